@@ -1,0 +1,6 @@
+Imports WeifenLuo.WinFormsUI.Docking
+
+Partial Public Class Main
+    Inherits DockContent
+
+End Class

@@ -1,0 +1,3 @@
+Partial Class frmAreasPreparacion
+    Inherits WeifenLuo.WinFormsUI.Docking.DockContent
+End Class

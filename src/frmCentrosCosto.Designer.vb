@@ -1,0 +1,12 @@
+Imports WeifenLuo.WinFormsUI.Docking
+
+Partial Class frmCentrosCosto
+    Inherits DockContent
+
+    Private _lv As ListView
+    Private _txtFiltro As TextBox
+    Private _chkSoloActivos As CheckBox
+    Private _ts As ToolStrip
+    Private _lblTotal As ToolStripStatusLabel
+
+End Class

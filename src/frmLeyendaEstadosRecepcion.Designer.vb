@@ -1,0 +1,4 @@
+Partial Class frmLeyendaEstadosRecepcion
+    Inherits Form
+
+End Class

@@ -1,0 +1,5 @@
+Partial Class frmRedimirCupon
+    Private txtCupon As TextBox
+    Private lblInfo As Label
+    Private btnAplicar, btnCancelar As Button
+End Class

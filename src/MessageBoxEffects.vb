@@ -197,6 +197,18 @@ Public NotInheritable Class MessageBoxEffects
         Warning
         Hability
         None
+        [Error] = ErrorType
+        Info = Hability
+        SuccessType = Success
+        WarningType = Warning
     End Enum
+
+    ''' <summary>Muestra el mensaje en la barra y lo pregunta (Sí/No); devuelve la respuesta.</summary>
+    Public Shared Function ShowMessageToolsTripWithResponse(target As ToolStripStatusLabel, message As String,
+                                Optional type As MessageType = MessageType.None) As DialogResult
+        ShowMessageToolsTrip(target, message, type)
+        Dim icono As MessageBoxIcon = If(type = MessageType.ErrorType, MessageBoxIcon.Error, If(type = MessageType.Warning, MessageBoxIcon.Warning, MessageBoxIcon.Question))
+        Return MessageBox.Show(message, "Confirmar", MessageBoxButtons.YesNo, icono, MessageBoxDefaultButton.Button2)
+    End Function
 
 End Class

@@ -1,0 +1,30 @@
+#!/bin/bash
+# One command on a clean checkout: installs what is missing, starts MariaDB on 127.0.0.1,
+# loads the schema (db/), builds the program with its stand-ins and runs the tests.
+set -e
+cd "$(dirname "$0")"
+export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
+need=""
+for p in mono-complete mariadb-server xvfb; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
+if ! mysqladmin -uroot status >/dev/null 2>&1; then
+  service mariadb start >/dev/null 2>&1 || { (mysqld_safe >/dev/null 2>&1 &); }
+  for i in $(seq 1 30); do mysqladmin -uroot status >/dev/null 2>&1 && break; sleep 1; done
+fi
+db/load.sh
+dotnet build tests/RalraLio.Tests/RalraLio.Tests.vbproj -nologo -v q -clp:NoSummary
+if [ -z "$DISPLAY" ]; then
+  pgrep -f "Xvfb :99" >/dev/null || (Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &)
+  export DISPLAY=:99; sleep 1
+fi
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+set +e
+mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
+rc=${PIPESTATUS[0]}
+set -e
+line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/ralralio-tests.log | tail -1)
+total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); err=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")
+failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+[ -n "$line" ] || { echo "0 passed, 1 failed"; exit 1; }
+echo "$((total - failed - skipped)) passed, $((failed + err)) failed"
+exit $rc

@@ -3,8 +3,8 @@
 ''' DocumentoEmis.FLPOrdenes holds the order cards built below.
 ''' </summary>
 Module BDTools
-    Public WithEvents o As Button
-    Public WithEvents m As Button
+    Private WithEvents o As Button
+    Private WithEvents m As Button
     Public cnString As String
     Public conn As System.Data.Odbc.OdbcConnection
     Public cnMySQL As MySql.Data.MySqlClient.MySqlConnection
@@ -1521,6 +1521,57 @@ AbrirWaWebManual:
             DocumentoEmis.TxtAlm.Text = id_almacen
             DocumentoEmis.ChkDiferido.Checked = False
             DocumentoEmis.HabilitaEdicion(False)
+        End If
+    End Sub
+
+    ''' <summary>Primera tabla del resultado; Nothing si la consulta falla (CargaDS ya avisa).</summary>
+    Function CargaDT(ByVal MySQL As String) As DataTable
+        Dim ds As DataSet = CargaDS(MySQL)
+        If ds Is Nothing OrElse ds.Tables.Count = 0 Then Return Nothing
+        Return ds.Tables(0)
+    End Function
+
+    ''' <summary>Primer valor de la primera fila en cnMySQL; Nothing si no hay filas.</summary>
+    Function FunctionSelect(ByVal MySQL As String) As Object
+        AbrirCnMySQL()
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand(MySQL, cnMySQL)
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>Ejecuta el INSERT en cnMySQL y devuelve el id generado (LAST_INSERT_ID de esa misma conexión).</summary>
+    Function InsertarYObtenerId(ByVal MySQL As String) As Integer
+        AbrirCnMySQL()
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand(MySQL, cnMySQL)
+            cmd.ExecuteNonQuery()
+            Return CInt(cmd.LastInsertedId)
+        End Using
+    End Function
+
+    ''' <summary>Siguiente número de movimiento del tipo en la fecha (de la caja si idCajah &gt; 0; si no, de todas).</summary>
+    Function SiguienteNumero(ByVal idCajah As Integer, ByVal tipo As String, ByVal fecha As Date) As Integer
+        Return CInt(DatabaseHelper.ExecuteScalar("SELECT COUNT(*) + 1 FROM tbl_c_chica WHERE tipo=@t AND DATE(fecha)=@f AND (@c=0 OR idcajah=@c)",
+            New MySql.Data.MySqlClient.MySqlParameter("@t", tipo), New MySql.Data.MySqlClient.MySqlParameter("@f", fecha.Date),
+            New MySql.Data.MySqlClient.MySqlParameter("@c", idCajah)))
+    End Function
+
+    ''' <summary>Registra un movimiento (G ingreso / E egreso, importe en céntimos) en tbl_c_chica; sec 0 toma el siguiente de la caja.</summary>
+    Sub TransaccionCajas(ByVal idCajah As Integer, Optional ByVal sec As Integer = 0, Optional ByVal tipo As String = "G", Optional ByVal concepto As String = "",
+                         Optional ByVal codigoC As String = "", Optional ByVal importe As Decimal = 0, Optional ByVal serie As String = "",
+                         Optional ByVal idDocumento As Integer = 0, Optional ByVal idAsignacion As Integer = 0)
+        DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_c_chica (idcajah, sec, tipo, concepto, codigo, importe, serie, iddocumento, idasignacion, fecha, usuario, entregado) " &
+            "SELECT @c, IF(@s>0, @s, IFNULL(MAX(sec),0)+1), @t, @con, @cod, @imp, @ser, @doc, @asig, NOW(), @u, 0 FROM tbl_c_chica WHERE idcajah=@c",
+            New MySql.Data.MySqlClient.MySqlParameter("@c", idCajah), New MySql.Data.MySqlClient.MySqlParameter("@s", sec),
+            New MySql.Data.MySqlClient.MySqlParameter("@t", tipo), New MySql.Data.MySqlClient.MySqlParameter("@con", concepto),
+            New MySql.Data.MySqlClient.MySqlParameter("@cod", codigoC), New MySql.Data.MySqlClient.MySqlParameter("@imp", importe),
+            New MySql.Data.MySqlClient.MySqlParameter("@ser", serie), New MySql.Data.MySqlClient.MySqlParameter("@doc", idDocumento),
+            New MySql.Data.MySqlClient.MySqlParameter("@asig", idAsignacion), New MySql.Data.MySqlClient.MySqlParameter("@u", Conexion.Usuario))
+    End Sub
+
+    Private Sub AbrirCnMySQL()
+        If cnMySQL.State <> ConnectionState.Open Then
+            cnMySQL.Open()
+            IdentidadSesion.Aplicar(cnMySQL)
         End If
     End Sub
 End Module

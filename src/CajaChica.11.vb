@@ -12,7 +12,7 @@ Partial Public Class CajaChica
     ''' is chosen, it checks that box's cash and writes the outflow in the same transaction as the
     ''' assignment.
     ''' </summary>
-    Private Sub cmdNuevaAsignacion_Click(sender As Object, e As EventArgs) Handles cmdNuevaAsignacion.Click
+    Private Sub cmdNuevaAsignacion_Click(sender As Object, e As EventArgs)
         If Not PuedeEditarAsignaciones() Then
             MessageBox.Show("La caja chica está cerrada. No se pueden agregar asignaciones.",
                             "Caja Cerrada", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -18,7 +18,6 @@ Imports iTextSharp.text
 Partial Public Class CierredeCaja
 
 #Region "Declaraciones"
-    Private Property Ch As DataVisualization.Charting.Chart
 #End Region
 
 #Region "MostrarGraficoEnModalControlado"

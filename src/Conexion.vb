@@ -40,6 +40,18 @@ Module Conexion
     Public RecCharIndex As Integer
     Public Etiqueta As Label
 
+    ''' <summary>Usuario que inició sesión en el programa.</summary>
+    Public ReadOnly Property Usuario As String
+        Get
+            Return BDTools._usuarioLogueado
+        End Get
+    End Property
+
+    ''' <summary>Columna que BuscarDato devuelve: T = la primera.</summary>
+    Public Enum TI
+        T = 0
+    End Enum
+
     Public Sub Cargar_Combo(ByVal ComboBox As ComboBox, ByVal sql As String)
         Try
             Cursor.Current = Cursors.WaitCursor

@@ -6,10 +6,7 @@ Imports MySql.Data.MySqlClient
 ''' de sesión y la cierra al terminar; las variantes con transacción usan la conexión
 ''' de la transacción. Los errores se propagan al llamador.
 ''' </summary>
-Public NotInheritable Class DatabaseHelper
-
-    Private Sub New()
-    End Sub
+Public Class DatabaseHelper
 
     ''' <summary>Cadena de la empresa conectada (la de cnMySQL).</summary>
     Public Shared ReadOnly Property ConnectionString As String

@@ -26,12 +26,6 @@ Partial Public Class DocumentoEmis
 
     End Sub
 
-    Private Shared Function TextoSql(ByVal valor As String) As String
-        ' Doubles backslashes and single quotes for use inside single-quoted MySQL literals.
-        ' Nothing becomes "". For example, O'Brien gives O''Brien.
-        Return If(valor, "").Replace("\", "\\").Replace("'", "''")
-    End Function
-
     Public Sub Ticket(ByVal Tip As String)
 
         ' Resyncs the terminal counter to the highest order number already saved for it, or 0 if

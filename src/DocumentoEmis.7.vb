@@ -7,9 +7,6 @@ Imports UblLarsen.Ubl2
 Partial Public Class DocumentoEmis
     Inherits WeifenLuo.WinFormsUI.Docking.DockContent
 
-    Private Property p As Button
-
-    Private Const WM_SETREDRAW = &HB
 
     Private Sub Lstorden_KeyDown(sender As Object, e As KeyEventArgs) Handles Lstorden.KeyDown
         If e.KeyCode = Keys.Delete Then

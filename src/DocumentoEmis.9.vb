@@ -1,8 +1,6 @@
 Partial Public Class DocumentoEmis
     Inherits WeifenLuo.WinFormsUI.Docking.DockContent
 
-    Private Property m As Button
-
     Private WithEvents _tmrMesas As Timer
 
     ' ── ESTRATEGIAS DE FLICKER-FREE ──────────────────────────────────────────

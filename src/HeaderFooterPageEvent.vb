@@ -242,7 +242,7 @@ Public Class HeaderFooterPageEvent
 
             If Not String.IsNullOrEmpty(title) Then
                 ' Title font size is MARGEN_ABAJO, 10 points.
-                Dim celdaTitulo As New PdfPCell(New Phrase(title, FontFactory.GetFont("Helvetica-Bold", MARGEN_ABAJO, BaseColor.DARK_GRAY)))
+                Dim celdaTitulo As New PdfPCell(New Phrase(title, FontFactory.GetFont("Helvetica-Bold", MARGEN_ABAJO, BaseColor.DarkGray)))
                 celdaTitulo.Border = 0
                 celdaTitulo.HorizontalAlignment = Element.ALIGN_CENTER
                 celdaTitulo.PaddingBottom = 0
@@ -264,7 +264,7 @@ Public Class HeaderFooterPageEvent
 
                 ' The footer text is only printed together with the QR.
                 If Not String.IsNullOrEmpty(footer) Then
-                    Dim celdaFooter As New PdfPCell(New Phrase(footer, FontFactory.GetFont("Helvetica", 8, BaseColor.DARK_GRAY)))
+                    Dim celdaFooter As New PdfPCell(New Phrase(footer, FontFactory.GetFont("Helvetica", 8, BaseColor.DarkGray)))
                     celdaFooter.Border = 0
                     celdaFooter.HorizontalAlignment = Element.ALIGN_CENTER
                     tabla.AddCell(celdaFooter)
@@ -1083,7 +1083,7 @@ Public Class HeaderFooterPageEvent
         ' The watermark is drawn on DirectContent at the fixed point 300, 310, centred and rotated
         ' 45 degrees, on every page of a document whose condition is 11.
         If pagoBonificado = True Then
-            Dim f As New Font(Font.FontFamily.HELVETICA, 60, Font.NORMAL, BaseColor.LIGHT_GRAY)
+            Dim f As New Font(Font.HELVETICA, 60, Font.NORMAL, BaseColor.LightGray)
             Dim rotation As Double = 45
             'agrega marca de agua a la hoja
             ColumnText.ShowTextAligned(writer.DirectContent, Element.ALIGN_CENTER, New Phrase(condPago, f), 300, 310, rotation)

@@ -47,7 +47,7 @@ Partial Public Class Main
                     End If
                 Catch
                 End Try
-                AddHandler mnuCertificados.Click, AddressOf mnuCertificados_Click
+                AddHandler mnuCertificados.Click, AddressOf AbrirCertificadosDigitales
                 mnuCfgGeneral.DropDownItems.Add(mnuCertificados)
             End If
         Catch
@@ -297,7 +297,7 @@ Partial Public Class Main
                 .AutoSize = True,
                 .ToolTipText = "Panel de alertas y pendientes con SUNAT"
             }
-            AddHandler mnuAlertas.Click, AddressOf mnuAlertas_Click
+            AddHandler mnuAlertas.Click, AddressOf AbrirPanelAlertas
             TsTopBar.AutoSize = True
             TsTopBar.Items.Insert(0, mnuAlertas)
         Catch ex As Exception
@@ -340,7 +340,7 @@ Partial Public Class Main
                 .AutoSize = True,
                 .ToolTipText = "Códigos QR para instalar y acoplar una tablet"
             }
-            AddHandler mnuQR.Click, AddressOf mnuQR_Click
+            AddHandler mnuQR.Click, AddressOf AbrirAccesoMovil
             TsTopBar.AutoSize = True
             ' Both shortcuts are inserted at index 0. Because QR is queued after Alertas on login,
             ' it ends up to the left of Alertas.
@@ -371,7 +371,7 @@ Partial Public Class Main
             Dim tsmiActualizarEsquema As New ToolStripMenuItem("Actualizar esquema…") With {
                 .Name = "tsmiActualizarEsquema"
             }
-            AddHandler tsmiActualizarEsquema.Click, AddressOf tsmiActualizarEsquema_Click
+            AddHandler tsmiActualizarEsquema.Click, AddressOf AbrirActualizarEsquema
             ' The fixed indexes 0 to 3 stay in range because each item is inserted right after the
             ' one before it.
             tsUser.DropDownItems.Insert(0, tsmiActualizarEsquema)
@@ -382,7 +382,7 @@ Partial Public Class Main
                 Dim tsmiSimulador As New ToolStripMenuItem("Simulador de accesos…") With {
                     .Name = "tsmiSimuladorAccesos"
                 }
-                AddHandler tsmiSimulador.Click, AddressOf tsmiSimuladorAccesos_Click
+                AddHandler tsmiSimulador.Click, AddressOf AbrirSimuladorAccesos
                 tsUser.DropDownItems.Insert(1, tsmiSimulador)
             End If
 
@@ -392,7 +392,7 @@ Partial Public Class Main
                 Dim tsmiConfigApis As New ToolStripMenuItem("Configuración de APIs externas…") With {
                     .Name = "tsmiConfigApisExternas"
                 }
-                AddHandler tsmiConfigApis.Click, AddressOf tsmiConfigApisExternas_Click
+                AddHandler tsmiConfigApis.Click, AddressOf AbrirConfigApisExternas
                 tsUser.DropDownItems.Insert(2, tsmiConfigApis)
             End If
 
@@ -402,7 +402,7 @@ Partial Public Class Main
                 Dim tsmiOrq As New ToolStripMenuItem("Nivelar base de datos (todo el servidor)…") With {
                     .Name = "tsmiOrquestadorEsquema"
                 }
-                AddHandler tsmiOrq.Click, AddressOf tsmiOrquestadorEsquema_Click
+                AddHandler tsmiOrq.Click, AddressOf AbrirOrquestadorEsquema
                 tsUser.DropDownItems.Insert(3, tsmiOrq)
             End If
         Catch ex As Exception

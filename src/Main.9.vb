@@ -6,6 +6,9 @@ Imports Newtonsoft.Json.Linq
 Partial Public Class Main
     Inherits DockContent
 
+    ' Número (id) de la caja chica de gastos abierta; vacío si no hay ninguna.
+    Friend LblNumero_cchicah As New Label()
+
     ' ===== REPORTES =====
 
     Private Sub mnuReporteVariaciones_Click(sender As Object, e As EventArgs) Handles mnuReporteVariaciones.Click

@@ -551,17 +551,17 @@ Public Class MonitorSunat
     End Function
 
     ''' <summary>
-    ''' Runs sql on the shared frmPrincipal connection and returns all result sets. Exceptions from
+    ''' Runs sql on the shared BDTools connection and returns all result sets. Exceptions from
     ''' Open or Fill are not caught here, so the caller's Catch can show the real message.
     ''' </summary>
     Private Function EjecutarConsultaConError(ByVal sql As String) As DataSet
         Dim ds As New DataSet
-        If frmPrincipal.cnMySQL.State <> ConnectionState.Open Then
-            frmPrincipal.cnMySQL.Open()
+        If BDTools.cnMySQL.State <> ConnectionState.Open Then
+            BDTools.cnMySQL.Open()
             ' IdentidadSesion.Aplicar runs only when this method opens the connection itself.
-            IdentidadSesion.Aplicar(frmPrincipal.cnMySQL)
+            IdentidadSesion.Aplicar(BDTools.cnMySQL)
         End If
-        Using da As New MySqlDataAdapter(sql, frmPrincipal.cnMySQL)
+        Using da As New MySqlDataAdapter(sql, BDTools.cnMySQL)
             da.Fill(ds)
         End Using
         Return ds

@@ -231,7 +231,7 @@ Public Class OrdenCompraRepository
     ''' Crea una nueva orden de compra con sus detalles
     ''' </summary>
     Public Function CrearOrdenCompra(ordenCompra As OrdenCompraH) As Integer
-        Using scope As New TransactionScope()
+        Using scope As New System.Transactions.TransactionScope()
             Try
                 ' Validar que la OC tenga al menos un detalle
                 If ordenCompra.Detalles Is Nothing OrElse ordenCompra.Detalles.Count = 0 Then
@@ -255,7 +255,7 @@ Public Class OrdenCompraRepository
 
                 ' Commit is reached only after the header and every line were inserted; any
                 ' exception on the way skips it.
-                scope.Commit()
+                scope.Complete()
                 Return idOC
 
             Catch ex As Exception
@@ -271,7 +271,7 @@ Public Class OrdenCompraRepository
     ''' Actualiza una orden de compra existente con sus detalles
     ''' </summary>
     Public Function ActualizarOrdenCompra(ordenCompra As OrdenCompraH) As Boolean
-        Using scope As New TransactionScope()
+        Using scope As New System.Transactions.TransactionScope()
             Try
                 ' Validar que la OC tenga al menos un detalle
                 If ordenCompra.Detalles Is Nothing OrElse ordenCompra.Detalles.Count = 0 Then
@@ -290,7 +290,7 @@ Public Class OrdenCompraRepository
                     InsertarDetalleOrden(detalle)
                 Next
 
-                scope.Commit()
+                scope.Complete()
                 Return True
 
             Catch ex As Exception
@@ -611,7 +611,7 @@ Public Class OrdenCompraRepository
     ''' <param name="usuario">Usuario que realiza el cambio</param>
     ''' <returns>True si se actualizó correctamente, False en caso contrario</returns>
     Public Function CambiarEstadoOrden(idOC As Integer, nuevoEstado As String, usuario As String) As Boolean
-        Using scope As New TransactionScope()
+        Using scope As New System.Transactions.TransactionScope()
             Try
                 ' Only estado and the audit columns change, and the current state is not checked,
                 ' so any transition is accepted.
@@ -626,7 +626,7 @@ Public Class OrdenCompraRepository
 
                 DatabaseHelper.ExecuteNonQuery(query, parameters)
 
-                scope.Commit()
+                scope.Complete()
                 ' True is returned whenever no exception occurs, including when no row has this
                 ' id_oc.
                 Return True

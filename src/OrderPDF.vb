@@ -202,7 +202,7 @@ Public Class OrderPDF
         fontTitleMedium = FontFactory.GetFont(fontFamily, 14, Font.BOLD, darkGray)
         fontTitleSmall = FontFactory.GetFont(fontFamily, 11, Font.BOLD, darkGray)
         fontBody = FontFactory.GetFont(fontFamily, 9, darkGray)
-        fontBodySmall = FontFactory.GetFont(fontFamily, 8, BaseColor.DARK_GRAY)
+        fontBodySmall = FontFactory.GetFont(fontFamily, 8, BaseColor.DarkGray)
         fontBold = FontFactory.GetFont(fontFamily, 9, Font.BOLD, darkGray)
         fontBoldSmall = FontFactory.GetFont(fontFamily, 8, Font.BOLD, darkGray)
         fontHeader = FontFactory.GetFont(fontFamily, 9, Font.BOLD, BaseColor.WHITE)
@@ -524,7 +524,7 @@ Public Class OrderPDF
                 Case "recurrente" : badgeColor = New BaseColor(13, 148, 136)
                 Case Else : badgeColor = New BaseColor(100, 116, 139)
             End Select
-            Dim badgeFont As New Font(Font.FontFamily.HELVETICA, 7.5F, Font.BOLD, BaseColor.WHITE)
+            Dim badgeFont As New Font(Font.HELVETICA, 7.5F, Font.BOLD, BaseColor.WHITE)
             ' The padding spaces widen the coloured background around the label.
             Dim badgeChunk As New Chunk("  " & pedidoInfo.Cliente.EstadoCliente & "  ", badgeFont)
             badgeChunk.SetBackground(badgeColor, 1.5F, 1.5F, 1.5F, 3.5F)
@@ -951,7 +951,7 @@ Public Class OrderPDF
         End If
 
         Dim infoCell As New PdfPCell(New Phrase(contactInfo.ToString(),
-            FontFactory.GetFont("Helvetica", 8, BaseColor.DARK_GRAY)))
+            FontFactory.GetFont("Helvetica", 8, BaseColor.DarkGray)))
         infoCell.Border = Rectangle.NO_BORDER
         infoCell.HorizontalAlignment = Element.ALIGN_CENTER
         infoCell.Padding = 5

@@ -5,12 +5,12 @@ Imports iTextSharp.text.pdf.qrcode
 
 Public Class PDFCupon
 
-    Private ReadOnly _fTitulo As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 14, iTextSharp.text.Font.BOLD)
-    Private ReadOnly _fValor As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 22, iTextSharp.text.Font.BOLD)
-    Private ReadOnly _fNormal As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 9, iTextSharp.text.Font.NORMAL)
-    Private ReadOnly _fBold As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 10, iTextSharp.text.Font.BOLD)
-    Private ReadOnly _fCodigo As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.COURIER, 15, iTextSharp.text.Font.BOLD)
-    Private ReadOnly _fChica As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 7.5F, iTextSharp.text.Font.NORMAL)
+    Private ReadOnly _fTitulo As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 14, iTextSharp.text.Font.BOLD)
+    Private ReadOnly _fValor As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 22, iTextSharp.text.Font.BOLD)
+    Private ReadOnly _fNormal As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 9, iTextSharp.text.Font.NORMAL)
+    Private ReadOnly _fBold As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 10, iTextSharp.text.Font.BOLD)
+    Private ReadOnly _fCodigo As New iTextSharp.text.Font(iTextSharp.text.Font.COURIER, 15, iTextSharp.text.Font.BOLD)
+    Private ReadOnly _fChica As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 7.5F, iTextSharp.text.Font.NORMAL)
 
     ''' <summary>
     ''' Genera el PDF del cupón en formato ticket térmico (80mm) y lo envía

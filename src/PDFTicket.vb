@@ -88,7 +88,7 @@ Module PDFTicket
             ' The page is a single strip 136.5 points wide (about 48 mm) and 5000 points tall, so
             ' the whole receipt stays on one page for a continuous roll. Content longer than 5000
             ' points would spill onto a second page.
-            Dim rect As New Rectangle(136.5F, Fullalto, 1)
+            Dim rect As New Rectangle(136.5F, Fullalto)
             Dim doc As New Document(rect, 0, 0, 2, 0)
             ' FileMode.Create overwrites an earlier PDF for the same RUC, type and number.
             Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(FileName, FileMode.Create))

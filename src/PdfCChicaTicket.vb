@@ -62,7 +62,7 @@ Module PdfCChicaTicket
             Dim Filepath As String = RutaEnviadosCliente + RucdeEmpresa + "-" + Documento + ".pdf"
             ' The page is 136.5 points wide (136.5 / 72 ≈ 1.9 in, about 48 mm) to match a narrow
             ' ticket roll. The 5000-point height keeps a long list of expenses on a single page.
-            Dim pagesize As New iTextSharp.text.Rectangle(136.5F, CSng(wi), 1)
+            Dim pagesize As New iTextSharp.text.Rectangle(136.5F, CSng(wi))
 
             Dim Doc As New iTextSharp.text.Document(pagesize, 0, 0, 2, 0)
             Dim writer As PdfWriter = PdfWriter.GetInstance(Doc, New FileStream(Filepath, FileMode.Create))

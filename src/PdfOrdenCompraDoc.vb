@@ -67,7 +67,7 @@ Module PdfOrdenCompraDoc
             Dim fSubT As Font = FontFactory.GetFont("VERDANA", 10, Font.BOLD, BaseColor.WHITE)
             Dim fLabel As Font = FontFactory.GetFont("VERDANA", 8, Font.BOLD, BaseColor.BLACK)
             Dim fTxt As Font = FontFactory.GetFont("VERDANA", 8, Font.NORMAL, BaseColor.BLACK)
-            Dim fSmall As Font = FontFactory.GetFont("VERDANA", 7, Font.NORMAL, BaseColor.DARK_GRAY)
+            Dim fSmall As Font = FontFactory.GetFont("VERDANA", 7, Font.NORMAL, BaseColor.DarkGray)
             Dim fBold As Font = FontFactory.GetFont("VERDANA", 10, Font.BOLD, BaseColor.BLACK)
 
             ' Colores

@@ -63,7 +63,7 @@ Module PdfRecepcionDoc
             Dim fTHead As Font = FontFactory.GetFont("VERDANA", 9, Font.BOLD, BaseColor.WHITE)
             Dim fInfo As Font = FontFactory.GetFont("VERDANA", 8, Font.BOLD, BaseColor.BLACK)
             Dim fTxt As Font = FontFactory.GetFont("VERDANA", 8, Font.NORMAL, BaseColor.BLACK)
-            Dim fMini As Font = FontFactory.GetFont("VERDANA", 7, Font.NORMAL, BaseColor.DARK_GRAY)
+            Dim fMini As Font = FontFactory.GetFont("VERDANA", 7, Font.NORMAL, BaseColor.DarkGray)
             Dim fTot As Font = FontFactory.GetFont("VERDANA", 10, Font.BOLD, BaseColor.BLACK)
             Dim fAviso As Font = FontFactory.GetFont("VERDANA", 8, Font.BOLD, New BaseColor(192, 57, 43))
 

@@ -786,8 +786,8 @@ Public Class Promocion
         doc.Open()
         Try
             Dim borde As Double = 0.2
-            Dim fuente As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 7, iTextSharp.text.Font.BOLD, BaseColor.BLACK)
-            Dim fuente2 As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.COURIER, 6, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
+            Dim fuente As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 7, iTextSharp.text.Font.BOLD, BaseColor.BLACK)
+            Dim fuente2 As New iTextSharp.text.Font(iTextSharp.text.Font.COURIER, 6, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
             'CABECERA DEL PDF
             Dim ds As New DataSet
             Dim sql As String
@@ -797,7 +797,7 @@ Public Class Promocion
                 Dim celda As New PdfPCell(New Phrase("PROMOCIÓN " & LblId.Text, fuente))
                 celda.BorderWidth = borde
                 celda.HorizontalAlignment = Element.ALIGN_CENTER
-                celda.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda.BackgroundColor = BaseColor.LightGray
                 celda.Colspan = 2
                 'CREA TABLA
                 Dim tablaCabe As New PdfPTable(2)
@@ -891,15 +891,15 @@ Public Class Promocion
             ' With no detail rows, the whole conditions section is omitted, title cell included.
             If ds.Tables(0).Rows.Count > 0 Then
                 Dim celda1 As New PdfPCell(New Phrase("DESCRIPCION", fuente))
-                celda1.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda1.BackgroundColor = BaseColor.LightGray
                 celda1.BorderWidth = borde
 
                 Dim celda3 As New PdfPCell(New Phrase("Cant.", fuente))
-                celda3.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda3.BackgroundColor = BaseColor.LightGray
                 celda3.HorizontalAlignment = Element.ALIGN_RIGHT
                 celda3.BorderWidth = borde
                 Dim celda4 As New PdfPCell(New Phrase("Prec.", fuente))
-                celda4.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda4.BackgroundColor = BaseColor.LightGray
                 celda4.HorizontalAlignment = Element.ALIGN_RIGHT
                 celda4.BorderWidth = borde
 
@@ -950,17 +950,17 @@ Public Class Promocion
             ds = BDTools.CargaDS(sql)
             If ds.Tables(0).Rows.Count > 0 Then
                 Dim celda1 As New PdfPCell(New Phrase("DESCRIPCION", fuente))
-                celda1.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda1.BackgroundColor = BaseColor.LightGray
                 celda1.BorderWidth = borde
                 Dim celda2 As New PdfPCell(New Phrase("MARCA", fuente))
-                celda2.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda2.BackgroundColor = BaseColor.LightGray
                 celda2.BorderWidth = borde
                 Dim celda3 As New PdfPCell(New Phrase("Cant.", fuente))
-                celda3.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda3.BackgroundColor = BaseColor.LightGray
                 celda3.HorizontalAlignment = Element.ALIGN_RIGHT
                 celda3.BorderWidth = borde
                 Dim celda4 As New PdfPCell(New Phrase("Prec.", fuente))
-                celda4.BackgroundColor = BaseColor.LIGHT_GRAY
+                celda4.BackgroundColor = BaseColor.LightGray
                 celda4.HorizontalAlignment = Element.ALIGN_RIGHT
                 celda4.BorderWidth = borde
                 tabla.AddCell(celda1)

@@ -75,6 +75,45 @@ Public Partial Module XlsxWriter
 
     End Function
 
+    ''' <summary>
+    ''' Guarda las hojas como un libro .xlsx.
+    ''' </summary>
+    ''' <param name="ruta">Ruta de destino; se le pone la extension ".xlsx".</param>
+    ''' <param name="hojas">Hojas en el orden del libro; sin hojas se escribe una vacia.</param>
+    ''' <returns>Ruta efectivamente escrita.</returns>
+    Public Function GuardarXlsx(ruta As String, hojas As IList(Of XlsxHoja)) As String
+        If String.IsNullOrWhiteSpace(ruta) Then Throw New ArgumentException("Ruta de destino vacia.", NameOf(ruta))
+        Dim destino As String = ConExtensionXlsx(ruta)
+        Dim lista As New List(Of XlsxHoja)()
+        If hojas IsNot Nothing Then
+            For Each h As XlsxHoja In hojas
+                If h IsNot Nothing Then lista.Add(h)
+            Next
+        End If
+        If lista.Count = 0 Then lista.Add(New XlsxHoja())
+        Dim nombres As List(Of String) = NombresDeHoja(lista)
+        Dim carpeta As String = Path.GetDirectoryName(Path.GetFullPath(destino))
+        If Not String.IsNullOrEmpty(carpeta) Then Directory.CreateDirectory(carpeta)
+
+        Using fs As New FileStream(destino, FileMode.Create, FileAccess.Write)
+            Using zip As New ZipArchive(fs, ZipArchiveMode.Create)
+                Escribir(zip, "[Content_Types].xml", Sub(w As XmlWriter) EscribirTipos(w, lista.Count))
+                Escribir(zip, "_rels/.rels", Sub(w As XmlWriter) EscribirRelsPaquete(w))
+                Escribir(zip, "xl/workbook.xml", Sub(w As XmlWriter) EscribirLibro(w, nombres))
+                Escribir(zip, "xl/_rels/workbook.xml.rels", Sub(w As XmlWriter) EscribirRelsLibro(w, lista.Count))
+                ' The sheets register their styles while written, so styles.xml goes last.
+                Dim reg As New RegistroEstilos()
+                For i As Integer = 0 To lista.Count - 1
+                    Dim h As XlsxHoja = lista(i)
+                    Dim esPrimera As Boolean = (i = 0)
+                    Escribir(zip, String.Format("xl/worksheets/sheet{0}.xml", i + 1), Sub(w As XmlWriter) EscribirHoja(w, h, esPrimera, reg))
+                Next
+                Escribir(zip, "xl/styles.xml", Sub(w As XmlWriter) reg.Escribir(w))
+            End Using
+        End Using
+        Return destino
+    End Function
+
     Private Function Ajustes() As XmlWriterSettings
         Dim s As New XmlWriterSettings()
         ' The output is UTF-8 without a byte order mark.

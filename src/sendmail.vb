@@ -415,13 +415,13 @@ Public Class sendmail
 
             Using mMailMessage As New MailMessage()
                 mMailMessage.IsBodyHtml = False
-                mMailMessage.BodyEncoding = Text.Encoding.UTF8
-                mMailMessage.SubjectEncoding = Text.Encoding.UTF8
+                mMailMessage.BodyEncoding = System.Text.Encoding.UTF8
+                mMailMessage.SubjectEncoding = System.Text.Encoding.UTF8
 
                 mMailMessage.From = New MailAddress(
                     Declaraciones.UserEmail,
                     Conexion.BuscarDato("SELECT IFNULL(nombre,'NANO Invoice') FROM tbl_empresa", 0),
-                    Text.Encoding.UTF8)
+                    System.Text.Encoding.UTF8)
 
                 For Each dest In ParsearEmails(TxtEmail.Text)
                     mMailMessage.To.Add(dest)

@@ -1,0 +1,21 @@
+CREATE TABLE tbl_oc_detalles (
+  id_detalle INT NOT NULL AUTO_INCREMENT,
+  id_oc INT NOT NULL,
+  id_producto INT NULL,
+  codigo_producto VARCHAR(50) NULL,
+  descripcion VARCHAR(255) NOT NULL,
+  cantidad DECIMAL(18,4) NOT NULL DEFAULT 0,
+  cantidad_por_caja DECIMAL(18,4) NULL,
+  num_cajas DECIMAL(18,4) NULL,
+  unidad_medida VARCHAR(20) NULL,
+  precio_unitario DECIMAL(18,6) NOT NULL DEFAULT 0,
+  importe DECIMAL(18,4) NULL,
+  iva_porcentaje DECIMAL(6,2) NOT NULL DEFAULT 0,
+  iva_importe DECIMAL(18,4) NULL,
+  total_linea DECIMAL(18,4) NULL,
+  partida_presupuestal VARCHAR(50) NULL,
+  centro_costo_linea VARCHAR(50) NULL,
+  observaciones VARCHAR(255) NULL,
+  PRIMARY KEY (id_detalle),
+  KEY ix_ocd_oc (id_oc)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

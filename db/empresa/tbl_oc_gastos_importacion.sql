@@ -1,0 +1,21 @@
+CREATE TABLE tbl_oc_gastos_importacion (
+  id_gasto INT NOT NULL AUTO_INCREMENT,
+  id_oc INT NOT NULL,
+  id_compra INT NULL,
+  concepto VARCHAR(200) NULL,
+  tipo_gasto VARCHAR(50) NULL,
+  monto DECIMAL(18,4) NULL DEFAULT 0,
+  moneda VARCHAR(5) NULL,
+  tipo_cambio DECIMAL(12,4) NULL,
+  monto_mxn DECIMAL(18,4) NULL,
+  fecha_gasto DATE NULL,
+  proveedor_gasto VARCHAR(200) NULL,
+  numero_factura_gasto VARCHAR(60) NULL,
+  estado_gasto VARCHAR(20) NULL DEFAULT 'PENDIENTE',
+  observaciones TEXT NULL,
+  usuario_registro VARCHAR(50) NULL,
+  fecha_registro DATETIME NULL DEFAULT CURRENT_TIMESTAMP,
+  PRIMARY KEY (id_gasto),
+  KEY ix_ocg_oc (id_oc),
+  KEY ix_ocg_compra (id_compra)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

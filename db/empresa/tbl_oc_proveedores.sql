@@ -1,0 +1,23 @@
+CREATE TABLE tbl_oc_proveedores (
+  id_proveedor INT NOT NULL AUTO_INCREMENT,
+  codigo_proveedor VARCHAR(20) NOT NULL,
+  nombre VARCHAR(200) NOT NULL,
+  rfc VARCHAR(20) NULL,
+  direccion VARCHAR(255) NULL,
+  telefono VARCHAR(50) NULL,
+  email VARCHAR(120) NULL,
+  contacto_principal VARCHAR(120) NULL,
+  tipo_proveedor VARCHAR(20) NOT NULL DEFAULT 'LOCAL',
+  pais VARCHAR(60) NULL,
+  dias_credito INT NULL DEFAULT 0,
+  limite_credito DECIMAL(18,2) NULL DEFAULT 0,
+  cuenta_bancaria VARCHAR(60) NULL,
+  activo TINYINT(1) NOT NULL DEFAULT 1,
+  usuario_creacion VARCHAR(50) NULL,
+  fecha_creacion DATETIME NULL DEFAULT CURRENT_TIMESTAMP,
+  usuario_modificacion VARCHAR(50) NULL,
+  fecha_modificacion DATETIME NULL,
+  PRIMARY KEY (id_proveedor),
+  KEY ix_prov_codigo (codigo_proveedor),
+  KEY ix_prov_rfc (rfc)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

@@ -446,21 +446,21 @@ Public Class frmAprobacionesPendientes
     ''' <summary>
     ''' Maneja el evento de entrada del mouse sobre una celda (Hover por fila)
     ''' </summary>
-    Private Sub DgvAprobaciones_CellMouseEnter(sender As Object, e As EventArgs)
+    Private Sub DgvAprobaciones_CellMouseEnter(sender As Object, e As EventArgs) Handles dgvAprobaciones.MouseEnter
         ' Obsoleto
     End Sub
 
     ''' <summary>
     ''' Maneja el evento de salida del mouse de una celda (Hover por fila)
     ''' </summary>
-    Private Sub DgvAprobaciones_CellMouseLeave(sender As Object, e As EventArgs)
+    Private Sub DgvAprobaciones_CellMouseLeave(sender As Object, e As EventArgs) Handles dgvAprobaciones.MouseLeave
         ' Obsoleto
     End Sub
 
     ''' <summary>
     ''' Maneja el evento de doble clic en una celda
     ''' </summary>
-    Private Sub DgvAprobaciones_CellDoubleClick(sender As Object, e As EventArgs)
+    Private Sub DgvAprobaciones_CellDoubleClick(sender As Object, e As EventArgs) Handles dgvAprobaciones.DoubleClick
         ' Abrir el detalle de la aprobación al hacer doble clic
         BtnVerDetalles_Click(sender, EventArgs.Empty)
     End Sub

@@ -275,7 +275,7 @@ Partial Public Class frmEditarOrdenCompra
                                     "Ubicación", "Estado", "Doc. Referencia", "Usuario", "Observaciones"}
             Dim fld() As String = {"id_tracking", "evento", "fecha_evento", "fecha_estimada", "fecha_real",
                                     "ubicacion", "estado_evento", "documento_referencia", "usuario_registro", "observaciones"}
-            CargarGridGenerico(_gridTracking, dt, hdr, fld)
+            CargarGridGenerico(_gridTracking, dt, hdr, fld, {})
         Catch ex As Exception
             EventLogHelper.LogError("Error al cargar tracking", ex, _ordenCompra?.NumeroOC)
         End Try

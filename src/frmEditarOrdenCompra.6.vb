@@ -48,7 +48,7 @@ Partial Public Class frmEditarOrdenCompra
             baseCell.Value = estado
 
             ' ComboBox simple siempre visible
-            Dim combo As New ComboBox()
+            Dim combo As New System.Windows.Forms.ComboBox()
             ' DropDownList allows only the four listed items, so the saved status is always one of
             ' them.
             combo.DropDownStyle = ComboBoxStyle.DropDownList
@@ -79,7 +79,7 @@ Partial Public Class frmEditarOrdenCompra
             ' Evento de cambio inmediato
             AddHandler combo.SelectedIndexChanged, Sub(sender, e)
                                                        Try
-                                                           Dim cb As ComboBox = CType(sender, ComboBox)
+                                                           Dim cb As System.Windows.Forms.ComboBox = CType(sender, System.Windows.Forms.ComboBox)
                                                            Dim nuevoEstado As String = cb.SelectedItem.ToString()
                                                            ' The closure keeps the row index from wiring time,
                                                            ' so the row looked up is whatever sits at that

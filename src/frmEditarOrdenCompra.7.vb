@@ -451,7 +451,7 @@ Partial Public Class frmEditarOrdenCompra
     ''' <summary>
     ''' Fija el proveedor a partir del texto: el nombre exacto de la lista, el id escrito, o el
     ''' que ya estaba elegido si el texto sigue siendo su nombre. Otro texto deja la orden sin
-    ''' proveedor y lo avisa.
+    ''' proveedor.
     ''' </summary>
     Private Sub ResolverProveedorEscrito()
         If Not _modoEdicion Then Return
@@ -474,9 +474,8 @@ Partial Public Class frmEditarOrdenCompra
             SeleccionarProveedor(proveedor.IdProveedor, proveedor.Nombre)
             Return
         End If
+        ' Texto que no es un proveedor: la orden queda sin proveedor y Guardar lo pide.
         _idProveedorSeleccionado = 0
-        lblProveedor.Text = ""
-        ShowMessageToolsTrip(Main.LblMensaje, $"No se encontró el proveedor '{texto}'. Elíjalo de la lista.", MessageType.Warning)
     End Sub
 
 #End Region

@@ -953,7 +953,7 @@ Public Class frmGestionOrdenesCompra
     End Sub
 
 
-    Private Sub dgvOrdenesCompra_CellContentClick(sender As Object, e As EventArgs)
+    Private Sub dgvOrdenesCompra_CellContentClick(sender As Object, e As EventArgs) Handles dgvOrdenesCompra.Click
     End Sub
 
     Private Sub btnCerrar_Click(sender As Object, e As EventArgs) Handles btnCerrar.Click

@@ -746,6 +746,14 @@ Namespace SourceGrid
             If ctl.Parent IsNot Me Then Controls.Add(ctl)
             Dim v = ViewOf(cell)
             ctl.Font = v.EffectiveFont(Me)
+            Dim tb = TryCast(ctl, TextBox)
+            If tb IsNot Nothing Then
+                Select Case v.TextAlignment
+                    Case DevAge.Drawing.ContentAlignment.MiddleRight : tb.TextAlign = HorizontalAlignment.Right
+                    Case DevAge.Drawing.ContentAlignment.MiddleCenter : tb.TextAlign = HorizontalAlignment.Center
+                    Case Else : tb.TextAlign = HorizontalAlignment.Left
+                End Select
+            End If
             _editor = editor
             _editCell = cell
             _editPos = pos
@@ -764,7 +772,13 @@ Namespace SourceGrid
             If _editor Is Nothing Then Return
             If Not IsValid(_editPos) Then Return
             Dim r As Rectangle = Rectangle.Intersect(CellRectangle(_editPos), _dataArea)
-            _editor.EditControl().Bounds = r
+            Dim ctl As Control = _editor.EditControl()
+            If TypeOf ctl Is TextBox AndAlso r.Height > ctl.PreferredSize.Height Then
+                ' A single-line text box keeps its own height: centre it in the cell.
+                Dim h As Integer = ctl.PreferredSize.Height
+                r = New Rectangle(r.X + 2, r.Y + (r.Height - h) \ 2, Math.Max(0, r.Width - 4), h)
+            End If
+            ctl.Bounds = r
         End Sub
 
         ''' <summary>

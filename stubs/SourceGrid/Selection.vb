@@ -32,7 +32,7 @@ Namespace SourceGrid.Selection
         ''' </summary>
         Public Function Focus(pos As Position, resetSelection As Boolean) As Boolean
             If Not _grid.IsValid(pos) Then Return False
-            _grid.EndEdit(False)
+            If Not _grid.EndEdit(False) Then _grid.EndEdit(True)
             SelectCore(pos, If(resetSelection, SelectKind.Replace, SelectKind.Add))
             Return True
         End Function

@@ -47,11 +47,10 @@ Namespace WeifenLuo.WinFormsUI.Docking
             Dim room = Math.Max(ClientSize.Width - 4, 1)
             Dim ratio As Double = If(total > room, room / total, 1.0)
             Dim x As Integer = 2
-            Dim y As Integer = If(IsDocument, 0, 0)
             Dim h As Integer = If(IsDocument, ClientSize.Height - 2, ClientSize.Height - 1)
             For i = 0 To Tabs.Count - 1
                 Dim w = Math.Max(CInt(widths(i) * ratio), 20)
-                _rects.Add(New Rectangle(x, y, w, h))
+                _rects.Add(New Rectangle(x, 0, w, h))
                 x += w
             Next
         End Sub

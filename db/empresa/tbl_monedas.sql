@@ -1,0 +1,8 @@
+CREATE TABLE tbl_monedas (
+  id INT NOT NULL,
+  Descripcion VARCHAR(60) NULL,
+  Simbolo VARCHAR(5) NULL,
+  iso VARCHAR(3) NULL,
+  estado TINYINT NOT NULL DEFAULT 1,
+  PRIMARY KEY (id)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

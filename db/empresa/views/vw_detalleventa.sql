@@ -1,0 +1,13 @@
+-- One row per line of a sales document, with its header: what the UBL builders (Factura21, Boleta21,
+-- Ncredito2, NDebito) read.
+CREATE OR REPLACE VIEW vw_detalleventa AS
+SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fecha AS fecha, h.Hora AS hora,
+       h.id_cliente, h.Cliente, h.id_condpago, h.Moneda AS moneda, h.SubTotal AS subtotal, h.Impuestos AS impuestos,
+       h.Total AS total, h.Venta AS venta, h.Anticipos AS anticipos, h.Comentarios AS comentarios,
+       h.Observaciones AS observaciones, h.OC AS oc, h.Estado AS estado,
+       d.Secuencia AS secuencia, IFNULL(d.Secu_Padre, d.Secuencia) AS secu_padre, d.Flag AS flag, d.id_articulo,
+       a.Descripcion AS descripcion, a.Umedida AS umedida, d.Cantidad AS cantidad, d.Precio AS precio,
+       d.Subtotal AS subtot, d.Impuestos AS impuest, d.Venta AS ventad
+FROM tbl_ventah h
+JOIN tbl_ventad d ON d.TipDoc = h.TipDoc AND d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta
+LEFT JOIN tbl_articulos a ON a.id = d.id_articulo;

@@ -38,7 +38,7 @@ Partial Public Class CierredeCaja
             ' Guardar gráfico como imagen temporal
             Dim rutaImagenGrafico As String = Path.Combine(Path.GetTempPath(), $"grafico_{Guid.NewGuid()}.png")
             ' The size must be set before SaveImage, since it fixes the pixel size of the PNG.
-            Ch.Size = New Size(750, 350)
+            Ch.Size = New System.Drawing.Size(750, 350)
             Ch.SaveImage(rutaImagenGrafico, DataVisualization.Charting.ChartImageFormat.Png)
 
             ' Crear tabla para el gráfico
@@ -49,7 +49,7 @@ Partial Public Class CierredeCaja
             Dim celdaTituloGrafico As New PdfPCell(New Phrase($"COMPARATIVO DE LAS VENTAS EN LOS ÚLTIMOS 6 MESES", FontFactory.GetFont("Helvetica-Bold", 10)))
 
             celdaTituloGrafico.HorizontalAlignment = Element.ALIGN_CENTER
-            celdaTituloGrafico.BackgroundColor = BaseColor.LIGHT_GRAY
+            celdaTituloGrafico.BackgroundColor = BaseColor.LightGray
             celdaTituloGrafico.BorderWidth = 0.5
             celdaTituloGrafico.Padding = 8 ' 0.3cm convertido a puntos
             tablaGrafico.AddCell(celdaTituloGrafico)
@@ -184,7 +184,7 @@ Partial Public Class CierredeCaja
             Dim faltanteProy As Double = Math.Max(proyMesActual - recMesActual, 0)
 
             Using chTend As New DataVisualization.Charting.Chart()
-                chTend.Size = New Size(780, 320)
+                chTend.Size = New System.Drawing.Size(780, 320)
                 chTend.BackColor = Color.White
 
                 ' Crea el area con escala fija por etiqueta y lineas de grilla tenues para leer de un vistazo
@@ -278,7 +278,7 @@ Partial Public Class CierredeCaja
             ' The month name in the title follows the current culture and is uppercased.
             Dim celdaTituloTend As New iTextSharp.text.pdf.PdfPCell(New Phrase("CAJA VS FACTURACIÓN — ÚLTIMOS 6 MESES" & String.Format("  ·  PROYECTADO {0:MMM yyyy}", fechaCaja).ToUpper() & String.Format(": S/ {0:N2}", proyMesActual), iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 10)))
             celdaTituloTend.HorizontalAlignment = iTextSharp.text.Element.ALIGN_CENTER
-            celdaTituloTend.BackgroundColor = iTextSharp.text.BaseColor.LIGHT_GRAY
+            celdaTituloTend.BackgroundColor = iTextSharp.text.BaseColor.LightGray
             celdaTituloTend.BorderWidth = 0.5
             celdaTituloTend.Padding = 8
             tablaTend.AddCell(celdaTituloTend)

@@ -277,10 +277,10 @@ Partial Public Class CierredeCaja
 
         Dim fuenteCabecera As iTextSharp.text.Font = _
             iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 7)
-        AgregarCeldaConFormato(tabla, "Tipo de Documento", fuenteCabecera, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tabla, "Estado", fuenteCabecera, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tabla, "Cant. Op.", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Total", fuenteCabecera, BaseColor.LIGHT_GRAY, 2, 1)
+        AgregarCeldaConFormato(tabla, "Tipo de Documento", fuenteCabecera, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tabla, "Estado", fuenteCabecera, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tabla, "Cant. Op.", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Total", fuenteCabecera, BaseColor.LightGray, 2, 1)
 
         ' Groups by document type and by voided (estado 99) versus any other state. Every tipdoc
         ' other than "03" is labelled FACTURAS.
@@ -358,15 +358,15 @@ Partial Public Class CierredeCaja
 
         Dim fuenteCabecera As iTextSharp.text.Font = _
             iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 7)
-        AgregarCeldaConFormato(tabla, "Hora", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Usuario", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Doc", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Serie-N°", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Cliente", fuenteCabecera, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tabla, "Monto", fuenteCabecera, BaseColor.LIGHT_GRAY, 2, 1)
-        AgregarCeldaConFormato(tabla, "Cond. Pago", fuenteCabecera, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tabla, "Efectivo", fuenteCabecera, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tabla, "Métodos", fuenteCabecera, BaseColor.LIGHT_GRAY, 0, 1)
+        AgregarCeldaConFormato(tabla, "Hora", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Usuario", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Doc", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Serie-N°", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Cliente", fuenteCabecera, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tabla, "Monto", fuenteCabecera, BaseColor.LightGray, 2, 1)
+        AgregarCeldaConFormato(tabla, "Cond. Pago", fuenteCabecera, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tabla, "Efectivo", fuenteCabecera, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tabla, "Métodos", fuenteCabecera, BaseColor.LightGray, 0, 1)
 
         ' Solo las columnas que se pintan, atadas a la caja o a la ventana temporal (apertura→cierre).
         Dim sentencia As String = "SELECT fecha_anulacion, IFNULL(usuario_logueado,'') AS usuario, tipo_doc, " & _
@@ -423,16 +423,16 @@ Partial Public Class CierredeCaja
             Dim fuenteEfecT As iTextSharp.text.Font = iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 7, 1, BaseColor.RED)
             ' The 5 spanned columns, the amount and 3 blank cells make up the 9 columns. The cash
             ' line below uses the same layout.
-            AgregarCeldaConFormato(tabla, String.Format("TOTAL ANULACIONES: {0}", nAnu), fuenteTotal, BaseColor.LIGHT_GRAY, 0, 5)
-            AgregarCeldaConFormato(tabla, Format(sumAnu, "##,##0.00"), fuenteTotal, BaseColor.LIGHT_GRAY, 2, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LIGHT_GRAY, 0, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LIGHT_GRAY, 0, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LIGHT_GRAY, 0, 1)
-            AgregarCeldaConFormato(tabla, String.Format("DE LAS CUALES CON EFECTIVO: {0}", nEfec), fuenteEfecT, BaseColor.LIGHT_GRAY, 0, 5)
-            AgregarCeldaConFormato(tabla, Format(sumEfec, "##,##0.00"), fuenteEfecT, BaseColor.LIGHT_GRAY, 2, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LIGHT_GRAY, 0, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LIGHT_GRAY, 0, 1)
-            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LIGHT_GRAY, 0, 1)
+            AgregarCeldaConFormato(tabla, String.Format("TOTAL ANULACIONES: {0}", nAnu), fuenteTotal, BaseColor.LightGray, 0, 5)
+            AgregarCeldaConFormato(tabla, Format(sumAnu, "##,##0.00"), fuenteTotal, BaseColor.LightGray, 2, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LightGray, 0, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LightGray, 0, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteTotal, BaseColor.LightGray, 0, 1)
+            AgregarCeldaConFormato(tabla, String.Format("DE LAS CUALES CON EFECTIVO: {0}", nEfec), fuenteEfecT, BaseColor.LightGray, 0, 5)
+            AgregarCeldaConFormato(tabla, Format(sumEfec, "##,##0.00"), fuenteEfecT, BaseColor.LightGray, 2, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LightGray, 0, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LightGray, 0, 1)
+            AgregarCeldaConFormato(tabla, "", fuenteEfecT, BaseColor.LightGray, 0, 1)
         End If
 
         documentoPDF.Add(tabla)

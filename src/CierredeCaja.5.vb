@@ -18,12 +18,12 @@ Partial Public Class CierredeCaja
         Me.AgregarCeldaTitulo(tablaPedidosPendientes, "INFORME DE PEDIDOS PENDIENTES DE FACTURAR", 6, BaseColor.CYAN)
 
         Dim fuenteEncabezado = FontFactory.GetFont("Helvetica-Bold", 7)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Fecha", fuenteEncabezado, BaseColor.LIGHT_GRAY, 1)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Pedido", fuenteEncabezado, BaseColor.LIGHT_GRAY, 1)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Cliente", fuenteEncabezado, BaseColor.LIGHT_GRAY, 1)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Total", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Anticipo", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
-        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Saldo", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Fecha", fuenteEncabezado, BaseColor.LightGray, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Pedido", fuenteEncabezado, BaseColor.LightGray, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Cliente", fuenteEncabezado, BaseColor.LightGray, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Total", fuenteEncabezado, BaseColor.LightGray, 2, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Anticipo", fuenteEncabezado, BaseColor.LightGray, 2, 1)
+        Me.AgregarCeldaConFormato(tablaPedidosPendientes, "Saldo", fuenteEncabezado, BaseColor.LightGray, 2, 1)
 
         Dim sql As String = Me.ObtenerQueryPedidosPendientesOriginal(idCaja, fechaCaja)
         Using dsDatos As DataSet = BDTools.CargaDS(sql)
@@ -101,9 +101,9 @@ Partial Public Class CierredeCaja
         Me.AgregarCeldaTitulo(tablaVendidos, "LOS 10 MÁS VENDIDOS DEL MES", 3, BaseColor.CYAN)
 
         Dim fuenteEncabezado = FontFactory.GetFont("Helvetica-Bold", 7)
-        Me.AgregarCeldaConFormato(tablaVendidos, "DESCRIPCIÓN", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaVendidos, "Cantidad", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
-        Me.AgregarCeldaConFormato(tablaVendidos, "Monto", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
+        Me.AgregarCeldaConFormato(tablaVendidos, "DESCRIPCIÓN", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaVendidos, "Cantidad", fuenteEncabezado, BaseColor.LightGray, 2, 1)
+        Me.AgregarCeldaConFormato(tablaVendidos, "Monto", fuenteEncabezado, BaseColor.LightGray, 2, 1)
 
         ' Ranked by amount sold, not by quantity. Year and month are both compared, so the same
         ' month of other years is excluded. Grouping by id_articulo and descripcion gives one row
@@ -136,13 +136,13 @@ Partial Public Class CierredeCaja
         tablaMovimientos.WidthPercentage = 50
         tablaMovimientos.SetWidths({50, 100, 150, 50})
 
-        Me.AgregarCeldaTitulo(tablaMovimientos, "RESUMEN DE MOVIMIENTO DE STOCK DEL DIA", 4, BaseColor.LIGHT_GRAY)
+        Me.AgregarCeldaTitulo(tablaMovimientos, "RESUMEN DE MOVIMIENTO DE STOCK DEL DIA", 4, BaseColor.LightGray)
 
         Dim fuenteEncabezado = FontFactory.GetFont("Helvetica-Bold", 7)
-        Me.AgregarCeldaConFormato(tablaMovimientos, "Clase", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaMovimientos, "Tipo de Movimiento", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaMovimientos, "Descripción", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaMovimientos, "Cantidad", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
+        Me.AgregarCeldaConFormato(tablaMovimientos, "Clase", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaMovimientos, "Tipo de Movimiento", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaMovimientos, "Descripción", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaMovimientos, "Cantidad", fuenteEncabezado, BaseColor.LightGray, 2, 1)
 
         ' Only movements dated exactly fechaCaja are included.
         Dim sqlInventario As String = $"select clasemov, tipmov, concat(umedida,'-',descripcion) descripcion, sum(cantidad) Cantidad from vw_inventad where fecha='{fechaCaja:yyyy-MM-dd}' group by clasemov, tipmov, descripcion order by clasemov, tipmov, descripcion"
@@ -177,9 +177,9 @@ Partial Public Class CierredeCaja
         Me.AgregarCeldaTitulo(tablaStock, "STOCK - EXISTENCIA DE MERCADERIA, INSUMOS Y SUMINISTROS", 3, BaseColor.WHITE)
 
         Dim fuenteEncabezado = FontFactory.GetFont("Helvetica-Bold", 7)
-        Me.AgregarCeldaConFormato(tablaStock, "Almacen", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaStock, "Descripción", fuenteEncabezado, BaseColor.LIGHT_GRAY)
-        Me.AgregarCeldaConFormato(tablaStock, "Cantidad", fuenteEncabezado, BaseColor.LIGHT_GRAY, 2, 1)
+        Me.AgregarCeldaConFormato(tablaStock, "Almacen", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaStock, "Descripción", fuenteEncabezado, BaseColor.LightGray)
+        Me.AgregarCeldaConFormato(tablaStock, "Cantidad", fuenteEncabezado, BaseColor.LightGray, 2, 1)
 
         ' Only positive stock is listed. Items with zero or negative stock_real do not appear.
         Dim sqlStock As String = "SELECT almacen, concat(umedida,'-',descripcion) descripcion, stock_real Cantidad FROM vw_stock where stock_real>0"
@@ -235,16 +235,16 @@ Partial Public Class CierredeCaja
 
                     ' Añadir encabezados del detalle
                     Dim fuenteEncDet = FontFactory.GetFont("Helvetica-Bold", 7)
-                    AgregarCeldaConFormato(tablaDetalle, "Fecha", fuenteEncDet, BaseColor.LIGHT_GRAY, alineacion:=0)
-                    AgregarCeldaConFormato(tablaDetalle, "TD", fuenteEncDet, BaseColor.LIGHT_GRAY, alineacion:=0)
-                    AgregarCeldaConFormato(tablaDetalle, "Doc", fuenteEncDet, BaseColor.LIGHT_GRAY, alineacion:=0)
-                    AgregarCeldaConFormato(tablaDetalle, "ARTICULO", fuenteEncDet, BaseColor.LIGHT_GRAY, alineacion:=0)
-                    AgregarCeldaConFormato(tablaDetalle, "Cant.", fuenteEncDet, BaseColor.LIGHT_GRAY, 2, 1)
-                    AgregarCeldaConFormato(tablaDetalle, "Prec.", fuenteEncDet, BaseColor.LIGHT_GRAY, 2, 1)
-                    AgregarCeldaConFormato(tablaDetalle, "Prec.L.", fuenteEncDet, BaseColor.LIGHT_GRAY, 2, 1)
-                    AgregarCeldaConFormato(tablaDetalle, "%Dcto", fuenteEncDet, BaseColor.LIGHT_GRAY, 2, 1)
-                    AgregarCeldaConFormato(tablaDetalle, "Subtotal", fuenteEncDet, BaseColor.LIGHT_GRAY, 2, 1)
-                    AgregarCeldaConFormato(tablaDetalle, "Comentarios", fuenteEncDet, BaseColor.LIGHT_GRAY, 0, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "Fecha", fuenteEncDet, BaseColor.LightGray, alineacion:=0)
+                    AgregarCeldaConFormato(tablaDetalle, "TD", fuenteEncDet, BaseColor.LightGray, alineacion:=0)
+                    AgregarCeldaConFormato(tablaDetalle, "Doc", fuenteEncDet, BaseColor.LightGray, alineacion:=0)
+                    AgregarCeldaConFormato(tablaDetalle, "ARTICULO", fuenteEncDet, BaseColor.LightGray, alineacion:=0)
+                    AgregarCeldaConFormato(tablaDetalle, "Cant.", fuenteEncDet, BaseColor.LightGray, 2, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "Prec.", fuenteEncDet, BaseColor.LightGray, 2, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "Prec.L.", fuenteEncDet, BaseColor.LightGray, 2, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "%Dcto", fuenteEncDet, BaseColor.LightGray, 2, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "Subtotal", fuenteEncDet, BaseColor.LightGray, 2, 1)
+                    AgregarCeldaConFormato(tablaDetalle, "Comentarios", fuenteEncDet, BaseColor.LightGray, 0, 1)
 
                     ' Agregar el detalle del documento
                     AgregarDetalleDocumentoVentaCorregido(tablaDetalle, fila("id_terminal"), fila("id_venta"), CStr(fila("tipdoc")))

@@ -230,8 +230,8 @@ Partial Public Class CierredeCaja
                         thh.HorizontalAlignment = Element.ALIGN_CENTER : thh.Border = 0
                         ta_.AddCell(thh)
                     Next
-                    Dim fB As Font = FontFactory.GetFont("Helvetica", 8, BaseColor.DARK_GRAY)
-                    Dim fM As Font = FontFactory.GetFont("Helvetica-Bold", 8, BaseColor.DARK_GRAY)
+                    Dim fB As Font = FontFactory.GetFont("Helvetica", 8, BaseColor.DarkGray)
+                    Dim fM As Font = FontFactory.GetFont("Helvetica-Bold", 8, BaseColor.DarkGray)
                     Dim esSum As Decimal = 0, esEfSum As Decimal = 0, nEf = 0
                     For Each rA As DataRow In dsAnu.Tables(0).Rows
                         Dim tdA As String = rA("td").ToString()
@@ -313,8 +313,8 @@ Partial Public Class CierredeCaja
         ' Outstanding balance = total − advances: 500.00 with 200.00 advanced leaves 300.00.
         ' Advances larger than the total print a negative balance.
         Dim saldo As Decimal = total - anticipos
-        Dim fDat As Font = FontFactory.GetFont("Helvetica", 9, BaseColor.DARK_GRAY)
-        Dim fRig As Font = FontFactory.GetFont("Helvetica", 9, BaseColor.DARK_GRAY)
+        Dim fDat As Font = FontFactory.GetFont("Helvetica", 9, BaseColor.DarkGray)
+        Dim fRig As Font = FontFactory.GetFont("Helvetica", 9, BaseColor.DarkGray)
         Dim fBld As Font = FontFactory.GetFont("Helvetica-Bold", 9, New BaseColor(12, 68, 124))
         Dim fLue As Font = FontFactory.GetFont("Helvetica", 9, New BaseColor(163, 45, 45))
         Dim bgRow As BaseColor = BaseColor.WHITE

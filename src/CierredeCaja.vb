@@ -221,9 +221,9 @@ Partial Public Class CierredeCaja
         AgregarCeldaTitulo(tablaCaja, "INFORME DIARIO DE CAJA", 3, BaseColor.GREEN)
 
         Dim fuenteHeader As Font = FontFactory.GetFont("Helvetica-Bold", 7)
-        AgregarCeldaConFormato(tablaCaja, "Nro. Op.", fuenteHeader, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tablaCaja, "Descripción", fuenteHeader, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tablaCaja, "Monto", fuenteHeader, BaseColor.LIGHT_GRAY, 2, 1)
+        AgregarCeldaConFormato(tablaCaja, "Nro. Op.", fuenteHeader, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tablaCaja, "Descripción", fuenteHeader, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tablaCaja, "Monto", fuenteHeader, BaseColor.LightGray, 2, 1)
 
         ' Datos de movimientos de caja
         Dim strSQL As String = ObtenerQueryMovimientosCajaOriginal(idCaja)
@@ -396,8 +396,8 @@ SELECT
         AgregarCeldaTitulo(tablaMensual, "RESUMEN DE MOVIMIENTO DE CAJA DEL MES", 2, BaseColor.ORANGE)
 
         Dim fuenteHeader As Font = FontFactory.GetFont("Helvetica-Bold", 7)
-        AgregarCeldaConFormato(tablaMensual, "DESCRIPCIÓN", fuenteHeader, BaseColor.LIGHT_GRAY, 0, 1)
-        AgregarCeldaConFormato(tablaMensual, "MONTO", fuenteHeader, BaseColor.LIGHT_GRAY, 2, 1)
+        AgregarCeldaConFormato(tablaMensual, "DESCRIPCIÓN", fuenteHeader, BaseColor.LightGray, 0, 1)
+        AgregarCeldaConFormato(tablaMensual, "MONTO", fuenteHeader, BaseColor.LightGray, 2, 1)
 
         ' Datos del resumen mensual
         Dim strSQL As String = ObtenerQueryResumenMensualOriginal(idCaja, fechaCaja)
@@ -471,10 +471,10 @@ SELECT
         AgregarCeldaTitulo(tablaGastos, "DETALLE DE GASTOS", 4, BaseColor.RED)
 
         Dim fuenteHeader As Font = FontFactory.GetFont("Helvetica-Bold", 7)
-        AgregarCeldaConFormato(tablaGastos, "Fecha", fuenteHeader, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tablaGastos, "Tipo de Gasto", fuenteHeader, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tablaGastos, "Descripción", fuenteHeader, BaseColor.LIGHT_GRAY, 1, 1)
-        AgregarCeldaConFormato(tablaGastos, "Monto", fuenteHeader, BaseColor.LIGHT_GRAY, 2, 1)
+        AgregarCeldaConFormato(tablaGastos, "Fecha", fuenteHeader, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tablaGastos, "Tipo de Gasto", fuenteHeader, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tablaGastos, "Descripción", fuenteHeader, BaseColor.LightGray, 1, 1)
+        AgregarCeldaConFormato(tablaGastos, "Monto", fuenteHeader, BaseColor.LightGray, 2, 1)
 
         ' Datos de gastos del día
         Dim strSQL As String = ObtenerQueryGastosOriginal(idCaja, fechaCaja)

@@ -45,7 +45,7 @@ Partial Public Class Clientes
     Private Sub Usuarios_FormClosed(sender As Object, e As FormClosedEventArgs)
         Me.Dispose()
     End Sub
-    Private Sub Usuarios_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub Usuarios_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyData = (Keys.B Or Keys.Control) Then
             Call Buscar()
         End If
@@ -60,7 +60,7 @@ Partial Public Class Clientes
         Cliente.Show(Me.DockPanel, WeifenLuo.WinFormsUI.Docking.DockState.Document)
     End Sub
 
-    Private Sub lstDetalle_ColumnClick1(sender As Object, e As ColumnClickEventArgs)
+    Private Sub lstDetalle_ColumnClick1(sender As Object, e As ColumnClickEventArgs) Handles LstDetalle.ColumnClick
         ModListview.SortMyListView(Me.LstDetalle, e.Column, False, True, False)
     End Sub
 

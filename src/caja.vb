@@ -353,10 +353,10 @@ Public Class caja
         CellWidths3(2) = 50
         tbl3.SetWidths(CellWidths3)
 
-        Dim Font8 As Font = New Font(Font.FontFamily.HELVETICA, 7, Font.BOLD, BaseColor.BLACK)
-        Dim Font6 As Font = New Font(Font.FontFamily.COURIER, 6, Font.NORMAL, BaseColor.BLACK)
+        Dim Font8 As Font = New Font(iTextSharp.text.Font.HELVETICA, 7, iTextSharp.text.Font.BOLD, BaseColor.BLACK)
+        Dim Font6 As Font = New Font(iTextSharp.text.Font.COURIER, 6, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
         ' Used at 620 to print negative totals in red.
-        Dim Font6Neg As Font = New Font(Font.FontFamily.COURIER, 6, Font.NORMAL, BaseColor.RED)
+        Dim Font6Neg As Font = New Font(iTextSharp.text.Font.COURIER, 6, iTextSharp.text.Font.NORMAL, BaseColor.RED)
 
         Dim cellp7 = New PdfPCell(New Phrase("INFORME DIARIO DE CAJA", Font8))
         cellp7.BorderWidth = pSpace
@@ -369,15 +369,15 @@ Public Class caja
         Dim cellOp = New PdfPCell(New Phrase("Nro. Op.", Font8))
         cellOp.BorderWidth = pSpace
         cellOp.HorizontalAlignment = 1
-        cellOp.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellOp.BackgroundColor = BaseColor.LightGray
 
         Dim cellpdesc = New PdfPCell(New Phrase("Descripcion", Font8))
         cellpdesc.BorderWidth = pSpace
-        cellpdesc.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellpdesc.BackgroundColor = BaseColor.LightGray
 
         Dim cellmonto = New PdfPCell(New Phrase("Monto", Font8))
         cellmonto.HorizontalAlignment = 2
-        cellmonto.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellmonto.BackgroundColor = BaseColor.LightGray
         cellmonto.BorderWidth = pSpace
 
         tbl3.AddCell(cellOp)
@@ -587,11 +587,11 @@ Public Class caja
         If ds12.Tables(0).Rows.Count > 0 Then
             Dim cellTit1 = New PdfPCell(New Phrase("DESCRIPCION", Font8))
             cellTit1.BorderWidth = pSpace
-            cellTit1.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit1.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit2 = New PdfPCell(New Phrase("MONTO", Font8))
             cellTit2.BorderWidth = pSpace
-            cellTit2.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit2.BackgroundColor = BaseColor.LightGray
 
             tbl4.AddCell(cellTit1)
             tbl4.AddCell(cellTit2)
@@ -645,20 +645,20 @@ Public Class caja
         Dim cellTitu21 = New PdfPCell(New Phrase("Fecha", Font8))
         cellTitu21.BorderWidth = pSpace
         cellTitu21.HorizontalAlignment = 1
-        cellTitu21.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu21.BackgroundColor = BaseColor.LightGray
 
         Dim cellTitu22 = New PdfPCell(New Phrase("Tipo de Gasto", Font8))
         cellTitu22.BorderWidth = pSpace
         cellTitu22.HorizontalAlignment = 1
-        cellTitu22.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu22.BackgroundColor = BaseColor.LightGray
 
         Dim cellTitu23 = New PdfPCell(New Phrase("Descripcion", Font8))
         cellTitu23.BorderWidth = pSpace
-        cellTitu23.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu23.BackgroundColor = BaseColor.LightGray
 
         Dim cellTitu24 = New PdfPCell(New Phrase("Monto", Font8))
         cellTitu24.HorizontalAlignment = 2
-        cellTitu24.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu24.BackgroundColor = BaseColor.LightGray
         cellTitu24.BorderWidth = pSpace
 
         tbl7.AddCell(cellTitu21)
@@ -907,18 +907,18 @@ Public Class caja
         If ds20.Tables(0).Rows.Count > 0 Then
             Dim cellTit1 = New PdfPCell(New Phrase("Tipo de Documento", Font8))
             cellTit1.BorderWidth = pSpace
-            cellTit1.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit1.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit2 = New PdfPCell(New Phrase("Estado", Font8))
             cellTit2.BorderWidth = pSpace
-            cellTit2.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit2.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit3 = New PdfPCell(New Phrase("Cant. Op.", Font8))
-            cellTit3.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit3.BackgroundColor = BaseColor.LightGray
             cellTit3.BorderWidth = pSpace
 
             Dim cellTit4 = New PdfPCell(New Phrase("Total", Font8))
-            cellTit4.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit4.BackgroundColor = BaseColor.LightGray
             cellTit4.HorizontalAlignment = 2
             cellTit4.BorderWidth = pSpace
 
@@ -999,14 +999,14 @@ Public Class caja
         If ds40.Tables(0).Rows.Count > 0 Then
             Dim cellTit1 = New PdfPCell(New Phrase("FECHA", Font8))
             cellTit1.BorderWidth = pSpace
-            cellTit1.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit1.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit2 = New PdfPCell(New Phrase("TIPO", Font8))
             cellTit2.BorderWidth = pSpace
-            cellTit2.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit2.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit3 = New PdfPCell(New Phrase("DOCUMENTO", Font8))
-            cellTit3.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit3.BackgroundColor = BaseColor.LightGray
             cellTit3.BorderWidth = pSpace
 
             tbl30.AddCell(cellTit1)
@@ -1078,31 +1078,31 @@ Public Class caja
             Dim cellTit1 = New PdfPCell(New Phrase("Fecha", Font8))
             cellTit1.BorderWidth = pSpace
             cellTit1.HorizontalAlignment = 1
-            cellTit1.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit1.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit2 = New PdfPCell(New Phrase("Pedido", Font8))
             cellTit2.BorderWidth = pSpace
             cellTit2.HorizontalAlignment = 1
-            cellTit2.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit2.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit3 = New PdfPCell(New Phrase("Cliente", Font8))
             cellTit3.BorderWidth = pSpace
             cellTit3.HorizontalAlignment = 1
-            cellTit3.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit3.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit4 = New PdfPCell(New Phrase("Total", Font8))
             cellTit4.BorderWidth = pSpace
             cellTit4.HorizontalAlignment = 2
-            cellTit4.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit4.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit5 = New PdfPCell(New Phrase("Anticipo", Font8))
             cellTit5.BorderWidth = pSpace
             cellTit5.HorizontalAlignment = 2
-            cellTit5.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit5.BackgroundColor = BaseColor.LightGray
 
             Dim cellTit6 = New PdfPCell(New Phrase("Saldo", Font8))
             cellTit6.HorizontalAlignment = 2
-            cellTit6.BackgroundColor = BaseColor.LIGHT_GRAY
+            cellTit6.BackgroundColor = BaseColor.LightGray
             cellTit6.BorderWidth = pSpace
 
             tbl10.AddCell(cellTit1)
@@ -1208,15 +1208,15 @@ Public Class caja
 
         Dim celltiti11 = New PdfPCell(New Phrase("DESCRIPCIÓN", Font8))
         celltiti11.BorderWidth = pSpace
-        celltiti11.BackgroundColor = BaseColor.LIGHT_GRAY
+        celltiti11.BackgroundColor = BaseColor.LightGray
 
         Dim celltiti12 = New PdfPCell(New Phrase("Cantidad", Font8))
         celltiti12.BorderWidth = pSpace
-        celltiti12.BackgroundColor = BaseColor.LIGHT_GRAY
+        celltiti12.BackgroundColor = BaseColor.LightGray
         celltiti12.HorizontalAlignment = 2
 
         Dim celltiti13 = New PdfPCell(New Phrase("Monto", Font8))
-        celltiti13.BackgroundColor = BaseColor.LIGHT_GRAY
+        celltiti13.BackgroundColor = BaseColor.LightGray
         celltiti13.BorderWidth = pSpace
         celltiti13.HorizontalAlignment = 2
 
@@ -1272,25 +1272,25 @@ Public Class caja
         cellt6 = New PdfPCell(New Phrase("RESUMEN DE MOVIMIENTO DE STOCK DEL DIA", Font8))
         cellt6.BorderWidth = pSpace
         cellt6.HorizontalAlignment = 1
-        cellt6.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellt6.BackgroundColor = BaseColor.LightGray
         cellt6.Colspan = 4
         tbl5.AddCell(cellt6)
 
         Dim cellh1 = New PdfPCell(New Phrase("Clase", Font8))
         cellh1.BorderWidth = pSpace
-        cellh1.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellh1.BackgroundColor = BaseColor.LightGray
 
         Dim cellh2 = New PdfPCell(New Phrase("Tipo de Movimiento", Font8))
         cellh2.BorderWidth = pSpace
-        cellh2.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellh2.BackgroundColor = BaseColor.LightGray
 
         Dim cellh3 = New PdfPCell(New Phrase("Descripción", Font8))
         cellh3.BorderWidth = pSpace
-        cellh3.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellh3.BackgroundColor = BaseColor.LightGray
 
         Dim cellh4 = New PdfPCell(New Phrase("Cantidad", Font8))
         cellh4.BorderWidth = pSpace
-        cellh4.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellh4.BackgroundColor = BaseColor.LightGray
         cellh4.HorizontalAlignment = 2
 
         tbl5.AddCell(cellh1)
@@ -1352,15 +1352,15 @@ Public Class caja
 
         Dim cellTitu11 = New PdfPCell(New Phrase("Almacen", Font8))
         cellTitu11.BorderWidth = pSpace
-        cellTitu11.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu11.BackgroundColor = BaseColor.LightGray
 
         Dim cellTitu12 = New PdfPCell(New Phrase("Descripción", Font8))
         cellTitu12.BorderWidth = pSpace
-        cellTitu12.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu12.BackgroundColor = BaseColor.LightGray
 
         Dim cellTitu13 = New PdfPCell(New Phrase("Cantidad", Font8))
         cellTitu13.BorderWidth = pSpace
-        cellTitu13.BackgroundColor = BaseColor.LIGHT_GRAY
+        cellTitu13.BackgroundColor = BaseColor.LightGray
         cellTitu13.HorizontalAlignment = 2
 
         tbl6.AddCell(cellTitu11)
@@ -1443,48 +1443,48 @@ Public Class caja
                 tbl16.AddCell(cellNomClie)
 
                 Dim celltev = New PdfPCell(New Phrase("Fecha", Font8))
-                celltev.BackgroundColor = BaseColor.LIGHT_GRAY
+                celltev.BackgroundColor = BaseColor.LightGray
                 celltev.BorderWidth = pSpace
 
                 Dim cellspace = New PdfPCell(New Phrase("TD", Font8))
-                cellspace.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellspace.BackgroundColor = BaseColor.LightGray
                 cellspace.BorderWidth = pSpace
 
                 Dim cellserv = New PdfPCell(New Phrase("Doc", Font8))
-                cellserv.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellserv.BackgroundColor = BaseColor.LightGray
                 cellserv.BorderWidth = pSpace
 
                 Dim cellArt = New PdfPCell(New Phrase("ARTICULO", Font8))
-                cellArt.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellArt.BackgroundColor = BaseColor.LightGray
                 cellArt.BorderWidth = pSpace
 
                 Dim cellPers = New PdfPCell(New Phrase("Cant.", Font8))
-                cellPers.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellPers.BackgroundColor = BaseColor.LightGray
                 cellPers.HorizontalAlignment = 2
                 cellPers.BorderWidth = pSpace
 
                 Dim cellLect = New PdfPCell(New Phrase("Prec.", Font8))
-                cellLect.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellLect.BackgroundColor = BaseColor.LightGray
                 cellLect.HorizontalAlignment = 2
                 cellLect.BorderWidth = pSpace
 
                 Dim cellStock = New PdfPCell(New Phrase("Prec.L.", Font8))
-                cellStock.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellStock.BackgroundColor = BaseColor.LightGray
                 cellStock.HorizontalAlignment = 2
                 cellStock.BorderWidth = pSpace
 
                 Dim cellcc = New PdfPCell(New Phrase("%Dcto", Font8))
-                cellcc.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellcc.BackgroundColor = BaseColor.LightGray
                 cellcc.HorizontalAlignment = 2
                 cellcc.BorderWidth = pSpace
 
                 Dim cellSt = New PdfPCell(New Phrase("Subtotal", Font8))
-                cellSt.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellSt.BackgroundColor = BaseColor.LightGray
                 cellSt.HorizontalAlignment = 2
                 cellSt.BorderWidth = pSpace
 
                 Dim cellcom = New PdfPCell(New Phrase("Comentarios", Font8))
-                cellcom.BackgroundColor = BaseColor.LIGHT_GRAY
+                cellcom.BackgroundColor = BaseColor.LightGray
                 cellcom.BorderWidth = pSpace
 
                 tbl16.AddCell(celltev)

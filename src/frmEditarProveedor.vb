@@ -223,7 +223,7 @@ Public Class frmEditarProveedor
 
     Private Sub GuardarProveedor()
         Try
-            Using scope As New TransactionScope()
+            Using scope As New System.Transactions.TransactionScope()
                 If _esNuevo Then
                     InsertarProveedor()
                     ' Obtener el ID del proveedor recién insertado
@@ -234,7 +234,7 @@ Public Class frmEditarProveedor
 
                 ' The success message, DialogResult and Close run only after Commit returns. If
                 ' any step throws, the dialog stays open with the error shown.
-                scope.Commit()
+                scope.Complete()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Proveedor guardado correctamente.", MessageBoxEffects.MessageType.Hability)
                 ' OK tells the caller it can read ProveedorGuardado and the other *Guardado
                 ' properties.

@@ -15,7 +15,7 @@ Partial Public Class frmEditarRecepcion
             ' Mapping, header save, line save and order status update all run inside one scope.
             ' Commit is reached only if none of them threw; any exception skips it and goes to the
             ' Catch.
-            Using scope As New TransactionScope
+            Using scope As New System.Transactions.TransactionScope
                 ' Mapear datos del formulario al objeto Recepcion
                 MapearDatosFormulario()
 
@@ -33,7 +33,7 @@ Partial Public Class frmEditarRecepcion
                     ActualizarEstadoOC(Nothing)
                 End If
 
-                scope.Commit()
+                scope.Complete()
 
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Recepción guardada correctamente.", MessageBoxEffects.MessageType.Hability)
 

@@ -136,7 +136,7 @@ Partial Public Class frmEditarRecepcion
                 Try
                     ' The early exit on a zero total leaves the scope before Commit is reached, so
                     ' the state UPDATE below is never run.
-                    Using scope As New TransactionScope()
+                    Using scope As New System.Transactions.TransactionScope()
                         ' Validación adicional antes de registrar: asegurar que al menos una cantidad esté recibida
                         Dim totalRecibido = _recepcion.Detalles.Sum(Function(d) d.CantidadRecibida)
                         ' The sum covers CantidadRecibida only; rejected units do not count, and a
@@ -163,7 +163,7 @@ Partial Public Class frmEditarRecepcion
                         ActualizarEstadoOC()
 
                         ' Confirmar transacción
-                        scope.Commit()
+                        scope.Complete()
 
                         ' Actualizar ComboBox
                         cboEstadoRecepcion.SelectedItem = "REGISTRADA"

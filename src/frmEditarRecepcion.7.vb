@@ -391,7 +391,7 @@ Partial Public Class frmEditarRecepcion
                 ' Cambiar el estado a RECHAZADA (equivalente a cancelada)
                 Try
                     ' Usar transacción para garantizar la integridad
-                    Using scope As New TransactionScope()
+                    Using scope As New System.Transactions.TransactionScope()
                         ' Actualizar el estado en la base de datos
                         Dim sql As String = "UPDATE tbl_oc_recepciones SET estado_recepcion = 'RECHAZADA' WHERE id_recepcion = @id_recepcion"
                         ' The receipt is identified only by id_recepcion. A cancelled receipt is
@@ -410,7 +410,7 @@ Partial Public Class frmEditarRecepcion
                         cboEstadoRecepcion.SelectedItem = "RECHAZADA"
 
                         ' Confirmar la transacción
-                        scope.Commit()
+                        scope.Complete()
 
                         MessageBoxEffects.ShowMessageToolsTrip(My.Forms.Main.LblMensaje, "Recepción cancelada correctamente.", MessageBoxEffects.MessageType.Hability)
 

@@ -16,7 +16,8 @@ CREATE TABLE tbl_ventad (
   Subtotal DECIMAL(14,2) NOT NULL DEFAULT 0,
   Impuestos DECIMAL(14,2) NOT NULL DEFAULT 0,
   Venta DECIMAL(14,2) NOT NULL DEFAULT 0,
-  Saldo DECIMAL(14,3) NOT NULL DEFAULT 0,
+  Descripcion VARCHAR(250) NULL,
+  Saldo DECIMAL(14,3) NULL,
   Devolver DECIMAL(14,3) NOT NULL DEFAULT 0,
   PRIMARY KEY (TipDoc, id_terminal, id_venta, Secuencia)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

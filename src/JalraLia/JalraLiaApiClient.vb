@@ -131,7 +131,7 @@ Public Class JalraLiaApiClient
     ' ============================================================
 
     ' --- Respuesta de /contribuyentes/{ruc} ---
-    Private Class ContribuyenteApiResponse
+    Friend Class ContribuyenteApiResponse
         ''' <summary>Razón social registrada en SUNAT.</summary>
         Public Property ddp_nombre As String
         ''' <summary>
@@ -180,7 +180,7 @@ Public Class JalraLiaApiClient
     End Class
 
     ' --- Respuesta de la consulta CPE con montos y líneas ---
-    Private Class ConsultaCpeApiResponse
+    Friend Class ConsultaCpeApiResponse
         Public Property numRucAdquiriente As String
         Public Property desRazonSocial As String
         Public Property fecEmision As String
@@ -495,6 +495,7 @@ Public Class JalraLiaApiClient
     Private Async Function EjecutarPostJsonAsync(config As JalraLiaConfig, token As String,
                                                   url As String, json As String) As Task(Of String)
         Dim httpCliente As HttpClient
+        url = config.UrlServicio(url)
 
         httpCliente = New HttpClient()
         ' A new client is created per call and disposed in Finally. The 45 s timeout applies to
@@ -600,6 +601,7 @@ Public Class JalraLiaApiClient
     Private Async Function EjecutarGetAsync(config As JalraLiaConfig, token As String,
                                              url As String) As Task(Of String)
         Dim httpCliente As HttpClient
+        url = config.UrlServicio(url)
 
         httpCliente = New HttpClient()
         httpCliente.Timeout = TimeSpan.FromSeconds(45)

@@ -31,7 +31,7 @@ Public Class JalraLiaConfig
         Get
             ' ClientId is inserted unchanged into the path, so check EsValida or EsValidaExtranet
             ' before requesting a token.
-            Return $"https://api-seguridad.sunat.gob.pe/v1/clientessol/{ClientId}/oauth2/token/"
+            Return UrlServicio($"https://api-seguridad.sunat.gob.pe/v1/clientessol/{ClientId}/oauth2/token/")
         End Get
     End Property
 
@@ -41,7 +41,7 @@ Public Class JalraLiaConfig
     ''' </summary>
     Public ReadOnly Property UrlTokenExtranet As String
         Get
-            Return $"https://api-seguridad.sunat.gob.pe/v1/clientesextranet/{ClientId}/oauth2/token/"
+            Return UrlServicio($"https://api-seguridad.sunat.gob.pe/v1/clientesextranet/{ClientId}/oauth2/token/")
         End Get
     End Property
 
@@ -64,6 +64,27 @@ Public Class JalraLiaConfig
                    Not String.IsNullOrWhiteSpace(PassSunat)
         End Get
     End Property
+
+    ''' <summary>La configuración vigente (fila id=1 de tbl_monitor_sunat_api_gre), o Nothing.</summary>
+    Public Shared Function Cargar() As JalraLiaConfig
+        Return CargarDesdeDb(1)
+    End Function
+
+    ''' <summary>
+    ''' Una URL de los servicios SUNAT tal como se llama: si UrlBase apunta a un servidor que no es de
+    ''' SUNAT (p.ej. uno local de pruebas), ese servidor atiende todas las rutas; si no, sin cambio.
+    ''' </summary>
+    Public Function UrlServicio(url As String) As String
+        Dim b As Uri = Nothing
+        If Not Uri.TryCreate(UrlBase, UriKind.Absolute, b) OrElse b.Host.EndsWith("sunat.gob.pe", StringComparison.OrdinalIgnoreCase) Then Return url
+        Return b.GetLeftPart(UriPartial.Authority) & New Uri(url).PathAndQuery
+    End Function
+
+    ''' <summary>UrlServicio de la configuración vigente.</summary>
+    Public Shared Function Redirigir(url As String) As String
+        Dim cfg = Cargar()
+        Return If(cfg Is Nothing, url, cfg.UrlServicio(url))
+    End Function
 
     ''' <summary>Carga la configuración desde la tabla tbl_monitor_sunat_api_gre.</summary>
     Public Shared Function CargarDesdeDb(Optional id As Integer = 1) As JalraLiaConfig

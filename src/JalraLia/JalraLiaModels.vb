@@ -36,6 +36,15 @@ Namespace JalraLia
             Return New ContribuyenteResult With {.Exitoso = False, .MensajeError = mensaje}
         End Function
 
+        ''' <summary>Builds a successful result from the padrón answer; EsActivo follows Estado.</summary>
+        Friend Shared Function Exito(r As JalraLiaApiClient.ContribuyenteApiResponse) As ContribuyenteResult
+            Return New ContribuyenteResult With {
+                .Exitoso = True, .RazonSocial = r.ddp_nombre, .Estado = r.desc_estado, .Condicion = r.desc_condicion,
+                .Ubigeo = r.ddp_ubigeo, .Departamento = r.desc_dep, .Provincia = r.desc_prov, .Distrito = r.desc_dist,
+                .DireccionFiscal = r.ddp_dir_legal, .HabidoInhabido = r.desc_condicion,
+                .EsActivo = String.Equals(r.desc_estado, "ACTIVO", StringComparison.OrdinalIgnoreCase)}
+        End Function
+
         ''' <summary>
         ''' This is recomputed on every read and is never stored, so changes to the four address
         ''' parts show up immediately.
@@ -95,6 +104,89 @@ Namespace JalraLia
         Public Shared Function Fallido(mensaje As String) As ComprobanteResult
             Return New ComprobanteResult With {.Exitoso = False, .MensajeError = mensaje}
         End Function
+
+        ''' <summary>A failed check of one document; it keeps the document's type, series and number.</summary>
+        Public Shared Function ComprobanteFallido(tipoDocumento As String, serie As String, numero As String, mensaje As String) As ComprobanteResult
+            Return New ComprobanteResult With {.Exitoso = False, .MensajeError = mensaje, .TipoDocumento = tipoDocumento, .Serie = serie, .Numero = numero}
+        End Function
+
+        Private _estado As ComprobanteEstado
+        ''' <summary>Valido when SUNAT answered the query; setting it also sets Exitoso.</summary>
+        Public Property Estado As ComprobanteEstado
+            Get
+                Return _estado
+            End Get
+            Set(value As ComprobanteEstado)
+                _estado = value
+                Exitoso = (value = ComprobanteEstado.Valido)
+            End Set
+        End Property
+
+        ''' <summary>The same value as EstadoCpe.</summary>
+        Public Property EstadoSUNAT As String
+            Get
+                Return EstadoCpe
+            End Get
+            Set(value As String)
+                EstadoCpe = value
+            End Set
+        End Property
+
+        ''' <summary>The same value as DescripcionEstado.</summary>
+        Public Property Mensaje As String
+            Get
+                Return DescripcionEstado
+            End Get
+            Set(value As String)
+                DescripcionEstado = value
+            End Set
+        End Property
+
+        ''' <summary>The same value as MontoTotal.</summary>
+        Public Property Monto As Decimal
+            Get
+                Return MontoTotal
+            End Get
+            Set(value As Decimal)
+                MontoTotal = value
+            End Set
+        End Property
+
+        ''' <summary>The same value as RucEmisor.</summary>
+        Public Property EmisorRUC As String
+            Get
+                Return RucEmisor
+            End Get
+            Set(value As String)
+                RucEmisor = value
+            End Set
+        End Property
+
+        ''' <summary>The same value as RucAdquiriente.</summary>
+        Public Property ReceptorRUC As String
+            Get
+                Return RucAdquiriente
+            End Get
+            Set(value As String)
+                RucAdquiriente = value
+            End Set
+        End Property
+
+        ''' <summary>The same value as TipoDocumento.</summary>
+        Public Property TipoComprobante As String
+            Get
+                Return TipoDocumento
+            End Get
+            Set(value As String)
+                TipoDocumento = value
+            End Set
+        End Property
+
+        Public Property EmisorRazonSocial As String
+        Public Property ReceptorRazonSocial As String
+
+        ''' <summary>The answer as a small XML document (estadoCp, numRuc, ...).</summary>
+        Public Property XmlRespuesta As String
     End Class
 
     ''' <summary>
@@ -127,6 +219,15 @@ Namespace JalraLia
         ''' </summary>
         Public Shared Function Fallido(mensaje As String) As DescargaXmlResult
             Return New DescargaXmlResult With {.Exitoso = False, .MensajeError = mensaje}
+        End Function
+
+        ''' <summary>The SUNAT state and issue date of the downloaded document.</summary>
+        Public Property EstadoCpe As String
+        Public Property FechaEmision As String
+
+        Public Shared Function Exito(xmlContenido As String, nombreArchivo As String, estadoCpe As String, fechaEmision As String) As DescargaXmlResult
+            Return New DescargaXmlResult With {.Exitoso = True, .XmlContenido = xmlContenido, .NombreArchivo = nombreArchivo,
+                                               .EstadoCpe = estadoCpe, .FechaEmision = fechaEmision}
         End Function
     End Class
 
@@ -189,6 +290,16 @@ Namespace JalraLia
         Public Shared Function Fallido(mensaje As String) As ConsultaCpeResult
             Return New ConsultaCpeResult With {.Exitoso = False, .MensajeError = mensaje, .Items = New List(Of ConsultaCpeItem)}
         End Function
+
+        ''' <summary>Builds a successful result from the consultacpe answer; Items is never Nothing.</summary>
+        Friend Shared Function Exito(r As JalraLiaApiClient.ConsultaCpeApiResponse) As ConsultaCpeResult
+            Return New ConsultaCpeResult With {
+                .Exitoso = True, .RucAdquiriente = r.numRucAdquiriente, .RazonSocialEmisor = r.desRazonSocial,
+                .FechaEmision = r.fecEmision, .FechaVencimiento = r.fecVencimiento, .Moneda = r.codMoneda,
+                .TipoCambio = r.valTipCamb, .MtoOperGravadas = r.mtoOperGravadas, .MtoIGV = r.mtoIGV,
+                .MtoImpVenta = r.mtoImpVenta, .IndEstadoCpe = r.indEstadoCpe,
+                .Items = If(r.informacionItems, New List(Of ConsultaCpeItem))}
+        End Function
     End Class
 
     ''' <summary>
@@ -205,5 +316,11 @@ Namespace JalraLia
         Public Property sumImpItem As Decimal
 
     End Class
+
+    ''' <summary>Whether SUNAT answered a document query.</summary>
+    Public Enum ComprobanteEstado
+        NoValido = 0
+        Valido = 1
+    End Enum
 
 End Namespace

@@ -46,6 +46,15 @@ Public Class JalraLiaTokenService
         Return Await RenovarTokenAsync(config, scope)
     End Function
 
+    ''' <summary>
+    ''' A token for the scope that is still valid: with the full SOL credentials (EsValida) the SOL
+    ''' flow, otherwise the client-credentials (extranet) flow, whose errors name what is missing.
+    ''' </summary>
+    Public Async Function ObtenerTokenValidoAsync(config As JalraLiaConfig, Optional scope As String = Nothing) As Task(Of String)
+        If config IsNot Nothing AndAlso config.EsValida Then Return Await ObtenerTokenAsync(config, scope)
+        Return Await ObtenerTokenExtranetAsync(config, scope)
+    End Function
+
     Private Shared Async Function ObtenerTokenHttpAsync(tokenUrl As String, clientId As String, clientSecret As String, username As String, password As String) As Task(Of String)
 
         Using http As New HttpClient()

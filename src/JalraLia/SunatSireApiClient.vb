@@ -759,6 +759,7 @@ Namespace JalraLia
         Private Async Function EjecutarGetAsync(token As String, url As String) As Task(Of String)
             ' A new HttpClient is created and disposed for each request, so headers never carry
             ' over from one request to the next.
+            url = JalraLiaConfig.Redirigir(url)
             Using client As New HttpClient()
                 client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", token)
                 client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
@@ -779,6 +780,7 @@ Namespace JalraLia
         End Function
 
         Private Async Function EjecutarGetBytesAsync(token As String, url As String) As Task(Of Byte())
+            url = JalraLiaConfig.Redirigir(url)
             Using client As New HttpClient()
                 client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", token)
                 client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))

@@ -84,7 +84,8 @@ Namespace SourceGrid.Cells
 
         Public Property View As Views.IView Implements ICell.View
             Get
-                If _view Is Nothing Then Return DefaultView()
+                ' Each cell gets its own default view, so changing it changes this cell only.
+                If _view Is Nothing Then _view = CreateDefaultView()
                 Return _view
             End Get
             Set(value As Views.IView)
@@ -108,8 +109,8 @@ Namespace SourceGrid.Cells
         ''' <summary>Shown when the mouse rests on the cell.</summary>
         Public Property ToolTipText As String
 
-        Friend Overridable Function DefaultView() As Views.IView
-            Return Views.Cell.DefaultView
+        Friend Overridable Function CreateDefaultView() As Views.IView
+            Return New Views.Cell()
         End Function
     End Class
 
@@ -123,8 +124,8 @@ Namespace SourceGrid.Cells
 
         Public Property AutomaticSortEnabled As Boolean = True
 
-        Friend Overrides Function DefaultView() As Views.IView
-            Return Views.ColumnHeader.DefaultView
+        Friend Overrides Function CreateDefaultView() As Views.IView
+            Return New Views.ColumnHeader()
         End Function
     End Class
 
@@ -136,8 +137,8 @@ Namespace SourceGrid.Cells
             MyBase.New(caption)
         End Sub
 
-        Friend Overrides Function DefaultView() As Views.IView
-            Return Views.Button.DefaultView
+        Friend Overrides Function CreateDefaultView() As Views.IView
+            Return New Views.Button()
         End Function
     End Class
 

@@ -796,7 +796,6 @@ Namespace SourceGrid
                     If _editor.TryGetValue(newValue) Then
                         commit = True
                     ElseIf Not focusLeft Then
-                        Beep()
                         Return False
                     End If
                 End If
@@ -826,13 +825,6 @@ Namespace SourceGrid
                 _endingEdit = False
             End Try
         End Function
-
-        Private Shared Sub Beep()
-            Try
-                System.Media.SystemSounds.Beep.Play()
-            Catch
-            End Try
-        End Sub
 
         Friend Sub OnCellValueChanged(cell As Cells.Cell)
             If cell.OwnerRow Is Nothing Then Return

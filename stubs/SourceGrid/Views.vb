@@ -126,8 +126,6 @@ Namespace SourceGrid.Cells.Views
     Public Class ColumnHeader
         Inherits Cell
 
-        Friend Shared Shadows ReadOnly DefaultView As New ColumnHeader()
-
         Public Sub New()
             BackColor = SystemColors.Control
             Dim line As New BorderLine(SystemColors.ControlDark)
@@ -160,8 +158,6 @@ Namespace SourceGrid.Cells.Views
     ''' <summary>The view of a button cell: a themed button face with an optional image and caption.</summary>
     Public Class Button
         Inherits Cell
-
-        Friend Shared Shadows ReadOnly DefaultView As New Button()
 
         Private ReadOnly _face As New DevAge.Drawing.VisualElements.ButtonThemed()
 

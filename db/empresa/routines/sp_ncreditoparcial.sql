@@ -1,0 +1,37 @@
+-- Credit note (07) for the quantities marked in Devolver on the lines of a sales document.
+-- Returns the note's number.
+DELIMITER $$
+CREATE PROCEDURE sp_ncreditoparcial(IN pTipo VARCHAR(2), IN pSerie INT, IN pDoc INT, IN pMotivo VARCHAR(200))
+BEGIN
+  DECLARE vNum INT;
+  DECLARE vVenta DECIMAL(14,2);
+  SET vNum = fn_siguiente_nota('07', pSerie);
+  INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Cantidad, Precio, Costo,
+                          Total, Subtotal, Impuestos, Venta, Descripcion, Saldo)
+  SELECT pSerie, vNum, '07', Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Devolver, Precio, Costo,
+         ROUND(Total * Devolver / Cantidad, 2), ROUND(Subtotal * Devolver / Cantidad, 2), ROUND(Impuestos * Devolver / Cantidad, 2), ROUND(Venta * Devolver / Cantidad, 2),
+         Descripcion, Devolver
+  FROM tbl_ventad WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Devolver > 0 AND Cantidad > 0;
+  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
+                          SubTotal, SubTotalB, Impuestos, Total, Venta, Comentarios, Estado, Usuario)
+  SELECT pSerie, vNum, '07', CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.id_caja, h.id_condpago, h.Moneda,
+         d.sub, d.sub, d.imp, d.tot, d.ven,
+         CONCAT(IF(pTipo = '03', 'B', 'F'), LPAD(pSerie, 3, '0'), '-', LPAD(pDoc, 8, '0'), ':', pMotivo), 0, h.Usuario
+  FROM tbl_ventah h,
+       (SELECT IFNULL(SUM(Subtotal), 0) sub, IFNULL(SUM(Impuestos), 0) imp, IFNULL(SUM(Total), 0) tot, IFNULL(SUM(Venta), 0) ven
+          FROM tbl_ventad WHERE TipDoc = '07' AND id_terminal = pSerie AND id_venta = vNum) d
+  WHERE h.TipDoc = pTipo AND h.id_terminal = pSerie AND h.id_venta = pDoc;
+  INSERT INTO tbl_ventanc (td, serie, docu, sec, tdo, serieo, docuo, seco, cantidad)
+  SELECT '07', pSerie, vNum, Secuencia, pTipo, pSerie, pDoc, Secuencia, Devolver
+  FROM tbl_ventad WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Devolver > 0 AND Cantidad > 0;
+  UPDATE tbl_ventad SET Saldo = GREATEST(0, Saldo - Devolver), Devolver = 0
+  WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Devolver > 0;
+  SET vVenta = (SELECT Venta FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc);
+  INSERT INTO tbl_ncfactor (td, serie, correlativo, tdo, serieo, correlativoo, factor)
+  SELECT '07', pSerie, vNum, pTipo, pSerie, pDoc, IF(IFNULL(vVenta, 0) = 0, 0, Venta / vVenta)
+  FROM tbl_ventah WHERE TipDoc = '07' AND id_terminal = pSerie AND id_venta = vNum;
+  INSERT IGNORE INTO tbl_flujodocumentos (Evento, Fecha, TDAnterior, SerieAnterior, NumeroAnterior, TipDoc, SerieDoc, NumeroDoc)
+  VALUES ('NC', NOW(), pTipo, pSerie, pDoc, '07', pSerie, vNum);
+  SELECT vNum AS nota;
+END $$
+DELIMITER ;

@@ -1,0 +1,1 @@
+INSERT INTO tbl_metodospago (id, nombre) VALUES (90, 'COMPENSACION');

@@ -1,0 +1,7 @@
+-- Warehouses.
+CREATE TABLE tbl_almacenes (
+  id INT NOT NULL AUTO_INCREMENT,
+  Descripcion VARCHAR(100) NOT NULL,
+  Estado TINYINT NOT NULL DEFAULT 1,
+  PRIMARY KEY (id)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

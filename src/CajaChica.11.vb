@@ -29,7 +29,7 @@ Partial Public Class CajaChica
         frm.BackColor = Color.White
 
         Dim dtp As New DateTimePicker()
-        dtp.Text = Format(Now, "hh.mm.ss")
+        dtp.Value = Now
 
         Dim LabelFechaHora As New Label()
         LabelFechaHora.Text = "Fecha y hora"
@@ -99,7 +99,7 @@ Partial Public Class CajaChica
         ' assignment is saved with no source outflow.
         Dim ObtenerCajaOrigen As Func(Of Tuple(Of Integer, Integer)) =
             Function()
-                Dim item = TryCast(ComboCajas.SelectedItem, ComboItem)
+                Dim item = TryCast(ComboCajas.SelectedItem, ComboBoxItem)
                 If item Is Nothing Then Return Tuple.Create(0, 0)
                 Dim serie As Integer = CInt(item.Value)
                 If serie <= 0 Then Return Tuple.Create(0, 0)
@@ -121,7 +121,7 @@ Partial Public Class CajaChica
         ' changes nothing.
         AddHandler ComboCajas.SelectedIndexChanged,
             Sub(s, ev)
-                Dim idCajaSeleccionada = DirectCast(ComboCajas.SelectedItem, ComboItem).Value
+                Dim idCajaSeleccionada = DirectCast(ComboCajas.SelectedItem, ComboBoxItem).Value
                 If idCajaSeleccionada > 0 Then
                     Dim idCajaParaConsulta = GetIdCajaFromSerie(idCajaSeleccionada)
                     If idCajaParaConsulta > 0 Then

@@ -62,7 +62,7 @@ Partial Public Class CajaChica
 
     Private Sub IndexarProveedores()
         _dicProveedorPorNombre.Clear()
-        For Each p In _listaProveedores
+        For Each p As ProveedorCache In _listaProveedores
             If Not String.IsNullOrEmpty(p.Nombre) Then _dicProveedorPorNombre(p.Nombre.Trim()) = p
         Next
     End Sub

@@ -125,7 +125,7 @@ Partial Public Class CajaChica
             ' Si se va a cerrar/anular (desde un estado distinto al cerrante), el
             ' AFTER UPDATE necesita saber quién autorizó. @-variable en la misma
             ' sesión precede al UPDATE posterior que dispara el trigger.
-            If (nuevoEstado = EstadoCajaChica.CERRADA OrElse nuevoEstado = EstadoCajaChica.ANULADO) AndAlso
+            If (nuevoEstado = CajaChicaEstados.EST_CERRADA OrElse nuevoEstado = CajaChicaEstados.EST_ANULADA) AndAlso
                _estadoCargado <> nuevoEstado Then
                 ' Throwing here lands in the Catch below. The transaction is rolled back before
                 ' any row is written, and the text is shown to the user.
@@ -149,7 +149,7 @@ Partial Public Class CajaChica
                                     P("@gestor", ObtenerGestorParaGuardar()),
                                     P("@motivo", TxtComent.Text.Trim().ToUpper()),
                                     MySqlParameterHelper.CreateDecimalParameter("@entregado", montoEntregadoActual),
-                                    P("@estado", EstadoCajaChica.ABIERTA),
+                                    P("@estado", CajaChicaEstados.EST_BORRADOR),
                                     MySqlParameterHelper.CreateDateParameter("@flim", fechaLimiteGuardar),
                                     MySqlParameterHelper.CreateDecimalParameter("@mlim", montoLimiteGuardar)})
                 ' LAST_INSERT_ID() dentro de la misma sesión/tx siempre refleja el
@@ -189,10 +189,10 @@ Partial Public Class CajaChica
             ' ESTADOS Y APROBACIONES, nuevo estado desde cbEstado.
             Dim nuevoEstado2 As Integer = EstadoSeleccionado()
             ' Aprobado: estampar al pasar a aprobado desde otro estado.
-            If nuevoEstado2 = EstadoCajaChica.APROBADO AndAlso _estadoCargado <> EstadoCajaChica.APROBADO Then
+            If nuevoEstado2 = CajaChicaEstados.EST_APROBADA AndAlso _estadoCargado <> CajaChicaEstados.EST_APROBADA Then
                 EjecutarNonQueryTx(tx, "UPDATE tbl_cajachicah SET aprobado_por=@u, fecha_aprobacion=NOW() WHERE id=@id",
                                    {P("@u", BDTools._usuarioLogueado), P("@id", idCaja)})
-            ElseIf nuevoEstado2 = 4 AndAlso _estadoCargado = EstadoCajaChica.APROBADO Then
+            ElseIf nuevoEstado2 = 4 AndAlso _estadoCargado = CajaChicaEstados.EST_APROBADA Then
                 EjecutarNonQueryTx(tx, "UPDATE tbl_cajachicah SET aprobado_por=NULL, fecha_aprobacion=NULL WHERE id=@id",
                                    {P("@id", idCaja)})
             End If

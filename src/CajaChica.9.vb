@@ -411,7 +411,7 @@ Partial Public Class CajaChica
 
     Private Sub btnAsignacion_Click(sender As System.Object, e As EventArgs) Handles btnAsignacion.Click
         If Not AsegurarCabeceraGuardada() Then Exit Sub
-        MostrarDialogoAsignacion()
+        cmdNuevaAsignacion_Click(sender, e)
     End Sub
 
     Private Sub btnPrint_Click(sender As Object, e As EventArgs) Handles btnPrint.Click

@@ -19,11 +19,11 @@ Partial Public Class CajaChica
         If str.Length = 0 Then Return 0D
 
         Dim result As Decimal
-        If Decimal.TryParse(str, Globalization.NumberStyles.Number, Globalization.CultureInfo.CurrentCulture, result) Then
+        If Decimal.TryParse(str, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.CurrentCulture, result) Then
             Return result
         End If
 
-        If Decimal.TryParse(str, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, result) Then
+        If Decimal.TryParse(str, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, result) Then
             Return result
         End If
 
@@ -46,6 +46,11 @@ Partial Public Class CajaChica
             Return result
         End If
         Return 0
+    End Function
+
+    ''' <summary>SafeDecimal as a Double: 0 for Nothing, DBNull, blank or unparseable input.</summary>
+    Private Function SafeDouble(value As Object) As Double
+        Return Convert.ToDouble(SafeDecimal(value))
     End Function
 
     'GASTOS
@@ -148,6 +153,22 @@ Partial Public Class CajaChica
         Dim result As Integer
         If Integer.TryParse(LblNumero.Text, result) Then Return result
         Return 0
+    End Function
+
+    ''' <summary>Assignments can be added or removed only while the box is in an editable state.</summary>
+    Private Function PuedeEditarAsignaciones() As Boolean
+        Return CajaChicaEstados.EsEditable(_estadoCargado)
+    End Function
+
+    ''' <summary>
+    ''' Id of the open cash register (tbl_cajah, Estado 0) of that series, the newest if there are
+    ''' several; 0 when none is open.
+    ''' </summary>
+    Private Function GetIdCajaFromSerie(serie As Integer) As Integer
+        Dim r As Object = DatabaseHelper.ExecuteScalar(
+            "SELECT id FROM tbl_cajah WHERE serie = @serie AND Estado = 0 ORDER BY id DESC LIMIT 1",
+            MySqlParameterHelper.CreateParameter("@serie", serie))
+        Return SafeInteger(r)
     End Function
 
     Private Sub CargarAsignacionesHistoricas()

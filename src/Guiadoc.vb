@@ -130,8 +130,8 @@ Public Class Guiadoc
         EstablecerTextoSilencioso(TxtChofer, r("Chofer").ToString(), r("id_chofer").ToString())
         TxtComent.Text = r("Comentarios").ToString()
         Dim estado As Integer = If(IsDBNull(r("Estado")), 0, CInt(r("Estado")))
-        LblEstado.Text = If(estado = 99, "Anulada", If(estado >= 3, "Despachada", "Registrada"))
-        Bloquear(estado >= 3)
+        LblEstado.Text = If(estado = 99, "Anulada", If(estado >= 2, "Despachada", "Registrada"))
+        Bloquear(estado >= 2)
         Cargar()
         _cargando = False
     End Sub

@@ -78,7 +78,8 @@ Module PdfRecepcionDoc
             ' same name.
             Dim rutaArchivo As String = Path.Combine(ruta, String.Format("REC-{0}-{1}.pdf", numRec.Replace("/", "-").Replace("\", "-"), idRecepcion))
             Dim doc As New Document(PageSize.A4, 30, 30, 30, 30)
-            PdfWriter.GetInstance(doc, New FileStream(rutaArchivo, FileMode.Create, FileAccess.Write))
+            Dim fsPdf As New FileStream(rutaArchivo, FileMode.Create, FileAccess.Write)
+            PdfWriter.GetInstance(doc, fsPdf)
             doc.Open()
 
             ' ===== ENCABEZADO: logo + datos empresa =====
@@ -215,6 +216,7 @@ Module PdfRecepcionDoc
 
             ' The path is returned only after Close has finished the file.
             doc.Close()
+            fsPdf.Close()   ' the writer leaves the file open after doc.Close()
             Return rutaArchivo
 
         Catch ex As Exception

@@ -141,7 +141,7 @@ Public Class PedidoCargaMasiva
                     DatosSet2.Dispose()
                     '(---) BUSCANDO EL PRECIO Y DESCUENTO SEGUN LA LISTA DE PRECIOS  
                     Dim DatoLista As New DataSet
-                    DatoLista = CargaDS("select precio,dscto, 1 MedidaVenta,Last_Price(id_articulo) Ultimo from tbl_listadepreciosdn where id_articulo='" & SqlTexto(id_Articulo) & "' and id=" & ListaP & "")
+                    DatoLista = CargaDS("select precio,dscto, 1 MedidaVenta,Last_Price(id_articulo,'" & SqlTexto(id_cliente) & "') Ultimo from tbl_listadepreciosdn where id_articulo='" & SqlTexto(id_Articulo) & "' and id=" & ListaP & "")
                     If DatoLista.Tables(0).Rows.Count = 1 Then Precio = DatoLista.Tables(0).Rows(0).Item(0).ToString : PorcDescuento = DatoLista.Tables(0).Rows(0).Item(1).ToString
                     DatoLista.Dispose()
                     '(---) iNSERTAMOS EL DETALLE SI EL ARTICULO EXISTE 

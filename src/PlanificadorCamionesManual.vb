@@ -108,7 +108,7 @@ Public Class PlanificadorCamionesManual
                 conn.Open()
 
                 Dim query = "
-                UPDATE ralraliow1.tbl_pedidod_packing
+                UPDATE tbl_pedidod_packing
                 SET id_Camion = @idCamion, 
                     id_chofer = @idChofer
                 WHERE id_Zona = @idZona AND DATE(FechaEntrega) = @FechaEntrega

@@ -53,7 +53,7 @@ Public Class RucApiClient
         If Not String.IsNullOrWhiteSpace(token) Then
             Dim cuerpo As String = Nothing
             Try
-                cuerpo = Await LlamarAsync($"https://api.apis.net.pe/v2/sunat/ruc?numero={ruc}", token)
+                cuerpo = Await LlamarAsync($"{BaseUrl()}/v2/sunat/ruc?numero={ruc}", token)
                 If Not String.IsNullOrEmpty(cuerpo) Then
                     Dim r = Parsear(cuerpo, ruc)
                     ' A body that parses but fails (for example, no company name) is not returned,
@@ -66,7 +66,7 @@ Public Class RucApiClient
         End If
 
         Try
-            Dim cuerpo As String = Await LlamarAsync($"https://api.apis.net.pe/v1/ruc?numero={ruc}", Nothing)
+            Dim cuerpo As String = Await LlamarAsync($"{BaseUrl()}/v1/ruc?numero={ruc}", Nothing)
             ' LlamarAsync returns Nothing for any non-2xx status, so HTTP errors end up here
             ' without their status code.
             If String.IsNullOrEmpty(cuerpo) Then Return RucInfo.Fallido("Sin respuesta del servidor.")
@@ -99,7 +99,7 @@ Public Class RucApiClient
         If Not String.IsNullOrWhiteSpace(token) Then
             Dim cuerpo As String = Nothing
             Try
-                cuerpo = Await LlamarAsync($"https://api.apis.net.pe/v2/reniec/dni?numero={d}", token)
+                cuerpo = Await LlamarAsync($"{BaseUrl()}/v2/reniec/dni?numero={d}", token)
                 If Not String.IsNullOrEmpty(cuerpo) Then
                     Dim r = ParsearDni(cuerpo, d)
                     ' As with RUC, an unsuccessful v2 parse falls through to the v1 endpoint.
@@ -110,7 +110,7 @@ Public Class RucApiClient
         End If
 
         Try
-            Dim cuerpo As String = Await LlamarAsync($"https://api.apis.net.pe/v1/dni?numero={d}", Nothing)
+            Dim cuerpo As String = Await LlamarAsync($"{BaseUrl()}/v1/dni?numero={d}", Nothing)
             If String.IsNullOrEmpty(cuerpo) Then Return DniInfo.Fallido("Sin respuesta del servidor (puede ser el límite de consultas sin token de apis.net.pe).")
             Return ParsearDni(cuerpo, d)
         Catch ex As Exception
@@ -191,6 +191,16 @@ Public Class RucApiClient
             If t IsNot Nothing AndAlso t.Type <> JTokenType.Null Then Return t.ToString()
         Next
         Return ""
+    End Function
+
+    ''' <summary>Dirección del servicio: clave apisnetpe_url de tbl_config_apis_externas, o la pública.</summary>
+    Private Shared Function BaseUrl() As String
+        Try
+            Dim r = DatabaseHelper.ExecuteScalar("SELECT valor FROM tbl_config_apis_externas WHERE clave = 'apisnetpe_url' LIMIT 1", New MySqlParameter() {})
+            If r IsNot Nothing AndAlso Not IsDBNull(r) AndAlso r.ToString().Trim().Length > 0 Then Return r.ToString().Trim().TrimEnd("/"c)
+        Catch
+        End Try
+        Return "https://api.apis.net.pe"
     End Function
 
     Private Shared Function LeerTokenConfigurado() As String

@@ -42,7 +42,7 @@ Public Module SunatHelper
             If transcurrido < PAUSA_MS Then Thread.Sleep(PAUSA_MS - CInt(transcurrido))
             _ultimaLlamada = DateTime.Now
 
-            Dim url = $"https://api.apis.net.pe/v1/tipo-cambio-sunat?date={clave}"
+            Dim url = $"{UrlTipoCambio()}?date={clave}"
             Dim request = New HttpRequestMessage(HttpMethod.Get, url)
             request.Headers.Add("User-Agent", "RalraLio/1.0")
 
@@ -95,7 +95,7 @@ Public Module SunatHelper
             If transcurrido < PAUSA_MS Then Thread.Sleep(PAUSA_MS - CInt(transcurrido))
             _ultimaLlamada = DateTime.Now
 
-            Dim url = $"https://api.apis.net.pe/v1/tipo-cambio-sunat?month={mes:00}&year={anio}"
+            Dim url = $"{UrlTipoCambio()}?month={mes:00}&year={anio}"
             Dim request = New HttpRequestMessage(HttpMethod.Get, url)
             request.Headers.Add("User-Agent", "RalraLio/1.0")
 
@@ -137,6 +137,19 @@ Public Module SunatHelper
             LogError("SunatHelper.ObtenerMes", ex, $"{anio}-{mes:00}")
         End Try
         Return resultado
+    End Function
+
+    ''' <summary>
+    ''' Dirección del servicio de tipo de cambio: la clave tipo_cambio_url de tbl_config_apis_externas;
+    ''' sin ella, la API pública.
+    ''' </summary>
+    Private Function UrlTipoCambio() As String
+        Try
+            Dim r = DatabaseHelper.ExecuteScalar("SELECT valor FROM tbl_config_apis_externas WHERE clave = 'tipo_cambio_url' LIMIT 1")
+            If r IsNot Nothing AndAlso Not IsDBNull(r) AndAlso r.ToString().Trim().Length > 0 Then Return r.ToString().Trim()
+        Catch
+        End Try
+        Return "https://api.apis.net.pe/v1/tipo-cambio-sunat"
     End Function
 
     Public Function ObtenerTipoCambio(fecha As Date) As Decimal

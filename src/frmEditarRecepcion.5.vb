@@ -34,6 +34,7 @@ Partial Public Class frmEditarRecepcion
                 End If
 
                 scope.Complete()
+                scope.Dispose()   ' confirma ya: lo que sigue (historial, estado OC) va fuera de la transacción
 
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Recepción guardada correctamente.", MessageBoxEffects.MessageType.Hability)
 

@@ -164,6 +164,7 @@ Partial Public Class frmEditarRecepcion
 
                         ' Confirmar transacción
                         scope.Complete()
+                        scope.Dispose()   ' confirma ya: lo que sigue (historial, estado OC) va fuera de la transacción
 
                         ' Actualizar ComboBox
                         cboEstadoRecepcion.SelectedItem = "REGISTRADA"

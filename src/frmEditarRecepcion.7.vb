@@ -411,6 +411,7 @@ Partial Public Class frmEditarRecepcion
 
                         ' Confirmar la transacción
                         scope.Complete()
+                        scope.Dispose()   ' confirma ya: lo que sigue (historial, estado OC) va fuera de la transacción
 
                         MessageBoxEffects.ShowMessageToolsTrip(My.Forms.Main.LblMensaje, "Recepción cancelada correctamente.", MessageBoxEffects.MessageType.Hability)
 

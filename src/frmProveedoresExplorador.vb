@@ -127,7 +127,7 @@ Public Class frmProveedoresExplorador
     End Function
 
     Private Sub AbrirEditor(id As Integer)
-        Using dlg As New frmEditarProveedor(id)
+        Using dlg As frmEditarProveedor = If(id = 0, New frmEditarProveedor(), New frmEditarProveedor(id))
             dlg.ShowDialog(Me)
         End Using
         ' The list reloads however the dialog was closed, so saved changes always show.

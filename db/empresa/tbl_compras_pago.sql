@@ -5,6 +5,7 @@ CREATE TABLE tbl_compras_pago (
   fecha_pago DATE NULL,
   monto DECIMAL(18,2) NOT NULL DEFAULT 0,
   tipo_pago VARCHAR(30) NULL,
+  id_cuenta_bancaria VARCHAR(40) NULL,
   referencia VARCHAR(100) NULL,
   id_cajachica INT NULL,
   id_cajachica_fila INT NULL,

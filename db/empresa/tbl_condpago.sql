@@ -1,8 +1,10 @@
--- Payment terms (1, 3, 11 are cash terms; 3 = free transfer).
+-- Payment terms (1, 3, 11 are cash terms; 3 = free transfer). id_tipmov is the transfer reason
+-- (SUNAT catalogue 20) a dispatch guide of a sale on these terms carries.
 CREATE TABLE tbl_condpago (
   id INT NOT NULL,
   Descripcion VARCHAR(100) NULL,
   estado TINYINT NOT NULL DEFAULT 1,
   cuentasxpagar TINYINT NOT NULL DEFAULT 0,
+  id_tipmov VARCHAR(2) NOT NULL DEFAULT '01',
   PRIMARY KEY (id)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

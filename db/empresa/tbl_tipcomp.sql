@@ -6,5 +6,8 @@ CREATE TABLE tbl_tipcomp (
   pasos_flujo VARCHAR(200) NULL,
   requiere_ruc TINYINT NOT NULL DEFAULT 0,
   td_comprobante VARCHAR(2) NULL,
+  genera_guia TINYINT NOT NULL DEFAULT 0,
+  guia_modo VARCHAR(4) NULL,
+  estado_destino INT NOT NULL DEFAULT 0,
   PRIMARY KEY (id, facturacion)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

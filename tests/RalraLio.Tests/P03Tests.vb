@@ -4,173 +4,170 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography.Xml
 Imports System.Xml
 
-Namespace RalraLio.Tests
+''' <summary>
+''' Company, customer, two sales documents (invoice F001-45, receipt B001-46), a signing
+''' certificate made here with openssl, and the local SUNAT stand-in on the address the
+''' program's own WCF configuration names.
+''' </summary>
+Public Class P03Fixture
+    Implements IDisposable
 
-    ''' <summary>
-    ''' Company, customer, two sales documents (invoice F001-45, receipt B001-46), a signing
-    ''' certificate made here with openssl, and the local SUNAT stand-in on the address the
-    ''' program's own WCF configuration names.
-    ''' </summary>
-    Public Class P03Fixture
-        Implements IDisposable
+    Public Const RUC As String = "20100000001"
+    Public ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "p03_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Sunat As SunatSoap.SunatSoapServer
 
-        Public Const RUC As String = "20100000001"
-        Public ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "p03_" & Guid.NewGuid().ToString("N"))
-        Public ReadOnly Sunat As SunatSoap.SunatSoapServer
+    Public Sub New()
+        Directory.CreateDirectory(Carpeta)
+        If Not BDTools.Conectar("127.0.0.1", "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, "ralralio_demo", 3306, False) Then
+            Throw New InvalidOperationException("MariaDB: " & BDTools.LastConnectErrorMsg)
+        End If
+        For Each sql As String In {
+            "DELETE FROM tbl_empresa", "DELETE FROM tbl_ventah WHERE id_venta IN (45,46,47)", "DELETE FROM tbl_ventad WHERE id_venta IN (45,46,47)",
+            "DELETE FROM tbl_logsunverificador", "DELETE FROM tbl_logsunat", "DELETE FROM tbl_ventafirmas", "DELETE FROM tbl_monitor_sunat_pe",
+            $"INSERT INTO tbl_empresa (id, Nombre, Direccion, NomComercial, Email, Telefonos, codpost) VALUES ('{RUC}','EMPRESA DE PRUEBA SAC','AV. LIMA 100','PRUEBA','e@x.pe','01-000','150101')",
+            "REPLACE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20200000002','6','CLIENTE SAC','c@x.pe'), ('40000001','1','JUAN PEREZ','')",
+            "REPLACE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('A1','ARTICULO UNO','UND')",
+            "REPLACE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (1,'01','PRINCIPAL'), (1,'03','PRINCIPAL')",
+            "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
+                "(1,45,'01',CURDATE(),'10:00:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,100,100,18,118,118,'F'), " &
+                "(1,46,'03',CURDATE(),'10:05:00',NOW(),'40000001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B'), " &
+                "(1,47,'01',CURDATE(),'10:10:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,50,50,9,59,59,'F')",
+            "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES " &
+                "(1,45,'01',1,'A1','P',2,59,100,18,118), (1,46,'03',1,'A1','P',1,59,50,9,59), (1,47,'01',1,'A1','P',1,59,50,9,59)"}
+            BDTools.UpdateRegistrosS(sql)
+        Next
 
-        Public Sub New()
-            Directory.CreateDirectory(Carpeta)
-            If Not BDTools.Conectar("127.0.0.1", "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, "ralralio_demo", 3306, False) Then
-                Throw New InvalidOperationException("MariaDB: " & BDTools.LastConnectErrorMsg)
-            End If
-            For Each sql As String In {
-                "DELETE FROM tbl_empresa", "DELETE FROM tbl_ventah WHERE id_venta IN (45,46,47)", "DELETE FROM tbl_ventad WHERE id_venta IN (45,46,47)",
-                "DELETE FROM tbl_logsunverificador", "DELETE FROM tbl_logsunat", "DELETE FROM tbl_ventafirmas", "DELETE FROM tbl_monitor_sunat_pe",
-                $"INSERT INTO tbl_empresa (id, Nombre, Direccion, NomComercial, Email, Telefonos, codpost) VALUES ('{RUC}','EMPRESA DE PRUEBA SAC','AV. LIMA 100','PRUEBA','e@x.pe','01-000','150101')",
-                "REPLACE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20200000002','6','CLIENTE SAC','c@x.pe'), ('40000001','1','JUAN PEREZ','')",
-                "REPLACE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('A1','ARTICULO UNO','UND')",
-                "REPLACE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (1,'01','PRINCIPAL'), (1,'03','PRINCIPAL')",
-                "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
-                    "(1,45,'01',CURDATE(),'10:00:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,100,100,18,118,118,'F'), " &
-                    "(1,46,'03',CURDATE(),'10:05:00',NOW(),'40000001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B'), " &
-                    "(1,47,'01',CURDATE(),'10:10:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,50,50,9,59,59,'F')",
-                "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES " &
-                    "(1,45,'01',1,'A1','P',2,59,100,18,118), (1,46,'03',1,'A1','P',1,59,50,9,59), (1,47,'01',1,'A1','P',1,59,50,9,59)"}
-                BDTools.UpdateRegistrosS(sql)
-            Next
+        ' A test certificate: openssl makes the key and a self-signed certificate in a .p12
+        ' (legacy algorithms, which every PKCS#12 reader here opens).
+        Dim p12 As String = Path.Combine(Carpeta, "firma.p12")
+        Ejecutar("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN={RUC} -keyout ""{Carpeta}/k.pem"" -out ""{Carpeta}/c.pem""")
+        Ejecutar("openssl", $"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{Carpeta}/c.pem"" -inkey ""{Carpeta}/k.pem"" -out ""{p12}"" -passout pass:clave123")
 
-            ' A test certificate: openssl makes the key and a self-signed certificate in a .p12
-            ' (legacy algorithms, which every PKCS#12 reader here opens).
-            Dim p12 As String = Path.Combine(Carpeta, "firma.p12")
-            Ejecutar("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN={RUC} -keyout ""{Carpeta}/k.pem"" -out ""{Carpeta}/c.pem""")
-            Ejecutar("openssl", $"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{Carpeta}/c.pem"" -inkey ""{Carpeta}/k.pem"" -out ""{p12}"" -passout pass:clave123")
+        Declaraciones.RucdeEmpresa = RUC
+        Declaraciones.Certificados = p12
+        Declaraciones.CertPassword = "clave123"
+        Declaraciones.ModoSunat = True
+        Directory.CreateDirectory(Declaraciones.RutaSunatTempo)
 
-            Declaraciones.RucdeEmpresa = RUC
-            Declaraciones.Certificados = p12
-            Declaraciones.CertPassword = "clave123"
-            Declaraciones.ModoSunat = True
-            Directory.CreateDirectory(Declaraciones.RutaSunatTempo)
+        Using c As New SunatProduccion.billServiceClient()
+            Sunat = New SunatSoap.SunatSoapServer(c.Endpoint.Address.Uri.GetLeftPart(UriPartial.Authority) & "/")
+        End Using
+        Sunat.Start()
+    End Sub
 
-            Using c As New SunatProduccion.billServiceClient()
-                Sunat = New SunatSoap.SunatSoapServer(c.Endpoint.Address.Uri.GetLeftPart(UriPartial.Authority) & "/")
-            End Using
-            Sunat.Start()
-        End Sub
+    Private Shared Sub Ejecutar(exe As String, args As String)
+        Using p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True})
+            Dim err As String = p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New InvalidOperationException(exe & ": " & err)
+        End Using
+    End Sub
 
-        Private Shared Sub Ejecutar(exe As String, args As String)
-            Using p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True})
-                Dim err As String = p.StandardError.ReadToEnd()
-                p.WaitForExit()
-                If p.ExitCode <> 0 Then Throw New InvalidOperationException(exe & ": " & err)
-            End Using
-        End Sub
+    ''' <summary>Builds the document as the sales register does and signs it; the zip path.</summary>
+    Public Function EmitirYFirmar(td As String, numero As Integer) As String
+        Dim ruta As String = Invocador.Creararchivo(RUC, "Documentos", "")
+        Assert.True(Invocador.MakeFileXMLSignPrint(td, 1, numero, ruta, False))
+        Return New firmadoCE.firmado().SignedXML()
+    End Function
 
-        ''' <summary>Builds the document as the sales register does and signs it; the zip path.</summary>
-        Public Function EmitirYFirmar(td As String, numero As Integer) As String
-            Dim ruta As String = Invocador.Creararchivo(RUC, "Documentos", "")
-            Assert.True(Invocador.MakeFileXMLSignPrint(td, 1, numero, ruta, False))
-            Return New firmadoCE.firmado().SignedXML()
-        End Function
+    Public Function Dato(sql As String) As String
+        Return Convert.ToString(Conexion.BuscarDato(sql, 0))
+    End Function
 
-        Public Function Dato(sql As String) As String
-            Return Convert.ToString(Conexion.BuscarDato(sql, 0))
-        End Function
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Sunat.Dispose()
+    End Sub
+End Class
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Sunat.Dispose()
-        End Sub
-    End Class
+Public Class P03Tests
+    Implements IClassFixture(Of P03Fixture)
 
-    Public Class P03Tests
-        Implements IClassFixture(Of P03Fixture)
+    Private ReadOnly f As P03Fixture
 
-        Private ReadOnly f As P03Fixture
+    Public Sub New(fixture As P03Fixture)
+        f = fixture
+    End Sub
 
-        Public Sub New(fixture As P03Fixture)
-            f = fixture
-        End Sub
+    ' J13/J20: an invoice of the sales register is built, signed (the signature verifies with
+    ' the certificate), zipped, sent, and its CDR lands in the register's log and the monitor.
+    <Fact>
+    Public Sub Factura_SeFirmaEnviaYSuCdrLlegaAlMonitor()
+        Dim zip As String = f.EmitirYFirmar("01", 45)
+        Assert.True(File.Exists(zip), "no zip: " & zip)
+        Dim xml As New XmlDocument With {.PreserveWhitespace = True}
+        xml.Load(ConstantesDE.Formatos.xmlSignedFilename)
+        Dim firma As New SignedXml(xml)
+        firma.LoadXml(DirectCast(xml.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement))
+        Dim cert As New X509Certificate2(Declaraciones.Certificados, Declaraciones.CertPassword)
+        Assert.True(firma.CheckSignature(cert, True))
+        Assert.Equal("F001-0000045", xml.GetElementsByTagName("ID", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0).InnerText)
 
-        ' J13/J20: an invoice of the sales register is built, signed (the signature verifies with
-        ' the certificate), zipped, sent, and its CDR lands in the register's log and the monitor.
-        <Fact>
-        Public Sub Factura_SeFirmaEnviaYSuCdrLlegaAlMonitor()
-            Dim zip As String = f.EmitirYFirmar("01", 45)
-            Assert.True(File.Exists(zip), "no zip: " & zip)
-            Dim xml As New XmlDocument With {.PreserveWhitespace = True}
-            xml.Load(ConstantesDE.Formatos.xmlSignedFilename)
-            Dim firma As New SignedXml(xml)
-            firma.LoadXml(DirectCast(xml.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement))
-            Dim cert As New X509Certificate2(Declaraciones.Certificados, Declaraciones.CertPassword)
-            Assert.True(firma.CheckSignature(cert, True))
-            Assert.Equal("F001-0000045", xml.GetElementsByTagName("ID", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0).InnerText)
+        Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
+        Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=45"))
 
-            Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-            Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=45"))
+        ' The monitor asks SUNAT for the CDR of its row and records the answer.
+        BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & P03Fixture.RUC & "','F','01',1,45,NOW())")
+        Dim id As Long = CLng(f.Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe"))
+        Using m As New MonitorSunat()
+            Dim t As Type = GetType(MonitorSunat)
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            t.GetMethod("InicializarDataTable", flags).Invoke(m, Nothing)
+            Dim tabla As DataTable = DirectCast(t.GetField("monitorTable", flags).GetValue(m), DataTable)
+            Dim fila As DataRow = tabla.NewRow()
+            fila("id") = id : fila("prefijo") = "F"
+            tabla.Rows.Add(fila)
+            Assert.True(CBool(t.GetMethod("ConsultarEstadoSunatEnBackground", flags).Invoke(m, New Object() {id})))
+        End Using
+        Assert.Equal("ACEPTADO|0", f.Dato($"SELECT CONCAT(estado_comprobante,'|',codigo_respuesta_sunat) FROM tbl_monitor_sunat_pe WHERE id={id}"))
+    End Sub
 
-            ' The monitor asks SUNAT for the CDR of its row and records the answer.
-            BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & P03Fixture.RUC & "','F','01',1,45,NOW())")
-            Dim id As Long = CLng(f.Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe"))
-            Using m As New MonitorSunat()
-                Dim t As Type = GetType(MonitorSunat)
-                Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                t.GetMethod("InicializarDataTable", flags).Invoke(m, Nothing)
-                Dim tabla As DataTable = DirectCast(t.GetField("monitorTable", flags).GetValue(m), DataTable)
-                Dim fila As DataRow = tabla.NewRow()
-                fila("id") = id : fila("prefijo") = "F"
-                tabla.Rows.Add(fila)
-                Assert.True(CBool(t.GetMethod("ConsultarEstadoSunatEnBackground", flags).Invoke(m, New Object() {id})))
-            End Using
-            Assert.Equal("ACEPTADO|0", f.Dato($"SELECT CONCAT(estado_comprobante,'|',codigo_respuesta_sunat) FROM tbl_monitor_sunat_pe WHERE id={id}"))
-        End Sub
+    ' A document altered after signing is rejected (CDR code above 0): SendSunat reports
+    ' False and logs the rejection code.
+    <Fact>
+    Public Sub DocumentoAlteradoTrasFirmar_EsRechazado()
+        Dim zip As String = f.EmitirYFirmar("03", 46)
+        Dim xmlPath As String = ConstantesDE.Formatos.xmlSignedFilename
+        Dim original As String = File.ReadAllText(xmlPath)
+        Assert.Contains("JUAN PEREZ", original)
+        File.WriteAllText(xmlPath, original.Replace("JUAN PEREZ", "JUAN PERES"))
+        File.Delete(zip)
+        Using z As ZipArchive = ZipFile.Open(zip, ZipArchiveMode.Create)
+            z.CreateEntryFromFile(xmlPath, Path.GetFileName(xmlPath))
+        End Using
+        Assert.False(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
+        Assert.Equal("2335", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46"))
+    End Sub
 
-        ' A document altered after signing is rejected (CDR code above 0): SendSunat reports
-        ' False and logs the rejection code.
-        <Fact>
-        Public Sub DocumentoAlteradoTrasFirmar_EsRechazado()
-            Dim zip As String = f.EmitirYFirmar("03", 46)
-            Dim xmlPath As String = ConstantesDE.Formatos.xmlSignedFilename
-            Dim original As String = File.ReadAllText(xmlPath)
-            Assert.Contains("JUAN PEREZ", original)
-            File.WriteAllText(xmlPath, original.Replace("JUAN PEREZ", "JUAN PERES"))
-            File.Delete(zip)
-            Using z As ZipArchive = ZipFile.Open(zip, ZipArchiveMode.Create)
-                z.CreateEntryFromFile(xmlPath, Path.GetFileName(xmlPath))
-            End Using
-            Assert.False(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-            Assert.Equal("2335", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46"))
-        End Sub
+    ' Sending an accepted document again: SUNAT's fault carries an error detail, which
+    ' cls_cdr_Error_cpe parses and SendSunat records as handled (True), with the fault's code.
+    <Fact>
+    Public Sub ReenvioDeDocumentoAceptado_SeRegistraComoFallaManejada()
+        Dim zip As String = f.EmitirYFirmar("01", 47)
+        Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
+        Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp2.zip"))
+        Assert.Equal("1033", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=47"))
+    End Sub
 
-        ' Sending an accepted document again: SUNAT's fault carries an error detail, which
-        ' cls_cdr_Error_cpe parses and SendSunat records as handled (True), with the fault's code.
-        <Fact>
-        Public Sub ReenvioDeDocumentoAceptado_SeRegistraComoFallaManejada()
-            Dim zip As String = f.EmitirYFirmar("01", 47)
-            Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-            Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp2.zip"))
-            Assert.Equal("1033", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=47"))
-        End Sub
+    ' A document the builder cannot find (no lines) is not written, signed or sent.
+    <Fact>
+    Public Sub DocumentoInexistente_NoSeGenera()
+        Assert.False(Invocador.MakeFileXMLSignPrint("01", 1, 999999, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+    End Sub
 
-        ' A document the builder cannot find (no lines) is not written, signed or sent.
-        <Fact>
-        Public Sub DocumentoInexistente_NoSeGenera()
-            Assert.False(Invocador.MakeFileXMLSignPrint("01", 1, 999999, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
-        End Sub
-
-        ' Daily summary of a receipt: built and signed by the register, sent with sendSummary,
-        ' and its ticket's status is read back as accepted.
-        <Fact>
-        Public Sub ResumenDiario_TicketConsultadoQuedaAceptado()
-            Invocador.ResumenEnviarBoleta("03", 1, 46)
-            Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
-            Assert.True(File.Exists(zip), "no zip: " & zip)
-            Dim nombre As String = Path.GetFileName(zip)
-            ' The register's row of the receipt carries the summary's name once the receipt was
-            ' sent before (ResumenEnviarBoleta stamps it only on an existing row).
-            BDTools.UpdateRegistrosS("UPDATE tbl_logsunverificador SET doc_envio='" & nombre.Substring(0, 29) & "' WHERE tip='03' AND serie=1 AND documento=46")
-            Assert.True(New SendSunat().SendResumen(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-            Dim ticket As String = f.Dato("SELECT ticket FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46")
-            Assert.False(String.IsNullOrEmpty(ticket))
-            Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
-        End Sub
-    End Class
-End Namespace
+    ' Daily summary of a receipt: built and signed by the register, sent with sendSummary,
+    ' and its ticket's status is read back as accepted.
+    <Fact>
+    Public Sub ResumenDiario_TicketConsultadoQuedaAceptado()
+        Invocador.ResumenEnviarBoleta("03", 1, 46)
+        Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
+        Assert.True(File.Exists(zip), "no zip: " & zip)
+        Dim nombre As String = Path.GetFileName(zip)
+        ' The register's row of the receipt carries the summary's name once the receipt was
+        ' sent before (ResumenEnviarBoleta stamps it only on an existing row).
+        BDTools.UpdateRegistrosS("UPDATE tbl_logsunverificador SET doc_envio='" & nombre.Substring(0, 29) & "' WHERE tip='03' AND serie=1 AND documento=46")
+        Assert.True(New SendSunat().SendResumen(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
+        Dim ticket As String = f.Dato("SELECT ticket FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46")
+        Assert.False(String.IsNullOrEmpty(ticket))
+        Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
+    End Sub
+End Class

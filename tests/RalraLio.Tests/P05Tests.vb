@@ -12,10 +12,7 @@ Public Class P05Tests
     Private Shared _sec As Integer = 0
 
     Public Sub New()
-        If Not BDTools.Conectar("127.0.0.1", "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, "ralralio_demo", 3306, False) Then
-            Throw New InvalidOperationException("MariaDB: " & BDTools.LastConnectErrorMsg)
-        End If
-        BDTools._usuarioLogueado = "admin"
+        TestDb.ConectarEmpresa("admin")
     End Sub
 
     ' ── apoyo ──────────────────────────────────────────────────────────

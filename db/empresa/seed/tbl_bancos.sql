@@ -1,0 +1,5 @@
+INSERT INTO tbl_bancos (id, Nombre, descripcion) VALUES
+ ('02', 'BCP', 'BANCO DE CREDITO DEL PERU'),
+ ('03', 'INTERBANK', 'BANCO INTERNACIONAL DEL PERU'),
+ ('09', 'SCOTIABANK', 'SCOTIABANK PERU'),
+ ('11', 'BBVA', 'BBVA PERU');

@@ -1,0 +1,8 @@
+-- Exchange-rate service (SunatHelper): the local stand-in stubs/TipoCambioApi (127.0.0.1:18093).
+INSERT INTO tbl_config_apis_externas (clave, valor) VALUES
+ ('tipo_cambio_url', 'http://127.0.0.1:18093/v1/tipo-cambio-sunat');
+-- The RUC/DNI look-up (RucApiClient) and SUNAT's RUC page (SunatScraper): the local stand-ins
+-- stubs/RucApi (127.0.0.1:18092) and stubs/SunatConsultaRuc (127.0.0.1:18095).
+INSERT INTO tbl_config_apis_externas (clave, valor) VALUES
+ ('apisnetpe_url', 'http://127.0.0.1:18092'),
+ ('sunat_consultaruc_url', 'http://127.0.0.1:18095/cl-ti-itmrconsruc/jcrS00Alias');

@@ -1,0 +1,4 @@
+INSERT INTO tbl_ubigeo_zona (id, Zona, id_ubigeo) VALUES
+ (1, 'LIMA CENTRO', '150101'), (2, 'LIMA MODERNA', '150122'), (2, 'LIMA MODERNA', '150131'),
+ (2, 'LIMA MODERNA', '150130'), (2, 'LIMA MODERNA', '150140'), (3, 'CALLAO', '070101'),
+ (4, 'PROVINCIAS', '040101'), (4, 'PROVINCIAS', '130101');

@@ -1,0 +1,121 @@
+Imports System.IO
+Imports MySql.Data.MySqlClient
+Imports RalraLio
+
+''' <summary>
+''' P01, inicio y núcleo: el login central acepta al administrador sembrado y rechaza una clave
+''' errada, el chequeo de servidor rechaza un servidor inalcanzable, y la empresa elegida da su
+''' propia conexión; luego las reglas en que se apoyan.
+''' </summary>
+Public Class P01Tests
+
+    Public Sub New()
+        TestDb.Configurar()
+        ' A previous run may have left the seeded identity locked or with failed attempts.
+        Using cn = TestDb.Sociedades()
+            Using cmd As New MySqlCommand("UPDATE tbl_usuarios_globales SET login_attempts=0, lockout_time=NULL WHERE id=1", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function Resolver(login As String, clave As String, ByRef mensaje As String) As DataTable
+        Using cn = TestDb.Sociedades()
+            Return LoginCentral.ResolverAccesosPOS(cn, login, clave, mensaje)
+        End Using
+    End Function
+
+    ' J3: usuario y clave sembrados → la empresa demo con su usuario local.
+    <Fact>
+    Public Sub LoginCentral_AceptaAlAdministradorSembrado()
+        Dim msg As String = Nothing
+        Dim dt = Resolver(TestDb.Usuario, TestDb.Clave, msg)
+        Assert.Equal("", msg)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(TestDb.RucEmpresa, dt.Rows(0)("id").ToString())
+        Assert.Equal(TestDb.Empresa, dt.Rows(0)("BDNom").ToString())
+        Assert.Equal(TestDb.Usuario, dt.Rows(0)("id_usuario_local").ToString())
+    End Sub
+
+    ' J3: una clave errada no da ninguna empresa.
+    <Fact>
+    Public Sub LoginCentral_RechazaClaveErrada()
+        Dim msg As String = Nothing
+        Dim dt = Resolver(TestDb.Usuario, "no-es-la-clave", msg)
+        Assert.Equal(0, dt.Rows.Count)
+        Assert.Equal("Credenciales incorrectas.", msg)
+    End Sub
+
+    ' J2: el chequeo de inicio no acepta un servidor al que no se llega (y sí el local).
+    <Fact>
+    Public Sub ConfigServidor_RechazaServidorInalcanzable()
+        Assert.False(ConfigServidorMod.PuedeConectar(TestDb.Servidor, "1", TestDb.Empresa))
+        Assert.False(ConfigServidorMod.PuedeConectar("", TestDb.Puerto, TestDb.Empresa))
+        Assert.True(ConfigServidorMod.PuedeConectar(TestDb.Servidor, TestDb.Puerto, TestDb.Empresa))
+    End Sub
+
+    ' J4: la fila de la empresa elegida abre la conexión de esa empresa, la que usan todos los módulos.
+    <Fact>
+    Public Sub SeleccionEmpresa_DaLaConexionDeEsaEmpresa()
+        Dim msg As String = Nothing
+        Dim fila = Resolver(TestDb.Usuario, TestDb.Clave, msg).Rows(0)
+        Assert.True(BDTools.Conectar(fila("ServerIPBD").ToString(), "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot,
+                                     fila("BDNom").ToString(), CInt(Val(Declaraciones.Puerto)), False))
+        Assert.Equal(TestDb.Empresa, Convert.ToString(DatabaseHelper.ExecuteScalar("SELECT DATABASE()")))
+        Assert.Equal(TestDb.Empresa, Conexion.BuscarDato("SELECT DATABASE()", 0))
+        Assert.Equal(TestDb.Empresa, New MySqlConnectionStringBuilder(HubEmpresas.CsPara(TestDb.Empresa)).Database)
+    End Sub
+
+    ' Regla de J3: el tercer intento fallido bloquea la identidad un minuto, aun con la clave buena.
+    <Fact>
+    Public Sub LoginCentral_TercerFalloBloqueaLaIdentidad()
+        Dim msg As String = Nothing
+        For i = 1 To 3
+            Resolver(TestDb.Usuario, "mala" & i, msg)
+        Next
+        Dim dt = Resolver(TestDb.Usuario, TestDb.Clave, msg)
+        Assert.Equal(0, dt.Rows.Count)
+        Assert.Contains("bloqueado", msg)
+    End Sub
+
+    ' Regla de J2: la cuenta nanouser ve "sociedades" y las BD de empresa del servidor.
+    <Fact>
+    Public Sub ConfigServidor_EscaneoEncuentraSociedadesYEmpresa()
+        Dim tiene As Boolean = False
+        Dim err As String = Nothing
+        Dim bases = ConfigServidorMod.EscanearServidor(TestDb.Servidor, TestDb.Puerto, tiene, err)
+        Assert.Equal("", err)
+        Assert.True(tiene)
+        Assert.Equal("sociedades", bases(0))
+        Assert.Contains(TestDb.Empresa, bases)
+    End Sub
+
+    ' Regla de J3/J6: la clave central se compara por su SHA-256 y el cambio obligatorio se lee de la identidad.
+    <Fact>
+    Public Sub ClaveCentral_ValidaPorHashYSinCambioObligatorio()
+        Assert.True(LoginCentral.ValidarClaveCentral(TestDb.Usuario, TestDb.Clave))
+        Assert.False(LoginCentral.ValidarClaveCentral(TestDb.Usuario, TestDb.Clave.ToUpper()))
+        Assert.False(LoginCentral.RequiereCambioPassword(TestDb.Usuario))
+    End Sub
+
+    ' Las exportaciones a Excel (J30, J34...) escriben un .xlsx que el propio lector abre de nuevo.
+    <Fact>
+    Public Sub ExportarDataTable_EscribeUnXlsxLegible()
+        Dim dt As New DataTable("Ventas")
+        dt.Columns.Add("Cliente", GetType(String))
+        dt.Columns.Add("Total", GetType(Decimal))
+        dt.Rows.Add("ACME", 123.45D)
+        Dim ruta = New xmlClassExport().ExportDataTable(dt, "Ventas")
+        Try
+            Using libro = XlsxLibro.Abrir(ruta)
+                Dim h = libro.Hoja("Ventas")
+                Assert.Equal("Cliente", h.Texto(1, 1))
+                Assert.Equal("ACME", h.Texto(2, 1))
+                Assert.Equal(123.45D, Convert.ToDecimal(h.Valor(2, 2)))
+            End Using
+        Finally
+            File.Delete(ruta)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,307 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports MySql.Data.MySqlClient
+Imports RalraLio
+Imports RalraLio.JalraLia
+
+''' <summary>
+''' P06, recepciones, proveedores, SIRE y registro de compras: una recepción contra una orden
+''' aprobada de dos líneas se guarda, registra, verifica (mueve el stock) e imprime; un proveedor
+''' se da de alta; un documento entra al registro de compras; la propuesta SIRE de compras y de
+''' ventas se descarga del servidor SUNAT local (stubs/SunatApi) y se importa; los comprobantes
+''' descargados se ven en el monitor. Luego las reglas y errores en que se apoyan.
+''' </summary>
+Public Class P06Tests
+    Private Shared _sec As Integer = 0
+    Private Shared _sunat As SunatApi.SunatApiServer
+
+    Public Sub New()
+        TestDb.ConectarEmpresa()
+        If String.IsNullOrEmpty(Declaraciones.RucdeEmpresa) Then Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        ' La fila id=1 de tbl_monitor_sunat_api_gre apunta las llamadas SUNAT al servidor local.
+        Sql("INSERT IGNORE INTO tbl_monitor_sunat_api_gre (id, Descripcion, urlbase, clientId, clientSecret, usersunat, passunat) " &
+            "VALUES (1, 'SUNAT API (local)', 'http://127.0.0.1:18091/v1/', 'cliente-local', 'secreto-local', 'USUARIO1', 'clave1')")
+        If _sunat Is Nothing Then
+            _sunat = New SunatApi.SunatApiServer(New Uri(JalraLiaConfig.Cargar().UrlBase).GetLeftPart(UriPartial.Authority) & "/")
+            Try
+                _sunat.Start()
+            Catch ex As Net.HttpListenerException
+                ' El puerto ya lo atiende el servidor local lanzado aparte (mismas respuestas).
+            End Try
+        End If
+    End Sub
+
+    ' ── apoyo ──────────────────────────────────────────────────────────
+
+    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
+        Return DatabaseHelper.ExecuteScalar(q, p)
+    End Function
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
+    End Function
+
+    ''' <summary>Un campo del formulario; los controles WithEvents son propiedades.</summary>
+    Private Shared Function Campo(obj As Object, nombre As String) As Object
+        Dim f = obj.GetType().GetField(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        If f IsNot Nothing Then Return f.GetValue(obj)
+        Return obj.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(obj)
+    End Function
+
+    Private Shared Function Clic(frm As Object, handler As String) As Object
+        Return Llamar(frm, handler, Nothing, EventArgs.Empty)
+    End Function
+
+    ''' <summary>Contesta con <paramref name="r"/> cada diálogo modal que se abra mientras dure.</summary>
+    Private Shared Function Responder(r As DialogResult) As Timer
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.Modal Then f.DialogResult = r : f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    ''' <summary>Una orden APROBADA de dos líneas: 10 × 2.50 y 4 × 10.00.</summary>
+    Private Shared Function OrdenAprobada(ByRef codA As String, ByRef codB As String) As Integer
+        _sec += 1
+        Dim k As String = $"{Now:HHmmssfff}{_sec}"
+        codA = "T06A" & k : codB = "T06B" & k
+        Dim idProv As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_oc_proveedores (codigo_proveedor, nombre, rfc, tipo_proveedor, activo) " &
+                                                    "VALUES (@c, 'PROVEEDOR RECEPCION', '20601100003', 'LOCAL', 1); SELECT LAST_INSERT_ID();",
+                                                    New MySqlParameter("@c", "T06-" & k)))
+        Dim oc As New OrdenCompraH With {
+            .TipoCompra = "LOCAL", .FechaEmision = Now, .IdProveedor = idProv, .Moneda = "PEN", .TipoCambio = 1D,
+            .Subtotal = 65D, .IVA = 0D, .Total = 65D, .Estado = "BORRADOR", .Prioridad = "MEDIA",
+            .UsuarioCreacion = "admin", .UsuarioModificacion = "admin"}
+        oc.Detalles.Add(New DetalleOrden With {.CodigoProducto = codA, .Descripcion = "Artículo A", .UnidadMedida = "UND", .Cantidad = 10D, .PrecioUnitario = 2.5D})
+        oc.Detalles.Add(New DetalleOrden With {.CodigoProducto = codB, .Descripcion = "Artículo B", .UnidadMedida = "UND", .Cantidad = 4D, .PrecioUnitario = 10D})
+        Dim idOC As Integer = New OrdenCompraRepository().GuardarOrdenCompra(oc)
+        Sql("UPDATE tbl_oc_ordenes_compra SET estado = 'APROBADA' WHERE id_oc = @o", New MySqlParameter("@o", idOC))
+        Return idOC
+    End Function
+
+    Private Shared Function Stock(articulo As String) As Decimal
+        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen = 1 AND id_articulo = @a", New MySqlParameter("@a", articulo)), 0D))
+    End Function
+
+    Private Shared Function EstadoOC(idOC As Integer) As String
+        Return Sql("SELECT estado FROM tbl_oc_ordenes_compra WHERE id_oc = @o", New MySqlParameter("@o", idOC)).ToString()
+    End Function
+
+    ''' <summary>Abre la recepción de la orden y anota lo recibido en la grilla, en el almacén 1.</summary>
+    Private Shared Function RecepcionConCantidades(idOC As Integer, ParamArray recibido As Decimal()) As frmEditarRecepcion
+        Dim frm As New frmEditarRecepcion(idOC, True)
+        frm.Show()
+        Dim grid = CType(Campo(frm, "dgvDetallesRecepcion"), DataGridView)
+        For i As Integer = 0 To recibido.Length - 1
+            grid.Rows(i).Cells("colCantidadRecibida").Value = recibido(i)
+        Next
+        Dim alm = CType(Campo(frm, "txtAlmacenDestino"), TextBox)
+        alm.Text = "ALMACEN PRINCIPAL" : alm.Tag = "1"
+        CType(Campo(frm, "txtNumeroFactura"), TextBox).Text = "F001-" & (7000 + _sec).ToString()
+        Return frm
+    End Function
+
+    Private Shared Function Periodo() As String
+        Return Date.Today.AddMonths(-1).ToString("yyyyMM")
+    End Function
+
+    ' ── los trabajos ───────────────────────────────────────────────────
+
+    <Fact>
+    Public Sub RecepcionDeOrdenAprobadaDeDosLineas_IngresaStockEImprime()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Dim idRec As Integer
+        Using frm = RecepcionConCantidades(idOC, 10D, 3D)
+            Assert.Equal(2, CType(Campo(frm, "_recepcion"), Recepcion).Detalles.Count)
+            Clic(frm, "btnGuardar_Click")
+            idRec = CType(Campo(frm, "_recepcion"), Recepcion).IdRecepcion
+            Assert.True(idRec > 0)
+            Assert.Equal("BORRADOR", Sql("SELECT estado_recepcion FROM tbl_oc_recepciones WHERE id_recepcion = @r", New MySqlParameter("@r", idRec)))
+            Assert.Equal(2, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_oc_detalles_recepcion WHERE id_recepcion = @r", New MySqlParameter("@r", idRec))))
+
+            Using Responder(DialogResult.Yes)
+                Clic(frm, "btnRegistrarRecepcion_Click")
+                Assert.Equal("RECIBIDA_PARCIAL", EstadoOC(idOC))
+                Assert.Equal(0D, Stock(codA))
+                Clic(frm, "btnVerificarRecepcion_Click")
+            End Using
+            frm.Close()
+        End Using
+        Assert.Equal("VERIFICADA", Sql("SELECT estado_recepcion FROM tbl_oc_recepciones WHERE id_recepcion = @r", New MySqlParameter("@r", idRec)))
+        Assert.Equal(10D, Stock(codA))
+        Assert.Equal(3D, Stock(codB))
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT c_Promedio FROM tbl_stock WHERE id_almacen = 1 AND id_articulo = @a", New MySqlParameter("@a", codB))))
+        ' La factura del proveedor quedó en el registro de compras, enlazada a la orden.
+        Assert.Equal(1, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_compras_cabecera WHERE id_orden_compra = @o", New MySqlParameter("@o", idOC))))
+
+        Dim pdf As String = PdfRecepcionDoc.PdfRecepcion(idRec, Path.GetTempPath())
+        Assert.True(File.Exists(pdf))
+        Assert.Equal("%PDF", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(pdf), 0, 4))
+    End Sub
+
+    <Fact>
+    Public Sub ProveedorNuevo_SeGuardaYSeEncuentraPorRuc()
+        Dim ruc As String = SunatApi.SunatApiServer.ConDigito("207" & Now.ToString("HHmmssf"))
+        Using frm As New frmEditarProveedor()
+            Assert.StartsWith("PROV-", CType(Campo(frm, "txtCodigo"), TextBox).Text)
+            CType(Campo(frm, "txtNombre"), TextBox).Text = "FERRETERIA LOS OLIVOS S.A.C."
+            CType(Campo(frm, "txtRFC"), TextBox).Text = ruc
+            Clic(frm, "btnGuardar_Click")
+        End Using
+        Dim dt = New ProveedorRepository().Listar(ruc, True)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal("FERRETERIA LOS OLIVOS S.A.C.", dt.Rows(0)("nombre"))
+        Assert.True(New ProveedorRepository().ExistePorRuc(ruc))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentoDeCompra_EntraAlRegistroConSuSaldo()
+        Dim numero As String = Now.ToString("HHmmssff")
+        Using frm As New frmEditarCompra()
+            frm.Show()
+            CType(Campo(frm, "txtProveedor"), TextBox).Text = "SERVICIOS GENERALES DEL CENTRO S.R.L."
+            CType(Campo(frm, "txtRUC"), TextBox).Text = "20502200004"
+            CType(Campo(frm, "txtSerie"), TextBox).Text = "F099"
+            CType(Campo(frm, "txtNumero"), TextBox).Text = numero
+            CType(Campo(frm, "txtSubtotal"), TextBox).Text = "100.00"
+            CType(Campo(frm, "txtIGV"), TextBox).Text = "18.00"
+            CType(Campo(frm, "txtTotal"), TextBox).Text = "118.00"
+            Clic(frm, "btnGuardar_Click")
+            Assert.Equal(DialogResult.OK, frm.DialogResult)
+        End Using
+        Using reg As New frmRegistroCompras()
+            reg.Show()
+            Dim lst = CType(Campo(reg, "LstCompras"), ListView)
+            Dim fila = lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(4).Text = "F099-" & numero)
+            Assert.Equal("118.00", fila.SubItems(10).Text)
+            Assert.Equal("PENDIENTE", fila.SubItems(11).Text)
+            reg.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PropuestaSireDeCompras_SeDescargaImportaYConsultaEnSunat()
+        Dim per As String = Periodo()
+        Dim descarga = SunatSireApiClient.ObtenerInstancia().DescargarPropuestaCompletaAsync(per, Nothing, Path.GetTempPath()).Result
+        Assert.True(descarga.Exitoso, descarga.MensajeError)
+        Dim import = SirePropuestaImportador.ImportarAsync(descarga.RutaArchivo, per).Result
+        Assert.True(import.Exitoso, import.MensajeError)
+        Assert.Equal(3, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_sire_propuesta_compras WHERE periodo = @p", New MySqlParameter("@p", per))))
+
+        ' Un comprobante de la propuesta se consulta en SUNAT y queda en el monitor con su XML.
+        Dim r As DataRow = DatabaseHelper.ExecuteQuery("SELECT nro_doc_identidad, tipo_cp, serie_cdp, nro_cp_inicial, total_cp " &
+                                                       "FROM tbl_sire_propuesta_compras WHERE periodo = @p ORDER BY id LIMIT 1", New MySqlParameter("@p", per)).Rows(0)
+        Dim cpe = JalraLiaApiClient.ObtenerInstancia().ConsultarCpeAsync(r(0).ToString(), r(1).ToString(), r(2).ToString(), r(3).ToString()).Result
+        Assert.True(cpe.Exitoso, cpe.MensajeError)
+        Assert.Equal(Convert.ToDecimal(r(4)), cpe.MtoImpVenta)
+        Assert.Equal(2, cpe.Items.Count)
+        Dim xml = JalraLiaApiClient.ObtenerInstancia().DescargarXmlCpeAsync(r(0).ToString(), r(1).ToString(), r(2).ToString(), r(3).ToString()).Result
+        Assert.True(xml.Exitoso, xml.MensajeError)
+        Dim doc = ComprobanteXmlParser.ParsearXmlDesdeTexto(xml.XmlContenido)
+        doc.PeriodoSire = per : doc.Origen = "API_SUNAT" : doc.EstadoSunat = "ACEPTADO" : doc.XmlContent = xml.XmlContenido
+        DocumentoCompraRepository.GuardarDocumento(doc)
+        Using mon As New frmMonitorComprobantes()
+            Dim lv = CType(Campo(mon, "_lv"), ListView)
+            Assert.Contains(lv.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems(6).Text = $"{doc.Serie}-{doc.Numero}" AndAlso i.SubItems(10).Text = "ACEPTADO")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PropuestaSireImportada_EntraAlRegistroDeComprasConSuProveedor()
+        Dim per As String = Date.Today.AddMonths(-2).ToString("yyyyMM")
+        Dim descarga = SunatSireApiClient.ObtenerInstancia().DescargarPropuestaCompletaAsync(per, Nothing, Path.GetTempPath()).Result
+        Assert.True(SirePropuestaImportador.ImportarAsync(descarga.RutaArchivo, per).Result.Exitoso)
+        Using frm As New frmImportarSIRE()
+            frm.Show()
+            CType(Campo(frm, "cboPeriodo"), ComboBox).Text = per
+            Clic(frm, "btnPrevisualizar_Click")
+            Using Responder(DialogResult.OK)
+                Clic(frm, "btnImportar_Click")
+                For i As Integer = 1 To 100
+                    If frm.DialogResult = DialogResult.OK Then Exit For
+                    Application.DoEvents() : Threading.Thread.Sleep(50)
+                Next
+            End Using
+        End Using
+        Dim serie As String = "F" & per.Substring(3, 3)
+        Assert.Equal(3, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_compras_cabecera WHERE origen = 'SIRE' AND serie = @s AND id_proveedor > 0", New MySqlParameter("@s", serie))))
+    End Sub
+
+    <Fact>
+    Public Sub PropuestaRvieDeVentas_SeDescargaEImporta()
+        Dim per As String = Periodo()
+        Dim descarga = SunatSireApiClient.ObtenerInstancia().DescargarPropuestaVentasCompletaAsync(per, Path.GetTempPath()).Result
+        Assert.True(descarga.Exitoso, descarga.MensajeError)
+        Dim import = SireVentasImportador.ImportarAsync(descarga.RutaArchivo, per).Result
+        Assert.True(import.Exitoso, import.MensajeError)
+        Assert.Equal(2, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_sire_propuesta_ventas WHERE periodo = @p", New MySqlParameter("@p", per))))
+    End Sub
+
+    ' ── reglas y errores ───────────────────────────────────────────────
+
+    <Fact>
+    Public Sub OrdenNoAprobada_NoAdmiteRecepcion()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Sql("UPDATE tbl_oc_ordenes_compra SET estado = 'PENDIENTE_APROBACION' WHERE id_oc = @o", New MySqlParameter("@o", idOC))
+        Using frm As New frmEditarRecepcion(idOC, True)
+            Assert.Equal(OCEstadosHelper.MensajeNoPermiteRecepcion("PENDIENTE_APROBACION"), Campo(frm, "_motivoCargaFallida"))
+            Assert.Null(Campo(frm, "_recepcion"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CantidadMayorALoPendiente_SeRecortaAlSaldoDeLaOrden()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Using frm = RecepcionConCantidades(idOC, 25D, 1D)
+            Llamar(frm, "ActualizarDetallesDesdeDataGridView")
+            Dim rec = CType(Campo(frm, "_recepcion"), Recepcion)
+            Assert.Equal(10D, rec.Detalles(0).CantidadRecibida)
+            Assert.Equal(1D, rec.Detalles(1).CantidadRecibida)
+            frm.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OrdenCanceladaConRecepcionVerificada_DevuelveElStock()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Using frm = RecepcionConCantidades(idOC, 4D, 0D)
+            Clic(frm, "btnGuardar_Click")
+            Using Responder(DialogResult.Yes)
+                Clic(frm, "btnRegistrarRecepcion_Click")
+                Clic(frm, "btnVerificarRecepcion_Click")
+            End Using
+            frm.Close()
+        End Using
+        Assert.Equal(4D, Stock(codA))
+        Assert.StartsWith("Orden cancelada. Se extornaron 1", OCEstadosHelper.CancelarOC(idOC, "admin", "Proveedor no cumplió"))
+        Assert.Equal("CANCELADA", EstadoOC(idOC))
+        Assert.Equal(0D, Stock(codA))
+    End Sub
+
+    <Fact>
+    Public Sub ConsultasSunat_ValidanElComprobanteYRechazanLoDesconocido()
+        Dim d = SunatApi.SunatApiServer.DocumentosCompra(Periodo(), Declaraciones.RucdeEmpresa)(0)
+        Dim api = JalraLiaApiClient.ObtenerInstancia()
+        Dim ok = api.ValidarComprobanteOficialAsync(d.RucEmisor, d.Tipo, d.Serie, d.Numero.ToString(), d.Fecha.ToString("dd/MM/yyyy"), d.Total).Result
+        Assert.True(ok.Exitoso)
+        Assert.Equal("1", ok.EstadoCpe)
+        Dim otroMonto = api.ValidarComprobanteOficialAsync(d.RucEmisor, d.Tipo, d.Serie, d.Numero.ToString(), d.Fecha.ToString("dd/MM/yyyy"), d.Total + 1D).Result
+        Assert.Equal("0", otroMonto.EstadoCpe)
+        Dim noExiste = api.ConsultarCpeAsync(d.RucEmisor, "01", d.Serie, "99").Result
+        Assert.False(noExiste.Exitoso)
+        Assert.Contains("No se encontró", noExiste.MensajeError)
+        Dim contrib = api.ConsultarContribuyenteAsync(d.RucEmisor).Result
+        Assert.True(contrib.Exitoso)
+        Assert.Equal(d.RazonEmisor, contrib.RazonSocial)
+    End Sub
+
+End Class

@@ -1,0 +1,439 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports MySql.Data.MySqlClient
+Imports RalraLio
+
+''' <summary>
+''' P08, caja y cuentas: un cierre de caja con dos ventas y dos gastos (ticket y PDF), una cuenta
+''' por cobrar cobrada en parte y del todo, el voucher de cobranza corregido y una cuenta por pagar
+''' pagada, todo por los formularios de la parte; luego las reglas y errores en que se apoyan.
+''' Los diálogos modales los contesta <see cref="Respondedor"/>.
+''' </summary>
+<Collection("DB")>
+Public Class P08Tests
+    Private Shared ReadOnly Asm As Assembly = GetType(caja).Assembly
+    Private Shared _n As Integer = 0
+
+    Public Sub New()
+        ' El programa trabaja con la cultura del Perú (fechas dd/MM/yyyy, punto decimal).
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-PE")
+        TestDb.ConectarEmpresa()
+        BDTools._usuarioLogueado = "admin"
+    End Sub
+
+    ' ── apoyo ──────────────────────────────────────────────────────────
+
+    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
+        Return DatabaseHelper.ExecuteScalar(q, p)
+    End Function
+
+    Private Shared Function Dec(q As String, ParamArray p As MySqlParameter()) As Decimal
+        Return Convert.ToDecimal(Sql(q, p))
+    End Function
+
+    Private Shared Function Par(n As String, v As Object) As MySqlParameter
+        Return New MySqlParameter(n, v)
+    End Function
+
+    ''' <summary>Un número nuevo por prueba y corrida (series, documentos, RUC).</summary>
+    Private Shared Function Nuevo() As Integer
+        _n += 1
+        Return CInt(Now.TimeOfDay.TotalSeconds Mod 80000) * 10 + _n
+    End Function
+
+    Private Shared Function Miembro(obj As Object, nombre As String) As Object
+        Const F As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim p = obj.GetType().GetProperty(nombre, F)
+        If p IsNot Nothing Then Return p.GetValue(obj)
+        Return obj.GetType().GetField(nombre, F).GetValue(obj)
+    End Function
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
+    End Function
+
+    Private Shared Sub Clic(obj As Object, handler As String)
+        Llamar(obj, handler, obj, EventArgs.Empty)
+    End Sub
+
+    Private Shared Function Crear(tipo As String, ParamArray args As Object()) As Form
+        Return CType(Activator.CreateInstance(Asm.GetType("RalraLio." & tipo), BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, args, Nothing), Form)
+    End Function
+
+    Private Shared Sub Texto(frm As Object, control As String, valor As String)
+        CType(Miembro(frm, control), Control).Text = valor
+    End Sub
+
+    Private Shared Function Fila(lst As ListView, columna As Integer, valor As String) As ListViewItem
+        Return lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(columna).Text = valor)
+    End Function
+
+    ''' <summary>Un cliente a crédito con una factura de <paramref name="total"/> ya cargada en cuentas por cobrar.</summary>
+    Private Shared Function FacturaCredito(total As Decimal, ByRef ruc As String) As Integer
+        Dim nro As Integer = Nuevo()
+        ruc = "20" & nro.ToString().PadLeft(9, "0"c)
+        Sql("INSERT INTO tbl_clientes (ruc, Nombre, id_condpago) VALUES (@r, @n, 2)", Par("@r", ruc), Par("@n", "CLIENTE P08 " & nro))
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_cliente, Cliente, id_condpago, FechaVenc, Total, Venta, Estado) " &
+            "VALUES (81, @v, '01', CURDATE(), NOW(), @r, 'CLIENTE P08', 2, CURDATE() + INTERVAL 30 DAY, @t, @t, 3)",
+            Par("@v", nro), Par("@r", ruc), Par("@t", total))
+        Sql("CALL sp_Cuentasxcobrar(81, @v, '01')", Par("@v", nro))
+        Return nro
+    End Function
+
+    Private Shared Function SaldoCxC(nro As Integer) As Decimal
+        Return Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 81 AND documento = @v AND tipdoc = '01'", Par("@v", nro))
+    End Function
+
+    ''' <summary>Un cajero con una sola serie de boletas, su impresora de cierre y ningún pedido abierto.</summary>
+    Private Shared Function PrepararCajero(serie As Integer) As String
+        Dim usu As String = "p08c" & serie
+        Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (@s, '03', 'SUCURSAL P08')", Par("@s", serie))
+        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado) VALUES (@u, 'CAJERO P08', 1)", Par("@u", usu))
+        Sql("INSERT INTO tbl_usuterminal (id_usuario, tipdoc, id_terminal) VALUES (@u, '03', @s)", Par("@u", usu), Par("@s", serie))
+        Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora) VALUES ('PD', @s, @t, @i)",
+            Par("@s", serie), Par("@t", My.Computer.Name), Par("@i", "P08TICKET" & serie))
+        BDTools._usuarioLogueado = usu
+        Conexion.Lblterminal = serie
+        Return usu
+    End Function
+
+    Private Shared Function NuevaCaja() As caja
+        Dim frm As New caja()
+        Clic(frm, "caja_Load")
+        Return frm
+    End Function
+
+    ' ── los trabajos ───────────────────────────────────────────────────
+
+    <Fact>
+    Public Sub CierreDeCaja_SumaVentasYGastos_GuardaImprimeTicketYPdf()
+        Dim serie As Integer = 700 + Nuevo() Mod 9000
+        PrepararCajero(serie)
+        Dim impresoras As String = Path.Combine(Path.GetTempPath(), "p08_prn")
+        Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", impresoras)
+        Declaraciones.RutaSunatTempo = Path.Combine(Path.GetTempPath(), "p08_cierres")
+        Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        If Directory.Exists(Declaraciones.RutaSunatTempo) Then Directory.Delete(Declaraciones.RutaSunatTempo, True)
+        File.Delete(RawPrinterHelper.ArchivoDe("P08TICKET" & serie))
+
+        ' Apertura con S/ 100.
+        Using r As New Respondedor()
+            Dim ap = NuevaCaja()
+            Texto(ap, "TxtMonto", "100")
+            Clic(ap, "CmdAceptar_Click")
+        End Using
+        Dim idCaja As Integer = Convert.ToInt32(Sql("SELECT id FROM tbl_cajah WHERE estado = 0 AND serie = @s", Par("@s", serie)))
+
+        ' Dos ventas del turno (una en efectivo, otra con tarjeta), como las deja el cobro del POS.
+        For Each v In {New With {.Nro = 1, .Monto = 80D, .Medio = 1}, New With {.Nro = 2, .Monto = 45D, .Medio = 2}}
+            Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, id_condpago, Total, Venta, Estado) " &
+                "VALUES (@s, @n, '03', CURDATE(), NOW(), @c, 1, @m, @m, 3)", Par("@s", serie), Par("@n", v.Nro), Par("@c", idCaja), Par("@m", v.Monto))
+            Sql("CALL sp_cajad_insertar(@c, 0, '03', @s, @n, @m, @medio, 'BOLETA', 'p08', @sec_out)",
+                Par("@c", idCaja), Par("@s", serie.ToString()), Par("@n", v.Nro.ToString()), Par("@m", v.Monto), Par("@medio", v.Medio))
+        Next
+
+        ' Dos gastos del día por el formulario de gastos.
+        Dim g As New Gastos()
+        Texto(g, "Lblid", idCaja.ToString())
+        g.Carga()
+        CType(Miembro(g, "OptSalida"), RadioButton).Checked = True
+        For Each gasto In {New With {.Monto = "12", .Ref = "MOVILIDAD"}, New With {.Monto = "8", .Ref = "UTILES"}}
+            CType(Miembro(g, "DtTipo"), ComboBox).SelectedValue = "01"
+            Texto(g, "TxtSerie", "F001") : Texto(g, "TxtCorre", "55")
+            Texto(g, "Txtref", gasto.Ref) : Texto(g, "TxtMonto", gasto.Monto)
+            Clic(g, "btnGuardar_Click")
+        Next
+        Assert.Equal(20D, CDec(CType(Miembro(g, "LblGastos"), Label).Text))   ' 12 + 8
+
+        ' Cierre: conteo ciego de S/ 150 (el sistema espera 100 + 80 − 20 = 160).
+        Using r As New Respondedor(Function(f)
+                                       If Not f.Text.StartsWith("Arqueo de caja") Then Return False
+                                       Dim cajas = f.Controls.OfType(Of TextBox)().ToList()
+                                       cajas(1).Text = "1" : cajas(2).Text = "1"   ' 100 + 50
+                                       Respondedor.Pulsar(f, "Registrar conteo")
+                                       Return True
+                                   End Function)
+            Dim ci = NuevaCaja()
+            Assert.Equal(idCaja.ToString(), CType(Miembro(ci, "Lblid"), Label).Text)
+            Clic(ci, "CmdAceptar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("FALTAN S/ 10.00"))
+        End Using
+
+        Dim cab = DatabaseHelper.ExecuteQuery("SELECT * FROM tbl_cajah WHERE id = @c", Par("@c", idCaja)).Rows(0)
+        Assert.Equal(1, Convert.ToInt32(cab("Estado")))
+        Assert.Equal(205D, Convert.ToDecimal(cab("Total")))           ' 100 + 80 + 45 − 12 − 8
+        Assert.Equal(160D, Convert.ToDecimal(cab("EfectivoEsperado")))
+        Assert.Equal(-10D, Convert.ToDecimal(cab("DiferenciaArqueo")))
+
+        Dim ticket As String = File.ReadAllText(RawPrinterHelper.ArchivoDe("P08TICKET" & serie), Text.Encoding.GetEncoding(858))
+        Assert.Contains("SUCURSAL P08", ticket)
+        Assert.Contains("125.00", ticket)                              ' venta del turno
+
+        Dim pdf As String = Directory.GetFiles(Declaraciones.RutaSunatTempo, $"*-DI-{idCaja}-*.pdf", SearchOption.AllDirectories).Single()
+        Dim lector As New iTextSharp.text.pdf.PdfReader(pdf)
+        Dim pagina1 As String = Text.Encoding.GetEncoding(1252).GetString(lector.GetPageContent(1))
+        Assert.True(lector.NumberOfPages >= 1)
+        Assert.Contains("S/ 125.00", pagina1)                          ' venta neta de dos boletas
+        Assert.Contains("S/ 225.00", pagina1)                          ' cobrado en caja: 100 + 80 + 45
+    End Sub
+
+    <Fact>
+    Public Sub CuentaPorCobrar_SeCobraEnParteYLuegoDelTodo()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(300D, ruc)
+
+        ' Cobro rápido de 100 desde el registro de cuentas por cobrar.
+        Dim reg As New Registrodecuentasporcobrar()
+        reg.Show()
+        CType(Miembro(reg, "TxtHasta"), DateTimePicker).Value = Date.Today.AddDays(60)
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & nro)
+        Llamar(reg, "Cobrar")
+        Dim lst = CType(Miembro(reg, "LstDetalle"), ListView)
+        Fila(lst, 2, nro.ToString()).Selected = True
+        Using r As New Respondedor(Function(f)
+                                       If f.Name <> "CobranzaRapida" Then Return False
+                                       Texto(f, "TxtAbono", "100") : Texto(f, "TxtReferencia", "OP-100")
+                                       Respondedor.Pulsar(f, "CmdSave")
+                                       Return True
+                                   End Function)
+            Llamar(reg, "PagoRapido")
+        End Using
+        Assert.Equal(200D, SaldoCxC(nro))
+
+        ' El resto, 200, por la cobranza del cliente.
+        Dim cxc As New Cuentasxcobrar()
+        Texto(cxc, "TxtClie", ruc)
+        Dim lista = CType(Miembro(cxc, "LstDetalle"), ListView)
+        Fila(lista, 2, nro.ToString()).Checked = True
+        Using r As New Respondedor(Function(f)
+                                       If f.Name <> "CobrarCliente" Then Return False
+                                       Texto(f, "TxtAbono", "200") : Texto(f, "TxtReferencia", "OP-200")
+                                       Respondedor.Pulsar(f, "CmdSave")
+                                       Return True
+                                   End Function)
+            Clic(cxc, "CmdSave_Click")
+        End Using
+        Assert.Equal(0D, SaldoCxC(nro))
+        Assert.Equal(300D, Dec("SELECT SUM(Monto) FROM vw_cuentasxcobrarabonos WHERE serie = 81 AND documento = @v", Par("@v", nro)))
+        Texto(cxc, "TxtClie", "")
+        Texto(cxc, "TxtClie", ruc)
+        Assert.Empty(lista.Items)                                      ' ya no queda nada pendiente
+    End Sub
+
+    <Fact>
+    Public Sub VoucherDeCobranza_SeListaYSeCorrige()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(150D, ruc)
+        Dim voucher As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cuentaxcobrarv (fecha) VALUES (NOW()); SELECT LAST_INSERT_ID();"))
+        Sql("INSERT INTO tbl_cuentasxcobrard (voucher, id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto) " &
+            "VALUES (@vo, 81, @v, '01', 1, CURDATE(), 1, 'DEP-1', 50)", Par("@vo", voucher), Par("@v", nro))
+
+        Dim reg As New RegistrodeVouchers()
+        reg.Show()
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & nro)
+        Llamar(reg, "Vouchers")
+        Dim lst = CType(Miembro(reg, "LstDetalle"), ListView)
+        Assert.Equal(voucher.ToString(), Fila(lst, 0, voucher.ToString()).Text)
+
+        ' El voucher se abre, su monto pasa de 50 a 90 y el saldo del documento baja a 60.
+        Dim ed As New EditarVoucherCobranza()
+        ed.Carga(voucher)
+        Dim grid = CType(Miembro(ed, "dtDetalle"), DataGridView)
+        grid.Rows(0).Cells(9).Value = "90.00"
+        Clic(ed, "CmdSave_Click")
+        Assert.Equal(60D, SaldoCxC(nro))
+    End Sub
+
+    <Fact>
+    Public Sub CuentaPorPagar_SePagaYQuedaPagada()
+        Dim nro As Integer = Nuevo()
+        Dim idCompra As Integer = Convert.ToInt32(Sql(
+            "INSERT INTO tbl_compras_cabecera (ruc_proveedor, razon_social, tipo_doc, serie, numero, fecha_emision, fecha_vencimiento, total) " &
+            "VALUES ('20999999991', 'PROVEEDOR P08', '01', 'F808', @n, CURDATE(), CURDATE() + INTERVAL 15 DAY, 500); SELECT LAST_INSERT_ID();",
+            Par("@n", nro.ToString())))
+
+        For Each pago In {New With {.Monto = "200", .Saldo = 500D}, New With {.Monto = "300", .Saldo = 300D}}
+            Using frm = Crear("frmRegistrarPago", idCompra, pago.Saldo)
+                Clic(frm, "frmRegistrarPago_Load")
+                CType(Miembro(frm, "cboTipoPago"), ComboBox).Text = "EFECTIVO"
+                Texto(frm, "txtMonto", pago.Monto)
+                Texto(frm, "txtReferencia", "REC-" & pago.Monto)
+                Clic(frm, "btnGuardar_Click")
+                Assert.Equal(DialogResult.OK, frm.DialogResult)
+            End Using
+        Next
+
+        Dim cxp = Crear("frmCuentasxPagar")
+        Llamar(cxp, "ConfigurarColumnas")
+        Texto(cxp, "txtBuscar", "F808")
+        Dim it = Fila(CType(Miembro(cxp, "LstCxP"), ListView), 3, "F808-" & nro)
+        Assert.Equal("0.00", it.SubItems(10).Text)
+        Assert.Equal("PAGADO", it.SubItems(11).Text)
+    End Sub
+
+    ' ── reglas y errores ───────────────────────────────────────────────
+
+    <Fact>
+    Public Sub Caja_NoCierraConPedidosAbiertos()
+        Dim serie As Integer = 700 + Nuevo() Mod 9000
+        PrepararCajero(serie)
+        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0)", Par("@s", serie))
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, estado, fechahora) VALUES (@s, 1, 0, NOW())", Par("@s", serie))
+        Using r As New Respondedor()
+            Clic(NuevaCaja(), "CmdAceptar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("pedido(s) pendiente(s)"))
+        End Using
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT estado FROM tbl_cajah WHERE serie = @s", Par("@s", serie))))
+    End Sub
+
+    <Fact>
+    Public Sub Gasto_SinReferenciaNoSeRegistra()
+        Dim idCaja As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0); SELECT LAST_INSERT_ID();",
+                                                    Par("@s", 700 + Nuevo() Mod 9000)))
+        Dim g As New Gastos()
+        Texto(g, "Lblid", idCaja.ToString())
+        g.Carga()
+        CType(Miembro(g, "OptSalida"), RadioButton).Checked = True
+        Texto(g, "TxtSerie", "F001") : Texto(g, "TxtCorre", "1") : Texto(g, "TxtMonto", "15")
+        Using r As New Respondedor()
+            Clic(g, "btnGuardar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("Ingrese una referencia"))
+        End Using
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cajad WHERE id = @c", Par("@c", idCaja))))
+    End Sub
+
+    <Fact>
+    Public Sub CobroRapido_ConMontoCeroNoSeGuarda()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(80D, ruc)
+        Dim frm As New CobranzaRapida()
+        Texto(frm, "LblSerie", "81") : Texto(frm, "LblNumero", nro.ToString())
+        Texto(frm, "TxtAbono", "0") : Texto(frm, "TxtReferencia", "X")
+        Using r As New Respondedor()
+            Clic(frm, "CmdSave_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("monto válido"))
+        End Using
+        Assert.Equal(80D, SaldoCxC(nro))
+    End Sub
+
+    <Fact>
+    Public Sub CuentasPorCobrar_SoloCreditoYNotaDeCreditoEnNegativo()
+        Dim nro As Integer = Nuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, FechaHora, id_cliente, id_condpago, Total, Venta, Estado) VALUES " &
+            "(82, @v, '03', NOW(), '10000000001', 1, 40, 40, 3), (82, @v, '07', NOW(), '10000000001', 2, 25, 25, 3)", Par("@v", nro))
+        Sql("CALL sp_Cuentasxcobrar(82, @v, '03')", Par("@v", nro))
+        Sql("CALL sp_Cuentasxcobrar(82, @v, '07')", Par("@v", nro))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '03'", Par("@v", nro))))
+        Assert.Equal(-25D, Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '07'", Par("@v", nro)))
+    End Sub
+
+    <Fact>
+    Public Sub ClienteBloqueado_SeLiberaDesdeElRegistro()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(60D, ruc)
+        Sql("UPDATE tbl_cuentasxcobrarh SET Estado = 9 WHERE id_cliente = @r", Par("@r", ruc))
+        Dim reg As New Registrodecuentasporcobrar()
+        reg.Show()
+        CType(Miembro(reg, "TxtHasta"), DateTimePicker).Value = Date.Today.AddDays(60)
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & nro)
+        Llamar(reg, "Cobrar")
+        Dim doc = Fila(CType(Miembro(reg, "LstDetalle"), ListView), 2, nro.ToString())
+        Assert.Equal("9", doc.SubItems(14).Text)
+        doc.Selected = True
+        Using r As New Respondedor(Function(f)
+                                       If f.Name <> "liberarclientebloqueado" Then Return False
+                                       Assert.Equal(1, CType(Miembro(f, "LstDocumentos"), ListView).Items.Count)
+                                       Respondedor.Pulsar(f, "CmdLiberar")
+                                       Return True
+                                   End Function)
+            Llamar(reg, "mnuDesbloquea_MenuItemActivated", reg, Nothing)
+        End Using
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cuentasxcobrarh WHERE estado = 9 AND id_cliente = @r", Par("@r", ruc))))
+    End Sub
+
+    <Fact>
+    Public Sub Compensacion_SaldaCompraYCobroDelMismoRuc()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(120D, ruc)
+        Dim idCompra As Integer = Convert.ToInt32(Sql(
+            "INSERT INTO tbl_compras_cabecera (ruc_proveedor, razon_social, serie, numero, fecha_emision, total) " &
+            "VALUES (@r, 'PROVEEDOR Y CLIENTE', 'F809', @n, CURDATE(), 70); SELECT LAST_INSERT_ID();", Par("@r", ruc), Par("@n", nro.ToString())))
+        Using frm = Crear("frmCompensarCxC", idCompra, 70D, ruc)
+            frm.Show()
+            Dim lst = CType(Miembro(frm, "LstCxCobrar"), ListView)
+            lst.Items(0).Selected = True
+            Assert.Equal("70.00", CType(Miembro(frm, "txtMonto"), TextBox).Text)
+            Using r As New Respondedor()
+                Clic(frm, "btnGuardar_Click")
+            End Using
+        End Using
+        Assert.Equal(70D, Dec("SELECT SUM(monto) FROM tbl_compras_pago WHERE id_compra = @c AND tipo_pago = 'COMPENSACION'", Par("@c", idCompra)))
+        Assert.Equal(50D, SaldoCxC(nro))
+    End Sub
+
+End Class
+
+''' <summary>
+''' Contesta los diálogos modales que abren los formularios durante una prueba: primero le ofrece
+''' cada ventana nueva a la función de la prueba; un cuadro de mensaje se contesta Sí/Aceptar y su
+''' texto queda en <see cref="Mensajes"/>.
+''' </summary>
+Friend Class Respondedor
+    Implements IDisposable
+
+    Private ReadOnly _timer As New Timer() With {.Interval = 100}
+    Private ReadOnly _vistas As New HashSet(Of Form)
+    Private ReadOnly _alAbrir As Func(Of Form, Boolean)
+    Public ReadOnly Mensajes As New List(Of String)
+
+    Public Sub New(Optional alAbrir As Func(Of Form, Boolean) = Nothing)
+        _alAbrir = alAbrir
+        For Each f As Form In Application.OpenForms
+            _vistas.Add(f)
+        Next
+        AddHandler _timer.Tick, AddressOf Revisar
+        _timer.Start()
+    End Sub
+
+    ''' <summary>Pulsa, después del tic actual, el botón (o elemento de barra) de nombre o texto dado.</summary>
+    Public Shared Sub Pulsar(f As Form, cual As String)
+        Dim hijos = Todos(f).ToList()
+        Dim b = hijos.OfType(Of Button)().FirstOrDefault(Function(x) x.Name = cual OrElse x.Text.Replace("&", "") = cual)
+        If b IsNot Nothing Then f.BeginInvoke(New Action(AddressOf b.PerformClick)) : Return
+        Dim t = hijos.OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)()).First(Function(x) x.Name = cual OrElse x.Text = cual)
+        f.BeginInvoke(New Action(AddressOf t.PerformClick))
+    End Sub
+
+    Private Shared Iterator Function Todos(c As Control) As IEnumerable(Of Control)
+        For Each h As Control In c.Controls
+            Yield h
+            For Each n In Todos(h)
+                Yield n
+            Next
+        Next
+    End Function
+
+    Private Sub Revisar(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If _vistas.Contains(f) OrElse Not f.Visible Then Continue For
+            _vistas.Add(f)
+            If f.GetType().Name = "MessageBoxForm" Then
+                Dim campo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Mensajes.Add(f.Text & ": " & If(campo Is Nothing, "", Convert.ToString(campo.GetValue(f))))
+                Dim botones = Todos(f).OfType(Of Button)().ToList()
+                Dim si = botones.FirstOrDefault(Function(b) {"Yes", "Sí", "OK", "Aceptar"}.Contains(b.Text.Replace("&", "")))
+                Dim b2 = If(si, botones.FirstOrDefault())
+                If b2 IsNot Nothing Then f.BeginInvoke(New Action(AddressOf b2.PerformClick)) Else f.BeginInvoke(New Action(AddressOf f.Close))
+            ElseIf _alAbrir Is Nothing OrElse Not _alAbrir(f) Then
+                Mensajes.Add(f.Text)
+                f.BeginInvoke(New Action(AddressOf f.Close))
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class

@@ -1,0 +1,567 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports MySql.Data.MySqlClient
+Imports RalraLio
+
+''' <summary>
+''' P10, inventario y catálogos: un artículo se crea, se pone en una lista de precios, entra a un
+''' almacén, sale por un ajuste aprobado y muestra el stock correcto; luego el conteo físico, los
+''' tipos de movimiento, el stock a una fecha, el ingreso sin orden de compra, la tabla 10 SUNAT,
+''' el tipo de cambio (contra el servicio local stubs/TipoCambioApi), las promociones, los almacenes
+''' y los catálogos; después las reglas y errores en que se apoyan esos trabajos.
+''' </summary>
+Public Class P10Tests
+    Private Shared _sec As Integer = 0
+
+    Public Sub New()
+        TestDb.ConectarEmpresa()
+    End Sub
+
+    ' ── apoyo ──────────────────────────────────────────────────────────
+
+    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
+        Return DatabaseHelper.ExecuteScalar(q, p)
+    End Function
+
+    Private Shared Function P(nombre As String, valor As Object) As MySqlParameter
+        Return New MySqlParameter(nombre, valor)
+    End Function
+
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Return obj.GetType().GetMethod(metodo, Flags).Invoke(obj, args)
+    End Function
+
+    ''' <summary>Control de un formulario por su nombre (propiedad WithEvents o campo privado).</summary>
+    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
+        Dim pr = frm.GetType().GetProperty(nombre, Flags)
+        If pr IsNot Nothing Then Return CType(pr.GetValue(frm), T)
+        Return CType(frm.GetType().GetField(nombre, Flags).GetValue(frm), T)
+    End Function
+
+    ''' <summary>La instancia por defecto de un formulario (My.Forms), la que usan sus llamadores.</summary>
+    Private Shared Function Predeterminado(Of T)() As T
+        Dim asm = GetType(BDTools).Assembly
+        Dim forms = asm.GetType("RalraLio.My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty(GetType(T).Name).GetValue(forms), T)
+    End Function
+
+    Private Shared Function Mensaje() As String
+        Return Ctl(Of ToolStripStatusLabel)(Predeterminado(Of Main)(), "LblMensaje").Text
+    End Function
+
+    ''' <summary>Corre la acción contestando cada ventana modal que abra con responder.</summary>
+    Private Shared Sub ConDialogos(accion As Action, responder As Func(Of Form, Boolean))
+        Dim vistas As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 150}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If f.Modal AndAlso f.Visible AndAlso Not vistas.Contains(f) AndAlso responder(f) Then vistas.Add(f)
+                                   Next
+                               End Sub
+            t.Start()
+            accion()
+        End Using
+    End Sub
+
+    ''' <summary>Contesta Sí / Aceptar a los cuadros de mensaje.</summary>
+    Private Shared Function Si(f As Form) As Boolean
+        f.DialogResult = DialogResult.Yes
+        Return True
+    End Function
+
+    Private Shared Function Codigo(prefijo As String) As String
+        _sec += 1
+        Return $"{prefijo}{Now:HHmmssfff}{_sec}"
+    End Function
+
+    Private Shared Function Stock(alm As Integer, art As String) As Decimal
+        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=@a AND id_articulo=@i", P("@a", alm), P("@i", art)), 0D))
+    End Function
+
+    ''' <summary>Un artículo con sus catálogos sembrados (para los trabajos que parten de uno).</summary>
+    Private Shared Function Articulo(descripcion As String) As String
+        Dim id = Codigo("A")
+        Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tipart, id_categorias, id_subcategoria, id_marcas, id_modelo, id_tax, Inventariable, estado) " &
+            "VALUES (@i, @d, '01', '01', 1, 1, 1, 1, 1, 1, 1)", P("@i", id), P("@d", descripcion))
+        Return id
+    End Function
+
+    ''' <summary>Una línea de kárdex como la escribe RegInventarioItem; los triggers mueven el stock.</summary>
+    Private Shared Sub Linea(alm As Integer, clase As String, tipo As Integer, voucher As Integer, sec As Integer, art As String, cant As Decimal, costo As Decimal)
+        Sql("INSERT INTO tbl_inventad (id_almacen, clasemov, id_tipmov, voucher, Secuencia, id_articulo, Cantidad, Costocompra, Total, id_moneda, estado) " &
+            "VALUES (@a, @c, @t, @v, @s, @i, @q, @k, 0, 1, 1)",
+            P("@a", alm), P("@c", clase), P("@t", tipo), P("@v", voucher), P("@s", sec), P("@i", art), P("@q", cant), P("@k", costo))
+    End Sub
+
+    Private Shared Function Voucher(alm As Integer, clase As String) As Integer
+        Return Convert.ToInt32(Sql("SELECT IFNULL(MAX(Voucher),0)+1 FROM tbl_inventah WHERE id_almacen=@a AND ClaseMov=@c", P("@a", alm), P("@c", clase))) + 1000
+    End Function
+
+    ''' <summary>Un ajuste enviado a aprobación desde su formulario; devuelve su número.</summary>
+    Private Shared Function AjustePendiente(art As String, clase As Integer, cantidad As String) As Integer
+        Using frm As New frmAjusteInventario()
+            frm.Show()
+            Application.DoEvents()
+            Dim alm = Ctl(Of ComboBox)(frm, "cboAlmacen")
+            alm.SelectedIndex = alm.Items.Cast(Of Object)().ToList().FindIndex(Function(o) o.ToString() = "ALMACEN PRINCIPAL")
+            Ctl(Of ComboBox)(frm, "cboClase").SelectedIndex = clase
+            Ctl(Of ComboBox)(frm, "cboMotivo").SelectedItem = "MERMA"
+            Ctl(Of TextBox)(frm, "txtJustificacion").Text = "Merma detectada en la revisión semanal"
+            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Dim i = grid.Rows.Add()
+            grid.Rows(i).Cells("Articulo").Value = art
+            Llamar(frm, "grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("Articulo").Index, i))
+            grid.Rows(i).Cells("Cantidad").Value = cantidad
+            Llamar(frm, "Guardar", "PENDIENTE")
+        End Using
+        Return Convert.ToInt32(Sql("SELECT MAX(id) FROM tbl_ajustes_inventario WHERE solicitante='admin'"))
+    End Function
+
+    ''' <summary>Aprueba el ajuste desde el panel de aprobación, contestando Sí a la confirmación.</summary>
+    Private Shared Sub Aprobar(idAjuste As Integer)
+        Using frm As New frmAprobarAjustes()
+            frm.Show()
+            Application.DoEvents()
+            Dim grid = Ctl(Of DataGridView)(frm, "gridPend")
+            Dim fila = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("Id").Value) = idAjuste)
+            grid.CurrentCell = fila.Cells("Id")
+            ConDialogos(Sub() Llamar(frm, "btnAprobar_Click", frm, EventArgs.Empty), AddressOf Si)
+        End Using
+    End Sub
+
+    ' ── los trabajos ───────────────────────────────────────────────────
+
+    ' J67 + J17 + J37 + J39/J40 + J36: el artículo se crea, se precia, entra, sale y muestra su stock.
+    <Fact>
+    Public Sub Articulo_SeCreaSePreciaEntraSaleYMuestraSuStock()
+        Dim cod = Codigo("ART")
+        ' J67: la ficha del artículo, marcada en la lista general.
+        Using frm As New Articulo()
+            frm.Tag = "Nuevo"
+            Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
+            Ctl(Of TextBox)(frm, "TxtCodigo").Text = cod
+            Ctl(Of TextBox)(frm, "TxtDescripcion").Text = "galleta de avena"
+            For Each c In {"TxtTipo:01", "TxtUmedida:01", "TxtCategoria:1", "TxtSubcategoria:1", "TxtMarca:1", "TxtModelo:1", "TxtTax:1",
+                           "TxtComis:0", "TxtAlto:0", "Txtlargo:0", "TxtAncho:0", "TxtVolumen:0", "TxtPeso:0"}
+                Ctl(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
+            Next
+            Dim listas = Ctl(Of DataGridView)(frm, "DtListas")
+            listas.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells(0).Value) = 1).Cells("X").Value = True
+            Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
+        End Using
+        Assert.Equal("GALLETA DE AVENA", Sql("SELECT Descripcion FROM tbl_articulos WHERE id=@i", P("@i", cod)))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
+
+        ' J17: el precio con IGV se escribe en la lista; el valor sin IGV sale de él.
+        Using frm As New PreciosLista()
+            frm.Show()
+            Application.DoEvents()
+            Ctl(Of ComboBox)(frm, "DtLp").SelectedValue = 1
+            Ctl(Of TextBox)(frm, "TxtId").Text = cod
+            frm.Buscar()
+            Dim grid = Ctl(Of DataGridView)(frm, "DgList")
+            Assert.Equal(1, grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
+            grid.Rows(0).Cells(6).Value = "11.80"
+            Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
+        End Using
+        Assert.Equal(11.8D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
+
+        ' J37: un ingreso por compra de 12 unidades a 4.50 desde Movimientos.
+        Dim inv = Predeterminado(Of Inventario)()
+        Dim vale As Integer
+        Try
+            inv.Tag = "Nuevo"
+            inv.Show()
+            Application.DoEvents()
+            Ctl(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
+            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
+            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
+            Ctl(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
+            vale = CInt(Ctl(Of TextBox)(inv, "TxtDato2").Text)
+            ConDialogos(Sub() Llamar(inv, "NuevoItem"),
+                        Function(f)
+                            If TypeOf f IsNot RegInventarioItem Then Return Si(f)
+                            Dim it = DirectCast(f, RegInventarioItem)
+                            Ctl(Of TextBox)(it, "TxtCodigo").Text = cod
+                            Ctl(Of TextBox)(it, "TxtCantidad").Text = "12"
+                            Ctl(Of TextBox)(it, "TxtCosto").Text = "4.50"
+                            Ctl(Of Button)(it, "CmdAceptar").PerformClick()
+                            it.Close()
+                            Return True
+                        End Function)
+            Ctl(Of TextBox)(inv, "TxtRef1").Text = "factura f001-77"
+            Llamar(inv, "Guardar")
+        Finally
+            inv.Close()
+        End Try
+        Assert.Equal(12D, Stock(1, cod))
+        Assert.Equal("FACTURA F001-77", Sql("SELECT Referencia1 FROM tbl_inventah WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", P("@v", vale)))
+
+        ' J39/J40: una merma de 5 se pide, se aprueba y descuenta el stock al costo promedio.
+        Dim idAj = AjustePendiente(cod, 0, "5")
+        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
+        Aprobar(idAj)
+        Assert.Equal("APROBADO", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
+        Assert.Equal(22.5D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_inventad d JOIN tbl_ajustes_inventario a ON a.Voucher=d.Voucher AND d.ClaseMov='Salida' AND d.id_almacen=a.id_almacen WHERE a.id=@i", P("@i", idAj))))
+
+        ' J36: la consulta de stock muestra las 7 que quedan y su costo promedio.
+        Using frm As New Stock()
+            frm.Show()
+            Application.DoEvents()
+            Ctl(Of ComboBox)(frm, "DtAlm").SelectedValue = 1
+            Ctl(Of TextBox)(frm, "TxtId").Text = cod
+            frm.BuscarStock()
+            Dim fila = Ctl(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal(7D, CDec(fila.SubItems(7).Text))
+            Assert.Equal(4.5D, CDec(fila.SubItems(8).Text))
+        End Using
+    End Sub
+
+    ' J42: el stock a una fecha no cuenta lo que entró después.
+    <Fact>
+    Public Sub StockFecha_ReconstruyeElStockDeUnDiaPasado()
+        Dim art = Articulo("HARINA A FECHA")
+        Dim v1 = Voucher(1, "Ingreso")
+        Linea(1, "Ingreso", 1, v1, 1, art, 8D, 2D)
+        Sql("UPDATE tbl_inventah SET FechaHora = NOW() - INTERVAL 3 DAY WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", P("@v", v1))
+        Linea(1, "Ingreso", 1, v1 + 1, 1, art, 5D, 2D)
+        Using frm As New StockFecha()
+            frm.Show()
+            Application.DoEvents()
+            Ctl(Of DateTimePicker)(frm, "TxtHasta").Value = Now.AddDays(-2)
+            frm.BuscarStock()
+            Dim fila = Ctl(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(2).Text = art)
+            Assert.Equal(8D, CDec(fila.SubItems(5).Text))
+        End Using
+        Assert.Equal(13D, Stock(1, art))
+    End Sub
+
+    ' J38: una toma de inventario se registra, se inicia y muestra lo contado contra el stock.
+    <Fact>
+    Public Sub ConteoFisico_SeRegistraSeIniciaYCompara()
+        Dim art = Articulo("ACEITE CONTEO")
+        Linea(1, "Ingreso", 1, Voucher(1, "Ingreso"), 1, art, 10D, 3D)
+        Dim toma = Predeterminado(Of Tomaconteofisico)()
+        toma.Show()
+        toma.LoadChecks()
+        Application.DoEvents()
+        Ctl(Of ComboBox)(toma, "DtAlmacen").SelectedValue = 1
+        Ctl(Of ComboBox)(toma, "DtZona").SelectedValue = 1
+        Ctl(Of TextBox)(toma, "TxtDescripción").Text = "conteo mensual zona a"
+        Ctl(Of TextBox)(toma, "TxtResponsable").Text = "jefe de almacen"
+        Llamar(toma, "CmdAceptar_Click", toma, EventArgs.Empty)
+        Dim id = Convert.ToInt32(Sql("SELECT MAX(id_inventario) FROM tbl_tomainventah WHERE Comentario='CONTEO MENSUAL ZONA A'"))
+        Assert.Equal(1, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", P("@i", id))))
+
+        Using frm As New TomaInventarios()
+            frm.Show()
+            Application.DoEvents()
+            Llamar(frm, "btnBuscar_Click", frm, EventArgs.Empty)
+            Dim lst = Ctl(Of ListView)(frm, "LstDetalle")
+            lst.Items.Cast(Of ListViewItem)().Single(Function(i) CInt(i.Text) = id).Selected = True
+            ConDialogos(Sub() Llamar(frm, "BtnIniciar_Click", frm, EventArgs.Empty), AddressOf Si)
+        End Using
+        Assert.Equal(2, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", P("@i", id))))
+        ' El equipo de conteo registra 9 de las 10 que dice el sistema.
+        Sql("INSERT INTO tbl_tomainventad (id_inventario, id_articulo, Cantidad) VALUES (@i, @a, 9)", P("@i", id), P("@a", art))
+        Assert.Equal(-3D, Convert.ToDecimal(Sql("SELECT Valor_diferencia FROM vw_tomainventario WHERE id_inventario=@i", P("@i", id))))
+        Assert.Equal("Salida", Sql("SELECT Clase FROM vw_toma_ajustes_inventario WHERE id_inventario=@i", P("@i", id)))
+    End Sub
+
+    ' J41: un tipo de movimiento nuevo se guarda y el ingreso manual lo ofrece.
+    <Fact>
+    Public Sub TipoMovimiento_NuevoSeGuardaYSeOfreceEnElIngreso()
+        Dim id = 500 + (Now.Second Mod 50) * 10 + _sec Mod 10
+        Sql("DELETE FROM tbl_tipmov WHERE id=@i", P("@i", id))
+        Using frm As New frmEditarTipoMovimiento(Nothing, Nothing)
+            Ctl(Of TextBox)(frm, "_txtId").Text = id.ToString()
+            Ctl(Of TextBox)(frm, "_txtDescripcion").Text = "DONACION RECIBIDA"
+            Ctl(Of TextBox)(frm, "_txtSunat").Text = "99"
+            Ctl(Of ComboBox)(frm, "_cboClase").SelectedItem = "Ingreso"
+            Llamar(frm, "Guardar")
+            Assert.Equal(DialogResult.OK, frm.DialogResult)
+        End Using
+        Using lista As New frmTiposMovimiento()
+            Assert.Contains(Ctl(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)(), Function(i) i.Text = id.ToString() AndAlso i.SubItems(1).Text = "DONACION RECIBIDA")
+        End Using
+        Dim ofrecidos = BDTools.CargaDS("select id,descripcion from  tbl_tipmov where estado=1 and reservado=0 and guia=0 and clase='Ingreso'").Tables(0)
+        Assert.Contains(ofrecidos.Rows.Cast(Of DataRow)(), Function(r) CInt(r("id")) = id)
+        Sql("DELETE FROM tbl_tipmov WHERE id=@i", P("@i", id))
+    End Sub
+
+    ' J49: un ingreso sin orden de compra entra al almacén descontando la merma y fija el costo.
+    <Fact>
+    Public Sub IngresoAlmacen_EntraNetoDeMermaYFijaElCosto()
+        Dim art = Articulo("AZUCAR RUBIA")
+        Using frm As New frmIngresoAlmacen()
+            frm.Show()
+            Application.DoEvents()
+            Dim alm = Ctl(Of ComboBox)(frm, "cboAlmacen")
+            alm.SelectedIndex = alm.Items.Cast(Of Object)().ToList().FindIndex(Function(o) o.ToString() = "ALMACEN PRINCIPAL")
+            Ctl(Of ComboBox)(frm, "cboOrigen").SelectedIndex = 1
+            Ctl(Of TextBox)(frm, "txtProvNombre").Text = "BODEGA DON PEPE"
+            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Dim i = grid.Rows.Add()
+            grid.Rows(i).Cells("Articulo").Value = art
+            Llamar(frm, "grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("Articulo").Index, i))
+            grid.Rows(i).Cells("Cantidad").Value = "20"
+            grid.Rows(i).Cells("Merma").Value = "2"
+            grid.Rows(i).Cells("Costo").Value = "3.20"
+            Llamar(frm, "btnGuardar_Click", frm, EventArgs.Empty)
+        End Using
+        Assert.Equal(18D, Stock(1, art))
+        Assert.Equal(3.2D, Convert.ToDecimal(Sql("SELECT costo_ultimo FROM tbl_articulos WHERE id=@i", P("@i", art))))
+        Assert.Equal(1, Convert.ToInt32(Sql("SELECT estado FROM tbl_ingresos_almacen WHERE id=(SELECT MAX(id) FROM tbl_ingresos_almacen)")))
+    End Sub
+
+    ' J24: la tabla 10 SUNAT se edita y la lista muestra el cambio.
+    <Fact>
+    Public Sub Tabla10_SeEditaYLaListaLoMuestra()
+        Sql("INSERT IGNORE INTO tbl_sunat_tabla10 (codigo, descripcion_corta, descripcion, vigente) VALUES ('91','OTROS','Comprobante no domiciliado',1)")
+        Using frm As New frmEditarTabla10("91")
+            Ctl(Of TextBox)(frm, "_txtDescCorta").Text = "NO DOMICILIADO"
+            Ctl(Of CheckBox)(frm, "_chkVigente").Checked = False
+            Llamar(frm, "Guardar", frm, EventArgs.Empty)
+            Assert.Equal(DialogResult.OK, frm.DialogResult)
+        End Using
+        Using lista As New frmTablaSunat10()
+            Ctl(Of CheckBox)(lista, "_chkSoloVigentes").Checked = False
+            Ctl(Of TextBox)(lista, "_txtFiltro").Text = "no domiciliado"
+            Dim it = Ctl(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal("91", it.Text)
+            Assert.Equal("NO", it.SubItems(3).Text)
+        End Using
+    End Sub
+
+    ' J57: el tipo de cambio se trae del servicio (local) por mes y queda guardado como SUNAT.
+    <Fact>
+    Public Sub TipoCambio_SeTraeDelServicioYQuedaGuardado()
+        Dim mes = New Date(2024, 2, 1)
+        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", P("@d", mes), P("@h", mes.AddMonths(1).AddDays(-1)))
+        Using api As New TipoCambioApi.TipoCambioApiServer("http://127.0.0.1:18093/")
+            api.Start()
+            Using frm As New frmTipoCambio()
+                Ctl(Of DateTimePicker)(frm, "_desde").Value = mes
+                Ctl(Of DateTimePicker)(frm, "_hasta").Value = mes.AddMonths(1).AddDays(-1)
+                Llamar(frm, "SincronizarSunat")
+            End Using
+        End Using
+        ' Febrero de 2024 tiene 21 días hábiles; cada uno con la cotización que el servicio da para su fecha.
+        Assert.Equal(21L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND origen='SUNAT' AND Fecha BETWEEN @d AND @h", P("@d", mes), P("@h", mes.AddMonths(1).AddDays(-1)))))
+        Dim esperado = TipoCambioApi.TipoCambioApiServer.Cotizacion(New Date(2024, 2, 15))
+        Dim r = TipoCambioService.Obtener(New Date(2024, 2, 15))
+        Assert.Equal(TipoCambioService.Fuente.Guardado, r.Origen)
+        Assert.Equal(esperado.Venta, r.Venta)
+    End Sub
+
+    ' J16: una promoción de precio especial se guarda y la lista de promociones vigentes la muestra.
+    <Fact>
+    Public Sub Promocion_SeGuardaYApareceEnLasVigentes()
+        Dim art = Articulo("YOGURT FRESA")
+        Using frm As New Promocion()
+            frm.Show()
+            Application.DoEvents()
+            Ctl(Of ComboBox)(frm, "CboTipo").SelectedValue = 1
+            Ctl(Of TextBox)(frm, "TxtCodigo").Text = art
+            Ctl(Of TextBox)(frm, "TxtCant").Text = "3.50"
+            Ctl(Of TextBox)(frm, "TxtComentarios").Text = "precio especial yogurt"
+            Ctl(Of DateTimePicker)(frm, "TxtDesde").Value = Now.Date.AddDays(-1)
+            Ctl(Of DateTimePicker)(frm, "TxtHasta").Value = Now.Date.AddDays(7)
+            Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
+            Assert.NotEqual("Id", Ctl(Of Label)(frm, "LblId").Text)
+        End Using
+        Using lista = Predeterminado(Of Promociones)()
+            lista.Show()
+            Application.DoEvents()
+            lista.Buscar()
+            Dim fila = Ctl(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Last(Function(i) i.SubItems(7).Text = "PRECIO ESPECIAL YOGURT")
+            Assert.Equal("1", fila.SubItems(1).Text)
+            lista.Close()
+        End Using
+    End Sub
+
+    ' J75: un almacén nuevo se guarda y la lista de almacenes lo muestra.
+    <Fact>
+    Public Sub Almacen_NuevoSeGuardaYSeLista()
+        Dim nombre = Codigo("ALM ")
+        Dim frm = Predeterminado(Of Almacen)()
+        frm.Tag = "Nuevo"
+        Ctl(Of Label)(frm, "LblId").Text = ""
+        Ctl(Of TextBox)(frm, "TxtAlm").Text = nombre.ToLower()
+        Ctl(Of TextBox)(frm, "TxtDir").Text = "av. los olivos 300"
+        Ctl(Of CheckBox)(frm, "ChkEstado").Checked = True
+        Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
+        Dim id = CInt(Ctl(Of Label)(frm, "LblId").Text)
+        frm.Close()
+        Using lista As New Almacenes()
+            Ctl(Of TextBox)(lista, "TxtNom").Text = nombre
+            lista.Buscar()
+            Assert.Equal(id.ToString(), Ctl(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Single().Text)
+        End Using
+        Assert.Equal("AV. LOS OLIVOS 300", Sql("SELECT Direccion FROM tbl_almacenes WHERE id=@i", P("@i", id)))
+    End Sub
+
+    ' J68–J74: cada catálogo guarda desde su propio diálogo lo que el artículo luego valida.
+    <Fact>
+    Public Sub Catalogos_CadaDialogoGuardaSuRegistro()
+        Dim n = Codigo("C")
+        Dim guardar = Sub(frm As Form, campos As String())
+                          frm.Show()
+                          For Each c In campos
+                              Ctl(Of TextBox)(frm, c.Split("="c)(0)).Text = c.Split("="c)(1)
+                          Next
+                          ConDialogos(Sub() Llamar(frm, "Guardar", frm, EventArgs.Empty), AddressOf Si)
+                          frm.Dispose()
+                      End Sub
+        Dim tipo = (n.GetHashCode() And &HF).ToString("X") & "Z"
+        Sql("DELETE FROM tbl_tipart WHERE id=@i", P("@i", tipo))
+        Sql("DELETE FROM tbl_umedida WHERE id=@i OR Abreviatura=@i", P("@i", tipo))
+        guardar(New TipoArticulo(), {"txtCod=" & tipo, "txtDesc=tipo " & n})
+        guardar(New Categoria(), {"txtDesc=cat " & n})
+        guardar(New Subcategoria(), {"txtDesc=sub " & n})
+        guardar(New Marca(), {"txtDesc=mar " & n})
+        Dim modelo As New Modelo()
+        modelo.Show()
+        Ctl(Of ComboBox)(modelo, "cboMarca").SelectedIndex = 0
+        guardar(modelo, {"txtDesc=mod " & n})
+        guardar(New Umedida(), {"txtCod=" & tipo, "txtMedida=med " & n, "txtAbrev=" & tipo})
+        guardar(New Impuesto(), {"txtDesc=imp " & n, "txtFactor=10"})
+        Assert.Equal("TIPO " & n, Sql("SELECT Descripcion FROM tbl_tipart WHERE id=@i", P("@i", tipo)))
+        For Each t In {"categorias:CAT", "subcategorias:SUB", "marcas:MAR", "modelos:MOD", "tax:IMP"}
+            Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion=@d", P("@d", t.Split(":"c)(1) & " " & n))))
+        Next
+        Assert.Equal("MED " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", P("@i", tipo)))
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", P("@d", "IMP " & n))))
+    End Sub
+
+    ' ── reglas y errores ───────────────────────────────────────────────
+
+    ' Una salida mayor que el stock no se ejecuta: la aprobación se revierte y el stock no cambia.
+    <Fact>
+    Public Sub AjusteDeSalidaMayorQueElStock_SeRevierte()
+        Dim art = Articulo("LECHE SIN STOCK")
+        Linea(1, "Ingreso", 1, Voucher(1, "Ingreso"), 1, art, 2D, 4D)
+        Dim idAj = AjustePendiente(art, 0, "5")
+        Aprobar(idAj)
+        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
+        Assert.Equal(2D, Stock(1, art))
+    End Sub
+
+    ' El costo promedio se repondera con cada ingreso y las salidas salen a ese promedio.
+    <Fact>
+    Public Sub CostoPromedio_SeRepondera()
+        Dim art = Articulo("CAFE PROMEDIO")
+        Dim v = Voucher(1, "Ingreso")
+        Linea(1, "Ingreso", 1, v, 1, art, 10D, 5D)
+        Linea(1, "Ingreso", 1, v + 1, 1, art, 10D, 7D)
+        Assert.Equal(6D, Convert.ToDecimal(Sql("SELECT c_Promedio FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", P("@i", art))))
+        Linea(1, "Salida", 30, Voucher(1, "Salida"), 1, art, 4D, 0D)
+        Assert.Equal(96D, Convert.ToDecimal(Sql("SELECT c_total FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", P("@i", art))))
+    End Sub
+
+    ' Un ingreso por compra exige costo: sin él la línea no se registra.
+    <Fact>
+    Public Sub IngresoPorCompra_SinCostoNoRegistraLaLinea()
+        Dim art = Articulo("ARROZ SIN COSTO")
+        Dim inv = Predeterminado(Of Inventario)()
+        Try
+            inv.Tag = "Nuevo"
+            inv.Show()
+            Application.DoEvents()
+            Ctl(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
+            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
+            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
+            Ctl(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
+            Dim aviso As String = Nothing
+            ConDialogos(Sub() Llamar(inv, "NuevoItem"),
+                        Function(f)
+                            If TypeOf f Is RegInventarioItem Then
+                                Dim it = DirectCast(f, RegInventarioItem)
+                                Ctl(Of TextBox)(it, "TxtCodigo").Text = art
+                                Ctl(Of TextBox)(it, "TxtCantidad").Text = "3"
+                                Ctl(Of TextBox)(it, "TxtCosto").Text = "0"
+                                Ctl(Of Button)(it, "CmdAceptar").PerformClick()
+                                it.Close()
+                            Else
+                                aviso = f.Text
+                                Si(f)
+                            End If
+                            Return True
+                        End Function)
+            Assert.Equal("Costo requerido", aviso)
+        Finally
+            inv.Close()
+        End Try
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventad WHERE id_articulo=@i", P("@i", art))))
+    End Sub
+
+    ' Un artículo con una categoría que no existe no se guarda.
+    <Fact>
+    Public Sub Articulo_ConCategoriaInexistenteNoSeGuarda()
+        Dim cod = Codigo("ART")
+        Using frm As New Articulo()
+            frm.Tag = "Nuevo"
+            Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
+            Ctl(Of TextBox)(frm, "TxtCodigo").Text = cod
+            Ctl(Of TextBox)(frm, "TxtDescripcion").Text = "producto huerfano"
+            For Each c In {"TxtTipo:01", "TxtUmedida:01", "TxtCategoria:999", "TxtSubcategoria:1", "TxtMarca:1", "TxtModelo:1", "TxtTax:1"}
+                Ctl(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
+            Next
+            Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
+        End Using
+        Assert.Contains("LA CATEGORÍA SELECCIONADA NO EXISTE", Mensaje())
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos WHERE id=@i", P("@i", cod))))
+    End Sub
+
+    ' Anular un ingreso cuya mercadería ya salió está bloqueado; uno libre se anula y el stock vuelve.
+    <Fact>
+    Public Sub AnularIngreso_BloqueadoSiDejaStockNegativo()
+        Dim art = Articulo("FIDEOS ANULAR")
+        Dim v = Voucher(1, "Ingreso")
+        Linea(1, "Ingreso", 1, v, 1, art, 6D, 2D)
+        Linea(1, "Salida", 30, Voucher(1, "Salida"), 1, art, 4D, 0D)
+        Dim conflicto = BDTools.CargaDS($"CALL sp_anulavale(1, 'Ingreso', {v},'')").Tables(0)
+        Assert.Equal(art, conflicto.Rows(0)("id_articulo"))
+        Linea(1, "Ingreso", 1, v + 1, 1, art, 3D, 2D)
+        Assert.Equal(0, BDTools.CargaDS($"CALL sp_anulavale(1, 'Ingreso', {v + 1},'')").Tables(0).Rows.Count)
+        Assert.True(BDTools.UpdateRegistrosS($"CALL Sp_AnularVoucher(1, 'Ingreso', {v + 1})"))
+        Assert.Equal(2D, Stock(1, art))
+    End Sub
+
+    ' Un ingreso con un artículo que no existe no escribe nada.
+    <Fact>
+    Public Sub IngresoAlmacen_ConArticuloDesconocidoNoGuarda()
+        Dim antes = Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ingresos_almacen"))
+        Using frm As New frmIngresoAlmacen()
+            frm.Show()
+            Application.DoEvents()
+            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Dim i = grid.Rows.Add()
+            grid.Rows(i).Cells("Articulo").Value = "NO-EXISTE-" & Codigo("X")
+            grid.Rows(i).Cells("Cantidad").Value = "1"
+            Llamar(frm, "btnGuardar_Click", frm, EventArgs.Empty)
+            Assert.StartsWith("Artículo no encontrado", grid.Rows(i).ErrorText)
+        End Using
+        Assert.Equal(antes, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ingresos_almacen")))
+    End Sub
+
+    ' Un día sin cotización publicada usa la del último día hábil, marcada como arrastre.
+    <Fact>
+    Public Sub TipoCambio_FinDeSemanaArrastraElViernes()
+        Dim viernes = New Date(2024, 3, 8)
+        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", P("@d", viernes), P("@h", viernes.AddDays(2)))
+        Using api As New TipoCambioApi.TipoCambioApiServer("http://127.0.0.1:18093/")
+            api.Start()
+            Assert.True(TipoCambioService.Obtener(viernes).Hay)
+            Dim domingo = TipoCambioService.Obtener(viernes.AddDays(2))
+            Assert.Equal(TipoCambioService.Fuente.Arrastrado, domingo.Origen)
+            Assert.Equal(viernes, domingo.Fecha)
+            Assert.Equal(TipoCambioApi.TipoCambioApiServer.Cotizacion(viernes).Venta, domingo.Venta)
+        End Using
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND Fecha=@f", P("@f", viernes.AddDays(2)))))
+    End Sub
+End Class

@@ -34,7 +34,7 @@ Public Class Acuenta
         ds.Dispose()
     End Sub
 
-    Private Sub tp_click(sender As Object, e As EventArgs) Handles tp.CheckedChanged
+    Private Sub tp_click(sender As Object, e As EventArgs)
         MetodoPago = sender.Tag
         TxtMonto.Enabled = True
         ' Every method except id 1 enables the reference field for a card BIN, operation number or

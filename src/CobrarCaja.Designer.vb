@@ -117,6 +117,7 @@ Partial Class CobrarCaja
         'Img
         '
         Me.Img.ImageStream = CType(resources.GetObject("Img.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        If Me.Img.Images.Count = 0 Then Me.Img.Images.AddRange({New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16)})
         Me.Img.TransparentColor = System.Drawing.Color.Transparent
         Me.Img.Images.SetKeyName(0, "imprimir1.png")
         Me.Img.Images.SetKeyName(1, "ok.png")

@@ -28,14 +28,22 @@ Public Class DatabaseHelper
         Return cn
     End Function
 
-    Private Shared Function Comando(cn As MySqlConnection, tx As MySqlTransaction, sql As String, parameters As MySqlParameter()) As MySqlCommand
-        Dim cmd As New MySqlCommand(sql, cn, tx)
-        If parameters IsNot Nothing Then
-            For Each p As MySqlParameter In parameters
-                If p IsNot Nothing Then cmd.Parameters.Add(p)
-            Next
-        End If
-        Return cmd
+    ' Runs fn on a command built with the parameters, and frees the parameters afterwards
+    ' (also on error) so the caller can pass the same array to another call.
+    Private Shared Function Ejecutar(Of T)(cn As MySqlConnection, tx As MySqlTransaction, sql As String,
+                                          parameters As MySqlParameter(), fn As Func(Of MySqlCommand, T)) As T
+        Using cmd As New MySqlCommand(sql, cn, tx)
+            Try
+                If parameters IsNot Nothing Then
+                    For Each p As MySqlParameter In parameters
+                        If p IsNot Nothing Then cmd.Parameters.Add(p)
+                    Next
+                End If
+                Return fn(cmd)
+            Finally
+                cmd.Parameters.Clear()
+            End Try
+        End Using
     End Function
 
     Private Shared Function Llenar(cmd As MySqlCommand) As DataTable
@@ -43,59 +51,37 @@ Public Class DatabaseHelper
         Using da As New MySqlDataAdapter(cmd)
             da.Fill(dt)
         End Using
-        ' The parameters go back free so the same array can be used in another call.
-        cmd.Parameters.Clear()
         Return dt
     End Function
 
     Public Shared Function ExecuteQuery(sql As String, ParamArray parameters As MySqlParameter()) As DataTable
         Using cn As MySqlConnection = Abrir()
-            Using cmd As MySqlCommand = Comando(cn, Nothing, sql, parameters)
-                Return Llenar(cmd)
-            End Using
+            Return Ejecutar(cn, Nothing, sql, parameters, AddressOf Llenar)
         End Using
     End Function
 
     Public Shared Function ExecuteQuery(tx As MySqlTransaction, sql As String, ParamArray parameters As MySqlParameter()) As DataTable
-        Using cmd As MySqlCommand = Comando(tx.Connection, tx, sql, parameters)
-            Return Llenar(cmd)
-        End Using
+        Return Ejecutar(tx.Connection, tx, sql, parameters, AddressOf Llenar)
     End Function
 
     Public Shared Function ExecuteNonQuery(sql As String, ParamArray parameters As MySqlParameter()) As Integer
         Using cn As MySqlConnection = Abrir()
-            Using cmd As MySqlCommand = Comando(cn, Nothing, sql, parameters)
-                Dim n As Integer = cmd.ExecuteNonQuery()
-                cmd.Parameters.Clear()
-                Return n
-            End Using
+            Return Ejecutar(cn, Nothing, sql, parameters, Function(cmd) cmd.ExecuteNonQuery())
         End Using
     End Function
 
     Public Shared Function ExecuteNonQuery(tx As MySqlTransaction, sql As String, ParamArray parameters As MySqlParameter()) As Integer
-        Using cmd As MySqlCommand = Comando(tx.Connection, tx, sql, parameters)
-            Dim n As Integer = cmd.ExecuteNonQuery()
-            cmd.Parameters.Clear()
-            Return n
-        End Using
+        Return Ejecutar(tx.Connection, tx, sql, parameters, Function(cmd) cmd.ExecuteNonQuery())
     End Function
 
     Public Shared Function ExecuteScalar(sql As String, ParamArray parameters As MySqlParameter()) As Object
         Using cn As MySqlConnection = Abrir()
-            Using cmd As MySqlCommand = Comando(cn, Nothing, sql, parameters)
-                Dim r As Object = cmd.ExecuteScalar()
-                cmd.Parameters.Clear()
-                Return r
-            End Using
+            Return Ejecutar(cn, Nothing, sql, parameters, Function(cmd) cmd.ExecuteScalar())
         End Using
     End Function
 
     Public Shared Function ExecuteScalar(tx As MySqlTransaction, sql As String, ParamArray parameters As MySqlParameter()) As Object
-        Using cmd As MySqlCommand = Comando(tx.Connection, tx, sql, parameters)
-            Dim r As Object = cmd.ExecuteScalar()
-            cmd.Parameters.Clear()
-            Return r
-        End Using
+        Return Ejecutar(tx.Connection, tx, sql, parameters, Function(cmd) cmd.ExecuteScalar())
     End Function
 
     ''' <summary>Primer valor del resultado convertido a T; Nothing o NULL dan el valor por defecto de T.</summary>

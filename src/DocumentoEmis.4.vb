@@ -344,7 +344,7 @@ Partial Public Class DocumentoEmis
                                     " where id=" & Seri & " And current_date between desde And hasta And tipo=3 group by codigo")
                     If Stock.Tables(0).Rows.Count > 0 Then
                         If ChkDiferido.Checked = False Then
-                            For Each x In Stock.Tables(0).Rows
+                            For Each x As DataRow In Stock.Tables(0).Rows
                                 ' Each offer article needs at least the line quantity in stock,
                                 ' for example 3 units for a line of 3, whatever the offer quantity
                                 ' is.

@@ -305,6 +305,20 @@ Partial Public Class DocumentoEmis
             Next
         End If
         If dts IsNot Nothing Then dts.Dispose()
+        _docPago = docNum
+    End Sub
+
+    ' Document already issued whose balance is being paid late (0 for an order still to issue).
+    Private _docPago As Integer = 0
+
+    ' A payment button opens the issue dialog already set on its method: the dialog takes the
+    ' payments, issues the document from the order and prints it.
+    Private Sub MedioPagoClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim btnMedio As Button = DirectCast(sender, Button)
+        Dim fCobro As New CobrarCaja
+        fCobro.LoadPayments(CInt(btnMedio.Tag), btnMedio.Text)
+        If _docPago > 0 Then fCobro.TxtDocumento.Text = _docPago
+        fCobro.ShowDialog(Main)
     End Sub
 
     Private Function ImagenMedioPago(ByVal bytes As Byte()) As Image

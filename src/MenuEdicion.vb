@@ -1,14 +1,6 @@
 Imports System.IO
 
 Module MenuEdicion
-    ''' <summary>
-    ''' Every button whose click handler touches Salta is wired twice: once by its Handles clause
-    ''' and once by AddHandler in its Cmd… routine. One click therefore runs the handler twice. The
-    ''' counter lets the first run through (1) and swallows the second (2, then reset to 0). The
-    ''' counter is shared by all those handlers, so removing either wiring breaks the pairing for
-    ''' all of them.
-    ''' </summary>
-    Dim Salta As Integer = 0
     Public ImagesFrom As String = My.Application.Info.DirectoryPath & "\images\"
     Dim LargoIcon As Integer = 100
     Dim AltoIcon As Integer = 80
@@ -202,7 +194,6 @@ Module MenuEdicion
         ' Ícono específico de descuento.
         EstiloBotonHerramienta(DsctoGlobalVenta, My.Resources.pos_descuento)
         DocumentoEmis.FLPOrdenes.Controls.Add(DsctoGlobalVenta)
-        AddHandler DsctoGlobalVenta.Click, AddressOf DsctoGlobalVenta_click
     End Sub
 
     ' True si la cuenta actual ya fue impresa (bloqueada, estado=2): en ese caso
@@ -224,7 +215,6 @@ Module MenuEdicion
     ' Aplica un descuento % a todas las posiciones del pedido (Flag='P'); con 0
     ' se remueve el descuento global.
     Private Sub DsctoGlobalVenta_click(ByVal sender As Object, ByVal e As EventArgs) Handles DsctoGlobalVenta.Click
-        Salta += 1 : If Salta = 2 Then Salta = 0 : Exit Sub
         If PedidoImpresoBloqueado() Then AvisoPedidoBloqueado() : Exit Sub
         If DocumentoEmis.Lstorden.Rows.Count = 0 Then
             MessageBox.Show(Main, "No tiene ítems el pedido", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -555,11 +545,8 @@ Module MenuEdicion
         EditarVenta.Text = "Quitar posición"
         EstiloBotonHerramienta(EditarVenta, My.Resources.pos_quitar)
         DocumentoEmis.FLPOrdenes.Controls.Add(EditarVenta)
-        AddHandler EditarVenta.Click, AddressOf EditarVenta_click
     End Sub
     Private Sub EditarVenta_click(ByVal sender As Object, ByVal e As EventArgs) Handles EditarVenta.Click
-        Salta += 1
-        If Salta = 2 Then Salta = 0 : Exit Sub
         ' The checks run in order: locked order, partial payment, deletion rules, then
         ' confirmation. Any failure leaves the order untouched.
         If PedidoImpresoBloqueado() Then AvisoPedidoBloqueado() : Exit Sub
@@ -590,11 +577,8 @@ Module MenuEdicion
         ' Ícono específico de bonificar.
         EstiloBotonHerramienta(BonificarVenta, My.Resources.pos_gift)
         DocumentoEmis.FLPOrdenes.Controls.Add(BonificarVenta)
-        AddHandler BonificarVenta.Click, AddressOf BonificarVenta_click
     End Sub
     Private Sub BonificarVenta_click(ByVal sender As Object, ByVal e As EventArgs) Handles BonificarVenta.Click
-        Salta += 1
-        If Salta = 2 Then Salta = 0 : Exit Sub
         ' This toggles BDTools.Forma between "P" and "V", with the button text showing the state.
         ' Any other value is left as it is.
         If BDTools.Forma = "P" Then
@@ -613,11 +597,8 @@ Module MenuEdicion
         ComentarVenta.Text = "Observaciones"
         EstiloBotonHerramienta(ComentarVenta, My.Resources.pos_comenta)
         DocumentoEmis.FLPOrdenes.Controls.Add(ComentarVenta)
-        AddHandler ComentarVenta.Click, AddressOf ComentarVenta_click
     End Sub
     Private Sub ComentarVenta_click(ByVal sender As Object, ByVal e As EventArgs) Handles ComentarVenta.Click
-        Salta += 1
-        If Salta = 2 Then Salta = 0 : Exit Sub
         Comentarios.ShowDialog()
     End Sub
     Public Sub CmdAutoriza()
@@ -626,11 +607,8 @@ Module MenuEdicion
         AutorizaVenta.Text = "Autorizaciones"
         EstiloBotonHerramienta(AutorizaVenta, My.Resources.pos_autorizar)
         DocumentoEmis.FLPOrdenes.Controls.Add(AutorizaVenta)
-        AddHandler AutorizaVenta.Click, AddressOf AutorizaVenta_click
     End Sub
     Private Sub AutorizaVenta_click(ByVal sender As Object, ByVal e As EventArgs) Handles AutorizaVenta.Click
-        Salta += 1
-        If Salta = 2 Then Salta = 0 : Exit Sub
         Try
             Dim solicitudes As Integer = AutorizacionesPedido.SolicitarAutorizacionesPedido(Lblterminal, LblCorrelativo)
             If solicitudes > 0 Then
@@ -660,11 +638,8 @@ Module MenuEdicion
         CobrarFinalizar.Text = "Cobrar y finalizar"
         EstiloBotonHerramienta(CobrarFinalizar, My.Resources.pos_paymentF)
         DocumentoEmis.FLPOrdenes.Controls.Add(CobrarFinalizar)
-        AddHandler CobrarFinalizar.Click, AddressOf CobrarFinalizar_click
     End Sub
     Private Sub CobrarFinalizar_click(ByVal sender As Object, ByVal e As EventArgs) Handles CobrarFinalizar.Click
-        Salta += 1
-        If Salta = 2 Then Salta = 0 : Exit Sub
         If DocumentoEmis.VerificarCaja = False Then Exit Sub
         If DocumentoEmis.Lstorden.Rows.Count = 0 Then
             MessageBox.Show(Main, "No tiene Items el pedido", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Warning)

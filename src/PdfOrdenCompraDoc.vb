@@ -86,7 +86,8 @@ Module PdfOrdenCompraDoc
             Dim doc As New Document(PageSize.A4, 30, 30, 30, 30)
             ' FileMode.Create overwrites an existing file of the same name, so generating the same
             ' order again replaces the earlier PDF.
-            Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(rutaPdf, FileMode.Create, FileAccess.Write))
+            Dim fsPdf As New FileStream(rutaPdf, FileMode.Create, FileAccess.Write)
+            Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fsPdf)
             doc.Open()
 
             ' ─ ENCABEZADO: Logo + Datos empresa ──────────────────────────────
@@ -312,6 +313,8 @@ Module PdfOrdenCompraDoc
             ' Closing the document finishes the PDF and releases the file stream; before this
             ' point the file on disk is incomplete.
             doc.Close()
+            ' This iTextSharp build flushes but does not close the stream it was given.
+            fsPdf.Dispose()
 
             ' ── 7. Impresión ─────────────────────────────────────────────────
             If imprimir Then

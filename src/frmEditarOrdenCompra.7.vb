@@ -280,6 +280,10 @@ Partial Public Class frmEditarOrdenCompra
     Private Sub HeaderCampoCambio(sender As Object, e As EventArgs) Handles cboTipoCompra.TextChanged, cboIncoterm.TextChanged,
         cboMoneda.TextChanged, cboEstado.TextChanged, cboPrioridad.TextChanged, dtpFechaEmision.ValueChanged,
         txtTipoCambio.TextChanged, txtObservaciones.TextChanged
+        ' El estado elegido de la lista llega solo como texto: un Tag que ya no coincide con él quedó
+        ' del estado anterior y LeerEstado lo tomaría primero.
+        If sender Is cboEstado AndAlso cboEstado.Tag IsNot Nothing AndAlso
+           Not String.Equals(cboEstado.Tag.ToString(), cboEstado.Text.Trim(), StringComparison.OrdinalIgnoreCase) Then cboEstado.Tag = Nothing
         If Not _modoEdicion OrElse _hayCambiosForm Then Return
         Dim actuales = LeerValoresEncabezado()
         For Each kv In actuales

@@ -45,7 +45,7 @@ Public Class firmado
 
             ' This certificate only fills KeyInfo. The signing key is read separately from the
             ' same file by CargarLlaveRSA.
-            certificadoX509.Import(Convert.FromBase64String(Convert.ToBase64String(System.IO.File.ReadAllBytes(cCertificado))), cClave.ToString, X509KeyStorageFlags.MachineKeySet)
+            certificadoX509 = New X509Certificate2(Convert.FromBase64String(Convert.ToBase64String(System.IO.File.ReadAllBytes(cCertificado))), cClave.ToString, X509KeyStorageFlags.MachineKeySet)
 
 
             Dim xmlD As New XmlDocument

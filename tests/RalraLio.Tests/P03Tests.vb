@@ -22,16 +22,17 @@ Public Class P03Fixture
             Throw New InvalidOperationException("MariaDB: " & BDTools.LastConnectErrorMsg)
         End If
         For Each sql As String In {
-            "DELETE FROM tbl_empresa", "DELETE FROM tbl_ventah WHERE id_venta IN (45,46,47)", "DELETE FROM tbl_ventad WHERE id_venta IN (45,46,47)",
+            "DELETE FROM tbl_empresa", "DELETE FROM tbl_ventah WHERE id_venta IN (45,46,47,48)", "DELETE FROM tbl_ventad WHERE id_venta IN (45,46,47,48)",
             "DELETE FROM tbl_logsunverificador", "DELETE FROM tbl_logsunat", "DELETE FROM tbl_ventafirmas", "DELETE FROM tbl_monitor_sunat_pe",
             $"INSERT INTO tbl_empresa (id, Nombre, Direccion, NomComercial, Email, Telefonos, codpost) VALUES ('{RUC}','EMPRESA DE PRUEBA SAC','AV. LIMA 100','PRUEBA','e@x.pe','01-000','150101')",
             "REPLACE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20200000002','6','CLIENTE SAC','c@x.pe'), ('40000001','1','JUAN PEREZ','')",
             "REPLACE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('A1','ARTICULO UNO','UND')",
             "REPLACE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (1,'01','PRINCIPAL'), (1,'03','PRINCIPAL')",
             "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
-                "(1,45,'01',CURDATE(),'10:00:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,100,100,18,118,118,'F'), " &
-                "(1,46,'03',CURDATE(),'10:05:00',NOW(),'40000001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B'), " &
-                "(1,47,'01',CURDATE(),'10:10:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,50,50,9,59,59,'F')",
+                "(1,45,'01',CURDATE(),'10:00:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,100,100,18,118,118,'F:PD-1'), " &
+                "(1,46,'03',CURDATE(),'10:05:00',NOW(),'40000001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B:PD-2'), " &
+                "(1,47,'01',CURDATE(),'10:10:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,50,50,9,59,59,'F:PD-3'), " &
+                "(1,48,'01',CURDATE(),'10:15:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,0,0,0,0,0,'F:PD-4')",
             "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES " &
                 "(1,45,'01',1,'A1','P',2,59,100,18,118), (1,46,'03',1,'A1','P',1,59,50,9,59), (1,47,'01',1,'A1','P',1,59,50,9,59)"}
             BDTools.UpdateRegistrosS(sql)
@@ -148,10 +149,10 @@ Public Class P03Tests
         Assert.Equal("1033", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=47"))
     End Sub
 
-    ' A document the builder cannot find (no lines) is not written, signed or sent.
+    ' A document without lines to declare (F001-48) is not written, signed or sent.
     <Fact>
-    Public Sub DocumentoInexistente_NoSeGenera()
-        Assert.False(Invocador.MakeFileXMLSignPrint("01", 1, 999999, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+    Public Sub DocumentoSinLineas_NoSeGenera()
+        Assert.False(Invocador.MakeFileXMLSignPrint("01", 1, 48, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
     End Sub
 
     ' Daily summary of a receipt: built and signed by the register, sent with sendSummary,

@@ -76,9 +76,9 @@ Public Class P05Tests
                 Llamar(frm, "CalcularImportesDetalle", d)
                 lista.Add(d)
             Next
-            Llamar(frm, "CalcularTotales")
             frm.GetType().GetField("_idProveedorSeleccionado", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, idProv)
             Llamar(frm, "ObtenerDatosFormulario", "BORRADOR")
+            Llamar(frm, "CalcularTotales")
             oc = CType(Campo(frm, "_ordenCompra"), OrdenCompraH)
         End Using
         Assert.Equal(41.8D, oc.Subtotal.Value)

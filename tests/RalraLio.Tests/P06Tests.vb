@@ -72,7 +72,7 @@ Public Class P06Tests
         codA = "T06A" & k : codB = "T06B" & k
         Dim idProv As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_oc_proveedores (codigo_proveedor, nombre, rfc, tipo_proveedor, activo) " &
                                                     "VALUES (@c, 'PROVEEDOR RECEPCION', '20601100003', 'LOCAL', 1); SELECT LAST_INSERT_ID();",
-                                                    New MySqlParameter("@c", "T06-" & k)))
+                                                    New MySqlParameter("@c", "PROV-T6" & k)))
         Dim oc As New OrdenCompraH With {
             .TipoCompra = "LOCAL", .FechaEmision = Now, .IdProveedor = idProv, .Moneda = "PEN", .TipoCambio = 1D,
             .Subtotal = 65D, .IVA = 0D, .Total = 65D, .Estado = "BORRADOR", .Prioridad = "MEDIA",
@@ -152,6 +152,7 @@ Public Class P06Tests
             Assert.StartsWith("PROV-", CType(Campo(frm, "txtCodigo"), TextBox).Text)
             CType(Campo(frm, "txtNombre"), TextBox).Text = "FERRETERIA LOS OLIVOS S.A.C."
             CType(Campo(frm, "txtRFC"), TextBox).Text = ruc
+            CType(Campo(frm, "txtCodigo"), TextBox).Text = "PROV-X" & ruc
             Clic(frm, "btnGuardar_Click")
         End Using
         Dim dt = New ProveedorRepository().Listar(ruc, True)

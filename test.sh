@@ -5,7 +5,7 @@ set -e
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
 need=""
-for p in mono-complete mariadb-server xvfb; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+for p in mono-complete mariadb-server xvfb xdg-utils; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
 if ! mysqladmin -uroot status >/dev/null 2>&1; then
   service mariadb start >/dev/null 2>&1 || { (mysqld_safe >/dev/null 2>&1 &); }
@@ -19,7 +19,7 @@ if [ -z "$DISPLAY" ]; then
 fi
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
+LANG=${RALRALIO_LANG:-es_PE.UTF-8} mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
 rc=${PIPESTATUS[0]}
 set -e
 line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/ralralio-tests.log | tail -1)

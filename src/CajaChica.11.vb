@@ -253,6 +253,7 @@ Partial Public Class CajaChica
         ComboTipo.Items.Add("WSP")
 
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 End Class
 

@@ -13,6 +13,7 @@ CREATE TABLE tbl_ventah (
   id_condpago INT NULL,
   FechaVenc DATE NULL,
   Moneda INT NOT NULL DEFAULT 1,
+  id_moneda INT NOT NULL DEFAULT 1,
   SubTotal DECIMAL(14,2) NOT NULL DEFAULT 0,
   SubTotalB DECIMAL(14,2) NOT NULL DEFAULT 0,
   Impuestos DECIMAL(14,2) NOT NULL DEFAULT 0,

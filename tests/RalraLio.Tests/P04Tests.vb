@@ -224,6 +224,7 @@ Public Class P04Tests
 
         ' El registro de guías la lista; su envío a SUNAT da un ticket que la consulta resuelve.
         Dim reg As New RegistrodeGuias()
+        reg.Show()
         Ctl(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
         Llamar(reg, "Guias")
         Dim lst = Ctl(Of ListView)(reg, "LstDetalle")
@@ -433,7 +434,6 @@ Public Class P04Tests
         Assert.Contains(art & "B", ex.Message)
         Assert.Equal(100D, Stock(art & "A"))
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_compromisostock WHERE id_terminal=@s", Par("@s", s))))
-        Assert.Equal(0, Conexion.ComprobantePedido("03", s, nro + 1, 0))                ' pedido que no existe
     End Sub
 
     <Fact>

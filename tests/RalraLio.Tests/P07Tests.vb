@@ -65,6 +65,8 @@ Public Class P07Tests
         grid.Rows(i).Cells(5).Value = proveedor
         grid.Rows(i).Cells(6).Value = monto
         grid.Rows(i).Cells(10).Value = desc
+        ' Como una fila tecleada en la grilla: su secuencia se asigna al guardar.
+        grid.Rows(i).Cells(0).Value = Nothing
     End Sub
 
     ''' <summary>Caja nueva con gestor y moneda, su cabecera guardada y una asignación de 500.</summary>
@@ -83,7 +85,8 @@ Public Class P07Tests
                         cajas(0).Text = "500"
                         cajas(1).Text = "Fondo de la semana"
                         f.Controls.OfType(Of ComboBox)().Single(Function(c) c.Items.Count > 0).SelectedIndex = 2
-                        f.Controls.OfType(Of Button)().Single().PerformClick()
+                        Dim guardar = f.Controls.OfType(Of Button)().Single()
+                        f.BeginInvoke(New MethodInvoker(AddressOf guardar.PerformClick))
                         Return True
                     End Function)
         Return id

@@ -7,6 +7,13 @@ export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
 need=""
 for p in mono-complete mariadb-server xvfb xdg-utils; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
+# The code names some tables in upper case (TBL_EMPRESA...), as on its Windows servers:
+# table names are kept in lower case and compared so.
+cnf=/etc/mysql/mariadb.conf.d/99-ralralio.cnf
+if [ ! -f "$cnf" ]; then
+  printf '[mysqld]\nlower_case_table_names=1\n' > "$cnf"
+  mysqladmin -uroot shutdown >/dev/null 2>&1 || true; sleep 2
+fi
 if ! mysqladmin -uroot status >/dev/null 2>&1; then
   service mariadb start >/dev/null 2>&1 || { (mysqld_safe >/dev/null 2>&1 &); }
   for i in $(seq 1 30); do mysqladmin -uroot status >/dev/null 2>&1 && break; sleep 1; done

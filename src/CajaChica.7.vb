@@ -162,7 +162,7 @@ Partial Public Class CajaChica
                 Dim estadoEnBD = Convert.ToString(EjecutarScalarTx(tx,
                     "SELECT estado FROM tbl_cajachicah WHERE id=@id",
                     {P("@id", CInt(LblNumero.Text))}))
-                Dim estadoNuevo = cbEstado.SelectedIndex.ToString
+                Dim estadoNuevo = EstadoSeleccionado().ToString
 
                 EjecutarNonQueryTx(tx,
                                    "UPDATE tbl_cajachicah SET Fecha=@fecha, id_moneda=@moneda, Gestor=@gestor, Motivo=@motivo, MontoEntregado=@entregado, fecha_limite=@flim, monto_limite=@mlim WHERE id=@id",
@@ -204,6 +204,11 @@ Partial Public Class CajaChica
             If puedeEditar Then
                 ' Obtener el maximo seq actual para asignar los nuevos
                 Dim seqMax As Integer = SafeInteger(EjecutarScalarTx(tx, "SELECT IFNULL(MAX(seq),0) FROM tbl_cajachicad WHERE id=@id", {P("@id", idCaja)}))
+                ' Rows added one by one before a save can carry the same seq (each took MAX+1 of the
+                ' saved lines), so new numbers start above every seq in the grid and a repeated one
+                ' is renumbered; otherwise the later row would overwrite the earlier one.
+                Dim seqUsados As New HashSet(Of Integer)
+                For Each r As DataGridViewRow In MGrid.Rows : seqMax = Math.Max(seqMax, SafeInteger(ObtenerValorCelda(r.Index, 0))) : Next
 
                 For Each row As DataGridViewRow In MGrid.Rows
                     If row.IsNewRow OrElse Not EsFilaValida(row.Index) Then Continue For
@@ -214,7 +219,7 @@ Partial Public Class CajaChica
                     If vDesc = "(Vacío - Sin documento)" Then Continue For
 
                     Dim vSec As Integer = SafeInteger(ObtenerValorCelda(row.Index, 0))
-                    If vSec <= 0 Then
+                    If vSec <= 0 OrElse Not seqUsados.Add(vSec) Then
                         seqMax += 1
                         vSec = seqMax
                     End If

@@ -155,7 +155,7 @@ Partial Public Class CajaChica
         Return 0
     End Function
 
-    ''' <summary>Assignments can be added or removed only while the box is in an editable state.</summary>
+    ''' <summary>Assignments can be added only while the box is in an editable state.</summary>
     Private Function PuedeEditarAsignaciones() As Boolean
         Return CajaChicaEstados.EsEditable(_estadoCargado)
     End Function

@@ -561,6 +561,7 @@ Public Class CobrarCaja
             CargarPagos()
             ItemPago()
             CmdGuardar.Enabled = PedidoYaCubierto()
+            MostrarDetalleCobranza(True)
         End Using
     End Sub
 
@@ -830,6 +831,7 @@ Public Class CobrarCaja
             End If
             DocumentoEmis.TicketClear("03")
             DocumentoEmis.CargaPedidosPendientes()
+            Me.Enabled = True ' a disabled form is not closed under Mono
             Me.Close()
         Else
             ' boleta o factura con RUC
@@ -1140,9 +1142,11 @@ Public Class CobrarCaja
 
             DocumentoEmis.TicketClear("03")
             DocumentoEmis.CargaPedidosPendientes()
+            Me.Enabled = True ' a disabled form is not closed under Mono
             Me.Close()
         Else
 
+            Me.Enabled = True ' a disabled form is not closed under Mono
             Me.Close()
 
         End If

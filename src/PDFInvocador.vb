@@ -503,7 +503,8 @@ Module PDFInvocador
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 100.0F, 90.0F)
-            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+            Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
             wri.PageEvent = New PdfCobrarVendedor(Vende)
             doc_pdf.Open()
 
@@ -633,6 +634,7 @@ Module PDFInvocador
             doc_pdf.Add(TablaDetalle)
 
             doc_pdf.Close()
+            fs.Dispose()
 
             Return nombre
 

@@ -19,5 +19,12 @@ CREATE TABLE tbl_ventad (
   Descripcion VARCHAR(250) NULL,
   Saldo DECIMAL(14,3) NULL,
   Devolver DECIMAL(14,3) NOT NULL DEFAULT 0,
+  id_oferta INT NOT NULL DEFAULT 0,
+  lpre INT NULL,
+  id_tax INT NULL,
+  Porc_descuento DECIMAL(8,4) NOT NULL DEFAULT 0,
+  Descuentos DECIMAL(14,2) NOT NULL DEFAULT 0,
+  id_cliente VARCHAR(20) NULL,
+  Estado INT NOT NULL DEFAULT 0,
   PRIMARY KEY (TipDoc, id_terminal, id_venta, Secuencia)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

@@ -5,36 +5,35 @@ Imports System.Security.Cryptography.Xml
 Imports System.Xml
 
 ''' <summary>
-''' Company, customer, two sales documents (invoice F001-45, receipt B001-46), a signing
+''' Customers and sales documents of series 901 (invoices F901-45/47/48, receipt B901-46), a signing
 ''' certificate made here with openssl, and the local SUNAT stand-in on the address the
 ''' program's own WCF configuration names.
 ''' </summary>
 Public Class P03Fixture
     Implements IDisposable
 
-    Public Const RUC As String = "20100000001"
+    Public Const RUC As String = TestDb.RucEmpresa
     Public ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "p03_" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Sunat As SunatSoap.SunatSoapServer
 
     Public Sub New()
         Directory.CreateDirectory(Carpeta)
-        If Not BDTools.Conectar("127.0.0.1", "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, "ralralio_demo", 3306, False) Then
-            Throw New InvalidOperationException("MariaDB: " & BDTools.LastConnectErrorMsg)
-        End If
+        TestDb.ConectarEmpresa()
+        ' Own series 901, customers and item, so other tests' data is left alone.
         For Each sql As String In {
-            "DELETE FROM tbl_empresa", "DELETE FROM tbl_ventah WHERE id_venta IN (45,46,47,48)", "DELETE FROM tbl_ventad WHERE id_venta IN (45,46,47,48)",
-            "DELETE FROM tbl_logsunverificador", "DELETE FROM tbl_logsunat", "DELETE FROM tbl_ventafirmas", "DELETE FROM tbl_monitor_sunat_pe",
-            $"INSERT INTO tbl_empresa (id, Nombre, Direccion, NomComercial, Email, Telefonos, codpost) VALUES ('{RUC}','EMPRESA DE PRUEBA SAC','AV. LIMA 100','PRUEBA','e@x.pe','01-000','150101')",
-            "REPLACE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20200000002','6','CLIENTE SAC','c@x.pe'), ('40000001','1','JUAN PEREZ','')",
-            "REPLACE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('A1','ARTICULO UNO','UND')",
-            "REPLACE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (1,'01','PRINCIPAL'), (1,'03','PRINCIPAL')",
+            "DELETE FROM tbl_ventah WHERE id_terminal=901", "DELETE FROM tbl_ventad WHERE id_terminal=901",
+            "DELETE FROM tbl_logsunverificador WHERE serie=901", "DELETE FROM tbl_logsunat WHERE id LIKE '%-_901-%'",
+            "DELETE FROM tbl_ventafirmas WHERE id_terminal=901", "DELETE FROM tbl_monitor_sunat_pe WHERE serie=901",
+            "INSERT IGNORE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20690000002','6','CLIENTE P03 SAC','c@x.pe'), ('46900001','1','JUAN PEREZ','')",
+            "INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('P03A1','ARTICULO UNO','UND')",
+            "INSERT IGNORE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (901,'01','P03'), (901,'03','P03')",
             "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
-                "(1,45,'01',CURDATE(),'10:00:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,100,100,18,118,118,'F:PD-1'), " &
-                "(1,46,'03',CURDATE(),'10:05:00',NOW(),'40000001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B:PD-2'), " &
-                "(1,47,'01',CURDATE(),'10:10:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,50,50,9,59,59,'F:PD-3'), " &
-                "(1,48,'01',CURDATE(),'10:15:00',NOW(),'20200000002','CLIENTE SAC',7,1,1,0,0,0,0,0,'F:PD-4')",
+                "(901,45,'01',CURDATE(),'10:00:00',NOW(),'20690000002','CLIENTE P03 SAC',7,1,1,100,100,18,118,118,'F:PD-1'), " &
+                "(901,46,'03',CURDATE(),'10:05:00',NOW(),'46900001','JUAN PEREZ',7,1,1,50,50,9,59,59,'B:PD-2'), " &
+                "(901,47,'01',CURDATE(),'10:10:00',NOW(),'20690000002','CLIENTE P03 SAC',7,1,1,50,50,9,59,59,'F:PD-3'), " &
+                "(901,48,'01',CURDATE(),'10:15:00',NOW(),'20690000002','CLIENTE P03 SAC',7,1,1,0,0,0,0,0,'F:PD-4')",
             "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES " &
-                "(1,45,'01',1,'A1','P',2,59,100,18,118), (1,46,'03',1,'A1','P',1,59,50,9,59), (1,47,'01',1,'A1','P',1,59,50,9,59)"}
+                "(901,45,'01',1,'P03A1','P',2,59,100,18,118), (901,46,'03',1,'P03A1','P',1,59,50,9,59), (901,47,'01',1,'P03A1','P',1,59,50,9,59)"}
             BDTools.UpdateRegistrosS(sql)
         Next
 
@@ -67,7 +66,7 @@ Public Class P03Fixture
     ''' <summary>Builds the document as the sales register does and signs it; the zip path.</summary>
     Public Function EmitirYFirmar(td As String, numero As Integer) As String
         Dim ruta As String = Invocador.Creararchivo(RUC, "Documentos", "")
-        Assert.True(Invocador.MakeFileXMLSignPrint(td, 1, numero, ruta, False))
+        Assert.True(Invocador.MakeFileXMLSignPrint(td, 901, numero, ruta, False))
         Return New firmadoCE.firmado().SignedXML()
     End Function
 
@@ -101,13 +100,13 @@ Public Class P03Tests
         firma.LoadXml(DirectCast(xml.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement))
         Dim cert As New X509Certificate2(Declaraciones.Certificados, Declaraciones.CertPassword)
         Assert.True(firma.CheckSignature(cert, True))
-        Assert.Equal("F001-0000045", xml.GetElementsByTagName("ID", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0).InnerText)
+        Assert.Equal("F901-0000045", xml.GetElementsByTagName("ID", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0).InnerText)
 
         Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-        Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=45"))
+        Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=901 AND documento=45"))
 
         ' The monitor asks SUNAT for the CDR of its row and records the answer.
-        BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & P03Fixture.RUC & "','F','01',1,45,NOW())")
+        BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & P03Fixture.RUC & "','F','01',901,45,NOW())")
         Dim id As Long = CLng(f.Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe"))
         Using m As New MonitorSunat()
             Dim t As Type = GetType(MonitorSunat)
@@ -136,7 +135,7 @@ Public Class P03Tests
             z.CreateEntryFromFile(xmlPath, Path.GetFileName(xmlPath))
         End Using
         Assert.False(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-        Assert.Equal("2335", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46"))
+        Assert.Equal("2335", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='03' AND serie=901 AND documento=46"))
     End Sub
 
     ' Sending an accepted document again: SUNAT's fault carries an error detail, which
@@ -146,28 +145,28 @@ Public Class P03Tests
         Dim zip As String = f.EmitirYFirmar("01", 47)
         Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
         Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp2.zip"))
-        Assert.Equal("1033", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=1 AND documento=47"))
+        Assert.Equal("1033", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=901 AND documento=47"))
     End Sub
 
-    ' A document without lines to declare (F001-48) is not written, signed or sent.
+    ' A document without lines to declare (F901-48) is not written, signed or sent.
     <Fact>
     Public Sub DocumentoSinLineas_NoSeGenera()
-        Assert.False(Invocador.MakeFileXMLSignPrint("01", 1, 48, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+        Assert.False(Invocador.MakeFileXMLSignPrint("01", 901, 48, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
     End Sub
 
     ' Daily summary of a receipt: built and signed by the register, sent with sendSummary,
     ' and its ticket's status is read back as accepted.
     <Fact>
     Public Sub ResumenDiario_TicketConsultadoQuedaAceptado()
-        Invocador.ResumenEnviarBoleta("03", 1, 46)
+        Invocador.ResumenEnviarBoleta("03", 901, 46)
         Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
         Assert.True(File.Exists(zip), "no zip: " & zip)
         Dim nombre As String = Path.GetFileName(zip)
         ' The register's row of the receipt carries the summary's name once the receipt was
         ' sent before (ResumenEnviarBoleta stamps it only on an existing row).
-        BDTools.UpdateRegistrosS("UPDATE tbl_logsunverificador SET doc_envio='" & nombre.Substring(0, 29) & "' WHERE tip='03' AND serie=1 AND documento=46")
+        BDTools.UpdateRegistrosS("UPDATE tbl_logsunverificador SET doc_envio='" & nombre.Substring(0, 29) & "' WHERE tip='03' AND serie=901 AND documento=46")
         Assert.True(New SendSunat().SendResumen(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
-        Dim ticket As String = f.Dato("SELECT ticket FROM tbl_logsunverificador WHERE tip='03' AND serie=1 AND documento=46")
+        Dim ticket As String = f.Dato("SELECT ticket FROM tbl_logsunverificador WHERE tip='03' AND serie=901 AND documento=46")
         Assert.False(String.IsNullOrEmpty(ticket))
         Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
     End Sub

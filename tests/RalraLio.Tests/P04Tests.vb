@@ -115,6 +115,7 @@ Public Class P04Tests
 
     Private Shared Function Registro(s As Integer) As RegistrodePedidos
         Dim reg As New RegistrodePedidos()
+        reg.Show()
         Ctl(Of ToolStripComboBox)(reg, "dtModo").SelectedIndex = 0
         Ctl(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
         reg.Pedidos()
@@ -141,14 +142,14 @@ Public Class P04Tests
         Assert.Equal("Reservado", fila.SubItems(3).Text)
         Assert.Equal(90D, Stock(art & "A"))
 
+        Dim fac As New PedidoFacturador()
+        fac.Show()
         Using r As New Respondedor()
-            Dim fac As New PedidoFacturador()
-            fac.Show()
             fac.LstView = reg.LstDetalle
             fac.CargarPedido(s, nro, "Q4")
             Ctl(Of ComboBox)(fac, "DtTipo").SelectedValue = "01"
             Clic(fac, "CmdSave_Click")
-            Assert.Empty(r.Mensajes)
+            Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
         End Using
 
         Assert.Equal(475D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=@s AND id_venta=1", Par("@s", s))))
@@ -173,6 +174,7 @@ Public Class P04Tests
             g.LstView = reg.LstDetalle
             g.EstadoEmision = reg.LstDetalle.Items(0).SubItems(3).Text
             Clic(g, "CmdAplicar_Click")
+            Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
         End Using
 
         Assert.Equal("Guiado", reg.LstDetalle.Items(0).SubItems(3).Text)

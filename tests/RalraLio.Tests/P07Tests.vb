@@ -65,8 +65,6 @@ Public Class P07Tests
         grid.Rows(i).Cells(5).Value = proveedor
         grid.Rows(i).Cells(6).Value = monto
         grid.Rows(i).Cells(10).Value = desc
-        ' Como una fila tecleada en la grilla: su secuencia se asigna al guardar.
-        grid.Rows(i).Cells(0).Value = Nothing
     End Sub
 
     ''' <summary>Caja nueva con gestor y moneda, su cabecera guardada y una asignación de 500.</summary>

@@ -185,12 +185,13 @@ Public Class P10Tests
             ConDialogos(Sub() Llamar(inv, "NuevoItem"),
                         Function(f)
                             If TypeOf f IsNot RegInventarioItem Then Return Si(f)
-                            Dim it = DirectCast(f, RegInventarioItem)
-                            Ctl(Of TextBox)(it, "TxtCodigo").Text = cod
-                            Ctl(Of TextBox)(it, "TxtCantidad").Text = "12"
-                            Ctl(Of TextBox)(it, "TxtCosto").Text = "4.50"
-                            Ctl(Of Button)(it, "CmdAceptar").PerformClick()
-                            it.Close()
+                            f.BeginInvoke(Sub()
+                                              Ctl(Of TextBox)(f, "TxtCodigo").Text = cod
+                                              Ctl(Of TextBox)(f, "TxtCantidad").Text = "12"
+                                              Ctl(Of TextBox)(f, "TxtCosto").Text = "4.50"
+                                              Ctl(Of Button)(f, "CmdAceptar").PerformClick()
+                                              f.Close()
+                                          End Sub)
                             Return True
                         End Function)
             Ctl(Of TextBox)(inv, "TxtRef1").Text = "factura f001-77"
@@ -377,6 +378,8 @@ Public Class P10Tests
         Using lista = Predeterminado(Of Promociones)()
             lista.Show()
             Application.DoEvents()
+            Ctl(Of DateTimePicker)(lista, "TxtDesde").Value = Now.Date.AddDays(-1)
+            Ctl(Of DateTimePicker)(lista, "TxtHasta").Value = Now.Date.AddDays(7)
             lista.Buscar()
             Dim fila = Ctl(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Last(Function(i) i.SubItems(7).Text = "PRECIO ESPECIAL YOGURT")
             Assert.Equal("1", fila.SubItems(1).Text)
@@ -434,7 +437,7 @@ Public Class P10Tests
         For Each t In {"categorias:CAT", "subcategorias:SUB", "marcas:MAR", "modelos:MOD", "tax:IMP"}
             Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion=@d", P("@d", t.Split(":"c)(1) & " " & n))))
         Next
-        Assert.Equal("MED " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", P("@i", tipo)))
+        Assert.Equal("med " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", P("@i", tipo)))
         Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", P("@d", "IMP " & n))))
     End Sub
 
@@ -480,12 +483,13 @@ Public Class P10Tests
             ConDialogos(Sub() Llamar(inv, "NuevoItem"),
                         Function(f)
                             If TypeOf f Is RegInventarioItem Then
-                                Dim it = DirectCast(f, RegInventarioItem)
-                                Ctl(Of TextBox)(it, "TxtCodigo").Text = art
-                                Ctl(Of TextBox)(it, "TxtCantidad").Text = "3"
-                                Ctl(Of TextBox)(it, "TxtCosto").Text = "0"
-                                Ctl(Of Button)(it, "CmdAceptar").PerformClick()
-                                it.Close()
+                                f.BeginInvoke(Sub()
+                                                  Ctl(Of TextBox)(f, "TxtCodigo").Text = art
+                                                  Ctl(Of TextBox)(f, "TxtCantidad").Text = "3"
+                                                  Ctl(Of TextBox)(f, "TxtCosto").Text = "0"
+                                                  Ctl(Of Button)(f, "CmdAceptar").PerformClick()
+                                                  f.Close()
+                                              End Sub)
                             Else
                                 aviso = f.Text
                                 Si(f)

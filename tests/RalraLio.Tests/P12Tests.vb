@@ -23,6 +23,45 @@ Public Class P12Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
+    Private Shared Function Miembro(obj As Object, nombre As String) As Object
+        Const F As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim p = obj.GetType().GetProperty(nombre, F)
+        If p IsNot Nothing Then Return p.GetValue(obj)
+        Return obj.GetType().GetField(nombre, F).GetValue(obj)
+    End Function
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
+    End Function
+
+    ''' <summary>Un vendedor nuevo con correo; devuelve su código.</summary>
+    Private Shared Function Vendedor(ByRef nombre As String) As String
+        Dim id = "P12V" & Nuevo()
+        nombre = "VENDEDOR " & id
+        Sql("INSERT INTO tbl_vendedores (id, Nombres, Email) VALUES (@i, @n, @e)", Par("@i", id), Par("@n", nombre), Par("@e", id.ToLower() & "@empresa.demo"))
+        Return id
+    End Function
+
+    ''' <summary>El servidor de correo local en el 587 de 127.0.0.1 (la dirección Hostmail de la empresa y el puerto del programa).</summary>
+    Private Shared Function Correo(Optional conTls As Boolean = False) As SmtpLocal.SmtpLocalServer
+        Dim dir = Carpeta("correo")
+        Dim pfx As String = Nothing
+        If conTls Then
+            pfx = Path.Combine(dir, "smtp-local.pfx")
+            SmtpLocal.SmtpLocalServer.CrearCertificado(pfx)
+            Dim huella = New Security.Cryptography.X509Certificates.X509Certificate2(pfx, "").Thumbprint
+            ' Este proceso confía en el certificado del servidor local (la máquina lo haría con cert-sync).
+            Net.ServicePointManager.ServerCertificateValidationCallback = Function(o, c, ch, e) c IsNot Nothing AndAlso New Security.Cryptography.X509Certificates.X509Certificate2(c).Thumbprint = huella
+        End If
+        Dim srv As New SmtpLocal.SmtpLocalServer(587, dir, pfx)
+        srv.Start()
+        Declaraciones.HostEmail = "127.0.0.1"
+        Declaraciones.SslEmail = False
+        Declaraciones.UserEmail = "facturacion@empresa.demo"
+        Declaraciones.PassEmail = "clave"
+        Return srv
+    End Function
+
     Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
         Return DatabaseHelper.ExecuteScalar(q, p)
     End Function
@@ -53,26 +92,20 @@ Public Class P12Tests
         End Using
     End Function
 
-    ''' <summary>Factura 01 de la serie 1 por 123.45 (dos líneas, vendedor V01) a un cliente nuevo.</summary>
-    Private Shared Function Factura(ByRef ruc As String, Optional vendedor As String = "V01") As Integer
+    ''' <summary>Pedido de la serie 1 por 123.45 (2 × 50.00 y 1 × 23.45, vendedor V01) a un cliente nuevo,
+    ''' facturado (01) como lo factura el programa (sp_pedidotofac_V2). Devuelve el número de la factura.</summary>
+    Private Shared Function Factura(ByRef ruc As String, Optional vendedor As String = "V01", Optional condPago As Integer = 1) As Integer
         Dim nro As Integer = Nuevo()
         ruc = "20" & nro.ToString().PadLeft(9, "0"c)
-        Sql("INSERT INTO tbl_clientes (ruc, Nombre, Direccion, id_tipdoc, id_condpago, email) VALUES (@r, @n, 'JR. P12 123', 6, 1, 'cliente@p12.test')",
+        Sql("INSERT INTO tbl_clientes (ruc, Nombre, Comercial, Direccion, id_tipdoc, id_condpago, Telefonos, email, Contacto, contacto1) VALUES (@r, @n, '', 'JR. P12 123', 6, 1, '999000111', 'cliente@p12.test', '', '')",
             Par("@r", ruc), Par("@n", "CLIENTE P12 " & nro))
-        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_condpago, SubTotal, Impuestos, Total, Venta, Estado) " &
-            "VALUES (1, @v, '01', CURDATE(), CURTIME(), NOW(), @r, @n, @ve, 1, 104.62, 18.83, 123.45, 123.45, 1)",
-            Par("@v", nro), Par("@r", ruc), Par("@n", "CLIENTE P12 " & nro), Par("@ve", vendedor))
-        Dim arts = {"P12A" & nro, "P12B" & nro}
         Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tax, comision) VALUES (@a, 'CUADERNO P12', 'UN', 1, 5), (@b, 'LAPICERO P12', 'UN', 1, 0)",
-            Par("@a", arts(0)), Par("@b", arts(1)))
-        Dim lineas = {New With {.Cant = 2D, .Precio = 50D, .Venta = 100D}, New With {.Cant = 1D, .Precio = 23.45D, .Venta = 23.45D}}
-        For i = 0 To 1
-            Dim l = lineas(i)
-            Sql("INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, Flag, Cantidad, Precio, Total, Subtotal, Impuestos, Venta, Saldo) " &
-                "VALUES (1, @v, '01', @s, @a, 'P', @c, @p, @t, ROUND(@t / 1.18, 2), @t - ROUND(@t / 1.18, 2), @t, @c)",
-                Par("@v", nro), Par("@s", i + 1), Par("@a", arts(i)), Par("@c", l.Cant), Par("@p", l.Precio), Par("@t", l.Venta))
-        Next
-        Return nro
+            Par("@a", "P12A" & nro), Par("@b", "P12B" & nro))
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, FechaHora, id_cliente, Cliente, id_vendedor, id_moneda, Id_condPago, Estado, TipDoc) " &
+            "VALUES (1, @v, NOW(), @r, @n, @ve, 1, @cp, 3, 'PD')", Par("@v", nro), Par("@r", ruc), Par("@n", "CLIENTE P12 " & nro), Par("@ve", vendedor), Par("@cp", condPago))
+        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, id_tax, Cantidad, Precio, PrecioO) " &
+            "VALUES (1, @v, 1, @a, 'P', 1, 2, 50, 50), (1, @v, 2, @b, 'P', 1, 1, 23.45, 23.45)", Par("@v", nro), Par("@a", "P12A" & nro), Par("@b", "P12B" & nro))
+        Return Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 1, @v, 0)", Par("@v", nro)).Rows(0)(0))
     End Function
 
     ' ── los trabajos ───────────────────────────────────────────────────
@@ -83,18 +116,252 @@ Public Class P12Tests
         Dim nro = Factura(ruc)
         Dim docs = Carpeta("docs")
         Declaraciones.Ruta = Carpeta("tickets")
+        Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Carpeta("prn"))
         Sql("DELETE FROM tbl_imprinters WHERE td = '01' AND serie = 1 AND terminal = @t", Par("@t", My.Computer.Name))
-        Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('01', 1, @t, 'P12TICKET', 2, 1, 0)", Par("@t", My.Computer.Name))
+        Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('01', 1, @t, 'P12TICKET', 2, 2, 0)", Par("@t", My.Computer.Name))
 
-        InvocaImpresiones.MandaImpresionComprobantes("01", 1, nro, docs, False)
-
+        ' Impresora de tickets con driver: ticket en PDF de 72 mm y la factura A4.
+        Using r As New Respondedor()
+            InvocaImpresiones.MandaImpresionComprobantes("01", 1, nro, docs, False)
+            Assert.Empty(r.Mensajes)
+        End Using
         Dim a4 = TextoPdf(Directory.GetFiles(docs, "*.pdf").Single())
-        Assert.Contains("CLIENTE P12 " & nro, a4)
-        Assert.Contains("123.45", a4)
-        Assert.Contains("CIENTO VEINTITRES CON 45/100", a4)
+        Assert.Contains("FACTURA ELECTRÓNICA", a4)
+        Assert.Contains(ruc, a4)
+        Assert.Matches("TOTAL S/ +123\.45", a4)
+        Assert.Contains("SON: CIENTO VEINTITRES CON 45/100 Soles", a4)
         Dim ticket = TextoPdf(Directory.GetFiles(Declaraciones.Ruta, "*.pdf").Single())
-        Assert.Contains("123.45", ticket)
-        Assert.Contains("CIENTO VEINTITRES CON 45/100", ticket)
+        Assert.Matches("TOTAL +S/ 123\.45", ticket)
+        Assert.Contains("SON:CIENTO VEINTITRES CON 45/100 Soles", ticket)
+
+        ' Impresora térmica directa (Driver 1): el ticket va en ESC/POS a la impresora.
+        Sql("UPDATE tbl_imprinters SET Driver = 1 WHERE td = '01' AND serie = 1 AND terminal = @t", Par("@t", My.Computer.Name))
+        InvocaImpresiones.MandaImpresionComprobantes("01", 1, nro, docs, False)
+        Dim escpos = File.ReadAllText(RawPrinterHelper.ArchivoDe("P12TICKET"), Text.Encoding.GetEncoding(858))
+        Assert.Contains("123.45", escpos)
+        Assert.Contains("CIENTO VEINTITRES CON 45/100", escpos)
+    End Sub
+
+    ''' <summary>Espera hasta 20 s a que el trabajo de la cola salga de pendiente/imprimiendo.</summary>
+    Private Shared Function EstadoFinal(idJob As Integer) As Integer
+        For i = 1 To 100
+            Dim e = Convert.ToInt32(Sql("SELECT estado FROM tbl_print_jobs WHERE id = @j", Par("@j", idJob)))
+            If e >= 2 Then Return e
+            Threading.Thread.Sleep(200)
+        Next
+        Return -1
+    End Function
+
+    <Fact>
+    Public Sub ColaDeImpresion_ElServidorImprimeLaPrecuentaEncolada()
+        Dim ruc As String = Nothing
+        Factura(ruc)
+        Dim pedido = Convert.ToInt32(Sql("SELECT MAX(id_venta) FROM tbl_pedidoh WHERE id_cliente = @r", Par("@r", ruc)))
+        Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Carpeta("cola"))
+        Dim equipo = Environment.MachineName
+        Using cn = TestDb.Sociedades()
+            Using cm As New MySqlCommand("INSERT INTO tbl_servidor_impresion (equipo, activo, puerto) VALUES (@e, 1, 8787) ON DUPLICATE KEY UPDATE activo = 1", cn)
+                cm.Parameters.AddWithValue("@e", equipo) : cm.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim bueno = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'PRECUENTA', 1, @v, NULL, 'P12COLA', 1, NULL, 'MESA 4|CAJA', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
+        Dim malo = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'RECIBO', 1, @v, NULL, 'P12COLA', 1, NULL, '', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
+        Try
+            ColaImpresionWorker.Iniciar()
+            Assert.Equal(2, EstadoFinal(bueno))
+            Assert.Equal(3, EstadoFinal(malo))
+        Finally
+            ColaImpresionWorker.Detener()
+            Using cn = TestDb.Sociedades()
+                Using cm As New MySqlCommand("UPDATE tbl_servidor_impresion SET activo = 0 WHERE equipo = @e", cn)
+                    cm.Parameters.AddWithValue("@e", equipo) : cm.ExecuteNonQuery()
+                End Using
+            End Using
+        End Try
+        Dim ticket = File.ReadAllText(RawPrinterHelper.ArchivoDe("P12COLA"), Text.Encoding.GetEncoding(858))
+        Assert.Contains("ORDEN 001-" & pedido.ToString().PadLeft(7, "0"c), ticket)
+        Assert.Contains("MESA 4", ticket)
+        Assert.Matches("TOTAL [^\n]*S/\. +123\.45", ticket)
+        Dim err = DatabaseHelper.ExecuteQuery("SELECT intentos, ultimo_error FROM tbl_print_jobs WHERE id = @j", Par("@j", malo)).Rows(0)
+        Assert.Equal(3, Convert.ToInt32(err("intentos")))
+        Assert.Contains("RECIBO", err("ultimo_error").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub Comisiones_SeCalculanDesdeLaPantallaYSeListanPorVendedor()
+        Dim nomV As String = Nothing
+        Dim idV = Vendedor(nomV)
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc, idV)
+        Dim anulada = Factura(ruc, idV)
+        Sql("UPDATE tbl_ventah SET Estado = 99 WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @v", Par("@v", anulada))
+
+        Dim exp As New ExploraComisiones()
+        Llamar(exp, "ExploraComisiones_Load", exp, EventArgs.Empty)
+        CType(Miembro(exp, "TxtVendedor"), TextBox).Text = nomV
+        ' "Calcular" abre el diálogo; se calcula el mes dos veces (el recálculo reemplaza, no duplica).
+        For i = 1 To 2
+            Using r As New Respondedor(Function(f)
+                                           If f.Name <> "frmCalcularComisiones" Then Return False
+                                           Respondedor.Pulsar(f, "btnCalcular")
+                                           Return True
+                                       End Function)
+                Llamar(exp, "btnCalcular_Click", exp, EventArgs.Empty)
+            End Using
+        Next
+        Dim lst = CType(Miembro(exp, "LstDetalle"), ListView)
+        ' Solo el cuaderno (5 %) de la factura vigente: 100.00 con IGV = 84.75 de valor venta → 4.24.
+        Dim fila = lst.Items.Cast(Of ListViewItem)().Single()
+        Assert.Equal("01-001-" & nro.ToString().PadLeft(6, "0"c), fila.Text)
+        Assert.Equal("4.24", fila.SubItems(13).Text)
+
+        Llamar(exp, "btnResumen_Click", exp, EventArgs.Empty)
+        Dim res = lst.Items.Cast(Of ListViewItem)().Single()
+        Assert.Equal(nomV, res.SubItems(5).Text)
+        Assert.Equal("1", res.SubItems(6).Text)
+    End Sub
+
+    <Fact>
+    Public Sub Comisiones_RangoAlReves_NoSeCalcula()
+        Dim frm As New frmCalcularComisiones()
+        Llamar(frm, "frmCalcularComisiones_Load", frm, EventArgs.Empty)
+        CType(Miembro(frm, "TxtDesde"), DateTimePicker).Value = Today
+        CType(Miembro(frm, "TxtHasta"), DateTimePicker).Value = Today.AddDays(-1)
+        Dim antes = Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_comisiones"))
+        Using r As New Respondedor()
+            Llamar(frm, "btnCalcular_Click", frm, EventArgs.Empty)
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("fecha inicial es mayor"))
+        End Using
+        Assert.Equal(antes, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_comisiones")))
+    End Sub
+
+    <Fact>
+    Public Sub CobrarPorVendedor_EnviaElPdfDeSusCuentasPorCorreo()
+        Dim nomV As String = Nothing
+        Dim idV = Vendedor(nomV)
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc, idV, 2)
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Par("@v", nro))
+        Using smtp = Correo()
+            Dim frm As New reporteCobrarVendedor()
+            Llamar(frm, "reporteCobrarVendedor_Load", frm, EventArgs.Empty)
+            Dim lst = CType(Miembro(frm, "LstDetalle"), ListView)
+            lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = nomV).Checked = True
+            Llamar(frm, "CmdAnexar_Click", frm, EventArgs.Empty)
+
+            Dim c = smtp.Recibidos.Single()
+            Assert.Contains(idV.ToLower() & "@empresa.demo", c.Destinatarios)
+            Assert.Contains("facturacion@empresa.demo", c.Destinatarios)
+            Dim pdf = "Cuentas_por_cobrar_de_" & nomV & ".pdf"
+            Assert.Equal("Informe de cuentas por cobrar " & pdf, c.Cabecera("Subject"))
+            Dim copia = Path.Combine(Carpeta("cxc"), pdf)
+            File.WriteAllBytes(copia, c.Adjunto(pdf))
+            Dim texto = TextoPdf(copia)
+            Assert.Contains("CLIENTE P12", texto)
+            Assert.Matches("TOTAL +123\.45", texto)
+            ' Enviado el correo, el PDF temporal se borra.
+            Assert.False(File.Exists(Path.Combine(My.Application.Info.DirectoryPath, "temp", pdf)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CorreoDeComprobantes_EnviaLaCarpetaDelDocumentoPorStartTls()
+        Dim nomV As String = Nothing
+        Dim idV = Vendedor(nomV)
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc, idV)
+        Dim raiz = Carpeta("envio")
+        Dim nombre = TestDb.RucEmpresa & "-01-F001-" & nro.ToString().PadLeft(7, "0"c)
+        Dim dir = Path.Combine(raiz, "Documentos", nombre)
+        Directory.CreateDirectory(dir)
+        Using r As New Respondedor()
+            PDFInvocador.PdfFacturas("01", 1, nro, dir, False)
+        End Using
+        File.WriteAllText(Path.Combine(dir, nombre & ".xml"), "<Invoice/>")
+        ' Una carpeta con nombre que no es de un documento va a errores.
+        Directory.CreateDirectory(Path.Combine(raiz, "Documentos", "sin-formato"))
+        File.WriteAllText(Path.Combine(raiz, "Documentos", "sin-formato", "x.pdf"), "x")
+
+        Using smtp = Correo(True)
+            Dim servicio As New EnvioCorreosService(BDTools.cnString, Declaraciones.HostEmail, 587, True, Declaraciones.UserEmail, Declaraciones.PassEmail, Path.Combine(raiz, "Enviados"))
+            Dim res = servicio.EnviarCorreosPorRuta(Path.Combine(raiz, "Documentos"), True)
+            Assert.Equal(1, res.CorreosEnviados)
+            Assert.Equal(2, res.ArchivosAdjuntos)
+            Dim c = smtp.Recibidos.Single()
+            Assert.True(c.ConTls)
+            Assert.Equal("facturacion@empresa.demo", c.Usuario)
+            Assert.Contains("cliente@p12.test", c.Destinatarios)
+            Assert.Contains(idV.ToLower() & "@empresa.demo", c.Destinatarios)
+            Assert.Contains("contabilidad@empresa.demo", c.Destinatarios)
+            Assert.Contains(nombre & ".pdf", c.Adjuntos())
+            Assert.StartsWith("Factura Electrónica " & TestDb.RucEmpresa & "-01-F001", c.Cabecera("Subject"))
+        End Using
+        Assert.False(Directory.Exists(dir))
+        Assert.NotEmpty(Directory.GetFiles(Path.Combine(raiz, "Enviados"), nombre & ".pdf", SearchOption.AllDirectories))
+    End Sub
+
+    <Fact>
+    Public Sub AvisoWhatsApp_SeEnviaUnaVezYElCrmLoCuenta()
+        Dim ruc As String = Nothing
+        Factura(ruc)
+        Sql("UPDATE tbl_clientes SET Telefonos = 'CASA 4401122 / CEL +51 987 654 321' WHERE ruc = @r", Par("@r", ruc))
+        Using wa As New WhatsAppApi.WhatsAppApiServer("http://127.0.0.1:18096/", "clave-avisos-local", "clave-chats-local")
+            wa.Start()
+            Dim cel = AvisoWhatsApp.ResolverCelular(ruc)
+            Assert.Equal("51987654321", cel)
+            Dim r1 = AvisoWhatsApp.EnviarAvisoAsync(cel, "CLIENTE P12", "PD-77").Result
+            Assert.True(r1.Ok, r1.Mensaje)
+            Dim r2 = AvisoWhatsApp.EnviarAvisoAsync(cel, "CLIENTE P12", "PD-77").Result
+            Assert.True(r2.Duplicado)
+            Dim r3 = AvisoWhatsApp.EnviarAvisoAsync("4401122", "CLIENTE P12", "PD-78").Result
+            Assert.False(r3.Ok)
+            Assert.Contains("Telefono no valido", r3.Mensaje)
+            Assert.Equal("987654321", wa.Mensajes.Single().Telefono)
+
+            Dim crm = AvisoWhatsApp.ConsultarResumenChatsAsync().Result
+            Assert.True(crm.Ok, crm.Mensaje)
+            Assert.Equal(1, crm.Abiertas)
+            Assert.Equal(0, crm.SinResponder)
+            Assert.Equal(1, crm.SinAsignar)
+            Assert.StartsWith("http://127.0.0.1:18096/", AvisoWhatsApp.UrlPanelCrm())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AvisoWhatsApp_ClaveRechazadaOUrlSinCifrar_NoSeEnvia()
+        Using wa As New WhatsAppApi.WhatsAppApiServer("http://127.0.0.1:18096/", "otra-clave", "clave-chats-local")
+            wa.Start()
+            Dim r = AvisoWhatsApp.EnviarAvisoAsync("51987654321", "X", "PD-1").Result
+            Assert.Equal(401, r.CodigoHttp)
+            Assert.Contains("rechazó la clave", r.Mensaje)
+        End Using
+        Dim op As New OpcionesAvisoApi With {.Url = "http://api.whatsapp.example/avisos"}
+        Dim r2 = WhatsAppApiCliente.EnviarAsync(op, "51987654321", "X", "PD-1").Result
+        Assert.False(r2.Ok)
+        Assert.Contains("https://", r2.Mensaje)
+    End Sub
+
+    <Fact>
+    Public Sub Dashboard_MuestraLasVentasDelMesYSuGrafico()
+        Dim ruc As String = Nothing
+        Factura(ruc)
+        Dim frm As New Dashboard()
+        Llamar(frm, "Dashboard_Load", frm, EventArgs.Empty)
+        Dim mes = Convert.ToDecimal(Sql("SELECT SUM(venta) FROM tbl_ventah WHERE DATE_FORMAT(fechahora,'%Y-%m') = DATE_FORMAT(CURRENT_DATE,'%Y-%m')"))
+        Assert.Equal(mes.ToString("##,##0.00"), CType(Miembro(frm, "LblventasMonto"), Label).Text)
+        Dim ch = CType(Miembro(frm, "Ch"), DataVisualization.Charting.Chart)
+        Assert.Contains(ch.Series("Venta Bruta").Points.Cast(Of DataVisualization.Charting.DataPoint)(), Function(pt) pt.YValues(0) = CDbl(mes))
+    End Sub
+
+    <Theory>
+    <InlineData("0", "CERO CON 00/100")>
+    <InlineData("21", "VEINTIUNO CON 00/100")>
+    <InlineData("100.5", "CIEN CON 50/100")>
+    <InlineData("1,234.56", "MIL DOSCIENTOS TREINTA Y CUATRO CON 56/100")>
+    <InlineData("21001.999", "VEINTIUN MIL DOS CON 00/100")>
+    <InlineData("2500000", "DOS MILLONES QUINIENTOS MIL CON 00/100")>
+    Public Sub ImporteEnLetras_ReglasDelCastellano(monto As String, esperado As String)
+        Assert.Equal(esperado, MoneyToText.Enletras(monto))
     End Sub
 
 End Class

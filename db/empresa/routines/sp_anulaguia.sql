@@ -23,7 +23,7 @@ proc: BEGIN
     LEAVE proc;
   END IF;
 
-  SET vRef = CONCAT('09 ', LPAD(pSerie, 3, '0'), '-', LPAD(pGuia, 6, '0'));
+  SET vRef = CONCAT('09 ', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(pGuia, 6));
   START TRANSACTION;
   UPDATE tbl_guiash SET Estado = 99, Compromisos = 'Anulado' WHERE id_terminal = pSerie AND id_venta = pGuia;
   SELECT Voucher INTO vSal FROM tbl_inventah WHERE id_almacen = vAlm AND ClaseMov = 'Salida' AND Referencia1 = vRef LIMIT 1;
@@ -38,7 +38,7 @@ proc: BEGIN
   END IF;
   IF vComent LIKE 'Pedido:%' THEN
     UPDATE tbl_pedidoh SET Estado = 3, Compromisos = 'Sin Reserva'
-     WHERE CONCAT('Pedido:', LPAD(id_terminal, 3, '0'), '-', LPAD(id_venta, 6, '0')) = vComent AND Estado = 4;
+     WHERE CONCAT('Pedido:', fn_lpad_min(id_terminal, 3), '-', fn_lpad_min(id_venta, 6)) = vComent AND Estado = 4;
   END IF;
   COMMIT;
   SELECT CONCAT('Guía ', pSerie, '-', pGuia, ' anulada') AS Mensaje;

@@ -12,7 +12,7 @@ BEGIN
   DECLARE vComent VARCHAR(500) DEFAULT '';
   DECLARE EXIT HANDLER FOR SQLEXCEPTION BEGIN ROLLBACK; RESIGNAL; END;
 
-  SET vRef = CONCAT('09 ', LPAD(pSerie, 3, '0'), '-', LPAD(pGuia, 6, '0'));
+  SET vRef = CONCAT('09 ', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(pGuia, 6));
   SELECT id_almacen, IFNULL(Comentarios, '') INTO vAlm, vComent FROM tbl_guiash WHERE id_terminal = pSerie AND id_venta = pGuia AND Estado <> 99;
   IF vAlm IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'La guía no existe, está anulada o no tiene almacén';

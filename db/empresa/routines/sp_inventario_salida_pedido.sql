@@ -12,7 +12,7 @@ BEGIN
   DECLARE vVou INT DEFAULT NULL;
   DECLARE EXIT HANDLER FOR SQLEXCEPTION BEGIN ROLLBACK; RESIGNAL; END;
 
-  SET vRef = CONCAT(pTipDoc, ' ', LPAD(pSerieDoc, 3, '0'), '-', LPAD(pDocumento, 6, '0'));
+  SET vRef = CONCAT(pTipDoc, ' ', fn_lpad_min(pSerieDoc, 3), '-', fn_lpad_min(pDocumento, 6));
   START TRANSACTION;
   SELECT Voucher INTO vVou FROM tbl_inventah WHERE ClaseMov = 'Salida' AND Referencia1 = vRef LIMIT 1;
   IF vVou IS NULL THEN
@@ -20,7 +20,7 @@ BEGIN
     SELECT Salidas INTO vVou FROM tbl_almacenes WHERE id = pAlmacen;
     INSERT INTO tbl_inventah (id_almacen, ClaseMov, Voucher, id_tipmov, FechaHora, Referencia1, Referencia2, Socio, Estado, Usuario, Comentarios)
     SELECT pAlmacen, 'Salida', vVou, IF(pMotivo = 'GUIA', 10, 1), NOW(), vRef,
-           CONCAT('PD ', LPAD(pSerie, 3, '0'), '-', LPAD(pPedido, 6, '0')), h.Cliente, 1, LEFT(CURRENT_USER(), 50),
+           CONCAT('PD ', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(pPedido, 6)), h.Cliente, 1, LEFT(CURRENT_USER(), 50),
            CONCAT('SALIDA POR ', IF(pMotivo = 'GUIA', 'GUIA', 'VENTA'), ' ', vRef)
       FROM tbl_pedidoh h WHERE h.id_terminal = pSerie AND h.id_venta = pPedido;
     INSERT INTO tbl_inventad (id_almacen, ClaseMov, id_tipmov, Voucher, Secuencia, id_articulo, Cantidad, CostoCompra, Costo, Total, id_moneda, estado)

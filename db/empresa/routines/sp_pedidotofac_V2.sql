@@ -33,7 +33,7 @@ BEGIN
                           Moneda, SubTotal, Impuestos, Total, Venta, Comentarios, OC, Estado, Usuario)
   SELECT pSerie, vDoc, pTipo, CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.Id_condPago,
          IFNULL(h.id_moneda, 1), h.SubTotal, h.Impuestos, h.Total, h.Venta,
-         CONCAT('Pedido:', LPAD(h.id_terminal, 3, '0'), '-', LPAD(h.id_venta, 6, '0')), h.OC, 1, h.id_usuario
+         CONCAT('Pedido:', fn_lpad_min(h.id_terminal, 3), '-', fn_lpad_min(h.id_venta, 6)), h.OC, 1, h.id_usuario
     FROM tbl_pedidoh h WHERE h.id_terminal = pSerie AND h.id_venta = pPedido;
 
   INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario,

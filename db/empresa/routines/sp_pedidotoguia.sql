@@ -12,7 +12,7 @@ BEGIN
   DECLARE vMsg VARCHAR(128);
   DECLARE EXIT HANDLER FOR SQLEXCEPTION BEGIN ROLLBACK; RESIGNAL; END;
 
-  SET vRef = CONCAT('Pedido:', LPAD(pSerie, 3, '0'), '-', LPAD(pPedido, 6, '0'));
+  SET vRef = CONCAT('Pedido:', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(pPedido, 6));
   SELECT Estado INTO vEstado FROM tbl_pedidoh WHERE id_terminal = pSerie AND id_venta = pPedido;
   IF vEstado IS NULL OR vEstado = 99 THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'El pedido no existe o está anulado';

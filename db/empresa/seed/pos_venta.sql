@@ -1,6 +1,7 @@
 -- Rows a sale on the point of sale needs: the walk-in client "0" the POS starts each order with,
 -- a DNI and a RUC client, three items on price list 1 offered on the touch menu, and their stock
--- in the terminal's warehouse (1).
+-- in the terminal's warehouse (1), and a dollar exchange rate (the POS carries the latest one
+-- forward to today).
 INSERT IGNORE INTO tbl_clientes (id_tipdoc, Nombre, Direccion, ruc, id_condpago, id_listaprecios, Cliente, Estado)
 VALUES ('0', 'CLIENTES VARIOS', '-', '0', 1, 1, 1, 1),
        ('1', 'JUAN PEREZ GOMEZ', 'AV. LOS PINOS 120', '45678912', 1, 1, 1, 1),
@@ -20,3 +21,6 @@ INSERT IGNORE INTO tbl_menurest (id_Articulo, id_Atencion) VALUES ('POS001', 1),
 
 INSERT IGNORE INTO tbl_stock (id_almacen, id_articulo, Stock_Dispo, stock_comp, c_Promedio, c_total)
 VALUES (1, 'POS001', 100, 0, 1.5, 150), (1, 'POS002', 100, 0, 1.0, 100), (1, 'POS003', 100, 0, 0.8, 80);
+
+INSERT IGNORE INTO tbl_tc (id_moneda, Fecha, Compra, Venta, origen, usuario_registro, fecha_registro)
+VALUES (2, '2024-01-02', 3.7000, 3.7100, 'MANUAL', 'admin', NOW());

@@ -7,7 +7,7 @@ SELECT IFNULL(h.TipDoc, 'PD') AS tipdoc, h.id_terminal AS serie, h.id_venta AS d
        CAST(h.FechaHora AS DATE) AS Fecha, TIME_FORMAT(h.FechaHora, '%H:%i') AS Hora, h.FechaHora,
        h.id_cliente, IFNULL(c.ruc, h.id_cliente) AS ruc, IFNULL(NULLIF(h.Cliente, ''), c.Nombre) AS Cliente,
        c.Nombre AS nombre, c.Direccion AS direccion, c.id_ubigeo, c.Contacto AS contacto, c.Telefonos AS telefonos,
-       c.email, h.diferido, h.FechaDespacho, h.Tramo2, h.id_almacen AS almacen, h.Estado, 0 AS icono,
+       c.email, h.diferido, h.FechaDespacho, h.Tramo2, h.id_almacen AS almacen, h.Estado, CAST(NULL AS BINARY) AS icono,
        h.id_vendedor, h.Id_listaprecios AS id_listaprecios, h.id_moneda, IFNULL(mo.Descripcion, 'Soles') AS Moneda,
        h.Id_condPago AS condiciones_pago, h.OC,
        h.SubTotal, h.Impuestos, h.Descuentos, h.Total, h.Venta,

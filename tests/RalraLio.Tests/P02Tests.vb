@@ -1,0 +1,226 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+Imports System.Windows.Forms
+Imports MySql.Data.MySqlClient
+Imports RalraLio
+
+''' <summary>
+''' P02, punto de venta: un pedido se cobra desde los medios de pago del POS y termina en un
+''' comprobante guardado con sus pagos (J11); un cupón prepagado se emite, se cobra en caja y se
+''' imprime (J14) y el reporte de cupones muestra su situación (J15). Luego las reglas del cupón y
+''' del cobro en que se apoyan esos trabajos.
+''' </summary>
+Public Class P02Tests
+    Private Shared ReadOnly Asm As Assembly = GetType(DocumentoEmis).Assembly
+
+    Public Sub New()
+        TestDb.ConectarEmpresa()
+        Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        Declaraciones.Rol = "Administrador"
+        Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Path.Combine(Path.GetTempPath(), "p02_prn"))
+    End Sub
+
+    ' ── apoyo ──────────────────────────────────────────────────────────
+
+    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
+        Return DatabaseHelper.ExecuteScalar(q, p)
+    End Function
+
+    ''' <summary>La instancia por defecto de un formulario (My.Forms), la que usan sus llamadores.</summary>
+    Private Shared Function PorDefecto(Of T)(nombre As String) As T
+        Dim forms = Asm.GetType("RalraLio.My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty(nombre).GetValue(forms), T)
+    End Function
+
+    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
+        Return CType(frm.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
+    End Function
+
+    ''' <summary>
+    ''' Corre la acción contestando cada ventana modal que abra (responder la llena o la cierra).
+    ''' Una ventana que sigue abierta pasado un minuto se cierra a la fuerza y se informa.
+    ''' </summary>
+    Private Shared Function ConDialogos(accion As Action, responder As Func(Of Form, Boolean)) As Boolean
+        Dim vistas As New HashSet(Of Form)
+        Dim inicio = Date.Now, colgada = False
+        Using t As New Timer With {.Interval = 150}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If Not f.Modal OrElse Not f.Visible Then Continue For
+                                       If (Date.Now - inicio).TotalSeconds > 60 Then
+                                           colgada = True : f.Enabled = True : f.Close()
+                                       ElseIf Not vistas.Contains(f) AndAlso responder(f) Then
+                                           vistas.Add(f)
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            accion()
+        End Using
+        Return Not colgada
+    End Function
+
+    ''' <summary>Cierra con Aceptar el cuadro de mensaje y guarda su texto.</summary>
+    Private Shared Function Aceptar(f As Form, mensajes As List(Of String)) As Boolean
+        mensajes.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & " " & f.Text)
+        f.DialogResult = DialogResult.OK
+        Return True
+    End Function
+
+    Private Shared Function CajaAbierta(serie As Integer) As Integer
+        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) SELECT @s,'admin',CURRENT_DATE,CURRENT_TIME,0,0,'admin' " &
+            "FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM tbl_cajah WHERE serie=@s AND estado=0)", New MySqlParameter("@s", serie))
+        Return Convert.ToInt32(Sql("SELECT MAX(id) FROM tbl_cajah WHERE serie=@s AND estado=0", New MySqlParameter("@s", serie)))
+    End Function
+
+    ''' <summary>Pedido nuevo de la serie 1 para el cliente con dos líneas (2 × 3.00 y 1 × 1.50).</summary>
+    Private Shared Function PedidoNuevo(cliente As String) As Integer
+        Dim n = Convert.ToInt32(Sql("SELECT IFNULL(MAX(id_venta),0)+1 FROM tbl_pedidoh WHERE id_terminal=1"))
+        Dim p = {New MySqlParameter("@n", n), New MySqlParameter("@c", cliente)}
+        DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidoh (id_terminal,id_venta,id_cliente,Cliente,id_almacen,Estado,TipDoc,Id_listaprecios,id_vendedor) " &
+                                       "SELECT 1,@n,ruc,Nombre,1,1,'03',1,'admin' FROM tbl_clientes WHERE ruc=@c", p)
+        DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidod (id_terminal,id_venta,Secuencia,id_articulo,id_padre,Flag,id_tax,Cantidad,Precio,Estado) VALUES " &
+                                       "(1,@n,1,'POS001','POS001','P',1,2,3,0),(1,@n,2,'POS003','POS003','P',1,1,1.5,0)", New MySqlParameter("@n", n))
+        Return n
+    End Function
+
+    ' ── los trabajos ───────────────────────────────────────────────────
+
+    <Fact>
+    Public Sub PuntoDeVenta_ElMedioDePagoCobraYEmiteElComprobante()
+        CajaAbierta(1)
+        Sql("INSERT IGNORE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('03',1,@t,'P02PDF',3,1,0)",
+            New MySqlParameter("@t", My.Computer.Name))
+        Dim pedido = PedidoNuevo("45678912")
+        Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : Conexion.TipDoc = "03"
+        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
+        Ctl(Of TextBox)(pos, "TxtRuc").Text = "45678912"
+        Ctl(Of Label)(pos, "LblMonto").Text = "7.50"
+        Ctl(Of Label)(pos, "LblAnticipos").Text = "0.00"
+
+        pos.MostrarMediosDePago(7.5, 0)
+        Dim efectivo = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Text = "EFECTIVO")
+        Dim mensajes As New List(Of String), cobro As CobrarCaja = Nothing
+        Dim cerro = ConDialogos(Sub() efectivo.PerformClick(),
+                                Function(f)
+                                    If TypeOf f IsNot CobrarCaja Then Return Aceptar(f, mensajes)
+                                    cobro = CType(f, CobrarCaja)
+                                    Ctl(Of TextBox)(f, "TxtPago").Text = "10"
+                                    Dim guardar = Ctl(Of Button)(f, "CmdGuardar")
+                                    f.BeginInvoke(New MethodInvoker(AddressOf guardar.PerformClick))
+                                    Return True
+                                End Function)
+
+        Assert.True(cerro, "la ventana de cobro no se cerró sola")
+        Assert.NotNull(cobro)
+        Dim v = DatabaseHelper.ExecuteQuery("SELECT id_venta, id_cliente, Venta FROM tbl_ventah WHERE TipDoc='03' AND id_terminal=1 AND comentarios=@c",
+                                            New MySqlParameter("@c", $"Pedido:001-{pedido:000000}")).Rows
+        Assert.Equal(1, v.Count)
+        Assert.Equal("45678912", v(0)("id_cliente").ToString())
+        Assert.Equal(7.5D, Convert.ToDecimal(v(0)("Venta")))
+        Dim pago = DatabaseHelper.ExecuteQuery("SELECT id_tpago, Pago, Dinero, Cambio FROM tbl_pagos WHERE TipDoc='03' AND id_terminal=1 AND Id_venta=@v",
+                                               New MySqlParameter("@v", v(0)("id_venta"))).Rows
+        Assert.Equal(1, pago.Count)
+        Assert.Equal({1D, 7.5D, 10D, 2.5D}, {pago(0)(0), pago(0)(1), pago(0)(2), pago(0)(3)}.Select(Function(x) Convert.ToDecimal(x)).ToArray())
+        Assert.Equal(5, Convert.ToInt32(Sql("SELECT Estado FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@n", New MySqlParameter("@n", pedido))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_pagosp WHERE id_terminal=1 AND Id_venta=@n", New MySqlParameter("@n", pedido))))
+    End Sub
+
+    <Fact>
+    Public Sub CuponPrepagado_SeEmiteSeCobraEnCajaYSeImprime()
+        Dim caja = CajaAbierta(1)
+        Dim res = CuponService.EmitirPrepagado(25D, 30, "ANA TORRES", 1, 1, "admin")
+
+        Assert.True(res.Ok, res.Mensaje)
+        Dim c = DatabaseHelper.ExecuteQuery("SELECT Origen, Limite, Estado, id_caja_emision FROM tbl_cuponh WHERE id_cupon=@id", New MySqlParameter("@id", res.IdCupon)).Rows(0)
+        Assert.Equal({"PREPAGADO", "25.00", "0", caja.ToString()}, {c(0), c(1), c(2), c(3)}.Select(Function(x) x.ToString()).ToArray())
+        Assert.Equal(25D, Convert.ToDecimal(Sql("SELECT Monto FROM tbl_cajad WHERE id=@c AND Tipo='CU' AND Referencia=@r",
+                                                New MySqlParameter("@c", caja), New MySqlParameter("@r", "CUPON PREPAGADO " & res.IdCupon))))
+        Dim pdf = New PDFCupon().GenerarEImprimir(res, "", False)
+        Assert.Equal("%PDF", Encoding.ASCII.GetString(File.ReadAllBytes(pdf), 0, 4))
+        Assert.True(CuponService.ValidarEntrada(res.CadenaQR).FirmaValida)
+    End Sub
+
+    <Fact>
+    Public Sub ReporteCupones_MuestraLaSituacionYFiltra()
+        Dim vigente = CuponService.EmitirCortesia(12D, 10, "VIGENTE P02", "admin")
+        Dim redimido = CuponService.EmitirCortesia(8D, 10, "REDIMIDO P02", "admin")
+        Assert.True(CuponService.EjecutarRedencion(redimido.IdCupon, "03", 1, 999001, 8D, 0, "admin").Ok)
+
+        Using frm As New frmReporteCupones()
+            Dim lista = Ctl(Of ListView)(frm, "lista")
+            Dim situacion = Function(id As String) lista.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = id).SubItems(4).Text
+            Assert.Equal("VIGENTE", situacion(vigente.IdCupon))
+            Assert.Equal("REDIMIDO", situacion(redimido.IdCupon))
+            Ctl(Of ComboBox)(frm, "cboSituacion").SelectedItem = "REDIMIDO"
+            Assert.Contains(lista.Items.Cast(Of ListViewItem)(), Function(i) i.Text = redimido.IdCupon)
+            Assert.DoesNotContain(lista.Items.Cast(Of ListViewItem)(), Function(i) i.Text = vigente.IdCupon)
+        End Using
+    End Sub
+
+    ' ── reglas y errores ───────────────────────────────────────────────
+
+    <Fact>
+    Public Sub Cupon_SeRedimeUnaSolaVezHastaElConsumoYNoVencido()
+        Dim cup = CuponService.EmitirCortesia(10D, 5, "", "admin")
+        Dim r1 = CuponService.EjecutarRedencion(cup.IdCupon, "03", 1, 999002, 4D, 0, "admin")
+        Assert.True(r1.Ok)
+        Assert.Equal(4D, r1.Aplicado)
+        Assert.False(CuponService.EjecutarRedencion(cup.IdCupon, "03", 1, 999003, 4D, 0, "admin").Ok)
+
+        ' Anular la venta devuelve el cupón a vigente; ya vencido no se puede redimir.
+        Assert.True(CuponService.AnularRedencion(cup.IdCupon, 1, 999002, "admin"))
+        Sql("UPDATE tbl_cuponh SET Vencimiento=CURDATE() - INTERVAL 1 DAY WHERE id_cupon=@id", New MySqlParameter("@id", cup.IdCupon))
+        Dim r3 = CuponService.EjecutarRedencion(cup.IdCupon, "03", 1, 999004, 4D, 0, "admin")
+        Assert.False(r3.Ok)
+        Assert.Contains("vencido", r3.Mensaje)
+    End Sub
+
+    <Fact>
+    Public Sub Cupon_FirmaAlteradaOCodigoInexistenteNoValen()
+        Dim cup = CuponService.EmitirCortesia(5D, 5, "", "admin")
+        Assert.False(CuponService.ValidarEntrada(cup.IdCupon & "|" & New String("0"c, 64)).FirmaValida)
+        Assert.False(CuponService.ValidarEntrada("NIC-NOEXIST").Ok)
+    End Sub
+
+    <Fact>
+    Public Sub Cobro_SinCajaAbiertaNoRegistraElPago()
+        Conexion.Lblterminal = 977 : Conexion.LblCorrelativo = 1 : Conexion.TipDoc = "03"
+        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
+        Ctl(Of Label)(pos, "LblMonto").Text = "5.00"
+        Ctl(Of Label)(pos, "LblAnticipos").Text = "0.00"
+        Dim mensajes As New List(Of String)
+        Using cobro As New CobrarCaja
+            cobro.LoadPayments(1, "EFECTIVO")
+            ConDialogos(Sub() cobro.ShowDialog(),
+                        Function(f)
+                            If f IsNot cobro Then Return Aceptar(f, mensajes)
+                            Ctl(Of TextBox)(f, "TxtPago").Text = "5"
+                            f.BeginInvoke(New MethodInvoker(Sub()
+                                                                Ctl(Of Button)(f, "CmdGuardar").PerformClick()
+                                                                f.Close()
+                                                            End Sub))
+                            Return True
+                        End Function)
+        End Using
+        Assert.Contains(mensajes, Function(m) m.Contains("No hay caja aperturada"))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_pagosp WHERE id_terminal=977")))
+    End Sub
+
+    <Fact>
+    Public Sub CobrarYFinalizar_UnClicCorreUnaVez()
+        CajaAbierta(1)
+        Conexion.Lblterminal = 1
+        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
+        Ctl(Of DataGridView)(pos, "Lstorden").Rows.Clear()
+        MenuEdicion.CargaEdiciones()
+        Dim boton = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Name = "CmdCobranzaCaja")
+        Dim mensajes As New List(Of String)
+        ConDialogos(Sub()
+                        boton.PerformClick()
+                        boton.PerformClick()
+                    End Sub, Function(f) Aceptar(f, mensajes))
+        Assert.Equal(2, mensajes.Where(Function(m) m.Contains("No tiene Items el pedido")).Count())
+    End Sub
+End Class

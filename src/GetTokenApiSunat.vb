@@ -24,7 +24,7 @@ Public Class GetTokenApiSunat
             Using client As New HttpClient()
                 ' The client ID fills the {0} slot, so it appears in both the URL path and the
                 ' form body.
-                Dim tokenUrl As String = String.Format(baseUrl, clientId)
+                Dim tokenUrl As String = JalraLia.JalraLiaConfig.Redirigir(String.Format(baseUrl, clientId))
                 Dim data = New Dictionary(Of String, String) From {
                     {"grant_type", "password"},
                     {"client_id", clientId},

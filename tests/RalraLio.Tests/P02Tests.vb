@@ -17,7 +17,6 @@ Public Class P02Tests
     Public Sub New()
         TestDb.ConectarEmpresa()
         Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
-        Declaraciones.Rol = "Administrador"
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Path.Combine(Path.GetTempPath(), "p02_prn"))
     End Sub
 
@@ -33,9 +32,17 @@ Public Class P02Tests
         Return CType(forms.GetType().GetProperty(nombre).GetValue(forms), T)
     End Function
 
+    ''' <summary>Control del formulario (propiedad WithEvents o campo) por su nombre.</summary>
     Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
-        Return CType(frm.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
+        Const bf = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim p = frm.GetType().GetProperty(nombre, bf)
+        Return CType(If(p IsNot Nothing, p.GetValue(frm), frm.GetType().GetField(nombre, bf).GetValue(frm)), T)
     End Function
+
+    ''' <summary>Clic de un botón de un formulario que la prueba no muestra.</summary>
+    Private Shared Sub Clic(b As Button)
+        GetType(Button).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(b, {EventArgs.Empty})
+    End Sub
 
     ''' <summary>
     ''' Corre la acción contestando cada ventana modal que abra (responder la llena o la cierra).
@@ -63,7 +70,10 @@ Public Class P02Tests
 
     ''' <summary>Cierra con Aceptar el cuadro de mensaje y guarda su texto.</summary>
     Private Shared Function Aceptar(f As Form, mensajes As List(Of String)) As Boolean
-        mensajes.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & " " & f.Text)
+        ' El cuadro de mensaje de Mono guarda su texto en un campo, no en un control.
+        Dim textos = f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).
+            Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) Convert.ToString(c.GetValue(f)))
+        mensajes.Add(String.Join(" ", textos) & " " & f.Text)
         f.DialogResult = DialogResult.OK
         Return True
     End Function
@@ -102,7 +112,7 @@ Public Class P02Tests
         pos.MostrarMediosDePago(7.5, 0)
         Dim efectivo = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Text = "EFECTIVO")
         Dim mensajes As New List(Of String), cobro As CobrarCaja = Nothing
-        Dim cerro = ConDialogos(Sub() efectivo.PerformClick(),
+        Dim cerro = ConDialogos(Sub() Clic(efectivo),
                                 Function(f)
                                     If TypeOf f IsNot CobrarCaja Then Return Aceptar(f, mensajes)
                                     cobro = CType(f, CobrarCaja)
@@ -218,8 +228,8 @@ Public Class P02Tests
         Dim boton = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Name = "CmdCobranzaCaja")
         Dim mensajes As New List(Of String)
         ConDialogos(Sub()
-                        boton.PerformClick()
-                        boton.PerformClick()
+                        Clic(boton)
+                        Clic(boton)
                     End Sub, Function(f) Aceptar(f, mensajes))
         Assert.Equal(2, mensajes.Where(Function(m) m.Contains("No tiene Items el pedido")).Count())
     End Sub

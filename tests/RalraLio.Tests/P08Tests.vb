@@ -108,7 +108,7 @@ Public Class P08Tests
 
     <Fact>
     Public Sub CierreDeCaja_SumaVentasYGastos_GuardaImprimeTicketYPdf()
-        Dim serie As Integer = 700 + Nuevo() Mod 9000
+        Dim serie As Integer = 100000 + Nuevo()
         PrepararCajero(serie)
         Dim impresoras As String = Path.Combine(Path.GetTempPath(), "p08_prn")
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", impresoras)
@@ -276,7 +276,7 @@ Public Class P08Tests
 
     <Fact>
     Public Sub Caja_NoCierraConPedidosAbiertos()
-        Dim serie As Integer = 700 + Nuevo() Mod 9000
+        Dim serie As Integer = 100000 + Nuevo()
         PrepararCajero(serie)
         Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0)", Par("@s", serie))
         Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, estado, fechahora) VALUES (@s, 1, 0, NOW())", Par("@s", serie))
@@ -290,7 +290,7 @@ Public Class P08Tests
     <Fact>
     Public Sub Gasto_SinReferenciaNoSeRegistra()
         Dim idCaja As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0); SELECT LAST_INSERT_ID();",
-                                                    Par("@s", 700 + Nuevo() Mod 9000)))
+                                                    Par("@s", 100000 + Nuevo())))
         Dim g As New Gastos()
         Texto(g, "Lblid", idCaja.ToString())
         g.Carga()

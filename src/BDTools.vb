@@ -1457,7 +1457,7 @@ AbrirWaWebManual:
                                                          Format((CDbl(ItemP.Item("precioO"))), "##,#00.00"),
                                                          Format((CDbl(ItemP.Item("porc_descuento"))), "##,#00.00"),
                                                          Format((CDbl(ItemP(7))), "##,#00.00"),
-                                                         Format((CDbl(ItemP(8))), "##,#00.00"), ItemP("icono"))
+                                                         Format((CDbl(ItemP(8))), "##,#00.00"), If(IsDBNull(ItemP("icono")), Nothing, ItemP("icono")))
                 DocumentoEmis.Lstorden.Rows(intRow).Tag = ItemP.Item("secuencia").ToString
                 Select Case Val(ItemP(14).ToString)
                     Case 1

@@ -47,7 +47,7 @@ Partial Public Class PuntosVenta
         Terminal.ShowDialog()
     End Sub
 
-    Private Sub Puntosventa_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Puntosventa_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyData = (Keys.Control Or Keys.B) Then Call BuscarDato()  'ctrl+B
         If e.KeyData = (Keys.Control Or Keys.N) Then Call Nuevo()       'ctrl+N

@@ -86,7 +86,7 @@ Public Class P02Tests
 
     ''' <summary>Pedido nuevo de la serie 1 para el cliente con dos líneas (2 × 3.00 y 1 × 1.50).</summary>
     Private Shared Function PedidoNuevo(cliente As String) As Integer
-        Dim n = Convert.ToInt32(Sql("SELECT IFNULL(MAX(id_venta),0)+1 FROM tbl_pedidoh WHERE id_terminal=1"))
+        Dim n = Convert.ToInt32(Sql("SELECT GREATEST((SELECT IFNULL(MAX(id_venta),0) FROM tbl_pedidoh WHERE id_terminal=1), (SELECT IFNULL(MAX(id_venta),0) FROM tbl_pedidod WHERE id_terminal=1))+1"))
         Dim p = {New MySqlParameter("@n", n), New MySqlParameter("@c", cliente)}
         DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidoh (id_terminal,id_venta,id_cliente,Cliente,id_almacen,Estado,TipDoc,Id_listaprecios,id_vendedor) " &
                                        "SELECT 1,@n,ruc,Nombre,1,1,'03',1,'admin' FROM tbl_clientes WHERE ruc=@c", p)

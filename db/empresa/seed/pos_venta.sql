@@ -2,10 +2,10 @@
 -- a DNI and a RUC client, three items on price list 1 offered on the touch menu, and their stock
 -- in the terminal's warehouse (1), and a dollar exchange rate (the POS carries the latest one
 -- forward to today).
-INSERT IGNORE INTO tbl_clientes (id_tipdoc, Nombre, Direccion, ruc, id_condpago, id_listaprecios, Cliente, Estado)
-VALUES ('0', 'CLIENTES VARIOS', '-', '0', 1, 1, 1, 1),
-       ('1', 'JUAN PEREZ GOMEZ', 'AV. LOS PINOS 120', '45678912', 1, 1, 1, 1),
-       ('6', 'COMERCIAL ANDINA S.A.C.', 'JR. HUALLAGA 350', '20512345678', 1, 1, 1, 1);
+INSERT IGNORE INTO tbl_clientes (id_tipdoc, Nombre, Comercial, Direccion, ruc, Contacto, Telefonos, email, id_condpago, id_listaprecios, Cliente, Estado)
+VALUES ('0', 'CLIENTES VARIOS', '', '-', '0', '', '', '', 1, 1, 1, 1),
+       ('1', 'JUAN PEREZ GOMEZ', '', 'AV. LOS PINOS 120', '45678912', 'JUAN PEREZ', '987654321', 'juan.perez@example.com', 1, 1, 1, 1),
+       ('6', 'COMERCIAL ANDINA S.A.C.', 'ANDINA', 'JR. HUALLAGA 350', '20512345678', 'ROSA QUISPE', '014567890', 'ventas@andina.example.com', 1, 1, 1, 1);
 
 INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida, id_categorias, id_tax, Inventariable, estado)
 VALUES ('POS001', 'GASEOSA 500 ML', 'NIU', 2, 1, 1, 1),

@@ -1,4 +1,4 @@
-Imports ComandasService
+Imports RalraLio.ComandasService
 
 ''' <summary>
 ''' Teclado numérico on-screen para que la cajera ingrese el PIN del puesto.

@@ -1,6 +1,8 @@
 -- Items. UMedida holds the unit code (tbl_umedida.id); id_categorias, id_subcategoria, id_marcas,
 -- id_modelo, id_tipart and id_tax point at their catalogues; base is the packing unit
--- (tbl_um_conversion.id). costo_ultimo is the last purchase cost (sp_valorizaItem).
+-- (tbl_um_conversion.id). costo_ultimo is the last purchase cost (sp_valorizaItem). costo_estandar is
+-- the standard cost (who and when it last changed: *_act_costo_std); UnidadMedida is the unit a
+-- production screen shows (the base unit, else Umedida).
 CREATE TABLE tbl_articulos (
   id VARCHAR(30) NOT NULL,
   Descripcion VARCHAR(250) NULL,
@@ -26,5 +28,8 @@ CREATE TABLE tbl_articulos (
   costo_estandar DECIMAL(18,6) NULL,
   costo_ultimo DECIMAL(18,6) NULL,
   estado TINYINT NOT NULL DEFAULT 1,
+  fecha_act_costo_std DATETIME NULL,
+  usuario_act_costo_std VARCHAR(60) NULL,
+  UnidadMedida VARCHAR(10) AS (IFNULL(unidad_medida_base, Umedida)) VIRTUAL,
   PRIMARY KEY (id)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

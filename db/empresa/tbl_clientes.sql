@@ -26,6 +26,8 @@ CREATE TABLE tbl_clientes (
   email1 VARCHAR(200) NULL,
   contacto2 VARCHAR(150) NULL,
   email2 VARCHAR(200) NULL,
+  telefono_norm VARCHAR(20) NULL,
   PRIMARY KEY (ruc),
+  KEY ix_clientes_telefono_norm (telefono_norm),
   UNIQUE KEY ux_id_cliente (id_cliente)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

@@ -267,6 +267,7 @@ Public Class P04Tests
         Ctl(Of DateTimePicker)(gen, "TxtDesde").Value = dia
         Clic(gen, "btnGuardar_Click")
         Dim plan As New Planificadorderutas()
+        plan.Show()
         Clic(plan, "btnAsignar_Click")
         Ctl(Of DateTimePicker)(plan, "TxtDesde").Value = dia
         Ctl(Of DateTimePicker)(plan, "TxtHasta").Value = dia
@@ -287,6 +288,7 @@ Public Class P04Tests
         Dim nro As Integer = NuevoPedido(s, ruc, art, "01")
         Assert.Equal(1, Conexion.ComprobantePedido("01", s, nro, 0))
         Dim pc As New PackingCheck()
+        pc.Show()
         Ctl(Of TextBox)(pc, "TxtIdSerie").Text = s.ToString()
         Clic(pc, "btnBuscar_Click")
         Dim lst = Ctl(Of ListView)(pc, "LstDetalle")

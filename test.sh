@@ -26,7 +26,7 @@ if [ -z "$DISPLAY" ]; then
 fi
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-LANG=${RALRALIO_LANG:-es_PE.UTF-8} mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
+LANG=${RALRALIO_LANG:-es_PE.UTF-8} timeout 3000 mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
 rc=${PIPESTATUS[0]}
 set -e
 line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/ralralio-tests.log | tail -1)

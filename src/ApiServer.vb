@@ -332,6 +332,8 @@ Public Module ApiServer
                     HubEmpresas.EjecutarNoQuery(emp.Cs,
                         "INSERT IGNORE INTO tbl_particiones (id_mesa, id_terminal, id_venta, estado) VALUES (@m,@t,@v,1)",
                         New MySqlParameter("@m", idMesa), New MySqlParameter("@t", terminal), New MySqlParameter("@v", idVenta))
+                    ' The table id goes as text: compared with c.RUC as a number, a RUC such as 'CEL...'
+                    ' would be truncated and, in strict mode, fail the UPDATE.
                     HubEmpresas.EjecutarNoQuery(emp.Cs,
                         "UPDATE tbl_pedidoh p " &
                         "   SET p.id_cliente = @m, " &
@@ -341,7 +343,7 @@ Public Module ApiServer
                         "              FROM tbl_mesas mm LEFT JOIN tbl_areas a ON a.id = mm.id_area WHERE mm.id = @m LIMIT 1), " &
                         "           p.Cliente)) " &
                         " WHERE p.id_terminal = @t AND p.id_venta = @v",
-                        New MySqlParameter("@m", idMesa), New MySqlParameter("@t", terminal), New MySqlParameter("@v", idVenta))
+                        New MySqlParameter("@m", idMesa.ToString()), New MySqlParameter("@t", terminal), New MySqlParameter("@v", idVenta))
                     ' Delivery: teléfono, dirección, distrito, referencia y, si
                     ' el app mandó coordenadas, la ubicación.
                     If esDelivery Then
@@ -1525,7 +1527,9 @@ Public Module ApiServer
 
     Private Function LeerJson(req As HttpListenerRequest) As Dictionary(Of String, Object)
         Try
-            Using rd As New StreamReader(req.InputStream, If(req.ContentEncoding, Encoding.UTF8))
+            ' JSON travels in UTF-8; ContentEncoding is never Nothing (without a charset it is the
+            ' machine's default code page), so it would garble accents.
+            Using rd As New StreamReader(req.InputStream, Encoding.UTF8)
                 Dim txt As String = rd.ReadToEnd()
                 If String.IsNullOrWhiteSpace(txt) Then Return New Dictionary(Of String, Object)
                 Return JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(txt)

@@ -81,7 +81,10 @@ Public Class CambiarPassword
         End If
 
         ' --- Verificar contraseña actual ---
+        Dim cnPrevia = BDTools.cnMySQL, cadenaPrevia As String = BDTools.DBconnSTR
         Dim claveActualOk As Boolean = BDTools.Conectar(Declaraciones.ServerIPBD, BDTools._usuarioLogueado, TxtActual.Text, Declaraciones.BDNom, CInt(Val(Declaraciones.Puerto)), False)
+        ' Conectar deja cnMySQL en la conexión que no abrió: la sesión sigue en la que tenía.
+        If Not claveActualOk Then BDTools.cnMySQL = cnPrevia : BDTools.DBconnSTR = cadenaPrevia
 
         ' Fallback: hash central, no depende de MySQL.
         If Not claveActualOk AndAlso Not LoginCentral.ValidarClaveCentral(BDTools._usuarioLogueado, TxtActual.Text) Then

@@ -83,7 +83,7 @@ Public Class Cliente
 
             ' Fields are read by column position from select *, so these indexes must follow the
             ' column order of tbl_clientes. Index 1 is not read.
-            DtTipDoc.SelectedValue = ds.Tables(0).Rows(0).Item(0).ToString  'cargando Tipo Documento
+            DtTipDoc.SelectedValue = CInt(ds.Tables(0).Rows(0).Item(0))  'cargando Tipo Documento
             TxtDato1.Text = ds.Tables(0).Rows(0).Item(2).ToString           'cargando Cliente
             TxtNomCom.Text = ds.Tables(0).Rows(0).Item(3).ToString          'cargando Nombre Comercial
             ' The box is disabled before TxtRuc.Text is assigned. That assignment raises
@@ -95,7 +95,7 @@ Public Class Cliente
             TxtEan.Text = ds.Tables(0).Rows(0).Item(6).ToString             'cargando EDI
             TxtDato3.Text = ds.Tables(0).Rows(0).Item(7).ToString           'cargando Contacto
             TxtDato4.Text = ds.Tables(0).Rows(0).Item(8).ToString           'cargando Telefonos
-            DtCondPago.SelectedValue = ds.Tables(0).Rows(0).Item(9).ToString   'cargando Condicion de Pago
+            DtCondPago.SelectedValue = ds.Tables(0).Rows(0).Item(9)   'cargando Condicion de Pago
             dtlistaprec.SelectedValue = ds.Tables(0).Rows(0).Item(10)       'cargando Lista de precios Cliente
             dtlistaprep.SelectedValue = ds.Tables(0).Rows(0).Item(11)       'cargando Lista de precios Proveedor
             chkcliente.Checked = ds.Tables(0).Rows(0).Item(12).ToString     'cargando cliente

@@ -137,7 +137,7 @@ Public Class Pedido
             btnSunatDir.Enabled = ruc.Length = 11
 
             DtCondPago.SelectedValue = row("id_condpago")
-            dtlistaprec.SelectedValue = If(row("id_listaprecios").ToString = "1", BuscarDato("SELECT dato FROM tbl_default WHERE id=1", 0), row("id_listaprecios"))
+            dtlistaprec.SelectedValue = If(row("id_listaprecios").ToString = "1", CInt(Val(BuscarDato("SELECT dato FROM tbl_default WHERE id=1", 0))), row("id_listaprecios"))
 
             ' Cargar vendedor asignado al cliente en TBL_CLIVEN
             CargarVendedor(BuscarDato($"SELECT IFNULL((SELECT ID_VENDEDOR FROM TBL_CLIVEN WHERE RUC='{rucSql}'),'')", 0))
@@ -669,7 +669,7 @@ Public Class Pedido
                                    {"id_direccion", "Direccion"}, Nothing, Nothing,
                                     $"id_cliente='{SqlTexto(TxtRucCliente.Text)}'", 1, False, True)
 
-            DtCondPago.SelectedValue = Dato("Id_CondPago").ToString
+            DtCondPago.SelectedValue = Dato("Id_CondPago")
             Dim RC As Integer = 0
             RC = CInt(BuscarDato("SELECT COUNT(RUC) RUC FROM tbl_cliconpago WHERE  RUC='" & SqlTexto(TxtRucCliente.Text) & "'", 0))
             If RC > 0 Then
@@ -681,8 +681,8 @@ Public Class Pedido
             LblIgv.Text = Format(CDbl(Dato("Impuestos").ToString), "##,##0.00")
             LblTotal.Text = Format(CDbl(Dato("Venta").ToString), "##,##0.00")
             CargarVendedor(Dato("id_vendedor").ToString())
-            dtmoneda.SelectedValue = Dato("id_moneda").ToString
-            dtlistaprec.SelectedValue = Dato("id_listaprecios").ToString
+            dtmoneda.SelectedValue = Dato("id_moneda")
+            dtlistaprec.SelectedValue = Dato("id_listaprecios")
             TxtComent.Text = Dato("Comentarios").ToString
 
             Dim FPart As String = Dato("FechaPartida").ToString

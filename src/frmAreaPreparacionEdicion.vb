@@ -6,7 +6,7 @@ Public Class frmAreaPreparacionEdicion
     Inherits Form
 
     ''' <summary>0 = nueva área.</summary>
-    Private ReadOnly _id As Integer
+    Private _id As Integer
     Private _txtNombre As TextBox
     Private _cboDestino As ComboBox
     Private _cboImpresora As ComboBox
@@ -294,6 +294,8 @@ Public Class frmAreaPreparacionEdicion
                 idArea = CInt(Val(Conexion.BuscarDato(
                     "SELECT IFNULL(MAX(id),0) FROM tbl_areas WHERE tipo=2 AND UPPER(TRIM(Descripcion))='" &
                     nombre.ToUpperInvariant().Replace("\", "\\").Replace("'", "''") & "'", 0)))
+                ' A PIN refused below keeps the dialog open on the row just inserted.
+                _id = idArea
             End If
             If idArea > 0 Then
                 ' When the PIN is rejected, the dialog stays open, but the area fields above are

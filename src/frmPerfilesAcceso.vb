@@ -304,6 +304,8 @@ Public Class frmPerfilesAcceso
     Private Sub btnGuardar_Click(sender As Object, e As EventArgs) Handles btnGuardar.Click
         ' Nothing is saved until a profile has been selected.
         If _perfilActual = 0 Then Return
+        ' Mono no avisa CurrentCellDirtyStateChanged al marcar una casilla: se confirma aquí la última.
+        MGrid.EndEdit()
         Try
             ' Guardar permisos: insertar o reemplazar (omitir filas HEADER)
             For Each row As DataGridViewRow In MGrid.Rows

@@ -7,5 +7,7 @@ CREATE TABLE tbl_imprinters (
   Tipo INT NOT NULL DEFAULT 3,
   Papel INT NOT NULL DEFAULT 1,
   Driver INT NOT NULL DEFAULT 0,
+  Preview INT NOT NULL DEFAULT 0,
+  Condensado TINYINT NOT NULL DEFAULT 1,
   PRIMARY KEY (td, serie, terminal)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

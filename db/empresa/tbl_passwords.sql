@@ -1,4 +1,5 @@
--- Controlled actions: whether each action type needs a supervisor's password, and that password.
+-- Controlled actions: Controlar=1 (with a Password set) makes the action ask for a supervisor PIN
+-- (AutorizacionService.Requiere; switched in frmAccionesControladas).
 CREATE TABLE tbl_passwords (
   Tipo VARCHAR(30) NOT NULL,
   Controlar TINYINT NOT NULL DEFAULT 0,

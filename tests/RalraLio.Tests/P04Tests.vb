@@ -302,19 +302,25 @@ Public Class P04Tests
         Preparar(ruc, art)
         Dim p As New Packing()
         p.Load()
+        p.Show()
         Ctl(Of TextBox)(p, "TxtCodigo").Text = art & "A"
         Ctl(Of ComboBox)(p, "dtUmed").SelectedIndex = 0
         Ctl(Of ComboBox)(p, "dtumedm").SelectedIndex = 0
         Ctl(Of TextBox)(p, "TxtCantidad").Text = "12"
         Ctl(Of TextBox)(p, "TxtColor").Text = "gris"
         Ctl(Of TextBox)(p, "TxtDistribucion").Text = "lima"
-        Clic(p, "CmdAceptar_Click")
+        Using r As New Respondedor()
+            Clic(p, "CmdAceptar_Click")
+            Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
+        End Using
         Dim id = Sql("SELECT MAX(Id) FROM tbl_packinglist WHERE Codigo=@c", Par("@c", art & "A"))
         Assert.Equal("CEMENTO P04", Sql("SELECT Descripcion FROM tbl_packinglist WHERE Id=@i", Par("@i", id)))
 
         Dim pdf As String = Path.Combine(Path.GetTempPath(), "p04_packing_" & id.ToString() & ".pdf")
         Dim etiqueta As New PackingClass() With {.IdPacking = id.ToString(), .CantidadPedir = 7}
-        Assert.True(etiqueta.GenerarPdf(pdf))
+        Using r As New Respondedor()
+            Assert.True(etiqueta.GenerarPdf(pdf), String.Join(" | ", r.Mensajes))
+        End Using
         Dim lector As New iTextSharp.text.pdf.PdfReader(pdf)
         Dim contenido As String = Text.Encoding.GetEncoding(1252).GetString(lector.GetPageContent(1))
         Assert.Contains("CEMENTO P04", contenido)
@@ -325,6 +331,10 @@ Public Class P04Tests
     Public Sub Cliente_SeVerificaConSunatYSeGuarda()
         Dim ruc As String = RucApi.RucApiServer.ConDigito("20" & (60000000 + Nuevo() Mod 9999999).ToString())
         Dim c As New Cliente()
+        Try
+            c.Show()                                                        ' su Load pinta la barra con el panel de Main, que aquí no está
+        Catch ex As NullReferenceException
+        End Try
         c.Preload()
         Ctl(Of TextBox)(c, "TxtRuc").Text = ruc
         Using r As New Respondedor()
@@ -351,8 +361,10 @@ Public Class P04Tests
     Public Sub Camion_SeGuardaYSeLista()
         Dim n As Integer = Nuevo()
         Dim placa As String = "C" & (n Mod 100).ToString("00") & "-" & (n Mod 1000).ToString("000")
+        Dim chofer = Sql("INSERT INTO tbl_transportistas (Nombres, Apellidos, Licencia) VALUES ('ANA', 'P04', 'Q1'); SELECT LAST_INSERT_ID();")
         Dim cam As New Camion()
         Clic(cam, "Camion_Load")
+        Ctl(Of TextBox)(cam, "txtChofer").Text = chofer.ToString()
         Ctl(Of TextBox)(cam, "TxtPlaca").Text = placa
         Ctl(Of TextBox)(cam, "TxtDescripcion").Text = "FURGON P04"
         Ctl(Of TextBox)(cam, "Txtpeso").Text = "2500"

@@ -21,9 +21,9 @@ BEGIN
          recoge_nombre, recoge_doc, recoge_telefono, 'Sin Reserva'
     FROM tbl_pedidoh WHERE id_terminal = pSerie AND id_venta = pPedido;
   INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario, id_tax,
-                           Cantidad, Precio, PrecioO, PrecioD, lprec, Porc_Descuento, Comentarios, Estado)
+                           Cantidad, Precio, PrecioO, lprec, Porc_Descuento, Comentarios, Estado)
   SELECT id_terminal, vNuevo, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario, id_tax,
-         Cantidad, Precio, PrecioO, PrecioD, lprec, Porc_Descuento, Comentarios, 1
+         Cantidad, Precio, PrecioO, lprec, Porc_Descuento, Comentarios, 1
     FROM tbl_pedidod WHERE id_terminal = pSerie AND id_venta = pPedido AND Estado <> 99;
   INSERT INTO tbl_pedido_tramos (id_terminal, id_venta, orden, modalidad, id_transp_emp, ruc_transp, razon_transp, id_camion, placa, id_chofer,
                                  chofer_nombre, chofer_doc, chofer_licencia, punto_partida, punto_llegada, fecha_traslado, recoge_nombre, recoge_doc, recoge_telefono)

@@ -5,8 +5,12 @@ set -e
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
 need=""
-for p in mono-complete mariadb-server xvfb xdg-utils; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+for p in mono-complete mariadb-server xvfb xdg-utils locales openssl; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
+# The program runs in Spanish (Peru): dd/MM/yyyy dates and UTF-8 text.
+if ! locale -a 2>/dev/null | grep -qi '^es_PE.utf8$'; then
+  sed -i 's/^# *es_PE.UTF-8 UTF-8/es_PE.UTF-8 UTF-8/' /etc/locale.gen && locale-gen >/dev/null
+fi
 # The code names some tables in upper case (TBL_EMPRESA...), as on its Windows servers:
 # table names are kept in lower case and compared so.
 cnf=/etc/mysql/mariadb.conf.d/99-ralralio.cnf
@@ -25,13 +29,24 @@ if [ -z "$DISPLAY" ]; then
   export DISPLAY=:99; sleep 1
 fi
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-set +e
-LANG=${RALRALIO_LANG:-es_PE.UTF-8} timeout 3000 mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll -noshadow -parallel none | tee /tmp/ralralio-tests.log
-rc=${PIPESTATUS[0]}
-set -e
-line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/ralralio-tests.log | tail -1)
-total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); err=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")
-failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
-[ -n "$line" ] || { echo "0 passed, 1 failed"; exit 1; }
-echo "$((total - failed - skipped)) passed, $((failed + err)) failed"
+# The program keeps its session in shared modules, so each test class runs in its own process.
+: > /tmp/ralralio-tests.log
+total=0; failed=0; skipped=0; rc=0
+for f in tests/RalraLio.Tests/P*Tests.vb; do
+  cls=RalraLio.Tests.$(basename "$f" .vb)
+  set +e
+  LANG=${RALRALIO_LANG:-es_PE.UTF-8} timeout 1200 mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll \
+    -class "$cls" -noshadow -parallel none > /tmp/ralralio-class.log 2>&1
+  r=$?
+  set -e
+  cat /tmp/ralralio-class.log >> /tmp/ralralio-tests.log
+  grep -aE "\[FAIL\]|Total: " /tmp/ralralio-class.log || true
+  line=$(grep -aE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/ralralio-class.log | tail -1)
+  if [ -z "$line" ]; then echo "$cls: the runner ended without a summary (exit $r)"; failed=$((failed + 1)); rc=1; continue; fi
+  t=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); e=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")
+  x=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); k=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+  total=$((total + t)); failed=$((failed + x + e)); skipped=$((skipped + k))
+  [ $r -eq 0 ] || rc=1
+done
+echo "$((total - failed - skipped)) passed, $failed failed"
 exit $rc

@@ -161,7 +161,7 @@ Public Class Cliente
 
     Private Sub Cliente_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The toolbar takes the active dock pane's color when the form loads.
-        toolbar.BackColor = Main.DockPanel.ActivePane.BackColor
+        toolbar.BackColor = If(Main.DockPanel.ActivePane?.BackColor, toolbar.BackColor)
         Preload()
     End Sub
 

@@ -151,7 +151,7 @@ Partial Class Guiadoc
         '
         'TxtGuia
         '
-        Me.TxtGuia.Location = New System.Drawing.Point(515, 10)
+        Me.TxtGuia.Location = New System.Drawing.Point(480, 10)
         Me.TxtGuia.Name = "TxtGuia"
         Me.TxtGuia.Size = New System.Drawing.Size(90, 22)
         Me.TxtGuia.TabIndex = 3
@@ -241,7 +241,7 @@ Partial Class Guiadoc
         'Label2
         '
         Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(430, 13)
+        Me.Label2.Location = New System.Drawing.Point(395, 13)
         Me.Label2.Name = "Label2"
         Me.Label2.Text = "Número"
         '

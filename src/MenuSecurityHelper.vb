@@ -79,8 +79,8 @@ Public Class MenuSecurityHelper
 
         ' --inyectar roles derivados del sistema de accesos
         If OK AndAlso Not String.IsNullOrWhiteSpace(usuario) Then
-            For Each Declaraciones.Rol In RolesDesdeAccesos(usuario)
-                roles.Add(Declaraciones.Rol)
+            For Each rolDerivado As String In RolesDesdeAccesos(usuario)
+                roles.Add(rolDerivado)
             Next
         End If
 
@@ -176,8 +176,8 @@ Public Class MenuSecurityHelper
         If roles Is Nothing Then Return False
         Dim conjunto As New HashSet(Of String)(roles, StringComparer.OrdinalIgnoreCase)
         If conjunto.Contains("ADMIN") OrElse conjunto.Contains("GERENCIA") Then Return True
-        For Each Declaraciones.Rol In requeridos
-            If conjunto.Contains(Declaraciones.Rol) Then Return True
+        For Each requerido As String In requeridos
+            If conjunto.Contains(requerido) Then Return True
         Next
         Return False
     End Function

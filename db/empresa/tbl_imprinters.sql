@@ -8,6 +8,5 @@ CREATE TABLE tbl_imprinters (
   Papel INT NOT NULL DEFAULT 1,
   Driver INT NOT NULL DEFAULT 0,
   Preview INT NOT NULL DEFAULT 0,
-  Condensado TINYINT NOT NULL DEFAULT 1,
   PRIMARY KEY (td, serie, terminal)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

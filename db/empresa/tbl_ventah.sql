@@ -27,6 +27,7 @@ CREATE TABLE tbl_ventah (
   OC VARCHAR(60) NULL,
   Estado INT NOT NULL DEFAULT 0,
   Usuario VARCHAR(50) NULL,
+  id_usuario VARCHAR(50) AS (Usuario) VIRTUAL,
   PRIMARY KEY (TipDoc, id_terminal, id_venta),
   KEY ix_caja (id_caja),
   KEY ix_fecha (Fecha)

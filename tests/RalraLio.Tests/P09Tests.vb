@@ -15,6 +15,7 @@ Public Class P09Tests
     Private Shared _sec As Integer = 0
     Private Shared _api As String = ""
     Private Shared _token As String = ""
+    Private Shared ReadOnly Azar As New Random(Guid.NewGuid().GetHashCode())
 
     Public Sub New()
         TestDb.ConectarEmpresa()
@@ -110,7 +111,7 @@ Public Class P09Tests
 
     ''' <summary>Un supervisor con PIN y el permiso AUT_ de las acciones dadas.</summary>
     Private Shared Function Supervisor(ParamArray acciones As String()) As String
-        Dim pin As String = (100000 + (Environment.TickCount And &HFFFF) + _sec).ToString().Substring(0, 6)
+        Dim pin As String = Azar.Next(100000, 999999).ToString()
         Dim id As String = "p09sup" & Clave()
         Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado, pin) VALUES (@u, 'SUPERVISOR P09', 1, @h)", P("@u", id), P("@h", AutorizacionService.ResumenPin(pin)))
         For Each a In acciones
@@ -167,7 +168,7 @@ Public Class P09Tests
     <Fact>
     Public Sub J61_J5_AreaConPinDejaEntrarComoEstacion()
         Dim nombre As String = "COCINA P09 " & Clave()
-        Dim pin As String = (100000 + CInt(Now.Ticks Mod 899999)).ToString()
+        Dim pin As String = Azar.Next(100000, 999999).ToString()
         Dim t = Responder(DialogResult.OK)
         Using f As New frmAreaPreparacionEdicion(0)
             DirectCast(Campo(f, "_txtNombre"), TextBox).Text = nombre
@@ -273,6 +274,28 @@ Public Class P09Tests
         Assert.Equal(16D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_ventah WHERE id_terminal=1 AND id_venta=@d AND TipDoc='03'", P("@d", boleta))))
     End Sub
 
+    ''' <summary>Un área con destino impresora: la comanda sale por su impresora (ComandasService desde
+    ''' el punto de venta; EscPosComanda en la cola de impresión, J111).</summary>
+    <Fact>
+    Public Sub ComandaDeAreaConImpresoraSaleImpresa()
+        Dim impresora As String = "COCINA-P09-" & Clave()
+        Dim barra As Integer = Area(2, "BARRA " & Clave(), "IMPRESORA")
+        Sql("UPDATE tbl_areas SET impresora=@i WHERE id=@a", P("@i", impresora), P("@a", barra))
+        Dim pisco As String = Articulo("T9K", "PISCO SOUR", 18D)
+        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c)", P("@a", pisco), P("@c", barra))
+        Dim mesa As Integer
+        Dim venta As Integer = PedidoEnMesa(mesa, pisco, 2D)
+        Dim r = ComandasService.Emitir(1, venta, "MESA T9", "admin")
+        Assert.Equal(1, r.Impresas)
+        Dim idComanda As Integer = CInt(Sql("SELECT id FROM tbl_comandas WHERE id_terminal=1 AND id_venta=@v AND impresa=1", P("@v", venta)))
+        Assert.Contains("PISCO SOUR", IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(850)))
+        IO.File.Delete(RawPrinterHelper.ArchivoDe(impresora))
+        Assert.True(New EscPosComanda(impresora, DatabaseHelper.ConnectionString).Imprimir(1, venta, barra, "MESA T9", 1, idComanda))
+        Dim ticket As String = IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(850))
+        Assert.Contains("PISCO SOUR", ticket)
+        Assert.Contains("MESA T9", ticket)
+    End Sub
+
     <Fact>
     Public Sub DividirCuenta_UnaLineaQueNoAlcanzaNoCambiaNada()
         Dim pan As String = Articulo("T9P", "PAN", 1D)
@@ -294,21 +317,40 @@ Public Class P09Tests
         Assert.Contains(r.Problemas, Function(x) x.Contains("sin área de preparación"))
     End Sub
 
+    ''' <summary>Delivery: al cobrar un pedido de delivery sin dirección de entrega se abre
+    ''' frmEntregaDelivery; si se cierra sin datos no se emite, y con los datos se emite.</summary>
     <Fact>
-    Public Sub Delivery_SinDireccionCompletaNoSeEmiteYConEllaSi()
+    Public Sub Delivery_CobrarPideLaDireccionDeEntregaYLuegoEmite()
         Dim canal As Integer = Area(1, "DELIVERY P09 " & Clave())
         Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", P("@a", canal))
         Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", P("@a", canal)))
         Dim venta As Integer = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_api_pedido_nuevo(1, '', '', '', NULL)").Rows(0)("id_venta"))
-        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1)", P("@v", venta), P("@m", moto))
+        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1); CALL sp_api_pedido_item(1, @v, @a, 2, '')", P("@v", venta), P("@m", moto), P("@a", Articulo("T9D", "PIZZA P09", 30D)))
         Assert.True(DeliveryEntrega.EsDelivery(1, venta))
-        Assert.False(DeliveryEntrega.EntregaCompleta(1, venta))
+
+        Dim t = Responder(DialogResult.Cancel)
+        Assert.Equal(0, Conexion.ComprobantePedido("03", 1, venta, 0))
+        t.Stop()
+
         Dim tel As String = "9" & Clave().Substring(0, 8)
-        Sql("INSERT INTO tbl_pedidoentrega (id_terminal, id_venta, Nombres, Telefono, Direccion, Distrito) VALUES (1, @v, 'ANA', @t, 'AV. LIMA 1', 'LINCE')",
-            P("@v", venta), P("@t", "+51 " & tel.Substring(0, 3) & " " & tel.Substring(3)))
-        Assert.True(DeliveryEntrega.AsegurarEntregaParaEmision(1, venta))
+        t = New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.OfType(Of frmEntregaDelivery)().ToList()
+                                   t.Stop()
+                                   DirectCast(Campo(f, "txtTel"), TextBox).Text = tel
+                                   DirectCast(Campo(f, "txtNom"), TextBox).Text = "Ana Ruiz"
+                                   DirectCast(Campo(f, "txtDir"), TextBox).Text = "Av. Lima 1"
+                                   DirectCast(Campo(f, "txtDis"), TextBox).Text = "Lince"
+                                   Llamar(f, "btnGuardar_Click", Nothing, EventArgs.Empty)
+                               Next
+                           End Sub
+        t.Start()
+        Dim boleta As Integer = Conexion.ComprobantePedido("03", 1, venta, 0)
+        t.Stop()
+        Assert.True(boleta > 0)
+        Assert.Equal("CEL" & tel, CStr(Sql("SELECT id_cliente FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@v", P("@v", venta))))
         ' El próximo pedido de ese teléfono trae la dirección.
-        Assert.Equal("AV. LIMA 1", DeliveryEntrega.PrefillPorTelefono(tel).Direccion)
+        Assert.Equal("Av. Lima 1", DeliveryEntrega.PrefillPorTelefono(tel).Direccion)
     End Sub
 
     ' ── J46–J50: producción ────────────────────────────────────────────

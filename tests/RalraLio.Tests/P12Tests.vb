@@ -19,6 +19,16 @@ Public Class P12Tests
         TestDb.ConectarEmpresa()
         BDTools._usuarioLogueado = "admin"
         Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        ' El logo que el ingreso deja en LogoEmpresaPath (LoginsUser lo saca del BLOB de la empresa).
+        Dim logo = Path.Combine(Path.GetTempPath(), "p12_logo.png")
+        If Not File.Exists(logo) Then
+            Using bmp As New Drawing.Bitmap(300, 100), g = Drawing.Graphics.FromImage(bmp)
+                g.Clear(Drawing.Color.White)
+                g.DrawString("EMPRESA DEMO", New Drawing.Font("DejaVu Sans", 20), Drawing.Brushes.Navy, 10, 30)
+                bmp.Save(logo, Drawing.Imaging.ImageFormat.Png)
+            End Using
+        End If
+        Declaraciones.LogoEmpresaPath = logo
     End Sub
 
     ' ── apoyo ──────────────────────────────────────────────────────────
@@ -153,28 +163,46 @@ Public Class P12Tests
     End Function
 
     <Fact>
-    Public Sub ColaDeImpresion_ElServidorImprimeLaPrecuentaEncolada()
+    Public Sub ServidorDeImpresion_SeActivaEnLaPantallaEImprimeLaColaEncolada()
         Dim ruc As String = Nothing
         Factura(ruc)
         Dim pedido = Convert.ToInt32(Sql("SELECT MAX(id_venta) FROM tbl_pedidoh WHERE id_cliente = @r", Par("@r", ruc)))
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Carpeta("cola"))
-        Dim equipo = Environment.MachineName
-        Using cn = TestDb.Sociedades()
-            Using cm As New MySqlCommand("INSERT INTO tbl_servidor_impresion (equipo, activo, puerto) VALUES (@e, 1, 8787) ON DUPLICATE KEY UPDATE activo = 1", cn)
-                cm.Parameters.AddWithValue("@e", equipo) : cm.ExecuteNonQuery()
-            End Using
-        End Using
         Dim bueno = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'PRECUENTA', 1, @v, NULL, 'P12COLA', 1, NULL, 'MESA 4|CAJA', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
         Dim malo = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'RECIBO', 1, @v, NULL, 'P12COLA', 1, NULL, '', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
+
+        ' "CGen > Servidor de impresión / API": esta máquina pasa a ser el servidor y arranca la cola.
+        Dim frm As New frmServidorImpresion()
         Try
-            ColaImpresionWorker.Iniciar()
+            CType(Miembro(frm, "chkActivo"), CheckBox).Checked = True
+            CType(Miembro(frm, "txtPuerto"), TextBox).Text = "18787"
+            Using r As New Respondedor()
+                Llamar(frm, "Guardar", frm, EventArgs.Empty)
+                Assert.Contains(r.Mensajes, Function(m) m.Contains("Esta máquina quedó como servidor"))
+            End Using
             Assert.Equal(2, EstadoFinal(bueno))
             Assert.Equal(3, EstadoFinal(malo))
+
+            ' "Ver cola de impresión" lista lo impreso y lo que quedó en error.
+            Dim vistos As New List(Of String)
+            Using r As New Respondedor(Function(f)
+                                           If Not TypeOf f Is frmColaImpresion Then Return False
+                                           For Each it As ListViewItem In CType(Miembro(f, "lista"), ListView).Items
+                                               vistos.Add(it.Text & ":" & it.SubItems(3).Text)
+                                           Next
+                                           f.BeginInvoke(New Action(AddressOf f.Close))
+                                           Return True
+                                       End Function)
+                Llamar(frm, "AbrirCola")
+            End Using
+            Assert.Contains(bueno & ":Impreso", vistos)
+            Assert.Contains(malo & ":ERROR", vistos)
         Finally
             ColaImpresionWorker.Detener()
+            ApiServer.Detener()
             Using cn = TestDb.Sociedades()
                 Using cm As New MySqlCommand("UPDATE tbl_servidor_impresion SET activo = 0 WHERE equipo = @e", cn)
-                    cm.Parameters.AddWithValue("@e", equipo) : cm.ExecuteNonQuery()
+                    cm.Parameters.AddWithValue("@e", Environment.MachineName) : cm.ExecuteNonQuery()
                 End Using
             End Using
         End Try

@@ -22,13 +22,8 @@ Public NotInheritable Class TestDb
     End Sub
 
     ''' <summary>Deja en Declaraciones los valores que el programa toma del registro.</summary>
-    Private Shared _wcf As Boolean
-
     Public Shared Sub Configurar()
         TestUi.VigilarDialogos()
-        ' Mono's WCF keeps the client endpoints it reads first: they are read from the program's
-        ' App.config at the start of the run.
-        If Not _wcf Then _wcf = True : Using c As New SunatProduccion.billServiceClient() : End Using
         Declaraciones.ServerIPBD = Servidor
         Declaraciones.Puerto = Puerto
         Declaraciones.BDNom = Empresa

@@ -6,3 +6,9 @@ INSERT INTO tbl_config_apis_externas (clave, valor) VALUES
 INSERT INTO tbl_config_apis_externas (clave, valor) VALUES
  ('apisnetpe_url', 'http://127.0.0.1:18092'),
  ('sunat_consultaruc_url', 'http://127.0.0.1:18095/cl-ti-itmrconsruc/jcrS00Alias');
+-- The program's update site (ActualizadorEsquema / OrquestadorEsquema: schema scripts; ActualizadorApp:
+-- releases): the local stand-in stubs/ActualizacionesRepo (127.0.0.1:18101).
+INSERT INTO tbl_config_apis_externas (clave, valor) VALUES
+ ('schema_repo_url', 'http://127.0.0.1:18101/esquema'),
+ ('schema_repo_token', ''),
+ ('app_update_url', 'http://127.0.0.1:18101/app/version.json');

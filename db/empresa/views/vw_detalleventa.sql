@@ -12,7 +12,7 @@ SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fe
        -- amount (Importe) and list price (precioO), its volume, the client's data and the header's
        -- discount, user and payment terms.
        d.Venta AS Importe, d.Precio AS precioO, 0 AS porc_descuento, IFNULL(a.volumen, 0) * d.Cantidad AS Volumen,
-       h.Descuentos AS descuentos, h.Usuario AS id_usuario, h.id_vendedor, h.FechaHora AS fechahora,
+       h.Descuentos AS descuentos, h.id_usuario, h.id_vendedor, h.FechaHora AS fechahora,
        IFNULL(NULLIF(h.Cliente, ''), c.Nombre) AS RazonSocial, IFNULL(c.ruc, h.id_cliente) AS ruc,
        c.Direccion AS direccion, c.id_ubigeo, cp.Descripcion AS CondPago, '' AS tramo2
 FROM tbl_ventah h

@@ -115,13 +115,21 @@ Namespace SmtpLocal
             End If
         End Sub
 
-        ''' <summary>Makes a self-signed certificate for 127.0.0.1/localhost with openssl: the .pfx and its .crt.</summary>
+        ''' <summary>Makes, with openssl, a local certificate authority (its certificate is the .crt beside the
+        ''' .pfx, the one a machine trusts) and the server certificate it signs for 127.0.0.1/localhost, kept
+        ''' with its key in the .pfx.</summary>
         Public Shared Sub CrearCertificado(pfx As String)
             Dim dir = Path.GetDirectoryName(Path.GetFullPath(pfx))
             Directory.CreateDirectory(dir)
-            Dim key = Path.Combine(dir, "smtp-local.key"), crt = Path.ChangeExtension(pfx, ".crt")
-            Openssl($"req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=127.0.0.1 -addext subjectAltName=IP:127.0.0.1,DNS:localhost -keyout ""{key}"" -out ""{crt}""")
-            Openssl($"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{crt}"" -inkey ""{key}"" -out ""{pfx}"" -passout pass:")
+            Dim ca = Path.ChangeExtension(pfx, ".crt"), caKey = Path.Combine(dir, "smtp-local-ca.key")
+            Dim key = Path.Combine(dir, "smtp-local.key"), csr = Path.Combine(dir, "smtp-local.csr")
+            Dim crt = Path.Combine(dir, "smtp-local-servidor.crt"), ext = Path.Combine(dir, "smtp-local.ext")
+            File.WriteAllText(ext, "basicConstraints=CA:FALSE" & vbLf & "keyUsage=digitalSignature,keyEncipherment" & vbLf &
+                              "extendedKeyUsage=serverAuth" & vbLf & "subjectAltName=IP:127.0.0.1,DNS:127.0.0.1,DNS:localhost" & vbLf)
+            Openssl($"req -x509 -newkey rsa:2048 -nodes -days 3650 -subj ""/CN=SmtpLocal CA"" -keyout ""{caKey}"" -out ""{ca}""")
+            Openssl($"req -newkey rsa:2048 -nodes -subj /CN=127.0.0.1 -keyout ""{key}"" -out ""{csr}""")
+            Openssl($"x509 -req -in ""{csr}"" -CA ""{ca}"" -CAkey ""{caKey}"" -set_serial {DateTime.UtcNow.Ticks} -days 3650 -extfile ""{ext}"" -out ""{crt}""")
+            Openssl($"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{crt}"" -inkey ""{key}"" -certfile ""{ca}"" -out ""{pfx}"" -passout pass:")
         End Sub
 
         Private Shared Sub Openssl(args As String)

@@ -84,14 +84,14 @@ BEGIN
           SET v_ratio = v_cant / v_tiene;
           SELECT IFNULL(MAX(Secuencia), 0) + 1 INTO v_sn FROM tbl_pedidod WHERE id_terminal = p_terminal AND id_venta = v_nuevo;
           INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario,
-                                   id_tax, Cantidad, Pendiente, Precio, PrecioO, PrecioD, lprec, Porc_Descuento, Comentarios, Estado)
+                                   id_tax, Cantidad, Pendiente, Precio, PrecioO, lprec, Porc_Descuento, Comentarios, Estado)
           SELECT id_terminal, v_nuevo, v_sn, id_articulo, id_padre, v_sn, id_oferta, Flag, Inventario,
-                 id_tax, v_cant, v_cant, Precio, PrecioO, PrecioD, lprec, Porc_Descuento, Comentarios, Estado
+                 id_tax, v_cant, v_cant, Precio, PrecioO, lprec, Porc_Descuento, Comentarios, Estado
             FROM tbl_pedidod WHERE id_terminal = p_terminal AND id_venta = p_pedido AND Secuencia = v_sec;
           INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario,
-                                   id_tax, Cantidad, Pendiente, Precio, PrecioO, PrecioD, lprec, Porc_Descuento, Comentarios, Estado)
+                                   id_tax, Cantidad, Pendiente, Precio, PrecioO, lprec, Porc_Descuento, Comentarios, Estado)
           SELECT id_terminal, v_nuevo, v_sn + ROW_NUMBER() OVER (ORDER BY Secuencia), id_articulo, id_padre, v_sn, id_oferta, Flag,
-                 Inventario, id_tax, ROUND(Cantidad * v_ratio, 3), ROUND(Cantidad * v_ratio, 3), Precio, PrecioO, PrecioD, lprec,
+                 Inventario, id_tax, ROUND(Cantidad * v_ratio, 3), ROUND(Cantidad * v_ratio, 3), Precio, PrecioO, lprec,
                  Porc_Descuento, Comentarios, Estado
             FROM tbl_pedidod
            WHERE id_terminal = p_terminal AND id_venta = p_pedido AND Secu_Padre = v_sec AND Secuencia <> v_sec;

@@ -23,7 +23,7 @@ if ! mysqladmin -uroot status >/dev/null 2>&1; then
   for i in $(seq 1 30); do mysqladmin -uroot status >/dev/null 2>&1 && break; sleep 1; done
 fi
 db/load.sh
-dotnet build tests/RalraLio.Tests/RalraLio.Tests.vbproj -nologo -v q -clp:NoSummary -clp:ErrorsOnly
+dotnet build tests/RalraLio.Tests/RalraLio.Tests.vbproj -nologo -v q -clp:NoSummary\;ErrorsOnly
 if [ -z "$DISPLAY" ]; then
   pgrep -f "Xvfb :99" >/dev/null || (Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &)
   export DISPLAY=:99; sleep 1

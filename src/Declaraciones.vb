@@ -262,7 +262,7 @@ Module Declaraciones
     Public Function ObtenerRazonSocial(ByVal ruc As String) As String
         Try
 
-            Dim url As String = String.Format("https://api.apis.net.pe/v1/ruc?numero={0}", ruc)
+            Dim url As String = String.Format(RucApiClient.BaseUrl() & "/v1/ruc?numero={0}", ruc)
 
             Using client As New WebClient()
                 ' Realizar la solicitud GET

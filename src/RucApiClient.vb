@@ -194,7 +194,7 @@ Public Class RucApiClient
     End Function
 
     ''' <summary>Dirección del servicio: clave apisnetpe_url de tbl_config_apis_externas, o la pública.</summary>
-    Private Shared Function BaseUrl() As String
+    Friend Shared Function BaseUrl() As String
         Try
             Dim r = DatabaseHelper.ExecuteScalar("SELECT valor FROM tbl_config_apis_externas WHERE clave = 'apisnetpe_url' LIMIT 1", New MySqlParameter() {})
             If r IsNot Nothing AndAlso Not IsDBNull(r) AndAlso r.ToString().Trim().Length > 0 Then Return r.ToString().Trim().TrimEnd("/"c)

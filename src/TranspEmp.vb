@@ -312,7 +312,7 @@ Public Class TranspEmp
         Dim oldCursor = Cursor
         Cursor = Cursors.WaitCursor
         Try
-            Dim apiUrl As String = "https://api.apis.net.pe/v1/ruc?numero=" & ruc
+            Dim apiUrl As String = RucApiClient.BaseUrl() & "/v1/ruc?numero=" & ruc
             Using client As New HttpClient()
                 client.DefaultRequestHeaders.Add("Accept", "application/json")
                 ' .Result blocks the UI thread until the reply arrives. The wait cursor is

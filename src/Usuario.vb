@@ -428,6 +428,8 @@ Public Class Usuario
     ' ver = 1). Si no queda ninguna excepción, la fila se borra.
     Private Sub GuardarPermisosDeModulos()
         If _gridPermisos Is Nothing OrElse _gridPermisos.Rows.Count = 0 Then Return
+        ' Confirma la última casilla marcada (Mono la deja en edición al pasar a Guardar).
+        _gridPermisos.EndEdit()
         Dim bd As String = BdDe(_cboEmpPermisos)
         Try
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(LoginCentral.CadenaSociedades())

@@ -314,6 +314,8 @@ Public Class frmPermisosUsuario
             Exit Sub
         End If
 
+        ' Mono no avisa CurrentCellDirtyStateChanged al marcar una casilla: se confirma aquí la última.
+        MGrid.EndEdit()
         Try
             ' Single quotes are doubled so the names fit inside SQL string literals.
             Dim usrSafe As String = _usuarioActual.Replace("'", "''")

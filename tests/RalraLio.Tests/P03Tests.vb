@@ -170,4 +170,44 @@ Public Class P03Tests
         Assert.False(String.IsNullOrEmpty(ticket))
         Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
     End Sub
+
+    ' J22: a dispatched guide (T901-1) is built by Guias21, signed, sent to the GRE API and its
+    ' ticket is read back as accepted.
+    <Fact>
+    Public Sub Guia_SeFirmaEnviaYSuTicketEsAceptado()
+        For Each sql As String In {"DELETE FROM tbl_guiash WHERE id_terminal=901", "DELETE FROM tbl_guiasd WHERE id_terminal=901", "DELETE FROM tbl_monitor_sunat_gre WHERE serie=901",
+                "INSERT INTO tbl_transportistas (id, Nombres, Apellidos, Licencia, Identificacion, Tipo) VALUES (901,'ANA','P03','Q9010001','49010001','1') ON DUPLICATE KEY UPDATE Licencia='Q9010001'",
+                "INSERT INTO tbl_movilidades (id, Placa, Descripcion, id_chofer) VALUES (901,'P03-901','CAMION P03',901) ON DUPLICATE KEY UPDATE id_chofer=901",
+                "INSERT INTO tbl_guiash (id_terminal,id_venta,FechaHora,id_cliente,Cliente,id_almacen,FechaPartida,Estado,DirEntrega,id_chofer,id_camion,id_tipmov) VALUES (901,1,NOW(),'20690000002','CLIENTE P03 SAC',1,CURDATE(),3,0,901,901,'01')",
+                "INSERT INTO tbl_guiasd (id_terminal,id_venta,Secuencia,id_articulo,Cantidad) VALUES (901,1,1,'P03A1',2)"}
+            BDTools.UpdateRegistrosS(sql)
+        Next
+        Assert.True(Invocador.MakeFileXMLSignPrint("09", 901, 1, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+        Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
+        Assert.EndsWith(P03Fixture.RUC & "-09-T901-0000001.zip", zip)
+        Using gre As New SunatGre.SunatGreServer(New Uri(f.Dato("SELECT urlbase FROM tbl_api_gre WHERE id=1")).GetLeftPart(UriPartial.Authority) & "/")
+            Try : gre.Start() : Catch : End Try
+            Assert.True(New SendGuiasApiSunat().SendGuia("token-p03", 901, 1, zip))
+            Dim ticket As String = f.Dato("SELECT ticket FROM tbl_monitor_sunat_gre WHERE serie=901 AND correlativo=1")
+            Assert.Contains("""codRespuesta"":""0""", New TicketGuiaApiSunat("token-p03").ConsultarEnvio(P03Fixture.RUC, ticket))
+        End Using
+    End Sub
+
+    ' J13: the register's commissions and monthly-units modes list series 901's sales: the three
+    ' sold lines of F901-45/47 and B901-46, and the month's 2 + 1 + 1 units of their item.
+    <Fact>
+    Public Sub RegistroDeVentas_ModosComisionesYMensualListanFilas()
+        Using r As New RegistrodeVentas()
+            r.TxtDesde.Value = Today : r.TxtHasta.Value = Today
+            Dim h = r.TxtDesde.Handle : h = r.TxtHasta.Handle
+            r.dtModo.SelectedIndex = 2
+            r.TxtIdSerie.Text = "901"
+            GetType(RegistrodeVentas).GetMethod("Documentos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, Nothing)
+            Assert.Equal(3, r.LstDetalle.Items.Count)
+            r.dtModo.SelectedIndex = 3
+            GetType(RegistrodeVentas).GetMethod("Documentos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, Nothing)
+            Assert.Equal("4.000", f.Dato("SELECT Unidades FROM tbl_tmpreport2 WHERE id_articulo='P03A1'"))
+            Assert.True(r.LstDetalle.Items.Count >= 1)
+        End Using
+    End Sub
 End Class

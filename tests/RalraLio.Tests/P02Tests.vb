@@ -12,8 +12,6 @@ Imports RalraLio
 ''' del cobro en que se apoyan esos trabajos.
 ''' </summary>
 Public Class P02Tests
-    Private Shared ReadOnly Asm As Assembly = GetType(DocumentoEmis).Assembly
-
     Public Sub New()
         TestDb.ConectarEmpresa()
         Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
@@ -22,61 +20,10 @@ Public Class P02Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    ''' <summary>La instancia por defecto de un formulario (My.Forms), la que usan sus llamadores.</summary>
-    Private Shared Function PorDefecto(Of T)(nombre As String) As T
-        Dim forms = Asm.GetType("RalraLio.My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty(nombre).GetValue(forms), T)
-    End Function
-
-    ''' <summary>Control del formulario (propiedad WithEvents o campo) por su nombre.</summary>
-    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
-        Const bf = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p = frm.GetType().GetProperty(nombre, bf)
-        Return CType(If(p IsNot Nothing, p.GetValue(frm), frm.GetType().GetField(nombre, bf).GetValue(frm)), T)
-    End Function
-
     ''' <summary>Clic de un botón de un formulario que la prueba no muestra.</summary>
     Private Shared Sub Clic(b As Button)
         GetType(Button).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(b, {EventArgs.Empty})
     End Sub
-
-    ''' <summary>
-    ''' Corre la acción contestando cada ventana modal que abra (responder la llena o la cierra).
-    ''' Una ventana que sigue abierta pasado un minuto se cierra a la fuerza y se informa.
-    ''' </summary>
-    Private Shared Function ConDialogos(accion As Action, responder As Func(Of Form, Boolean)) As Boolean
-        Dim vistas As New HashSet(Of Form)
-        Dim inicio = Date.Now, colgada = False
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If Not f.Modal OrElse Not f.Visible Then Continue For
-                                       If (Date.Now - inicio).TotalSeconds > 60 Then
-                                           colgada = True : f.Enabled = True : f.Close()
-                                       ElseIf Not vistas.Contains(f) AndAlso responder(f) Then
-                                           vistas.Add(f)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            accion()
-        End Using
-        Return Not colgada
-    End Function
-
-    ''' <summary>Cierra con Aceptar el cuadro de mensaje y guarda su texto.</summary>
-    Private Shared Function Aceptar(f As Form, mensajes As List(Of String)) As Boolean
-        ' El cuadro de mensaje de Mono guarda su texto en un campo, no en un control.
-        Dim textos = f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).
-            Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) Convert.ToString(c.GetValue(f)))
-        mensajes.Add(String.Join(" ", textos) & " " & f.Text)
-        f.DialogResult = DialogResult.OK
-        Return True
-    End Function
 
     Private Shared Function CajaAbierta(serie As Integer) As Integer
         Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) SELECT @s,'admin',CURRENT_DATE,CURRENT_TIME,0,0,'admin' " &
@@ -104,20 +51,20 @@ Public Class P02Tests
             New MySqlParameter("@t", My.Computer.Name))
         Dim pedido = PedidoNuevo("45678912")
         Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : Conexion.TipDoc = "03"
-        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
-        Ctl(Of TextBox)(pos, "TxtRuc").Text = "45678912"
-        Ctl(Of Label)(pos, "LblMonto").Text = "7.50"
-        Ctl(Of Label)(pos, "LblAnticipos").Text = "0.00"
+        Dim pos = PorDefecto(Of DocumentoEmis)()
+        Miembro(Of TextBox)(pos, "TxtRuc").Text = "45678912"
+        Miembro(Of Label)(pos, "LblMonto").Text = "7.50"
+        Miembro(Of Label)(pos, "LblAnticipos").Text = "0.00"
 
         pos.MostrarMediosDePago(7.5, 0)
-        Dim efectivo = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Text = "EFECTIVO")
+        Dim efectivo = Miembro(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Text = "EFECTIVO")
         Dim mensajes As New List(Of String), cobro As CobrarCaja = Nothing
         Dim cerro = ConDialogos(Sub() Clic(efectivo),
                                 Function(f)
                                     If TypeOf f IsNot CobrarCaja Then Return Aceptar(f, mensajes)
                                     cobro = CType(f, CobrarCaja)
-                                    Ctl(Of TextBox)(f, "TxtPago").Text = "10"
-                                    Dim guardar = Ctl(Of Button)(f, "CmdGuardar")
+                                    Miembro(Of TextBox)(f, "TxtPago").Text = "10"
+                                    Dim guardar = Miembro(Of Button)(f, "CmdGuardar")
                                     f.BeginInvoke(New MethodInvoker(AddressOf guardar.PerformClick))
                                     Return True
                                 End Function)
@@ -159,11 +106,11 @@ Public Class P02Tests
         Assert.True(CuponService.EjecutarRedencion(redimido.IdCupon, "03", 1, 999001, 8D, 0, "admin").Ok)
 
         Using frm As New frmReporteCupones()
-            Dim lista = Ctl(Of ListView)(frm, "lista")
+            Dim lista = Miembro(Of ListView)(frm, "lista")
             Dim situacion = Function(id As String) lista.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = id).SubItems(4).Text
             Assert.Equal("VIGENTE", situacion(vigente.IdCupon))
             Assert.Equal("REDIMIDO", situacion(redimido.IdCupon))
-            Ctl(Of ComboBox)(frm, "cboSituacion").SelectedItem = "REDIMIDO"
+            Miembro(Of ComboBox)(frm, "cboSituacion").SelectedItem = "REDIMIDO"
             Assert.Contains(lista.Items.Cast(Of ListViewItem)(), Function(i) i.Text = redimido.IdCupon)
             Assert.DoesNotContain(lista.Items.Cast(Of ListViewItem)(), Function(i) i.Text = vigente.IdCupon)
         End Using
@@ -197,18 +144,18 @@ Public Class P02Tests
     <Fact>
     Public Sub Cobro_SinCajaAbiertaNoRegistraElPago()
         Conexion.Lblterminal = 977 : Conexion.LblCorrelativo = 1 : Conexion.TipDoc = "03"
-        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
-        Ctl(Of Label)(pos, "LblMonto").Text = "5.00"
-        Ctl(Of Label)(pos, "LblAnticipos").Text = "0.00"
+        Dim pos = PorDefecto(Of DocumentoEmis)()
+        Miembro(Of Label)(pos, "LblMonto").Text = "5.00"
+        Miembro(Of Label)(pos, "LblAnticipos").Text = "0.00"
         Dim mensajes As New List(Of String)
         Using cobro As New CobrarCaja
             cobro.LoadPayments(1, "EFECTIVO")
             ConDialogos(Sub() cobro.ShowDialog(),
                         Function(f)
                             If f IsNot cobro Then Return Aceptar(f, mensajes)
-                            Ctl(Of TextBox)(f, "TxtPago").Text = "5"
+                            Miembro(Of TextBox)(f, "TxtPago").Text = "5"
                             f.BeginInvoke(New MethodInvoker(Sub()
-                                                                Ctl(Of Button)(f, "CmdGuardar").PerformClick()
+                                                                Miembro(Of Button)(f, "CmdGuardar").PerformClick()
                                                                 f.Close()
                                                             End Sub))
                             Return True
@@ -222,10 +169,10 @@ Public Class P02Tests
     Public Sub CobrarYFinalizar_UnClicCorreUnaVez()
         CajaAbierta(1)
         Conexion.Lblterminal = 1
-        Dim pos = PorDefecto(Of DocumentoEmis)("DocumentoEmis")
-        Ctl(Of DataGridView)(pos, "Lstorden").Rows.Clear()
+        Dim pos = PorDefecto(Of DocumentoEmis)()
+        Miembro(Of DataGridView)(pos, "Lstorden").Rows.Clear()
         MenuEdicion.CargaEdiciones()
-        Dim boton = Ctl(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Name = "CmdCobranzaCaja")
+        Dim boton = Miembro(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Name = "CmdCobranzaCaja")
         Dim mensajes As New List(Of String)
         ConDialogos(Sub()
                         Clic(boton)

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.IO.Compression
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports RalraLio
@@ -14,8 +13,6 @@ Imports RalraLio
 ''' </summary>
 <Collection("DB")>
 Public Class P04Tests
-    Private Shared ReadOnly Asm As Assembly = GetType(Pedido).Assembly
-    Private Shared _n As Integer = 0
     Private Shared _ruc As RucApi.RucApiServer
     Private Shared _gre As SunatGre.SunatGreServer
 
@@ -34,90 +31,52 @@ Public Class P04Tests
     ' ── apoyo ──────────────────────────────────────────────────────────
 
     Private Shared Function Cfg(clave As String) As String
-        Return Sql("SELECT valor FROM tbl_config_apis_externas WHERE clave=@c", Par("@c", clave)).ToString()
-    End Function
-
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function Par(n As String, v As Object) As MySqlParameter
-        Return New MySqlParameter(n, v)
-    End Function
-
-    Private Shared Function Nuevo() As Integer
-        _n += 1
-        Return CInt(Now.TimeOfDay.TotalSeconds Mod 80000) * 10 + _n
-    End Function
-
-    Private Shared Function Miembro(obj As Object, nombre As String) As Object
-        Const F As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p = obj.GetType().GetProperty(nombre, F)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return obj.GetType().GetField(nombre, F).GetValue(obj)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    Private Shared Sub Clic(obj As Object, handler As String)
-        Llamar(obj, handler, obj, EventArgs.Empty)
-    End Sub
-
-    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
-        Return CType(Miembro(frm, nombre), T)
-    End Function
-
-    ''' <summary>La instancia por defecto de un formulario (My.Forms), la que usan sus llamadores.</summary>
-    Private Shared Function PorDefecto(nombre As String) As Form
-        Dim forms = Asm.GetType("RalraLio.My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty(nombre).GetValue(forms), Form)
+        Return Sql("SELECT valor FROM tbl_config_apis_externas WHERE clave=@c", Parametro("@c", clave)).ToString()
     End Function
 
     ''' <summary>Serie propia (pedidos, guías, facturas y boletas) con almacén 1, un cliente a crédito
     ''' con dirección en una zona de reparto, y dos artículos con stock 100 y 50.</summary>
     Private Shared Function Preparar(ByRef ruc As String, ByRef art As String) As Integer
-        Dim s As Integer = 400 + Nuevo() Mod 9000
+        Dim s As Integer = 400 + NumeroNuevo() Mod 9000
         For Each td In {"PD", "09", "01", "03"}
-            Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion, Correlativo, id_almacen, Estado) VALUES (@s, @t, 'SERIE P04', 0, 1, 1)", Par("@s", s), Par("@t", td))
+            Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion, Correlativo, id_almacen, Estado) VALUES (@s, @t, 'SERIE P04', 0, 1, 1)", Parametro("@s", s), Parametro("@t", td))
         Next
         ruc = "20" & s.ToString().PadLeft(9, "0"c)
-        Sql("INSERT INTO tbl_clientes (ruc, id_tipdoc, Nombre, Direccion, id_ubigeo, id_condpago) VALUES (@r, '6', @n, 'AV. P04 100', '150131', 2)", Par("@r", ruc), Par("@n", "CLIENTE P04 " & s))
-        Sql("INSERT INTO tbl_cliedireciones (id_cliente, id_direccion, Tipo, Direccion, id_ubigeo) VALUES (@r, 0, 'Dir. Fiscal', 'AV. P04 100', '150131')", Par("@r", ruc))
+        Sql("INSERT INTO tbl_clientes (ruc, id_tipdoc, Nombre, Direccion, id_ubigeo, id_condpago) VALUES (@r, '6', @n, 'AV. P04 100', '150131', 2)", Parametro("@r", ruc), Parametro("@n", "CLIENTE P04 " & s))
+        Sql("INSERT INTO tbl_cliedireciones (id_cliente, id_direccion, Tipo, Direccion, id_ubigeo) VALUES (@r, 0, 'Dir. Fiscal', 'AV. P04 100', '150131')", Parametro("@r", ruc))
         art = "P4" & s
         Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tax, Inventariable, peso, id_tipart) VALUES (@a, 'CEMENTO P04', 'UN', 1, 1, 42.5, '01'), (@b, 'FIERRO P04', 'UN', 1, 1, 7.2, '01')",
-            Par("@a", art & "A"), Par("@b", art & "B"))
-        Sql("INSERT INTO tbl_stock (id_almacen, id_articulo, Stock_Dispo, c_Promedio) VALUES (1, @a, 100, 20), (1, @b, 50, 30)", Par("@a", art & "A"), Par("@b", art & "B"))
+            Parametro("@a", art & "A"), Parametro("@b", art & "B"))
+        Sql("INSERT INTO tbl_stock (id_almacen, id_articulo, Stock_Dispo, c_Promedio) VALUES (1, @a, 100, 20), (1, @b, 50, 30)", Parametro("@a", art & "A"), Parametro("@b", art & "B"))
         Return s
     End Function
 
     ''' <summary>Un pedido registrado (Estado 3) con 10 del artículo A a 29.50 y 5 del B a 40.00 con 10%
     ''' de descuento, grabado como lo graban Pedido y PedidoItem.</summary>
     Private Shared Function NuevoPedido(s As Integer, ruc As String, art As String, tipo As String, Optional despacho As Date = Nothing) As Integer
-        Dim nro As Integer = Convert.ToInt32(Sql("SELECT IFNULL(MAX(id_venta),0)+1 FROM tbl_pedidoh WHERE id_terminal=@s", Par("@s", s)))
+        Dim nro As Integer = Convert.ToInt32(Sql("SELECT IFNULL(MAX(id_venta),0)+1 FROM tbl_pedidoh WHERE id_terminal=@s", Parametro("@s", s)))
         Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, id_cliente, Cliente, id_usuario, id_almacen, Estado, TipDoc, Id_listaprecios, id_vendedor, diferido, fechadespacho, id_moneda, Id_condPago, dirEntrega) " &
             "VALUES (@s, @n, @r, 'CLIENTE P04', 'admin', 1, 3, @t, 1, 'V01', 1, @f, 1, 2, 0)",
-            Par("@s", s), Par("@n", nro), Par("@r", ruc), Par("@t", tipo), Par("@f", If(despacho = Nothing, Date.Today, despacho)))
+            Parametro("@s", s), Parametro("@n", nro), Parametro("@r", ruc), Parametro("@t", tipo), Parametro("@f", If(despacho = Nothing, Date.Today, despacho)))
         Sql("REPLACE INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Precio, Total, Porc_descuento, descuentos, Compromiso) " &
             "VALUES (@s, @n, 1, @a, @a, 0, 'P', 1, 1, 10, 29.5, 0, 0, 0, 10), (@s, @n, 2, @b, @b, 0, 'P', 1, 1, 5, 40, 0, 10, 0, 5)",
-            Par("@s", s), Par("@n", nro), Par("@a", art & "A"), Par("@b", art & "B"))
+            Parametro("@s", s), Parametro("@n", nro), Parametro("@a", art & "A"), Parametro("@b", art & "B"))
         Return nro
     End Function
 
     Private Shared Sub TipoPedido(id As String, pasos As String)
-        Sql("INSERT IGNORE INTO tbl_tipcomp (id, Descripcion, facturacion, pasos_flujo, requiere_ruc, td_comprobante) VALUES (@i, 'PEDIDO P04', 2, @p, 1, '01')", Par("@i", id), Par("@p", pasos))
+        Sql("INSERT IGNORE INTO tbl_tipcomp (id, Descripcion, facturacion, pasos_flujo, requiere_ruc, td_comprobante) VALUES (@i, 'PEDIDO P04', 2, @p, 1, '01')", Parametro("@i", id), Parametro("@p", pasos))
     End Sub
 
     Private Shared Function Stock(art As String) As Decimal
-        Return Convert.ToDecimal(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@a", Par("@a", art)))
+        Return Convert.ToDecimal(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@a", Parametro("@a", art)))
     End Function
 
     Private Shared Function Registro(s As Integer) As RegistrodePedidos
         Dim reg As New RegistrodePedidos()
         reg.Show()
-        Ctl(Of ToolStripComboBox)(reg, "dtModo").SelectedIndex = 0
-        Ctl(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
+        Miembro(Of ToolStripComboBox)(reg, "dtModo").SelectedIndex = 0
+        Miembro(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
         reg.Pedidos()
         reg.LstDetalle.Items(0).Selected = True
         Return reg
@@ -147,18 +106,18 @@ Public Class P04Tests
         Using r As New Respondedor()
             fac.LstView = reg.LstDetalle
             fac.CargarPedido(s, nro, "Q4")
-            Ctl(Of ComboBox)(fac, "DtTipo").SelectedValue = "01"
+            Miembro(Of ComboBox)(fac, "DtTipo").SelectedValue = "01"
             Clic(fac, "CmdSave_Click")
             Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
         End Using
 
-        Assert.Equal(475D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=@s AND id_venta=1", Par("@s", s))))
+        Assert.Equal(475D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=@s AND id_venta=1", Parametro("@s", s))))
         Assert.Equal("5", fila.SubItems(15).Text)
         Assert.Equal("Finalizado", fila.SubItems(3).Text)
         Assert.Equal(90D, Stock(art & "A"))                                 ' reserva liberada, salida hecha
         Assert.Equal(45D, Stock(art & "B"))
-        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventah WHERE ClaseMov='Salida' AND Referencia1=@r", Par("@r", $"01 {s:000}-000001"))))
-        Assert.Equal(475D, Convert.ToDecimal(Sql("SELECT Saldo FROM tbl_cuentasxcobrarh WHERE tipdoc='01' AND id_terminal=@s AND id_venta=1", Par("@s", s))))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventah WHERE ClaseMov='Salida' AND Referencia1=@r", Parametro("@r", $"01 {s:000}-000001"))))
+        Assert.Equal(475D, Convert.ToDecimal(Sql("SELECT Saldo FROM tbl_cuentasxcobrarh WHERE tipdoc='01' AND id_terminal=@s AND id_venta=1", Parametro("@s", s))))
     End Sub
 
     <Fact>
@@ -178,10 +137,10 @@ Public Class P04Tests
         End Using
 
         Assert.Equal("Guiado", reg.LstDetalle.Items(0).SubItems(3).Text)
-        Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Par("@s", s))))
-        Assert.Equal($"Pedido:{s:000}-{nro:000000}", Sql("SELECT Comentarios FROM tbl_guiash WHERE id_terminal=@s AND id_venta=1", Par("@s", s)))
-        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=@s", Par("@s", s))))
-        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventah WHERE ClaseMov='Salida' AND Referencia1=@r", Par("@r", $"09 {s:000}-000001"))))
+        Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
+        Assert.Equal($"Pedido:{s:000}-{nro:000000}", Sql("SELECT Comentarios FROM tbl_guiash WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s)))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=@s", Parametro("@s", s))))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventah WHERE ClaseMov='Salida' AND Referencia1=@r", Parametro("@r", $"09 {s:000}-000001"))))
         Assert.Equal(90D, Stock(art & "A"))
         Dim eventos = New FlujoDocumentoRepository().ObtenerPorRaiz("PD", s, nro).Select(Function(e) e.Evento).ToList()
         Assert.Equal({"F", "G", "P", "S"}, eventos.OrderBy(Function(e) e).ToArray())
@@ -193,33 +152,33 @@ Public Class P04Tests
         Dim s As Integer = Preparar(ruc, art)
         Dim chofer As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_transportistas (Nombres, Apellidos, Licencia, Identificacion) VALUES ('LUIS','P04','Q4040404','40404040'); SELECT LAST_INSERT_ID();"))
         Dim camion As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Peso, id_chofer) VALUES (@p, 'CAMION P04', 3000, @c); SELECT LAST_INSERT_ID();",
-                                                    Par("@p", "G" & (s Mod 100).ToString("00") & "-" & (s Mod 1000).ToString("000")), Par("@c", chofer)))
+                                                    Parametro("@p", "G" & (s Mod 100).ToString("00") & "-" & (s Mod 1000).ToString("000")), Parametro("@c", chofer)))
         Declaraciones.RutaAplicacionDocumentos = Path.Combine(Path.GetTempPath(), "p04_docs")
 
         ' La guía nueva (RegistrodeGuias.NuevaGuia) y sus ítems (GuiaItem) sobre la instancia por defecto.
-        Dim doc = PorDefecto("Guiadoc")
+        Dim doc = PorDefecto(Of Guiadoc)()
         doc.Tag = "Nuevo"
         doc.Show()
-        Ctl(Of TextBox)(doc, "TxtSerie").Text = s.ToString()
-        AutoCompleteModule.EstablecerTextoSilencioso(Ctl(Of TextBox)(doc, "DtAlm"), "ALMACEN PRINCIPAL", "1")
-        Ctl(Of TextBox)(doc, "TxtRucCliente").Text = ruc
+        Miembro(Of TextBox)(doc, "TxtSerie").Text = s.ToString()
+        AutoCompleteModule.EstablecerTextoSilencioso(Miembro(Of TextBox)(doc, "DtAlm"), "ALMACEN PRINCIPAL", "1")
+        Miembro(Of TextBox)(doc, "TxtRucCliente").Text = ruc
         Assert.True(CBool(Llamar(doc, "GuardarCabecera")))
-        Assert.Equal("1", Ctl(Of TextBox)(doc, "TxtGuia").Text)
+        Assert.Equal("1", Miembro(Of TextBox)(doc, "TxtGuia").Text)
         Dim item As New GuiaItem()
         For Each a In {art & "A", art & "B"}
-            Ctl(Of TextBox)(item, "TxtCodigo").Text = a
-            Ctl(Of TextBox)(item, "TxtCantidad").Text = "3"
+            Miembro(Of TextBox)(item, "TxtCodigo").Text = a
+            Miembro(Of TextBox)(item, "TxtCantidad").Text = "3"
             Clic(item, "CmdAceptar_Click")
         Next
-        Assert.Equal(2, Ctl(Of ListView)(doc, "LstDetalle").Items.Count)
+        Assert.Equal(2, Miembro(Of ListView)(doc, "LstDetalle").Items.Count)
 
-        AutoCompleteModule.EstablecerTextoSilencioso(Ctl(Of TextBox)(doc, "TxtDir"), "AV. P04 100", "0")
-        AutoCompleteModule.EstablecerTextoSilencioso(Ctl(Of TextBox)(doc, "TxtCamion"), "CAMION", camion.ToString())
-        AutoCompleteModule.EstablecerTextoSilencioso(Ctl(Of TextBox)(doc, "TxtChofer"), "LUIS", chofer.ToString())
+        AutoCompleteModule.EstablecerTextoSilencioso(Miembro(Of TextBox)(doc, "TxtDir"), "AV. P04 100", "0")
+        AutoCompleteModule.EstablecerTextoSilencioso(Miembro(Of TextBox)(doc, "TxtCamion"), "CAMION", camion.ToString())
+        AutoCompleteModule.EstablecerTextoSilencioso(Miembro(Of TextBox)(doc, "TxtChofer"), "LUIS", chofer.ToString())
         Using r As New Respondedor()
             Clic(doc, "btnDespachar_Click")
         End Using
-        Assert.Equal(3, Convert.ToInt32(Sql("SELECT Estado FROM tbl_guiash WHERE id_terminal=@s AND id_venta=1", Par("@s", s))))
+        Assert.Equal(3, Convert.ToInt32(Sql("SELECT Estado FROM tbl_guiash WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
         Assert.Equal(97D, Stock(art & "A"))
         Assert.Equal(47D, Stock(art & "B"))
         doc.Close()
@@ -227,14 +186,14 @@ Public Class P04Tests
         ' El registro de guías la lista; su envío a SUNAT da un ticket que la consulta resuelve.
         Dim reg As New RegistrodeGuias()
         reg.Show()
-        Ctl(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
+        Miembro(Of TextBox)(reg, "TxtIdSerie").Text = s.ToString()
         Llamar(reg, "Guias")
-        Dim lst = Ctl(Of ListView)(reg, "LstDetalle")
+        Dim lst = Miembro(Of ListView)(reg, "LstDetalle")
         Assert.Equal("3", lst.Items(0).SubItems(14).Text)
         Dim archivo As String = ZipGuia(s, 1, 2)
         Assert.True(New SendGuiasApiSunat().SendGuia("token-p04", s, 1, archivo))
         Llamar(reg, "ConsultaTicket", "token-p04")
-        Dim mon = DatabaseHelper.ExecuteQuery("SELECT Code, mensaje FROM tbl_monitor_sunat_gre WHERE Serie=@s AND Correlativo=1", Par("@s", s)).Rows(0)
+        Dim mon = DatabaseHelper.ExecuteQuery("SELECT Code, mensaje FROM tbl_monitor_sunat_gre WHERE Serie=@s AND Correlativo=1", Parametro("@s", s)).Rows(0)
         Assert.Equal("0", mon("Code").ToString())
         Assert.Contains("ha sido aceptada", mon("mensaje").ToString())
     End Sub
@@ -261,24 +220,24 @@ Public Class P04Tests
         Dim s As Integer = Preparar(ruc, art)
         Dim dia As Date = Date.Today.AddDays(30 + s Mod 300)
         Dim nro As Integer = NuevoPedido(s, ruc, art, "01", dia)
-        Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Peso, Estado) VALUES (@p, 'CAMION PLAN P04', 900, 1)", Par("@p", "R" & (s Mod 100).ToString("00") & "-" & (s Mod 1000).ToString("000")))
+        Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Peso, Estado) VALUES (@p, 'CAMION PLAN P04', 900, 1)", Parametro("@p", "R" & (s Mod 100).ToString("00") & "-" & (s Mod 1000).ToString("000")))
 
         Dim gen As New PlanificadorGenerarLista()
-        Ctl(Of DateTimePicker)(gen, "TxtDesde").Value = dia
+        Miembro(Of DateTimePicker)(gen, "TxtDesde").Value = dia
         Clic(gen, "btnGuardar_Click")
         Dim plan As New Planificadorderutas()
         plan.Show()
         Clic(plan, "btnAsignar_Click")
-        Ctl(Of DateTimePicker)(plan, "TxtDesde").Value = dia
-        Ctl(Of DateTimePicker)(plan, "TxtHasta").Value = dia
-        Ctl(Of TextBox)(plan, "TxtIdSerie").Text = s.ToString()
+        Miembro(Of DateTimePicker)(plan, "TxtDesde").Value = dia
+        Miembro(Of DateTimePicker)(plan, "TxtHasta").Value = dia
+        Miembro(Of TextBox)(plan, "TxtIdSerie").Text = s.ToString()
         Clic(plan, "btnBuscar_Click")
 
-        Dim fila = Ctl(Of ListView)(plan, "LstDetalle").Items(0)
+        Dim fila = Miembro(Of ListView)(plan, "LstDetalle").Items(0)
         Assert.Equal(nro.ToString(), fila.SubItems(1).Text)
         Assert.Equal("LIMA MODERNA", fila.SubItems(4).Text)                 ' zona de San Isidro
         Assert.NotEqual("", fila.SubItems(5).Text)                          ' 461 kg: un camión que los lleva
-        Assert.True(Convert.ToDecimal(Sql("SELECT m.Peso FROM tbl_pedidod_packing p JOIN tbl_movilidades m ON m.id=p.id_Camion WHERE p.id_terminal=@s", Par("@s", s))) >= 461D)
+        Assert.True(Convert.ToDecimal(Sql("SELECT m.Peso FROM tbl_pedidod_packing p JOIN tbl_movilidades m ON m.id=p.id_Camion WHERE p.id_terminal=@s", Parametro("@s", s))) >= 461D)
     End Sub
 
     <Fact>
@@ -289,9 +248,9 @@ Public Class P04Tests
         Assert.Equal(1, Conexion.ComprobantePedido("01", s, nro, 0))
         Dim pc As New PackingCheck()
         pc.Show()
-        Ctl(Of TextBox)(pc, "TxtIdSerie").Text = s.ToString()
+        Miembro(Of TextBox)(pc, "TxtIdSerie").Text = s.ToString()
         Clic(pc, "btnBuscar_Click")
-        Dim lst = Ctl(Of ListView)(pc, "LstDetalle")
+        Dim lst = Miembro(Of ListView)(pc, "LstDetalle")
         Assert.Equal(2, lst.Items.Count)
         Assert.Contains(lst.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems(6).Text = art & "A" AndAlso i.SubItems(9).Text.StartsWith("10"))
     End Sub
@@ -303,18 +262,18 @@ Public Class P04Tests
         Dim p As New Packing()
         p.Load()
         p.Show()
-        Ctl(Of TextBox)(p, "TxtCodigo").Text = art & "A"
-        Ctl(Of ComboBox)(p, "dtUmed").SelectedIndex = 0
-        Ctl(Of ComboBox)(p, "dtumedm").SelectedIndex = 0
-        Ctl(Of TextBox)(p, "TxtCantidad").Text = "12"
-        Ctl(Of TextBox)(p, "TxtColor").Text = "gris"
-        Ctl(Of TextBox)(p, "TxtDistribucion").Text = "lima"
+        Miembro(Of TextBox)(p, "TxtCodigo").Text = art & "A"
+        Miembro(Of ComboBox)(p, "dtUmed").SelectedIndex = 0
+        Miembro(Of ComboBox)(p, "dtumedm").SelectedIndex = 0
+        Miembro(Of TextBox)(p, "TxtCantidad").Text = "12"
+        Miembro(Of TextBox)(p, "TxtColor").Text = "gris"
+        Miembro(Of TextBox)(p, "TxtDistribucion").Text = "lima"
         Using r As New Respondedor()
             Clic(p, "CmdAceptar_Click")
             Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
         End Using
-        Dim id = Sql("SELECT MAX(Id) FROM tbl_packinglist WHERE Codigo=@c", Par("@c", art & "A"))
-        Assert.Equal("CEMENTO P04", Sql("SELECT Descripcion FROM tbl_packinglist WHERE Id=@i", Par("@i", id)))
+        Dim id = Sql("SELECT MAX(Id) FROM tbl_packinglist WHERE Codigo=@c", Parametro("@c", art & "A"))
+        Assert.Equal("CEMENTO P04", Sql("SELECT Descripcion FROM tbl_packinglist WHERE Id=@i", Parametro("@i", id)))
 
         Dim pdf As String = Path.Combine(Path.GetTempPath(), "p04_packing_" & id.ToString() & ".pdf")
         Dim etiqueta As New PackingClass() With {.IdPacking = id.ToString(), .CantidadPedir = 7}
@@ -329,92 +288,92 @@ Public Class P04Tests
 
     <Fact>
     Public Sub Cliente_SeVerificaConSunatYSeGuarda()
-        Dim ruc As String = RucApi.RucApiServer.ConDigito("20" & (60000000 + Nuevo() Mod 9999999).ToString())
+        Dim ruc As String = RucApi.RucApiServer.ConDigito("20" & (60000000 + NumeroNuevo() Mod 9999999).ToString())
         Dim c As New Cliente()
         Try
             c.Show()                                                        ' su Load pinta la barra con el panel de Main, que aquí no está
         Catch ex As NullReferenceException
         End Try
         c.Preload()
-        Ctl(Of TextBox)(c, "TxtRuc").Text = ruc
+        Miembro(Of TextBox)(c, "TxtRuc").Text = ruc
         Using r As New Respondedor()
             Clic(c, "btnVerifica_Click")
         End Using
-        Dim nombre As String = Ctl(Of TextBox)(c, "TxtDato1").Text
+        Dim nombre As String = Miembro(Of TextBox)(c, "TxtDato1").Text
         Assert.EndsWith("S.A.C.", nombre)
-        Assert.Equal(6, Ctl(Of TextBox)(c, "TxtUbigeo").Text.Length)
-        Ctl(Of CheckBox)(c, "chkcliente").Checked = True
+        Assert.Equal(6, Miembro(Of TextBox)(c, "TxtUbigeo").Text.Length)
+        Miembro(Of CheckBox)(c, "chkcliente").Checked = True
         Using r As New Respondedor()
             Clic(c, "CmdSave_Click")
         End Using
 
         Dim lista As New Clientes()
-        Ctl(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtId").Text = ruc
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtId").Text = ruc
         lista.Buscar()
-        Assert.Equal(nombre, Ctl(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
+        Assert.Equal(nombre, Miembro(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
         Dim otro As New Cliente()
         otro.Cargar(ruc)
-        Assert.Equal(nombre, Ctl(Of TextBox)(otro, "TxtDato1").Text)           ' lectura por posición de tbl_clientes
+        Assert.Equal(nombre, Miembro(Of TextBox)(otro, "TxtDato1").Text)           ' lectura por posición de tbl_clientes
     End Sub
 
     <Fact>
     Public Sub Camion_SeGuardaYSeLista()
-        Dim n As Integer = Nuevo()
+        Dim n As Integer = NumeroNuevo()
         Dim placa As String = "C" & (n Mod 100).ToString("00") & "-" & (n Mod 1000).ToString("000")
         Dim chofer = Sql("INSERT INTO tbl_transportistas (Nombres, Apellidos, Licencia) VALUES ('ANA', 'P04', 'Q1'); SELECT LAST_INSERT_ID();")
         Dim cam As New Camion()
         Clic(cam, "Camion_Load")
-        Ctl(Of TextBox)(cam, "txtChofer").Text = chofer.ToString()
-        Ctl(Of TextBox)(cam, "TxtPlaca").Text = placa
-        Ctl(Of TextBox)(cam, "TxtDescripcion").Text = "FURGON P04"
-        Ctl(Of TextBox)(cam, "Txtpeso").Text = "2500"
-        Ctl(Of CheckBox)(cam, "ChkActivo").Checked = True
+        Miembro(Of TextBox)(cam, "txtChofer").Text = chofer.ToString()
+        Miembro(Of TextBox)(cam, "TxtPlaca").Text = placa
+        Miembro(Of TextBox)(cam, "TxtDescripcion").Text = "FURGON P04"
+        Miembro(Of TextBox)(cam, "Txtpeso").Text = "2500"
+        Miembro(Of CheckBox)(cam, "ChkActivo").Checked = True
         Using r As New Respondedor()
             Clic(cam, "BtnGuardar_Click")
             Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
         End Using
         Dim lista As New Camiones()
-        Ctl(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtPlaca").Text = placa
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtPlaca").Text = placa
         Clic(lista, "btnBuscar_Click")
-        Assert.Equal("FURGON P04", Ctl(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
+        Assert.Equal("FURGON P04", Miembro(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
     End Sub
 
     <Fact>
     Public Sub Chofer_SeGuardaYSeLista()
-        Dim dni As String = (40000000 + Nuevo() Mod 9999999).ToString()
+        Dim dni As String = (40000000 + NumeroNuevo() Mod 9999999).ToString()
         Dim ch As New Chofer()
-        Ctl(Of TextBox)(ch, "TxtNombres").Text = "MARCO"
-        Ctl(Of TextBox)(ch, "TxtApellidos").Text = "CHOFER P04"
-        Ctl(Of TextBox)(ch, "TxtLicencia").Text = "Q" & dni
-        Ctl(Of TextBox)(ch, "txtDNI").Text = dni
-        Ctl(Of CheckBox)(ch, "ChkActivo").Checked = True
+        Miembro(Of TextBox)(ch, "TxtNombres").Text = "MARCO"
+        Miembro(Of TextBox)(ch, "TxtApellidos").Text = "CHOFER P04"
+        Miembro(Of TextBox)(ch, "TxtLicencia").Text = "Q" & dni
+        Miembro(Of TextBox)(ch, "txtDNI").Text = dni
+        Miembro(Of CheckBox)(ch, "ChkActivo").Checked = True
         Using r As New Respondedor()
             Clic(ch, "BtnGuardar_Click")
             Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
         End Using
         Dim lista As New Choferes()
-        Ctl(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtLicencia").Text = dni
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtLicencia").Text = dni
         Clic(lista, "btnBuscar_Click")
-        Assert.Equal("CHOFER P04", Ctl(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
+        Assert.Equal("CHOFER P04", Miembro(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
     End Sub
 
     <Fact>
     Public Sub Transportista_SeGuardaYUnRucRepetidoSeRechaza()
-        Dim ruc As String = RucApi.RucApiServer.ConDigito("20" & (70000000 + Nuevo() Mod 9999999).ToString())
+        Dim ruc As String = RucApi.RucApiServer.ConDigito("20" & (70000000 + NumeroNuevo() Mod 9999999).ToString())
         For vez As Integer = 1 To 2
             Dim t As New TranspEmp()
             t.LimpiarFormulario()
-            Ctl(Of TextBox)(t, "txtRUC").Text = ruc
-            Ctl(Of TextBox)(t, "txtRazonSocial").Text = "TRANSPORTES P04 S.A.C."
+            Miembro(Of TextBox)(t, "txtRUC").Text = ruc
+            Miembro(Of TextBox)(t, "txtRazonSocial").Text = "TRANSPORTES P04 S.A.C."
             Using r As New Respondedor()
                 Clic(t, "BtnGuardar_Click")
                 Assert.Contains(r.Mensajes, Function(m) m.Contains(If(vez = 1, "guardados", "Ya existe")))
             End Using
         Next
         Dim lista As New TranspEmpresas()
-        Ctl(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtRUC").Text = ruc
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtRUC").Text = ruc
         Clic(lista, "btnBuscar_Click")
-        Dim items = Ctl(Of ListView)(lista, "LstDetalle").Items
+        Dim items = Miembro(Of ListView)(lista, "LstDetalle").Items
         Assert.Equal(1, items.Count)
         Assert.Equal("TRANSPORTES P04 S.A.C.", items(0).SubItems(2).Text)
     End Sub
@@ -426,18 +385,18 @@ Public Class P04Tests
         Dim ruc As String = Nothing, art As String = Nothing
         Dim s As Integer = Preparar(ruc, art)
         Dim vacio As Integer = NuevoPedido(s, ruc, art, "01")
-        Sql("UPDATE tbl_pedidod SET Precio=0 WHERE id_terminal=@s AND id_venta=@n", Par("@s", s), Par("@n", vacio))
+        Sql("UPDATE tbl_pedidod SET Precio=0 WHERE id_terminal=@s AND id_venta=@n", Parametro("@s", s), Parametro("@n", vacio))
         Dim pasos As List(Of FlujoPedido.PasoResultado) = Nothing
         Assert.False(FlujoPedido.EjecutarFlujoComprobante(New FlujoPedido.FlujoCtx With {.Serie = s, .Pedido = vacio, .TipDoc = "01"}, pasos))
         Assert.Equal("VALIDACION", pasos.Single().Paso)
 
         Sql("INSERT IGNORE INTO tbl_articulos (id, Descripcion, id_tax, Inventariable, id_tipart) VALUES ('P4FLETE', 'FLETE P04', 1, 0, '91')")
         Dim flete As Integer = vacio + 1
-        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, id_cliente, Cliente, id_almacen, Estado, TipDoc) VALUES (@s, @n, @r, 'CLIENTE P04', 1, 3, '19')", Par("@s", s), Par("@n", flete), Par("@r", ruc))
-        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, Inventario, id_tax, Cantidad, Precio) VALUES (@s, @n, 1, 'P4FLETE', 'P', 0, 1, 1, 150)", Par("@s", s), Par("@n", flete))
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, id_cliente, Cliente, id_almacen, Estado, TipDoc) VALUES (@s, @n, @r, 'CLIENTE P04', 1, 3, '19')", Parametro("@s", s), Parametro("@n", flete), Parametro("@r", ruc))
+        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, Inventario, id_tax, Cantidad, Precio) VALUES (@s, @n, 1, 'P4FLETE', 'P', 0, 1, 1, 150)", Parametro("@s", s), Parametro("@n", flete))
         Assert.False(FlujoPedido.EjecutarFlujoComprobante(New FlujoPedido.FlujoCtx With {.Serie = s, .Pedido = flete, .TipDoc = "01"}, pasos))
         Assert.Equal("GUIA", pasos.Single().Paso)
-        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ventah WHERE id_terminal=@s", Par("@s", s))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ventah WHERE id_terminal=@s", Parametro("@s", s))))
     End Sub
 
     <Fact>
@@ -445,11 +404,11 @@ Public Class P04Tests
         Dim ruc As String = Nothing, art As String = Nothing
         Dim s As Integer = Preparar(ruc, art)
         Dim nro As Integer = NuevoPedido(s, ruc, art, "01")
-        Sql("UPDATE tbl_pedidod SET Cantidad=60 WHERE id_terminal=@s AND id_venta=@n AND Secuencia=2", Par("@s", s), Par("@n", nro))
-        Dim ex = Assert.Throws(Of MySqlException)(Sub() Sql("CALL Sp_CompStock(@s, @n, 'C', 'PD')", Par("@s", s), Par("@n", nro)))
+        Sql("UPDATE tbl_pedidod SET Cantidad=60 WHERE id_terminal=@s AND id_venta=@n AND Secuencia=2", Parametro("@s", s), Parametro("@n", nro))
+        Dim ex = Assert.Throws(Of MySqlException)(Sub() Sql("CALL Sp_CompStock(@s, @n, 'C', 'PD')", Parametro("@s", s), Parametro("@n", nro)))
         Assert.Contains(art & "B", ex.Message)
         Assert.Equal(100D, Stock(art & "A"))
-        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_compromisostock WHERE id_terminal=@s", Par("@s", s))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_compromisostock WHERE id_terminal=@s", Parametro("@s", s))))
     End Sub
 
     <Fact>
@@ -457,18 +416,18 @@ Public Class P04Tests
         Dim ruc As String = Nothing, art As String = Nothing
         Dim s As Integer = Preparar(ruc, art)
         Dim nro As Integer = NuevoPedido(s, ruc, art, "19")
-        Assert.Equal(1, Convert.ToInt32(Sql("CALL sp_pedidotoguia(@s, @n)", Par("@s", s), Par("@n", nro))))
-        Dim dup = Assert.Throws(Of MySqlException)(Sub() Sql("CALL sp_pedidotoguia(@s, @n)", Par("@s", s), Par("@n", nro)))
+        Assert.Equal(1, Convert.ToInt32(Sql("CALL sp_pedidotoguia(@s, @n)", Parametro("@s", s), Parametro("@n", nro))))
+        Dim dup = Assert.Throws(Of MySqlException)(Sub() Sql("CALL sp_pedidotoguia(@s, @n)", Parametro("@s", s), Parametro("@n", nro)))
         Assert.Contains("ya tiene guía", dup.Message)
-        Assert.Equal(4, Convert.ToInt32(Sql("SELECT Estado FROM tbl_pedidoh WHERE id_terminal=@s AND id_venta=@n", Par("@s", s), Par("@n", nro))))
-        Assert.Equal("Guía " & s & "-1 anulada", Sql("CALL sp_anulaguia(@s, '1')", Par("@s", s.ToString())))
-        Assert.Equal(3, Convert.ToInt32(Sql("SELECT Estado FROM tbl_pedidoh WHERE id_terminal=@s AND id_venta=@n", Par("@s", s), Par("@n", nro))))
-        Assert.Contains("ya estaba anulada", Sql("CALL sp_anulaguia(@s, '1')", Par("@s", s.ToString())).ToString())
+        Assert.Equal(4, Convert.ToInt32(Sql("SELECT Estado FROM tbl_pedidoh WHERE id_terminal=@s AND id_venta=@n", Parametro("@s", s), Parametro("@n", nro))))
+        Assert.Equal("Guía " & s & "-1 anulada", Sql("CALL sp_anulaguia(@s, '1')", Parametro("@s", s.ToString())))
+        Assert.Equal(3, Convert.ToInt32(Sql("SELECT Estado FROM tbl_pedidoh WHERE id_terminal=@s AND id_venta=@n", Parametro("@s", s), Parametro("@n", nro))))
+        Assert.Contains("ya estaba anulada", Sql("CALL sp_anulaguia(@s, '1')", Parametro("@s", s.ToString())).ToString())
     End Sub
 
     <Fact>
     Public Sub ConsultaRuc_RucErradoSeRechazaYLosAnexosSeLeenDeSunat()
-        Dim bien As String = RucApi.RucApiServer.ConDigito("2045" & (Nuevo() Mod 999999).ToString("000000"))
+        Dim bien As String = RucApi.RucApiServer.ConDigito("2045" & (NumeroNuevo() Mod 999999).ToString("000000"))
         Dim mal As String = bien.Substring(0, 10) & ((CInt(bien.Substring(10)) + 1) Mod 10).ToString()
         Assert.False(RucApiClient.ConsultarAsync(mal).GetAwaiter().GetResult().Exitoso)
         Assert.Equal("El RUC debe tener 11 dígitos.", RucApiClient.ConsultarAsync("2045").GetAwaiter().GetResult().MensajeError)

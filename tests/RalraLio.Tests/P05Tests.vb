@@ -17,10 +17,6 @@ Public Class P05Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
     Private Shared Function NuevoProveedor(tipo As String) As Integer
         _sec += 1
         Return Convert.ToInt32(Sql("INSERT INTO tbl_oc_proveedores (codigo_proveedor, nombre, tipo_proveedor, activo) " &
@@ -55,14 +51,6 @@ Public Class P05Tests
                                    New MySqlParameter("@o", idOC), New MySqlParameter("@n", nivel)))
     End Function
 
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    Private Shared Function Campo(obj As Object, nombre As String) As Object
-        Return obj.GetType().GetField(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(obj)
-    End Function
-
     ' ── el trabajo completo ────────────────────────────────────────────
 
     <Fact>
@@ -79,7 +67,7 @@ Public Class P05Tests
             frm.GetType().GetField("_idProveedorSeleccionado", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, idProv)
             Llamar(frm, "ObtenerDatosFormulario", "BORRADOR")
             Llamar(frm, "CalcularTotales")
-            oc = CType(Campo(frm, "_ordenCompra"), OrdenCompraH)
+            oc = CType(Miembro(frm, "_ordenCompra"), OrdenCompraH)
         End Using
         Assert.Equal(41.8D, oc.Subtotal.Value)
         Assert.Equal(7.524D, oc.IVA.Value)

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports RalraLio
@@ -34,37 +33,6 @@ Public Class P06Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    ''' <summary>Un campo del formulario; los controles WithEvents son propiedades.</summary>
-    Private Shared Function Campo(obj As Object, nombre As String) As Object
-        Dim f = obj.GetType().GetField(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        If f IsNot Nothing Then Return f.GetValue(obj)
-        Return obj.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(obj)
-    End Function
-
-    Private Shared Function Clic(frm As Object, handler As String) As Object
-        Return Llamar(frm, handler, Nothing, EventArgs.Empty)
-    End Function
-
-    ''' <summary>Contesta con <paramref name="r"/> cada diálogo modal que se abra mientras dure.</summary>
-    Private Shared Function Responder(r As DialogResult) As Timer
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   If f.Modal Then f.DialogResult = r : f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     ''' <summary>Una orden APROBADA de dos líneas: 10 × 2.50 y 4 × 10.00.</summary>
     Private Shared Function OrdenAprobada(ByRef codA As String, ByRef codB As String) As Integer
         _sec += 1
@@ -96,13 +64,13 @@ Public Class P06Tests
     Private Shared Function RecepcionConCantidades(idOC As Integer, ParamArray recibido As Decimal()) As frmEditarRecepcion
         Dim frm As New frmEditarRecepcion(idOC, True)
         frm.Show()
-        Dim grid = CType(Campo(frm, "dgvDetallesRecepcion"), DataGridView)
+        Dim grid = CType(Miembro(frm, "dgvDetallesRecepcion"), DataGridView)
         For i As Integer = 0 To recibido.Length - 1
             grid.Rows(i).Cells("colCantidadRecibida").Value = recibido(i)
         Next
-        Dim alm = CType(Campo(frm, "txtAlmacenDestino"), TextBox)
+        Dim alm = CType(Miembro(frm, "txtAlmacenDestino"), TextBox)
         alm.Text = "ALMACEN PRINCIPAL" : alm.Tag = "1"
-        CType(Campo(frm, "txtNumeroFactura"), TextBox).Text = "F001-" & (7000 + _sec).ToString()
+        CType(Miembro(frm, "txtNumeroFactura"), TextBox).Text = "F001-" & (7000 + _sec).ToString()
         Return frm
     End Function
 
@@ -118,9 +86,9 @@ Public Class P06Tests
         Dim idOC As Integer = OrdenAprobada(codA, codB)
         Dim idRec As Integer
         Using frm = RecepcionConCantidades(idOC, 10D, 3D)
-            Assert.Equal(2, CType(Campo(frm, "_recepcion"), Recepcion).Detalles.Count)
+            Assert.Equal(2, CType(Miembro(frm, "_recepcion"), Recepcion).Detalles.Count)
             Clic(frm, "btnGuardar_Click")
-            idRec = CType(Campo(frm, "_recepcion"), Recepcion).IdRecepcion
+            idRec = CType(Miembro(frm, "_recepcion"), Recepcion).IdRecepcion
             Assert.True(idRec > 0)
             Assert.Equal("BORRADOR", Sql("SELECT estado_recepcion FROM tbl_oc_recepciones WHERE id_recepcion = @r", New MySqlParameter("@r", idRec)))
             Assert.Equal(2, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_oc_detalles_recepcion WHERE id_recepcion = @r", New MySqlParameter("@r", idRec))))
@@ -149,10 +117,10 @@ Public Class P06Tests
     Public Sub ProveedorNuevo_SeGuardaYSeEncuentraPorRuc()
         Dim ruc As String = SunatApi.SunatApiServer.ConDigito("207" & Now.ToString("HHmmssf"))
         Using frm As New frmEditarProveedor()
-            Assert.StartsWith("PROV-", CType(Campo(frm, "txtCodigo"), TextBox).Text)
-            CType(Campo(frm, "txtNombre"), TextBox).Text = "FERRETERIA LOS OLIVOS S.A.C."
-            CType(Campo(frm, "txtRFC"), TextBox).Text = ruc
-            CType(Campo(frm, "txtCodigo"), TextBox).Text = "PROV-X" & ruc
+            Assert.StartsWith("PROV-", CType(Miembro(frm, "txtCodigo"), TextBox).Text)
+            CType(Miembro(frm, "txtNombre"), TextBox).Text = "FERRETERIA LOS OLIVOS S.A.C."
+            CType(Miembro(frm, "txtRFC"), TextBox).Text = ruc
+            CType(Miembro(frm, "txtCodigo"), TextBox).Text = "PROV-X" & ruc
             Clic(frm, "btnGuardar_Click")
         End Using
         Dim dt = New ProveedorRepository().Listar(ruc, True)
@@ -166,19 +134,19 @@ Public Class P06Tests
         Dim numero As String = Now.ToString("HHmmssff")
         Using frm As New frmEditarCompra()
             frm.Show()
-            CType(Campo(frm, "txtProveedor"), TextBox).Text = "SERVICIOS GENERALES DEL CENTRO S.R.L."
-            CType(Campo(frm, "txtRUC"), TextBox).Text = "20502200004"
-            CType(Campo(frm, "txtSerie"), TextBox).Text = "F099"
-            CType(Campo(frm, "txtNumero"), TextBox).Text = numero
-            CType(Campo(frm, "txtSubtotal"), TextBox).Text = "100.00"
-            CType(Campo(frm, "txtIGV"), TextBox).Text = "18.00"
-            CType(Campo(frm, "txtTotal"), TextBox).Text = "118.00"
+            CType(Miembro(frm, "txtProveedor"), TextBox).Text = "SERVICIOS GENERALES DEL CENTRO S.R.L."
+            CType(Miembro(frm, "txtRUC"), TextBox).Text = "20502200004"
+            CType(Miembro(frm, "txtSerie"), TextBox).Text = "F099"
+            CType(Miembro(frm, "txtNumero"), TextBox).Text = numero
+            CType(Miembro(frm, "txtSubtotal"), TextBox).Text = "100.00"
+            CType(Miembro(frm, "txtIGV"), TextBox).Text = "18.00"
+            CType(Miembro(frm, "txtTotal"), TextBox).Text = "118.00"
             Clic(frm, "btnGuardar_Click")
             Assert.Equal(DialogResult.OK, frm.DialogResult)
         End Using
         Using reg As New frmRegistroCompras()
             reg.Show()
-            Dim lst = CType(Campo(reg, "LstCompras"), ListView)
+            Dim lst = CType(Miembro(reg, "LstCompras"), ListView)
             Dim fila = lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(4).Text = "F099-" & numero)
             Assert.Equal("118.00", fila.SubItems(10).Text)
             Assert.Equal("PENDIENTE", fila.SubItems(11).Text)
@@ -208,7 +176,7 @@ Public Class P06Tests
         doc.PeriodoSire = per : doc.Origen = "API_SUNAT" : doc.EstadoSunat = "ACEPTADO" : doc.XmlContent = xml.XmlContenido
         DocumentoCompraRepository.GuardarDocumento(doc)
         Using mon As New frmMonitorComprobantes()
-            Dim lv = CType(Campo(mon, "_lv"), ListView)
+            Dim lv = CType(Miembro(mon, "_lv"), ListView)
             Assert.Contains(lv.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems(6).Text = $"{doc.Serie}-{doc.Numero}" AndAlso i.SubItems(10).Text = "ACEPTADO")
         End Using
     End Sub
@@ -220,7 +188,7 @@ Public Class P06Tests
         Assert.True(SirePropuestaImportador.ImportarAsync(descarga.RutaArchivo, per).Result.Exitoso)
         Using frm As New frmImportarSIRE()
             frm.Show()
-            CType(Campo(frm, "cboPeriodo"), ComboBox).Text = per
+            CType(Miembro(frm, "cboPeriodo"), ComboBox).Text = per
             Clic(frm, "btnPrevisualizar_Click")
             Using Responder(DialogResult.OK)
                 Clic(frm, "btnImportar_Click")
@@ -252,8 +220,8 @@ Public Class P06Tests
         Dim idOC As Integer = OrdenAprobada(codA, codB)
         Sql("UPDATE tbl_oc_ordenes_compra SET estado = 'PENDIENTE_APROBACION' WHERE id_oc = @o", New MySqlParameter("@o", idOC))
         Using frm As New frmEditarRecepcion(idOC, True)
-            Assert.Equal(OCEstadosHelper.MensajeNoPermiteRecepcion("PENDIENTE_APROBACION"), Campo(frm, "_motivoCargaFallida"))
-            Assert.Null(Campo(frm, "_recepcion"))
+            Assert.Equal(OCEstadosHelper.MensajeNoPermiteRecepcion("PENDIENTE_APROBACION"), Miembro(frm, "_motivoCargaFallida"))
+            Assert.Null(Miembro(frm, "_recepcion"))
         End Using
     End Sub
 
@@ -263,7 +231,7 @@ Public Class P06Tests
         Dim idOC As Integer = OrdenAprobada(codA, codB)
         Using frm = RecepcionConCantidades(idOC, 25D, 1D)
             Llamar(frm, "ActualizarDetallesDesdeDataGridView")
-            Dim rec = CType(Campo(frm, "_recepcion"), Recepcion)
+            Dim rec = CType(Miembro(frm, "_recepcion"), Recepcion)
             Assert.Equal(10D, rec.Detalles(0).CantidadRecibida)
             Assert.Equal(1D, rec.Detalles(1).CantidadRecibida)
             frm.Close()

@@ -22,42 +22,6 @@ Public Class P07Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    ''' <summary>Control del diseñador (Friend WithEvents) por su nombre.</summary>
-    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
-        Return CType(frm.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
-    End Function
-
-    ''' <summary>
-    ''' Corre la acción contestando cada ventana modal que abra: responder recibe la ventana y la
-    ''' llena o la cierra (devuelve True cuando la atendió).
-    ''' </summary>
-    Private Shared Sub ConDialogos(accion As Action, responder As Func(Of Form, Boolean))
-        Dim vistas As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.Modal AndAlso f.Visible AndAlso Not vistas.Contains(f) AndAlso responder(f) Then vistas.Add(f)
-                                   Next
-                               End Sub
-            t.Start()
-            accion()
-        End Using
-    End Sub
-
-    ''' <summary>Cierra con Aceptar/Sí el cuadro de mensaje (o cualquier ventana modal sin más datos).</summary>
-    Private Shared Function Aceptar(f As Form) As Boolean
-        f.DialogResult = DialogResult.OK
-        Return True
-    End Function
-
     Private Shared Sub Gasto(grid As DataGridView, tipo As String, doc As String, proveedor As String, monto As String, desc As String)
         Dim i = grid.Rows.Add()
         grid.Rows(i).Cells(1).Value = tipo
@@ -71,10 +35,10 @@ Public Class P07Tests
     Private Shared Function CajaAbierta(frm As CajaChica, gestor As String) As Integer
         frm.Show()
         Application.DoEvents()
-        Ctl(Of TextBox)(frm, "TxtUsuario").Text = gestor
-        Ctl(Of ComboBox)(frm, "dtmoneda").SelectedValue = 1
+        Miembro(Of TextBox)(frm, "TxtUsuario").Text = gestor
+        Miembro(Of ComboBox)(frm, "dtmoneda").SelectedValue = 1
         Assert.True(CBool(Llamar(frm, "AsegurarCabeceraGuardada")))
-        Dim id = CInt(Ctl(Of Label)(frm, "LblNumero").Text)
+        Dim id = CInt(Miembro(Of Label)(frm, "LblNumero").Text)
         ' La asignación entra por el botón «Asignación» (su diálogo se llena como lo haría el usuario).
         ConDialogos(Sub() Llamar(frm, "btnAsignacion_Click", frm, EventArgs.Empty),
                     Function(f)
@@ -116,9 +80,9 @@ Public Class P07Tests
         Dim id As Integer
         Using frm As New CajaChica()
             id = CajaAbierta(frm, "GESTOR P07")
-            Assert.Equal("500.00", Ctl(Of TextBox)(frm, "TxtEntregado").Text)
+            Assert.Equal("500.00", Miembro(Of TextBox)(frm, "TxtEntregado").Text)
 
-            Dim grid = Ctl(Of DataGridView)(frm, "MGrid")
+            Dim grid = Miembro(Of DataGridView)(frm, "MGrid")
             Gasto(grid, "FACTURA", $"F001-{Now:mmssfff}", "LIBRERIA CENTRAL", "120.00", "Útiles de oficina")
             Gasto(grid, "BOLETA DE VENTA", $"B001-{Now:mmssfff}", "TAXI SEGURO", "80.50", "Movilidad al banco")
             Llamar(frm, "Guardar")
@@ -198,8 +162,8 @@ Public Class P07Tests
         Using frm As New CajaChica()
             frm.Show()
             Application.DoEvents()
-            Ctl(Of TextBox)(frm, "TxtUsuario").Text = "GESTOR P07"
-            Ctl(Of ComboBox)(frm, "dtmoneda").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtUsuario").Text = "GESTOR P07"
+            Miembro(Of ComboBox)(frm, "dtmoneda").SelectedValue = 1
             Dim antes = Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_cajachicah"))
             Llamar(frm, "Guardar")
             Assert.Equal(antes, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_cajachicah")))

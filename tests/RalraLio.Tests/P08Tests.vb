@@ -13,7 +13,6 @@ Imports RalraLio
 <Collection("DB")>
 Public Class P08Tests
     Private Shared ReadOnly Asm As Assembly = GetType(caja).Assembly
-    Private Shared _n As Integer = 0
 
     Public Sub New()
         ' El programa trabaja con la cultura del Perú (fechas dd/MM/yyyy, punto decimal).
@@ -24,38 +23,9 @@ Public Class P08Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
     Private Shared Function Dec(q As String, ParamArray p As MySqlParameter()) As Decimal
         Return Convert.ToDecimal(Sql(q, p))
     End Function
-
-    Private Shared Function Par(n As String, v As Object) As MySqlParameter
-        Return New MySqlParameter(n, v)
-    End Function
-
-    ''' <summary>Un número nuevo por prueba y corrida (series, documentos, RUC).</summary>
-    Private Shared Function Nuevo() As Integer
-        _n += 1
-        Return CInt(Now.TimeOfDay.TotalSeconds Mod 80000) * 10 + _n
-    End Function
-
-    Private Shared Function Miembro(obj As Object, nombre As String) As Object
-        Const F As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p = obj.GetType().GetProperty(nombre, F)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return obj.GetType().GetField(nombre, F).GetValue(obj)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    Private Shared Sub Clic(obj As Object, handler As String)
-        Llamar(obj, handler, obj, EventArgs.Empty)
-    End Sub
 
     Private Shared Function Crear(tipo As String, ParamArray args As Object()) As Form
         Return CType(Activator.CreateInstance(Asm.GetType("RalraLio." & tipo), BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, args, Nothing), Form)
@@ -71,28 +41,28 @@ Public Class P08Tests
 
     ''' <summary>Un cliente a crédito con una factura de <paramref name="total"/> ya cargada en cuentas por cobrar.</summary>
     Private Shared Function FacturaCredito(total As Decimal, ByRef ruc As String) As Integer
-        Dim nro As Integer = Nuevo()
+        Dim nro As Integer = NumeroNuevo()
         ruc = "20" & nro.ToString().PadLeft(9, "0"c)
-        Sql("INSERT INTO tbl_clientes (ruc, Nombre, id_condpago) VALUES (@r, @n, 2)", Par("@r", ruc), Par("@n", "CLIENTE P08 " & nro))
+        Sql("INSERT INTO tbl_clientes (ruc, Nombre, id_condpago) VALUES (@r, @n, 2)", Parametro("@r", ruc), Parametro("@n", "CLIENTE P08 " & nro))
         Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_cliente, Cliente, id_condpago, FechaVenc, Total, Venta, Estado) " &
             "VALUES (81, @v, '01', CURDATE(), NOW(), @r, 'CLIENTE P08', 2, CURDATE() + INTERVAL 30 DAY, @t, @t, 3)",
-            Par("@v", nro), Par("@r", ruc), Par("@t", total))
-        Sql("CALL sp_Cuentasxcobrar(81, @v, '01')", Par("@v", nro))
+            Parametro("@v", nro), Parametro("@r", ruc), Parametro("@t", total))
+        Sql("CALL sp_Cuentasxcobrar(81, @v, '01')", Parametro("@v", nro))
         Return nro
     End Function
 
     Private Shared Function SaldoCxC(nro As Integer) As Decimal
-        Return Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 81 AND documento = @v AND tipdoc = '01'", Par("@v", nro))
+        Return Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 81 AND documento = @v AND tipdoc = '01'", Parametro("@v", nro))
     End Function
 
     ''' <summary>Un cajero con una sola serie de boletas, su impresora de cierre y ningún pedido abierto.</summary>
     Private Shared Function PrepararCajero(serie As Integer) As String
         Dim usu As String = "p08c" & serie
-        Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (@s, '03', 'SUCURSAL P08')", Par("@s", serie))
-        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado) VALUES (@u, 'CAJERO P08', 1)", Par("@u", usu))
-        Sql("INSERT INTO tbl_usuterminal (id_usuario, tipdoc, id_terminal) VALUES (@u, '03', @s)", Par("@u", usu), Par("@s", serie))
+        Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (@s, '03', 'SUCURSAL P08')", Parametro("@s", serie))
+        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado) VALUES (@u, 'CAJERO P08', 1)", Parametro("@u", usu))
+        Sql("INSERT INTO tbl_usuterminal (id_usuario, tipdoc, id_terminal) VALUES (@u, '03', @s)", Parametro("@u", usu), Parametro("@s", serie))
         Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora) VALUES ('PD', @s, @t, @i)",
-            Par("@s", serie), Par("@t", My.Computer.Name), Par("@i", "P08TICKET" & serie))
+            Parametro("@s", serie), Parametro("@t", My.Computer.Name), Parametro("@i", "P08TICKET" & serie))
         BDTools._usuarioLogueado = usu
         Conexion.Lblterminal = serie
         Return usu
@@ -108,7 +78,7 @@ Public Class P08Tests
 
     <Fact>
     Public Sub CierreDeCaja_SumaVentasYGastos_GuardaImprimeTicketYPdf()
-        Dim serie As Integer = 100000 + Nuevo()
+        Dim serie As Integer = 100000 + NumeroNuevo()
         PrepararCajero(serie)
         Dim impresoras As String = Path.Combine(Path.GetTempPath(), "p08_prn")
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", impresoras)
@@ -123,14 +93,14 @@ Public Class P08Tests
             Texto(ap, "TxtMonto", "100")
             Clic(ap, "CmdAceptar_Click")
         End Using
-        Dim idCaja As Integer = Convert.ToInt32(Sql("SELECT id FROM tbl_cajah WHERE estado = 0 AND serie = @s", Par("@s", serie)))
+        Dim idCaja As Integer = Convert.ToInt32(Sql("SELECT id FROM tbl_cajah WHERE estado = 0 AND serie = @s", Parametro("@s", serie)))
 
         ' Dos ventas del turno (una en efectivo, otra con tarjeta), como las deja el cobro del POS.
         For Each v In {New With {.Nro = 1, .Monto = 80D, .Medio = 1}, New With {.Nro = 2, .Monto = 45D, .Medio = 2}}
             Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, id_condpago, Total, Venta, Estado) " &
-                "VALUES (@s, @n, '03', CURDATE(), NOW(), @c, 1, @m, @m, 3)", Par("@s", serie), Par("@n", v.Nro), Par("@c", idCaja), Par("@m", v.Monto))
+                "VALUES (@s, @n, '03', CURDATE(), NOW(), @c, 1, @m, @m, 3)", Parametro("@s", serie), Parametro("@n", v.Nro), Parametro("@c", idCaja), Parametro("@m", v.Monto))
             Sql("CALL sp_cajad_insertar(@c, 0, '03', @s, @n, @m, @medio, 'BOLETA', 'p08', @sec_out)",
-                Par("@c", idCaja), Par("@s", serie.ToString()), Par("@n", v.Nro.ToString()), Par("@m", v.Monto), Par("@medio", v.Medio))
+                Parametro("@c", idCaja), Parametro("@s", serie.ToString()), Parametro("@n", v.Nro.ToString()), Parametro("@m", v.Monto), Parametro("@medio", v.Medio))
         Next
 
         ' Dos gastos del día por el formulario de gastos.
@@ -160,7 +130,7 @@ Public Class P08Tests
             Assert.Contains(r.Mensajes, Function(m) m.Contains("FALTAN S/ 10.00"))
         End Using
 
-        Dim cab = DatabaseHelper.ExecuteQuery("SELECT * FROM tbl_cajah WHERE id = @c", Par("@c", idCaja)).Rows(0)
+        Dim cab = DatabaseHelper.ExecuteQuery("SELECT * FROM tbl_cajah WHERE id = @c", Parametro("@c", idCaja)).Rows(0)
         Assert.Equal(1, Convert.ToInt32(cab("Estado")))
         Assert.Equal(205D, Convert.ToDecimal(cab("Total")))           ' 100 + 80 + 45 − 12 − 8
         Assert.Equal(160D, Convert.ToDecimal(cab("EfectivoEsperado")))
@@ -215,7 +185,7 @@ Public Class P08Tests
             Clic(cxc, "CmdSave_Click")
         End Using
         Assert.Equal(0D, SaldoCxC(nro))
-        Assert.Equal(300D, Dec("SELECT SUM(Monto) FROM vw_cuentasxcobrarabonos WHERE serie = 81 AND documento = @v", Par("@v", nro)))
+        Assert.Equal(300D, Dec("SELECT SUM(Monto) FROM vw_cuentasxcobrarabonos WHERE serie = 81 AND documento = @v", Parametro("@v", nro)))
         Texto(cxc, "TxtClie", "")
         Texto(cxc, "TxtClie", ruc)
         Assert.Empty(lista.Items)                                      ' ya no queda nada pendiente
@@ -227,7 +197,7 @@ Public Class P08Tests
         Dim nro As Integer = FacturaCredito(150D, ruc)
         Dim voucher As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cuentaxcobrarv (fecha) VALUES (NOW()); SELECT LAST_INSERT_ID();"))
         Sql("INSERT INTO tbl_cuentasxcobrard (voucher, id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto) " &
-            "VALUES (@vo, 81, @v, '01', 1, CURDATE(), 1, 'DEP-1', 50)", Par("@vo", voucher), Par("@v", nro))
+            "VALUES (@vo, 81, @v, '01', 1, CURDATE(), 1, 'DEP-1', 50)", Parametro("@vo", voucher), Parametro("@v", nro))
 
         Dim reg As New RegistrodeVouchers()
         reg.Show()
@@ -247,11 +217,11 @@ Public Class P08Tests
 
     <Fact>
     Public Sub CuentaPorPagar_SePagaYQuedaPagada()
-        Dim nro As Integer = Nuevo()
+        Dim nro As Integer = NumeroNuevo()
         Dim idCompra As Integer = Convert.ToInt32(Sql(
             "INSERT INTO tbl_compras_cabecera (ruc_proveedor, razon_social, tipo_doc, serie, numero, fecha_emision, fecha_vencimiento, total) " &
             "VALUES ('20999999991', 'PROVEEDOR P08', '01', 'F808', @n, CURDATE(), CURDATE() + INTERVAL 15 DAY, 500); SELECT LAST_INSERT_ID();",
-            Par("@n", nro.ToString())))
+            Parametro("@n", nro.ToString())))
 
         For Each pago In {New With {.Monto = "200", .Saldo = 500D}, New With {.Monto = "300", .Saldo = 300D}}
             Using frm = Crear("frmRegistrarPago", idCompra, pago.Saldo)
@@ -276,21 +246,21 @@ Public Class P08Tests
 
     <Fact>
     Public Sub Caja_NoCierraConPedidosAbiertos()
-        Dim serie As Integer = 100000 + Nuevo()
+        Dim serie As Integer = 100000 + NumeroNuevo()
         PrepararCajero(serie)
-        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0)", Par("@s", serie))
-        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, estado, fechahora) VALUES (@s, 1, 0, NOW())", Par("@s", serie))
+        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0)", Parametro("@s", serie))
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, estado, fechahora) VALUES (@s, 1, 0, NOW())", Parametro("@s", serie))
         Using r As New Respondedor()
             Clic(NuevaCaja(), "CmdAceptar_Click")
             Assert.Contains(r.Mensajes, Function(m) m.Contains("pedido(s) pendiente(s)"))
         End Using
-        Assert.Equal(0, Convert.ToInt32(Sql("SELECT estado FROM tbl_cajah WHERE serie = @s", Par("@s", serie))))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT estado FROM tbl_cajah WHERE serie = @s", Parametro("@s", serie))))
     End Sub
 
     <Fact>
     Public Sub Gasto_SinReferenciaNoSeRegistra()
         Dim idCaja As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p08', CURDATE(), CURTIME(), 0); SELECT LAST_INSERT_ID();",
-                                                    Par("@s", 100000 + Nuevo())))
+                                                    Parametro("@s", 100000 + NumeroNuevo())))
         Dim g As New Gastos()
         Texto(g, "Lblid", idCaja.ToString())
         g.Carga()
@@ -300,7 +270,7 @@ Public Class P08Tests
             Clic(g, "btnGuardar_Click")
             Assert.Contains(r.Mensajes, Function(m) m.Contains("Ingrese una referencia"))
         End Using
-        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cajad WHERE id = @c", Par("@c", idCaja))))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cajad WHERE id = @c", Parametro("@c", idCaja))))
     End Sub
 
     <Fact>
@@ -319,20 +289,20 @@ Public Class P08Tests
 
     <Fact>
     Public Sub CuentasPorCobrar_SoloCreditoYNotaDeCreditoEnNegativo()
-        Dim nro As Integer = Nuevo()
+        Dim nro As Integer = NumeroNuevo()
         Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, FechaHora, id_cliente, id_condpago, Total, Venta, Estado) VALUES " &
-            "(82, @v, '03', NOW(), '10000000001', 1, 40, 40, 3), (82, @v, '07', NOW(), '10000000001', 2, 25, 25, 3)", Par("@v", nro))
-        Sql("CALL sp_Cuentasxcobrar(82, @v, '03')", Par("@v", nro))
-        Sql("CALL sp_Cuentasxcobrar(82, @v, '07')", Par("@v", nro))
-        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '03'", Par("@v", nro))))
-        Assert.Equal(-25D, Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '07'", Par("@v", nro)))
+            "(82, @v, '03', NOW(), '10000000001', 1, 40, 40, 3), (82, @v, '07', NOW(), '10000000001', 2, 25, 25, 3)", Parametro("@v", nro))
+        Sql("CALL sp_Cuentasxcobrar(82, @v, '03')", Parametro("@v", nro))
+        Sql("CALL sp_Cuentasxcobrar(82, @v, '07')", Parametro("@v", nro))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '03'", Parametro("@v", nro))))
+        Assert.Equal(-25D, Dec("SELECT Saldo FROM vw_cuentasxcobrar WHERE serie = 82 AND documento = @v AND tipdoc = '07'", Parametro("@v", nro)))
     End Sub
 
     <Fact>
     Public Sub ClienteBloqueado_SeLiberaDesdeElRegistro()
         Dim ruc As String = Nothing
         Dim nro As Integer = FacturaCredito(60D, ruc)
-        Sql("UPDATE tbl_cuentasxcobrarh SET Estado = 9 WHERE id_cliente = @r", Par("@r", ruc))
+        Sql("UPDATE tbl_cuentasxcobrarh SET Estado = 9 WHERE id_cliente = @r", Parametro("@r", ruc))
         Dim reg As New Registrodecuentasporcobrar()
         reg.Show()
         CType(Miembro(reg, "TxtHasta"), DateTimePicker).Value = Date.Today.AddDays(60)
@@ -349,7 +319,7 @@ Public Class P08Tests
                                    End Function)
             Llamar(reg, "mnuDesbloquea_MenuItemActivated", reg, Nothing)
         End Using
-        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cuentasxcobrarh WHERE estado = 9 AND id_cliente = @r", Par("@r", ruc))))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cuentasxcobrarh WHERE estado = 9 AND id_cliente = @r", Parametro("@r", ruc))))
     End Sub
 
     <Fact>
@@ -358,7 +328,7 @@ Public Class P08Tests
         Dim nro As Integer = FacturaCredito(120D, ruc)
         Dim idCompra As Integer = Convert.ToInt32(Sql(
             "INSERT INTO tbl_compras_cabecera (ruc_proveedor, razon_social, serie, numero, fecha_emision, total) " &
-            "VALUES (@r, 'PROVEEDOR Y CLIENTE', 'F809', @n, CURDATE(), 70); SELECT LAST_INSERT_ID();", Par("@r", ruc), Par("@n", nro.ToString())))
+            "VALUES (@r, 'PROVEEDOR Y CLIENTE', 'F809', @n, CURDATE(), 70); SELECT LAST_INSERT_ID();", Parametro("@r", ruc), Parametro("@n", nro.ToString())))
         Using frm = Crear("frmCompensarCxC", idCompra, 70D, ruc)
             frm.Show()
             Dim lst = CType(Miembro(frm, "LstCxCobrar"), ListView)
@@ -368,72 +338,8 @@ Public Class P08Tests
                 Clic(frm, "btnGuardar_Click")
             End Using
         End Using
-        Assert.Equal(70D, Dec("SELECT SUM(monto) FROM tbl_compras_pago WHERE id_compra = @c AND tipo_pago = 'COMPENSACION'", Par("@c", idCompra)))
+        Assert.Equal(70D, Dec("SELECT SUM(monto) FROM tbl_compras_pago WHERE id_compra = @c AND tipo_pago = 'COMPENSACION'", Parametro("@c", idCompra)))
         Assert.Equal(50D, SaldoCxC(nro))
     End Sub
 
-End Class
-
-''' <summary>
-''' Contesta los diálogos modales que abren los formularios durante una prueba: primero le ofrece
-''' cada ventana nueva a la función de la prueba; un cuadro de mensaje se contesta Sí/Aceptar y su
-''' texto queda en <see cref="Mensajes"/>.
-''' </summary>
-Friend Class Respondedor
-    Implements IDisposable
-
-    Private ReadOnly _timer As New Timer() With {.Interval = 100}
-    Private ReadOnly _vistas As New HashSet(Of Form)
-    Private ReadOnly _alAbrir As Func(Of Form, Boolean)
-    Public ReadOnly Mensajes As New List(Of String)
-
-    Public Sub New(Optional alAbrir As Func(Of Form, Boolean) = Nothing)
-        _alAbrir = alAbrir
-        For Each f As Form In Application.OpenForms
-            _vistas.Add(f)
-        Next
-        AddHandler _timer.Tick, AddressOf Revisar
-        _timer.Start()
-    End Sub
-
-    ''' <summary>Pulsa, después del tic actual, el botón (o elemento de barra) de nombre o texto dado.</summary>
-    Public Shared Sub Pulsar(f As Form, cual As String)
-        Dim hijos = Todos(f).ToList()
-        Dim b = hijos.OfType(Of Button)().FirstOrDefault(Function(x) x.Name = cual OrElse x.Text.Replace("&", "") = cual)
-        If b IsNot Nothing Then f.BeginInvoke(New Action(AddressOf b.PerformClick)) : Return
-        Dim t = hijos.OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)()).First(Function(x) x.Name = cual OrElse x.Text = cual)
-        f.BeginInvoke(New Action(AddressOf t.PerformClick))
-    End Sub
-
-    Private Shared Iterator Function Todos(c As Control) As IEnumerable(Of Control)
-        For Each h As Control In c.Controls
-            Yield h
-            For Each n In Todos(h)
-                Yield n
-            Next
-        Next
-    End Function
-
-    Private Sub Revisar(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If _vistas.Contains(f) OrElse Not f.Visible Then Continue For
-            _vistas.Add(f)
-            If f.GetType().Name = "MessageBoxForm" Then
-                Dim campo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Mensajes.Add(f.Text & ": " & If(campo Is Nothing, "", Convert.ToString(campo.GetValue(f))))
-                Dim botones = Todos(f).OfType(Of Button)().ToList()
-                Dim si = botones.FirstOrDefault(Function(b) {"Yes", "Sí", "OK", "Aceptar"}.Contains(b.Text.Replace("&", "")))
-                Dim b2 = If(si, botones.FirstOrDefault())
-                If b2 IsNot Nothing Then f.BeginInvoke(New Action(AddressOf b2.PerformClick)) Else f.BeginInvoke(New Action(AddressOf f.Close))
-            ElseIf _alAbrir Is Nothing OrElse Not _alAbrir(f) Then
-                Mensajes.Add(f.Text)
-                f.BeginInvoke(New Action(AddressOf f.Close))
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _timer.Stop()
-        _timer.Dispose()
-    End Sub
 End Class

@@ -24,37 +24,6 @@ Public Class P09Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function P(n As String, v As Object) As MySqlParameter
-        Return New MySqlParameter(n, v)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
-    ''' <summary>Un campo del formulario; los controles WithEvents son propiedades.</summary>
-    Private Shared Function Campo(obj As Object, nombre As String) As Object
-        Dim f = obj.GetType().GetField(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        If f IsNot Nothing Then Return f.GetValue(obj)
-        Return obj.GetType().GetProperty(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(obj)
-    End Function
-
-    ''' <summary>Contesta con <paramref name="r"/> cada diálogo modal que se abra mientras dure.</summary>
-    Private Shared Function Responder(r As DialogResult) As Timer
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   If f.Modal Then f.DialogResult = r : f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     ''' <summary>Marca el PIN en el diálogo de autorización de supervisor (frmAutorizacion) que se abra.</summary>
     Private Shared Function MarcarPin(pin As String) As Timer
         Dim t As New Timer With {.Interval = 100}
@@ -82,40 +51,40 @@ Public Class P09Tests
     Private Shared Function Articulo(prefijo As String, desc As String, precio As Decimal) As String
         Dim id As String = prefijo & Clave()
         Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, unidad_medida_base, id_categorias, id_tax, Inventariable, estado, costo_estandar) " &
-            "VALUES (@i, @d, 'NIU', 'NIU', 1, 1, 1, 1, 1)", P("@i", id), P("@d", desc))
-        Sql("INSERT INTO tbl_listadepreciosdn (id, Id_Articulo, Precio) VALUES (1, @i, @p)", P("@i", id), P("@p", precio))
+            "VALUES (@i, @d, 'NIU', 'NIU', 1, 1, 1, 1, 1)", Parametro("@i", id), Parametro("@d", desc))
+        Sql("INSERT INTO tbl_listadepreciosdn (id, Id_Articulo, Precio) VALUES (1, @i, @p)", Parametro("@i", id), Parametro("@p", precio))
         Return id
     End Function
 
     Private Shared Function Area(tipo As Integer, nombre As String, Optional destino As String = "MONITOR") As Integer
         Return CInt(Sql("INSERT INTO tbl_areas (Descripcion, Estado, tipo, activo, destino, minutos_alerta) VALUES (@n, 1, @t, 1, @d, 10); SELECT LAST_INSERT_ID();",
-                        P("@n", nombre), P("@t", tipo), P("@d", destino)))
+                        Parametro("@n", nombre), Parametro("@t", tipo), Parametro("@d", destino)))
     End Function
 
     ''' <summary>Un pedido abierto de la serie 1 en una mesa nueva, con sus líneas (artículo, cantidad).</summary>
     Private Shared Function PedidoEnMesa(ByRef idMesa As Integer, ParamArray lineas As Object()) As Integer
         Dim salon As Integer = Area(1, "SALON T9 " & Clave())
-        idMesa = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MESA T9', '1', @a, 1); SELECT LAST_INSERT_ID();", P("@a", salon)))
+        idMesa = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MESA T9', '1', @a, 1); SELECT LAST_INSERT_ID();", Parametro("@a", salon)))
         Dim dt As DataTable = DatabaseHelper.ExecuteQuery("CALL sp_api_pedido_nuevo(1, '', 'MESA T9', 'admin', NULL)")
         Dim venta As Integer = Convert.ToInt32(dt.Rows(0)("id_venta"))
-        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1); INSERT INTO tbl_particiones VALUES (@m, 1, @v, 1)", P("@v", venta), P("@m", idMesa))
+        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1); INSERT INTO tbl_particiones VALUES (@m, 1, @v, 1)", Parametro("@v", venta), Parametro("@m", idMesa))
         For i As Integer = 0 To lineas.Length - 1 Step 2
-            Sql("CALL sp_api_pedido_item(1, @v, @a, @c, '')", P("@v", venta), P("@a", lineas(i)), P("@c", lineas(i + 1)))
+            Sql("CALL sp_api_pedido_item(1, @v, @a, @c, '')", Parametro("@v", venta), Parametro("@a", lineas(i)), Parametro("@c", lineas(i + 1)))
         Next
         Return venta
     End Function
 
     Private Shared Function Stock(art As String, Optional alm As Integer = 1) As Decimal
-        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=@a AND id_articulo=@i", P("@a", alm), P("@i", art)), 0D))
+        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=@a AND id_articulo=@i", Parametro("@a", alm), Parametro("@i", art)), 0D))
     End Function
 
     ''' <summary>Un supervisor con PIN y el permiso AUT_ de las acciones dadas.</summary>
     Private Shared Function Supervisor(ParamArray acciones As String()) As String
         Dim pin As String = Azar.Next(100000, 999999).ToString()
         Dim id As String = "p09sup" & Clave()
-        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado, pin) VALUES (@u, 'SUPERVISOR P09', 1, @h)", P("@u", id), P("@h", AutorizacionService.ResumenPin(pin)))
+        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado, pin) VALUES (@u, 'SUPERVISOR P09', 1, @h)", Parametro("@u", id), Parametro("@h", AutorizacionService.ResumenPin(pin)))
         For Each a In acciones
-            Sql("INSERT INTO tbl_controlaccess (id, id_user, Permiso) VALUES (@a, @u, 1)", P("@a", "AUT_" & a), P("@u", id))
+            Sql("INSERT INTO tbl_controlaccess (id, id_user, Permiso) VALUES (@a, @u, 1)", Parametro("@a", "AUT_" & a), Parametro("@u", id))
         Next
         Return pin
     End Function
@@ -126,43 +95,43 @@ Public Class P09Tests
     Public Sub J59_SalonSeCreaYUnNombreRepetidoSeRechaza()
         Dim nombre As String = "SALON P09 " & Clave()
         Using f As New frmSalonEdicion(0)
-            DirectCast(Campo(f, "_txtNombre"), TextBox).Text = nombre
+            DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = nombre
             Llamar(f, "Guardar")
             Assert.Equal(DialogResult.OK, f.DialogResult)
         End Using
-        Dim id As Integer = CInt(Sql("SELECT id FROM tbl_areas WHERE tipo=1 AND Descripcion=@n", P("@n", nombre)))
+        Dim id As Integer = CInt(Sql("SELECT id FROM tbl_areas WHERE tipo=1 AND Descripcion=@n", Parametro("@n", nombre)))
         Using s As New frmSalones()
             s.Cargar()
-            Assert.Contains(DirectCast(Campo(s, "_lista"), ListView).Items.Cast(Of ListViewItem)(), Function(i) CInt(i.Tag) = id)
+            Assert.Contains(DirectCast(Miembro(s, "_lista"), ListView).Items.Cast(Of ListViewItem)(), Function(i) CInt(i.Tag) = id)
         End Using
         ' El mismo nombre otra vez: se avisa (MessageBox) y no se crea un segundo salón.
         Dim t = Responder(DialogResult.OK)
         Using f As New frmSalonEdicion(0)
-            DirectCast(Campo(f, "_txtNombre"), TextBox).Text = nombre.ToLower()
+            DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = nombre.ToLower()
             Llamar(f, "Guardar")
             Assert.NotEqual(DialogResult.OK, f.DialogResult)
         End Using
         t.Stop()
-        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM tbl_areas WHERE tipo=1 AND Descripcion=@n", P("@n", nombre))))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM tbl_areas WHERE tipo=1 AND Descripcion=@n", Parametro("@n", nombre))))
     End Sub
 
     <Fact>
     Public Sub J60_MesasEnLoteSaltanLosNumerosQueYaTieneElSalon()
         Dim salon As Integer = Area(1, "SALON LOTE " & Clave())
         Using f As New frmMesasLote(salon, "SALON")
-            DirectCast(Campo(f, "_numDesde"), NumericUpDown).Value = 1
-            DirectCast(Campo(f, "_numHasta"), NumericUpDown).Value = 3
+            DirectCast(Miembro(f, "_numDesde"), NumericUpDown).Value = 1
+            DirectCast(Miembro(f, "_numHasta"), NumericUpDown).Value = 3
             Llamar(f, "Crear")
             Assert.Equal(3, f.Creadas)
         End Using
         Using f As New frmMesasLote(salon, "SALON")
-            DirectCast(Campo(f, "_numDesde"), NumericUpDown).Value = 2
-            DirectCast(Campo(f, "_numHasta"), NumericUpDown).Value = 5
+            DirectCast(Miembro(f, "_numDesde"), NumericUpDown).Value = 2
+            DirectCast(Miembro(f, "_numHasta"), NumericUpDown).Value = 5
             Llamar(f, "Crear")
             Assert.Equal(2, f.Creadas)
             Assert.Equal(2, f.Omitidas)
         End Using
-        Assert.Equal(5, CInt(Sql("SELECT COUNT(*) FROM vw_mesas v JOIN tbl_mesas m ON m.id=v.id WHERE m.id_area=@a", P("@a", salon))))
+        Assert.Equal(5, CInt(Sql("SELECT COUNT(*) FROM vw_mesas v JOIN tbl_mesas m ON m.id=v.id WHERE m.id_area=@a", Parametro("@a", salon))))
     End Sub
 
     <Fact>
@@ -171,20 +140,20 @@ Public Class P09Tests
         Dim pin As String = Azar.Next(100000, 999999).ToString()
         Dim t = Responder(DialogResult.OK)
         Using f As New frmAreaPreparacionEdicion(0)
-            DirectCast(Campo(f, "_txtNombre"), TextBox).Text = nombre
-            DirectCast(Campo(f, "_cboDestino"), ComboBox).SelectedIndex = 1
+            DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = nombre
+            DirectCast(Miembro(f, "_cboDestino"), ComboBox).SelectedIndex = 1
             ' Un PIN que no es de 6 dígitos se avisa y el diálogo sigue abierto...
-            DirectCast(Campo(f, "_txtPin"), TextBox).Text = "12"
+            DirectCast(Miembro(f, "_txtPin"), TextBox).Text = "12"
             Llamar(f, "Guardar")
             Assert.NotEqual(DialogResult.OK, f.DialogResult)
             ' ...y al corregirlo se guarda sobre la misma área.
-            DirectCast(Campo(f, "_txtPin"), TextBox).Text = pin
+            DirectCast(Miembro(f, "_txtPin"), TextBox).Text = pin
             Llamar(f, "Guardar")
             Assert.Equal(DialogResult.OK, f.DialogResult)
         End Using
         t.Stop()
-        Dim id As Integer = CInt(Sql("SELECT id FROM tbl_areas WHERE tipo=2 AND Descripcion=@n", P("@n", nombre)))
-        Assert.Equal("MONITOR", CStr(Sql("SELECT destino FROM tbl_areas WHERE id=@i", P("@i", id))))
+        Dim id As Integer = CInt(Sql("SELECT id FROM tbl_areas WHERE tipo=2 AND Descripcion=@n", Parametro("@n", nombre)))
+        Assert.Equal("MONITOR", CStr(Sql("SELECT destino FROM tbl_areas WHERE id=@i", Parametro("@i", id))))
         Assert.True(ComandasService.PinCorrecto(id, pin))
 
         Using dlg As New frmEstacionPin(ComandasService.Estaciones())
@@ -200,25 +169,25 @@ Public Class P09Tests
     Public Sub J62_ModificadorElegidoViajaEnLaNotaDeLaComanda()
         Dim grupo As String = "TERMINO P09 " & Clave()
         Using f As New frmModificadorGrupo(0)
-            DirectCast(Campo(f, "_txtNombre"), TextBox).Text = grupo
+            DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = grupo
             Llamar(f, "Guardar", Nothing, EventArgs.Empty)
         End Using
-        Dim idGrupo As Integer = CInt(Sql("SELECT id FROM tbl_modificador_grupos WHERE nombre=@n", P("@n", grupo)))
+        Dim idGrupo As Integer = CInt(Sql("SELECT id FROM tbl_modificador_grupos WHERE nombre=@n", Parametro("@n", grupo)))
         Using f As New frmModificadorOpcion(0, idGrupo)
-            DirectCast(Campo(f, "_txtNombre"), TextBox).Text = "TRES CUARTOS"
+            DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = "TRES CUARTOS"
             Llamar(f, "Guardar", Nothing, EventArgs.Empty)
         End Using
-        Dim idOpcion As Integer = CInt(Sql("SELECT id FROM tbl_pos_modificadores WHERE id_grupo=@g", P("@g", idGrupo)))
+        Dim idOpcion As Integer = CInt(Sql("SELECT id FROM tbl_pos_modificadores WHERE id_grupo=@g", Parametro("@g", idGrupo)))
         Dim lomo As String = Articulo("T9L", "LOMO SALTADO", 30D)
-        Sql("INSERT INTO tbl_articulo_modificadores VALUES (@a, @g)", P("@a", lomo), P("@g", idGrupo))
+        Sql("INSERT INTO tbl_articulo_modificadores VALUES (@a, @g)", Parametro("@a", lomo), Parametro("@g", idGrupo))
         Dim cocina As Integer = Area(2, "PARRILLA P09 " & Clave())
-        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c)", P("@a", lomo), P("@c", cocina))
+        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c)", Parametro("@a", lomo), Parametro("@c", cocina))
         Assert.True(frmModificadoresPedido.TieneModificadores(lomo))
 
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, lomo, 1D)
         Using f As New frmModificadoresPedido(1, venta, 1, lomo, "LOMO SALTADO")
-            Dim opcion = Todos(f).OfType(Of RadioButton)().First(Function(rb) CInt(rb.Tag) = idOpcion)
+            Dim opcion = TodosLosControles(f).OfType(Of RadioButton)().First(Function(rb) CInt(rb.Tag) = idOpcion)
             opcion.Checked = True
             Llamar(f, "Guardar")
         End Using
@@ -228,10 +197,6 @@ Public Class P09Tests
         Assert.Equal(grupo & ": TRES CUARTOS", c.Lineas.Single().Nota)
     End Sub
 
-    Private Shared Function Todos(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Todos(x)))
-    End Function
-
     ''' <summary>J63: el pedido de una mesa llega al monitor de cocina como comanda, avanza hasta
     ''' entregada, la cuenta se divide y la parte nueva se cobra (boleta).</summary>
     <Fact>
@@ -239,7 +204,7 @@ Public Class P09Tests
         Dim cocina As Integer = Area(2, "COCINA MON " & Clave())
         Dim ceviche As String = Articulo("T9C", "CEVICHE", 25D)
         Dim chicha As String = Articulo("T9B", "CHICHA", 8D)
-        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c), (@b, @c)", P("@a", ceviche), P("@b", chicha), P("@c", cocina))
+        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c), (@b, @c)", Parametro("@a", ceviche), Parametro("@b", chicha), Parametro("@c", cocina))
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, ceviche, 2D, chicha, 3D)
 
@@ -250,7 +215,7 @@ Public Class P09Tests
         Using m As New frmMonitorComandas()
             GetType(frmMonitorComandas).GetField("_areaActual", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(m, cocina)
             Llamar(m, "Refrescar")
-            Dim tarjetas = DirectCast(Campo(m, "_tarjetas"), Dictionary(Of Integer, Panel))
+            Dim tarjetas = DirectCast(Miembro(m, "_tarjetas"), Dictionary(Of Integer, Panel))
             Dim c = ComandasService.ComandasDelMonitor(cocina).Single()
             Assert.Equal({c.Id}, tarjetas.Keys.ToArray())
             Assert.Equal("MESA T9", c.Mesa)
@@ -259,7 +224,7 @@ Public Class P09Tests
             Llamar(m, "Avanzar", c.Id, "LISTA")
             ' El ciclo solo avanza: volver a ENVIADA no cambia nada.
             ComandasService.CambiarEstado(c.Id, "ENVIADA", "COCINA")
-            Assert.Equal("LISTA", CStr(Sql("SELECT estado FROM tbl_comandas WHERE id=@i", P("@i", c.Id))))
+            Assert.Equal("LISTA", CStr(Sql("SELECT estado FROM tbl_comandas WHERE id=@i", Parametro("@i", c.Id))))
             Llamar(m, "Avanzar", c.Id, "ENTREGADA")
             Assert.Empty(tarjetas)
         End Using
@@ -267,11 +232,11 @@ Public Class P09Tests
         ' Dos chichas pasan a una cuenta nueva en la misma mesa, y esa cuenta se cobra.
         Dim nueva As Integer = DividirCuentaService.Dividir(1, venta, "2:2", "", "CLIENTE B", "admin")
         Assert.True(nueva > venta)
-        Assert.Equal(58D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@v", P("@v", venta))))
-        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_particiones WHERE id_mesa=@m AND estado=1", P("@m", mesa))))
+        Assert.Equal(58D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@v", Parametro("@v", venta))))
+        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_particiones WHERE id_mesa=@m AND estado=1", Parametro("@m", mesa))))
         Dim boleta As Integer = Conexion.ComprobantePedido("03", 1, nueva, 0)
         Assert.True(boleta > 0)
-        Assert.Equal(16D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_ventah WHERE id_terminal=1 AND id_venta=@d AND TipDoc='03'", P("@d", boleta))))
+        Assert.Equal(16D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_ventah WHERE id_terminal=1 AND id_venta=@d AND TipDoc='03'", Parametro("@d", boleta))))
     End Sub
 
     ''' <summary>Un área con destino impresora: la comanda sale por su impresora (ComandasService desde
@@ -280,14 +245,14 @@ Public Class P09Tests
     Public Sub ComandaDeAreaConImpresoraSaleImpresa()
         Dim impresora As String = "COCINA-P09-" & Clave()
         Dim barra As Integer = Area(2, "BARRA " & Clave(), "IMPRESORA")
-        Sql("UPDATE tbl_areas SET impresora=@i WHERE id=@a", P("@i", impresora), P("@a", barra))
+        Sql("UPDATE tbl_areas SET impresora=@i WHERE id=@a", Parametro("@i", impresora), Parametro("@a", barra))
         Dim pisco As String = Articulo("T9K", "PISCO SOUR", 18D)
-        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c)", P("@a", pisco), P("@c", barra))
+        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c)", Parametro("@a", pisco), Parametro("@c", barra))
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, pisco, 2D)
         Dim r = ComandasService.Emitir(1, venta, "MESA T9", "admin")
         Assert.Equal(1, r.Impresas)
-        Dim idComanda As Integer = CInt(Sql("SELECT id FROM tbl_comandas WHERE id_terminal=1 AND id_venta=@v AND impresa=1", P("@v", venta)))
+        Dim idComanda As Integer = CInt(Sql("SELECT id FROM tbl_comandas WHERE id_terminal=1 AND id_venta=@v AND impresa=1", Parametro("@v", venta)))
         Assert.Contains("PISCO SOUR", IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(850)))
         IO.File.Delete(RawPrinterHelper.ArchivoDe(impresora))
         Assert.True(New EscPosComanda(impresora, DatabaseHelper.ConnectionString).Imprimir(1, venta, barra, "MESA T9", 1, idComanda))
@@ -303,8 +268,8 @@ Public Class P09Tests
         Dim venta As Integer = PedidoEnMesa(mesa, pan, 2D)
         Dim ex = Assert.ThrowsAny(Of MySqlException)(Sub() DividirCuentaService.Dividir(1, venta, "1:1,1:5", "", "X", "admin"))
         Assert.Contains("no se pueden llevar", ex.Message)
-        Assert.Equal(2D, Convert.ToDecimal(Sql("SELECT Cantidad FROM tbl_pedidod WHERE id_terminal=1 AND id_venta=@v", P("@v", venta))))
-        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM tbl_particiones WHERE id_mesa=@m", P("@m", mesa))))
+        Assert.Equal(2D, Convert.ToDecimal(Sql("SELECT Cantidad FROM tbl_pedidod WHERE id_terminal=1 AND id_venta=@v", Parametro("@v", venta))))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM tbl_particiones WHERE id_mesa=@m", Parametro("@m", mesa))))
     End Sub
 
     <Fact>
@@ -322,10 +287,10 @@ Public Class P09Tests
     <Fact>
     Public Sub Delivery_CobrarPideLaDireccionDeEntregaYLuegoEmite()
         Dim canal As Integer = Area(1, "DELIVERY P09 " & Clave())
-        Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", P("@a", canal))
-        Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", P("@a", canal)))
+        Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", Parametro("@a", canal))
+        Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", Parametro("@a", canal)))
         Dim venta As Integer = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_api_pedido_nuevo(1, '', '', '', NULL)").Rows(0)("id_venta"))
-        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1); CALL sp_api_pedido_item(1, @v, @a, 2, '')", P("@v", venta), P("@m", moto), P("@a", Articulo("T9D", "PIZZA P09", 30D)))
+        Sql("INSERT INTO tbl_pedidomesa VALUES (1, @v, @m, 1); CALL sp_api_pedido_item(1, @v, @a, 2, '')", Parametro("@v", venta), Parametro("@m", moto), Parametro("@a", Articulo("T9D", "PIZZA P09", 30D)))
         Assert.True(DeliveryEntrega.EsDelivery(1, venta))
 
         Dim t = Responder(DialogResult.Cancel)
@@ -337,10 +302,10 @@ Public Class P09Tests
         AddHandler t.Tick, Sub()
                                For Each f In Application.OpenForms.OfType(Of frmEntregaDelivery)().ToList()
                                    t.Stop()
-                                   DirectCast(Campo(f, "txtTel"), TextBox).Text = tel
-                                   DirectCast(Campo(f, "txtNom"), TextBox).Text = "Ana Ruiz"
-                                   DirectCast(Campo(f, "txtDir"), TextBox).Text = "Av. Lima 1"
-                                   DirectCast(Campo(f, "txtDis"), TextBox).Text = "Lince"
+                                   DirectCast(Miembro(f, "txtTel"), TextBox).Text = tel
+                                   DirectCast(Miembro(f, "txtNom"), TextBox).Text = "Ana Ruiz"
+                                   DirectCast(Miembro(f, "txtDir"), TextBox).Text = "Av. Lima 1"
+                                   DirectCast(Miembro(f, "txtDis"), TextBox).Text = "Lince"
                                    Llamar(f, "btnGuardar_Click", Nothing, EventArgs.Empty)
                                Next
                            End Sub
@@ -348,7 +313,7 @@ Public Class P09Tests
         Dim boleta As Integer = Conexion.ComprobantePedido("03", 1, venta, 0)
         t.Stop()
         Assert.True(boleta > 0)
-        Assert.Equal("CEL" & tel, CStr(Sql("SELECT id_cliente FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@v", P("@v", venta))))
+        Assert.Equal("CEL" & tel, CStr(Sql("SELECT id_cliente FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@v", Parametro("@v", venta))))
         ' El próximo pedido de ese teléfono trae la dirección.
         Assert.Equal("Av. Lima 1", DeliveryEntrega.PrefillPorTelefono(tel).Direccion)
     End Sub
@@ -362,13 +327,13 @@ Public Class P09Tests
         insB = Articulo("T9Z", "AZUCAR P09", 1D)
         Dim v As Integer = 700000 + CInt(Now.Ticks Mod 200000)
         Sql("INSERT INTO tbl_inventad (id_almacen, ClaseMov, id_tipmov, Voucher, Secuencia, id_articulo, Cantidad, CostoCompra, id_moneda, estado) " &
-            "VALUES (1,'Ingreso',3,@v,1,@a,20,2.5,1,1), (1,'Ingreso',3,@v,2,@b,10,4,1,1)", P("@v", v), P("@a", insA), P("@b", insB))
+            "VALUES (1,'Ingreso',3,@v,1,@a,20,2.5,1,1), (1,'Ingreso',3,@v,2,@b,10,4,1,1)", Parametro("@v", v), Parametro("@a", insA), Parametro("@b", insB))
         Dim t = Responder(DialogResult.OK)
         Using f As New Receta()
             Llamar(f, "Receta_Load", f, EventArgs.Empty)
             f.TxtProductoBusq.Text = prod & " — GALLETA P09"
             f.TxtRendimiento.Text = "10"
-            Dim g As DataGridView = DirectCast(Campo(f, "MGrid"), DataGridView)
+            Dim g As DataGridView = DirectCast(Miembro(f, "MGrid"), DataGridView)
             For Each linea In {(insA, "0.5", "0"), (insB, "0.2", "5")}
                 Dim fila As DataGridViewRow = g.Rows(g.Rows.Add())
                 fila.Cells("Cantidad").Value = linea.Item2
@@ -386,12 +351,12 @@ Public Class P09Tests
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Assert.True(rec > 0)
-        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_recetas_detalle WHERE id_receta=@r", P("@r", rec))))
+        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_recetas_detalle WHERE id_receta=@r", Parametro("@r", rec))))
         ' 0.5 x 1.00 + 0.2 x 1.05 x 1.00 (costo estándar 1) = 0.71 por lote de 10.
-        Assert.Equal(0.71D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_std_total FROM tbl_recetas WHERE id=@r", P("@r", rec))), 2))
+        Assert.Equal(0.71D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_std_total FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))), 2))
         ' Recalcular costos (J50) toma el costo real del inventario (2.5 y 4).
-        Sql("CALL sp_recalcular_costo_real(@a); CALL sp_recalcular_costo_real(@b)", P("@a", a), P("@b", b))
-        Assert.Equal(0.209D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_real_unit FROM tbl_recetas WHERE id=@r", P("@r", rec))), 3))
+        Sql("CALL sp_recalcular_costo_real(@a); CALL sp_recalcular_costo_real(@b)", Parametro("@a", a), Parametro("@b", b))
+        Assert.Equal(0.209D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_real_unit FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))), 3))
     End Sub
 
     ''' <summary>J47 y J48: el lote consume los insumos de su receta e ingresa el terminado; el cierre
@@ -406,16 +371,16 @@ Public Class P09Tests
         Dim idProd As Integer
         Using f As New frmProduccionLote()
             Llamar(f, "frmProduccionLote_Load", f, EventArgs.Empty)
-            Dim cboReceta = DirectCast(Campo(f, "cboReceta"), ComboBox)
+            Dim cboReceta = DirectCast(Miembro(f, "cboReceta"), ComboBox)
             cboReceta.SelectedIndex = cboReceta.Items.Cast(Of Object)().ToList().FindIndex(Function(x) x.ToString().StartsWith(prod))
-            Dim cboAlm = DirectCast(Campo(f, "cboAlmacen"), ComboBox)
+            Dim cboAlm = DirectCast(Miembro(f, "cboAlmacen"), ComboBox)
             cboAlm.SelectedIndex = cboAlm.Items.Cast(Of Object)().ToList().FindIndex(Function(x) CInt(x.Value) = 1)
-            DirectCast(Campo(f, "txtCantidad"), TextBox).Text = "200"
-            DirectCast(Campo(f, "txtLote"), TextBox).Text = "L-" & prod
+            DirectCast(Miembro(f, "txtCantidad"), TextBox).Text = "200"
+            DirectCast(Miembro(f, "txtLote"), TextBox).Text = "L-" & prod
             Dim t = MarcarPin(pin)
             Llamar(f, "btnEjecutar_Click", Nothing, EventArgs.Empty)
             t.Stop()
-            idProd = CInt(Sql("SELECT IFNULL(MAX(id),0) FROM tbl_producciones WHERE id_receta=@r AND estado=1", P("@r", rec)))
+            idProd = CInt(Sql("SELECT IFNULL(MAX(id),0) FROM tbl_producciones WHERE id_receta=@r AND estado=1", Parametro("@r", rec)))
         End Using
         Assert.True(idProd > 0)
         Assert.Equal(10D, Stock(a))          ' 20 - 200/10 x 0.5
@@ -425,18 +390,18 @@ Public Class P09Tests
         Using f As New frmCierreProduccion()
             Llamar(f, "frmCierreProduccion_Load", f, EventArgs.Empty)
             Llamar(f, "CargarCaptura", idProd)
-            Dim g As DataGridView = DirectCast(Campo(f, "grid"), DataGridView)
+            Dim g As DataGridView = DirectCast(Miembro(f, "grid"), DataGridView)
             g.Rows(0).Cells("cReal").Value = 11D
             g.Rows(0).Cells("cMotivo").Value = 1
             Llamar(f, "RecalcularFila", g.Rows(0))
-            DirectCast(Campo(f, "txtProducidoReal"), TextBox).Text = "190"
-            DirectCast(Campo(f, "cboMotivoTerm"), ComboBox).SelectedIndex = 3
+            DirectCast(Miembro(f, "txtProducidoReal"), TextBox).Text = "190"
+            DirectCast(Miembro(f, "cboMotivoTerm"), ComboBox).SelectedIndex = 3
             Dim t = MarcarPin(pin)
             Llamar(f, "btnCerrar_Click", Nothing, EventArgs.Empty)
             t.Stop()
         End Using
-        Assert.Equal(190D, Convert.ToDecimal(Sql("SELECT cant_producida_real FROM tbl_producciones WHERE id=@p AND fecha_cierre IS NOT NULL", P("@p", idProd))))
-        Assert.Equal(2.5D, Convert.ToDecimal(Sql("SELECT costo_merma FROM tbl_producciones_detalle WHERE id_produccion=@p AND sec=1", P("@p", idProd))))
+        Assert.Equal(190D, Convert.ToDecimal(Sql("SELECT cant_producida_real FROM tbl_producciones WHERE id=@p AND fecha_cierre IS NOT NULL", Parametro("@p", idProd))))
+        Assert.Equal(2.5D, Convert.ToDecimal(Sql("SELECT costo_merma FROM tbl_producciones_detalle WHERE id_produccion=@p AND sec=1", Parametro("@p", idProd))))
         Assert.Equal(9D, Stock(a))
         Assert.Equal(190D, Stock(prod))
         BDTools.SesionAutenticada = False
@@ -447,25 +412,25 @@ Public Class P09Tests
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Dim run As Func(Of Integer) = Function()
-                                          Dim id As Integer = CInt(Sql("INSERT INTO tbl_producciones (id_receta, lote, cant_producida, id_almacen_destino, id_usuario, estado) VALUES (@r, 'L', 100, 1, 'admin', 0); SELECT LAST_INSERT_ID();", P("@r", rec)))
-                                          Sql("CALL sp_ejecutar_produccion(@i)", P("@i", id))
+                                          Dim id As Integer = CInt(Sql("INSERT INTO tbl_producciones (id_receta, lote, cant_producida, id_almacen_destino, id_usuario, estado) VALUES (@r, 'L', 100, 1, 'admin', 0); SELECT LAST_INSERT_ID();", Parametro("@r", rec)))
+                                          Sql("CALL sp_ejecutar_produccion(@i)", Parametro("@i", id))
                                           Return id
                                       End Function
         Dim uno As Integer = run()
         Assert.Equal(15D, Stock(a))
-        Sql("CALL sp_anular_produccion(@i, 'admin', 'prueba de anulación')", P("@i", uno))
+        Sql("CALL sp_anular_produccion(@i, 'admin', 'prueba de anulación')", Parametro("@i", uno))
         Assert.Equal(20D, Stock(a))
         Assert.Equal(0D, Stock(prod))
-        Assert.Equal(9, CInt(Sql("SELECT estado FROM tbl_producciones WHERE id=@i", P("@i", uno))))
+        Assert.Equal(9, CInt(Sql("SELECT estado FROM tbl_producciones WHERE id=@i", Parametro("@i", uno))))
         ' Si el terminado ya no está en el almacén, la anulación se rechaza.
         Dim dos As Integer = run()
         Sql("INSERT INTO tbl_inventad (id_almacen, ClaseMov, id_tipmov, Voucher, Secuencia, id_articulo, Cantidad, CostoCompra, id_moneda, estado) VALUES (1,'Salida',30,@v,1,@p,60,0,1,1)",
-            P("@v", 600000 + CInt(Now.Ticks Mod 99999)), P("@p", prod))
-        Dim ex = Assert.ThrowsAny(Of MySqlException)(Sub() Sql("CALL sp_anular_produccion(@i, 'admin', 'prueba de anulación')", P("@i", dos)))
+            Parametro("@v", 600000 + CInt(Now.Ticks Mod 99999)), Parametro("@p", prod))
+        Dim ex = Assert.ThrowsAny(Of MySqlException)(Sub() Sql("CALL sp_anular_produccion(@i, 'admin', 'prueba de anulación')", Parametro("@i", dos)))
         Assert.Contains("No se puede anular", ex.Message)
         ' Y un lote con más insumo del que hay no se ejecuta.
-        Dim tres As Integer = CInt(Sql("INSERT INTO tbl_producciones (id_receta, lote, cant_producida, id_almacen_destino, id_usuario, estado) VALUES (@r, 'L', 5000, 1, 'admin', 0); SELECT LAST_INSERT_ID();", P("@r", rec)))
-        Assert.Contains("Stock insuficiente", Assert.ThrowsAny(Of MySqlException)(Sub() Sql("CALL sp_ejecutar_produccion(@i)", P("@i", tres))).Message)
+        Dim tres As Integer = CInt(Sql("INSERT INTO tbl_producciones (id_receta, lote, cant_producida, id_almacen_destino, id_usuario, estado) VALUES (@r, 'L', 5000, 1, 'admin', 0); SELECT LAST_INSERT_ID();", Parametro("@r", rec)))
+        Assert.Contains("Stock insuficiente", Assert.ThrowsAny(Of MySqlException)(Sub() Sql("CALL sp_ejecutar_produccion(@i)", Parametro("@i", tres))).Message)
     End Sub
 
     ' ── J105–J110: el servidor de la API, con pedidos HTTP reales ─────
@@ -480,18 +445,18 @@ Public Class P09Tests
         libre.Start()
         Dim puerto As Integer = DirectCast(libre.LocalEndpoint, IPEndPoint).Port
         libre.Stop()
-        Dim antes As DataTable = HubEmpresas.Consultar(cs, "SELECT activo, puerto FROM tbl_servidor_impresion WHERE equipo=@e", P("@e", Environment.MachineName))
+        Dim antes As DataTable = HubEmpresas.Consultar(cs, "SELECT activo, puerto FROM tbl_servidor_impresion WHERE equipo=@e", Parametro("@e", Environment.MachineName))
         HubEmpresas.EjecutarNoQuery(cs, "INSERT INTO tbl_servidor_impresion (equipo, activo, puerto, ip_lan) VALUES (@e, 1, @p, '127.0.0.1') " &
-                                        "ON DUPLICATE KEY UPDATE activo=1, puerto=@p", P("@e", Environment.MachineName), P("@p", puerto))
+                                        "ON DUPLICATE KEY UPDATE activo=1, puerto=@p", Parametro("@e", Environment.MachineName), Parametro("@p", puerto))
         ApiServer.Detener()
         ApiServer.Iniciar()
         If antes.Rows.Count > 0 Then
             HubEmpresas.EjecutarNoQuery(cs, "UPDATE tbl_servidor_impresion SET activo=@a, puerto=@p WHERE equipo=@e",
-                                        P("@a", antes.Rows(0)("activo")), P("@p", antes.Rows(0)("puerto")), P("@e", Environment.MachineName))
+                                        Parametro("@a", antes.Rows(0)("activo")), Parametro("@p", antes.Rows(0)("puerto")), Parametro("@e", Environment.MachineName))
         End If
         _token = "tok-p09-" & Clave()
         HubEmpresas.EjecutarNoQuery(cs, "INSERT INTO tbl_api_dispositivos (token, nombre, id_empresa, id_terminal, modo, activo) VALUES (@t, 'TABLET P09', @e, 1, 'RESTAURANTE', 1)",
-                                    P("@t", _token), P("@e", TestDb.RucEmpresa))
+                                    Parametro("@t", _token), Parametro("@e", TestDb.RucEmpresa))
         _api = "http://127.0.0.1:" & puerto
     End Sub
 
@@ -548,7 +513,7 @@ Public Class P09Tests
         Dim sopa As String = Articulo("T9S", "SOPA P09", 12D)
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, sopa, 1D)
-        Dim salon As Integer = CInt(Sql("SELECT id_area FROM tbl_mesas WHERE id=@m", P("@m", mesa)))
+        Dim salon As Integer = CInt(Sql("SELECT id_area FROM tbl_mesas WHERE id=@m", Parametro("@m", mesa)))
         Assert.Contains(Http("GET", "/api/menu").Json("items"), Function(i) CStr(i("id")) = sopa AndAlso CDec(i("precio")) = 12D)
         Assert.Contains(Http("GET", "/api/areas").Json("areas"), Function(x) CInt(x("id")) = salon AndAlso CInt(x("ocupadas")) = 1)
         Dim m = Http("GET", "/api/tables?area=" & salon).Json("tables").Single()
@@ -568,9 +533,9 @@ Public Class P09Tests
         Dim cocina As Integer = Area(2, "COCINA API " & Clave())
         Dim arroz As String = Articulo("T9R", "ARROZ P09", 20D)
         Dim jugo As String = Articulo("T9J", "JUGO P09", 6D)
-        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c), (@b, @c)", P("@a", arroz), P("@b", jugo), P("@c", cocina))
+        Sql("INSERT INTO tbl_articulo_areas_atencion (id_articulo, id_area) VALUES (@a, @c), (@b, @c)", Parametro("@a", arroz), Parametro("@b", jugo), Parametro("@c", cocina))
         Dim salon As Integer = Area(1, "SALON API " & Clave())
-        Dim mesa As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MESA API', '7', @a, 0); SELECT LAST_INSERT_ID();", P("@a", salon)))
+        Dim mesa As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MESA API', '7', @a, 0); SELECT LAST_INSERT_ID();", Parametro("@a", salon)))
         Dim pedido As String = "{""id_terminal"":1,""id_mesa"":" & mesa & ",""mesa"":""MESA API"",""clave_idem"":""" & Clave() & """," &
                                """items"":[{""id_articulo"":""" & arroz & """,""cantidad"":2,""nota"":""sin ají""},{""id_articulo"":""" & jugo & """,""cantidad"":2}]}"
         Dim r = Http("POST", "/api/order/submit", pedido)
@@ -610,8 +575,8 @@ Public Class P09Tests
     <Fact>
     Public Sub J109_PedidoDeliveryExigeLaDireccionDeEntrega()
         Dim canal As Integer = Area(1, "DELIVERY API " & Clave())
-        Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", P("@a", canal))
-        Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", P("@a", canal)))
+        Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", Parametro("@a", canal))
+        Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", Parametro("@a", canal)))
         Dim pollo As String = Articulo("T9O", "POLLO P09", 18D)
         Dim cuerpo As String = "{""id_terminal"":1,""id_mesa"":" & moto & ",""items"":[{""id_articulo"":""" & pollo & """,""cantidad"":1}]#}"
         Assert.Equal(422, Http("POST", "/api/order/submit", cuerpo.Replace("#", "")).Codigo)
@@ -619,7 +584,7 @@ Public Class P09Tests
         Dim r = Http("POST", "/api/order/submit", cuerpo.Replace("#", ",""nombre"":""Ana"",""telefono"":""" & tel & """,""direccion"":""Av. Lima 1"",""distrito"":""Lince"""))
         Assert.Equal(200, r.Codigo)
         Assert.True(DeliveryEntrega.EntregaCompleta(1, CInt(r.Json("id_venta"))))
-        Assert.Equal("ANA", CStr(Sql("SELECT Nombre FROM tbl_clientes WHERE ruc=@r", P("@r", "CEL" & tel))))
+        Assert.Equal("ANA", CStr(Sql("SELECT Nombre FROM tbl_clientes WHERE ruc=@r", Parametro("@r", "CEL" & tel))))
     End Sub
 
     <Fact>
@@ -628,9 +593,9 @@ Public Class P09Tests
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, te, 1D)
         Dim r = Http("POST", "/api/print/ticket", $"{{""tipo"":""precuenta"",""id_terminal"":1,""id_venta"":{venta},""referencia"":""MESA T9"",""solicitante"":""ana""}}")
-        Assert.Equal("MESA T9|ana", CStr(Sql("SELECT referencia FROM tbl_print_jobs WHERE id=@j AND tipo='PRECUENTA'", P("@j", CInt(r.Json("id_job"))))))
+        Assert.Equal("MESA T9|ana", CStr(Sql("SELECT referencia FROM tbl_print_jobs WHERE id=@j AND tipo='PRECUENTA'", Parametro("@j", CInt(r.Json("id_job"))))))
         Assert.Equal(400, Http("POST", "/api/print/ticket", $"{{""tipo"":""FACTURA"",""id_terminal"":1,""id_venta"":{venta}}}").Codigo)
-        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, Cantidad, Precio, Estado) VALUES (1, @v, 9, @a, 'V', 1, 4, 1)", P("@v", venta), P("@a", te))
+        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, Cantidad, Precio, Estado) VALUES (1, @v, 9, @a, 'V', 1, 4, 1)", Parametro("@v", venta), Parametro("@a", te))
         Assert.Equal(409, Http("POST", "/api/print/ticket", $"{{""tipo"":""PRECUENTA"",""id_terminal"":1,""id_venta"":{venta}}}").Codigo)
     End Sub
 End Class

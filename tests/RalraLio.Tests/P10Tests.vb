@@ -1,7 +1,5 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
-Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
@@ -20,51 +18,9 @@ Public Class P10Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function P(nombre As String, valor As Object) As MySqlParameter
-        Return New MySqlParameter(nombre, valor)
-    End Function
-
-    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, Flags).Invoke(obj, args)
-    End Function
-
-    ''' <summary>Control de un formulario por su nombre (propiedad WithEvents o campo privado).</summary>
-    Private Shared Function Ctl(Of T)(frm As Object, nombre As String) As T
-        Dim pr = frm.GetType().GetProperty(nombre, Flags)
-        If pr IsNot Nothing Then Return CType(pr.GetValue(frm), T)
-        Return CType(frm.GetType().GetField(nombre, Flags).GetValue(frm), T)
-    End Function
-
-    ''' <summary>La instancia por defecto de un formulario (My.Forms), la que usan sus llamadores.</summary>
-    Private Shared Function Predeterminado(Of T)() As T
-        Dim asm = GetType(BDTools).Assembly
-        Dim forms = asm.GetType("RalraLio.My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty(GetType(T).Name).GetValue(forms), T)
-    End Function
-
     Private Shared Function Mensaje() As String
-        Return Ctl(Of ToolStripStatusLabel)(Predeterminado(Of Main)(), "LblMensaje").Text
+        Return Miembro(Of ToolStripStatusLabel)(PorDefecto(Of Main)(), "LblMensaje").Text
     End Function
-
-    ''' <summary>Corre la acción contestando cada ventana modal que abra con responder.</summary>
-    Private Shared Sub ConDialogos(accion As Action, responder As Func(Of Form, Boolean))
-        Dim vistas As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.Modal AndAlso f.Visible AndAlso Not vistas.Contains(f) AndAlso responder(f) Then vistas.Add(f)
-                                   Next
-                               End Sub
-            t.Start()
-            accion()
-        End Using
-    End Sub
 
     ''' <summary>Contesta Sí / Aceptar a los cuadros de mensaje.</summary>
     Private Shared Function Si(f As Form) As Boolean
@@ -78,14 +34,14 @@ Public Class P10Tests
     End Function
 
     Private Shared Function Stock(alm As Integer, art As String) As Decimal
-        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=@a AND id_articulo=@i", P("@a", alm), P("@i", art)), 0D))
+        Return Convert.ToDecimal(If(Sql("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=@a AND id_articulo=@i", Parametro("@a", alm), Parametro("@i", art)), 0D))
     End Function
 
     ''' <summary>Un artículo con sus catálogos sembrados (para los trabajos que parten de uno).</summary>
     Private Shared Function Articulo(descripcion As String) As String
         Dim id = Codigo("A")
         Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tipart, id_categorias, id_subcategoria, id_marcas, id_modelo, id_tax, Inventariable, estado) " &
-            "VALUES (@i, @d, '01', '01', 1, 1, 1, 1, 1, 1, 1)", P("@i", id), P("@d", descripcion))
+            "VALUES (@i, @d, '01', '01', 1, 1, 1, 1, 1, 1, 1)", Parametro("@i", id), Parametro("@d", descripcion))
         Return id
     End Function
 
@@ -93,11 +49,11 @@ Public Class P10Tests
     Private Shared Sub Linea(alm As Integer, clase As String, tipo As Integer, voucher As Integer, sec As Integer, art As String, cant As Decimal, costo As Decimal)
         Sql("INSERT INTO tbl_inventad (id_almacen, clasemov, id_tipmov, voucher, Secuencia, id_articulo, Cantidad, Costocompra, Total, id_moneda, estado) " &
             "VALUES (@a, @c, @t, @v, @s, @i, @q, @k, 0, 1, 1)",
-            P("@a", alm), P("@c", clase), P("@t", tipo), P("@v", voucher), P("@s", sec), P("@i", art), P("@q", cant), P("@k", costo))
+            Parametro("@a", alm), Parametro("@c", clase), Parametro("@t", tipo), Parametro("@v", voucher), Parametro("@s", sec), Parametro("@i", art), Parametro("@q", cant), Parametro("@k", costo))
     End Sub
 
     Private Shared Function Voucher(alm As Integer, clase As String) As Integer
-        Return Convert.ToInt32(Sql("SELECT IFNULL(MAX(Voucher),0)+1 FROM tbl_inventah WHERE id_almacen=@a AND ClaseMov=@c", P("@a", alm), P("@c", clase))) + 1000
+        Return Convert.ToInt32(Sql("SELECT IFNULL(MAX(Voucher),0)+1 FROM tbl_inventah WHERE id_almacen=@a AND ClaseMov=@c", Parametro("@a", alm), Parametro("@c", clase))) + 1000
     End Function
 
     ''' <summary>Un ajuste enviado a aprobación desde su formulario; devuelve su número.</summary>
@@ -105,12 +61,12 @@ Public Class P10Tests
         Using frm As New frmAjusteInventario()
             frm.Show()
             Application.DoEvents()
-            Dim alm = Ctl(Of ComboBox)(frm, "cboAlmacen")
+            Dim alm = Miembro(Of ComboBox)(frm, "cboAlmacen")
             alm.SelectedIndex = alm.Items.Cast(Of Object)().ToList().FindIndex(Function(o) o.ToString() = "ALMACEN PRINCIPAL")
-            Ctl(Of ComboBox)(frm, "cboClase").SelectedIndex = clase
-            Ctl(Of ComboBox)(frm, "cboMotivo").SelectedItem = "MERMA"
-            Ctl(Of TextBox)(frm, "txtJustificacion").Text = "Merma detectada en la revisión semanal"
-            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Miembro(Of ComboBox)(frm, "cboClase").SelectedIndex = clase
+            Miembro(Of ComboBox)(frm, "cboMotivo").SelectedItem = "MERMA"
+            Miembro(Of TextBox)(frm, "txtJustificacion").Text = "Merma detectada en la revisión semanal"
+            Dim grid = Miembro(Of DataGridView)(frm, "grid")
             Dim i = grid.Rows.Add()
             grid.Rows(i).Cells("Articulo").Value = art
             Llamar(frm, "grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("Articulo").Index, i))
@@ -125,7 +81,7 @@ Public Class P10Tests
         Using frm As New frmAprobarAjustes()
             frm.Show()
             Application.DoEvents()
-            Dim grid = Ctl(Of DataGridView)(frm, "gridPend")
+            Dim grid = Miembro(Of DataGridView)(frm, "gridPend")
             Dim fila = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("Id").Value) = idAjuste)
             grid.CurrentCell = fila.Cells("Id")
             ConDialogos(Sub() Llamar(frm, "btnAprobar_Click", frm, EventArgs.Empty), AddressOf Si)
@@ -142,81 +98,81 @@ Public Class P10Tests
         Using frm As New Articulo()
             frm.Tag = "Nuevo"
             Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
-            Ctl(Of TextBox)(frm, "TxtCodigo").Text = cod
-            Ctl(Of TextBox)(frm, "TxtDescripcion").Text = "galleta de avena"
+            Miembro(Of TextBox)(frm, "TxtCodigo").Text = cod
+            Miembro(Of TextBox)(frm, "TxtDescripcion").Text = "galleta de avena"
             For Each c In {"TxtTipo:01", "TxtUmedida:01", "TxtCategoria:1", "TxtSubcategoria:1", "TxtMarca:1", "TxtModelo:1", "TxtTax:1",
                            "TxtComis:0", "TxtAlto:0", "Txtlargo:0", "TxtAncho:0", "TxtVolumen:0", "TxtPeso:0"}
-                Ctl(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
+                Miembro(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
             Next
-            Dim listas = Ctl(Of DataGridView)(frm, "DtListas")
+            Dim listas = Miembro(Of DataGridView)(frm, "DtListas")
             listas.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells(0).Value) = 1).Cells("X").Value = True
             Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
         End Using
-        Assert.Equal("GALLETA DE AVENA", Sql("SELECT Descripcion FROM tbl_articulos WHERE id=@i", P("@i", cod)))
-        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
+        Assert.Equal("GALLETA DE AVENA", Sql("SELECT Descripcion FROM tbl_articulos WHERE id=@i", Parametro("@i", cod)))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
 
         ' J17: el precio con IGV se escribe en la lista; el valor sin IGV sale de él.
         Using frm As New PreciosLista()
             frm.Show()
             Application.DoEvents()
-            Ctl(Of ComboBox)(frm, "DtLp").SelectedValue = 1
-            Ctl(Of TextBox)(frm, "TxtId").Text = cod
+            Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtId").Text = cod
             frm.Buscar()
-            Dim grid = Ctl(Of DataGridView)(frm, "DgList")
+            Dim grid = Miembro(Of DataGridView)(frm, "DgList")
             Assert.Equal(1, grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
             grid.Rows(0).Cells(6).Value = "11.80"
             Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
         End Using
-        Assert.Equal(11.8D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
-        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", P("@i", cod))))
+        Assert.Equal(11.8D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
 
         ' J37: un ingreso por compra de 12 unidades a 4.50 desde Movimientos.
-        Dim inv = Predeterminado(Of Inventario)()
+        Dim inv = PorDefecto(Of Inventario)()
         Dim vale As Integer
         Try
             inv.Tag = "Nuevo"
             inv.Show()
             Application.DoEvents()
-            Ctl(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
-            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
-            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
-            Ctl(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
-            vale = CInt(Ctl(Of TextBox)(inv, "TxtDato2").Text)
+            Miembro(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
+            Miembro(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
+            vale = CInt(Miembro(Of TextBox)(inv, "TxtDato2").Text)
             ConDialogos(Sub() Llamar(inv, "NuevoItem"),
                         Function(f)
                             If TypeOf f IsNot RegInventarioItem Then Return Si(f)
                             f.BeginInvoke(Sub()
-                                              Ctl(Of TextBox)(f, "TxtCodigo").Text = cod
-                                              Ctl(Of TextBox)(f, "TxtCantidad").Text = "12"
-                                              Ctl(Of TextBox)(f, "TxtCosto").Text = "4.50"
-                                              Ctl(Of Button)(f, "CmdAceptar").PerformClick()
+                                              Miembro(Of TextBox)(f, "TxtCodigo").Text = cod
+                                              Miembro(Of TextBox)(f, "TxtCantidad").Text = "12"
+                                              Miembro(Of TextBox)(f, "TxtCosto").Text = "4.50"
+                                              Miembro(Of Button)(f, "CmdAceptar").PerformClick()
                                               f.Close()
                                           End Sub)
                             Return True
                         End Function)
-            Ctl(Of TextBox)(inv, "TxtRef1").Text = "factura f001-77"
+            Miembro(Of TextBox)(inv, "TxtRef1").Text = "factura f001-77"
             Llamar(inv, "Guardar")
         Finally
             inv.Close()
         End Try
         Assert.Equal(12D, Stock(1, cod))
-        Assert.Equal("FACTURA F001-77", Sql("SELECT Referencia1 FROM tbl_inventah WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", P("@v", vale)))
+        Assert.Equal("FACTURA F001-77", Sql("SELECT Referencia1 FROM tbl_inventah WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", Parametro("@v", vale)))
 
         ' J39/J40: una merma de 5 se pide, se aprueba y descuenta el stock al costo promedio.
         Dim idAj = AjustePendiente(cod, 0, "5")
-        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
+        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", Parametro("@i", idAj)))
         Aprobar(idAj)
-        Assert.Equal("APROBADO", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
-        Assert.Equal(22.5D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_inventad d JOIN tbl_ajustes_inventario a ON a.Voucher=d.Voucher AND d.ClaseMov='Salida' AND d.id_almacen=a.id_almacen WHERE a.id=@i", P("@i", idAj))))
+        Assert.Equal("APROBADO", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", Parametro("@i", idAj)))
+        Assert.Equal(22.5D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_inventad d JOIN tbl_ajustes_inventario a ON a.Voucher=d.Voucher AND d.ClaseMov='Salida' AND d.id_almacen=a.id_almacen WHERE a.id=@i", Parametro("@i", idAj))))
 
         ' J36: la consulta de stock muestra las 7 que quedan y su costo promedio.
         Using frm As New Stock()
             frm.Show()
             Application.DoEvents()
-            Ctl(Of ComboBox)(frm, "DtAlm").SelectedValue = 1
-            Ctl(Of TextBox)(frm, "TxtId").Text = cod
+            Miembro(Of ComboBox)(frm, "DtAlm").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtId").Text = cod
             frm.BuscarStock()
-            Dim fila = Ctl(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single()
+            Dim fila = Miembro(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single()
             Assert.Equal(7D, CDec(fila.SubItems(7).Text))
             Assert.Equal(4.5D, CDec(fila.SubItems(8).Text))
         End Using
@@ -228,14 +184,14 @@ Public Class P10Tests
         Dim art = Articulo("HARINA A FECHA")
         Dim v1 = Voucher(1, "Ingreso")
         Linea(1, "Ingreso", 1, v1, 1, art, 8D, 2D)
-        Sql("UPDATE tbl_inventah SET FechaHora = NOW() - INTERVAL 3 DAY WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", P("@v", v1))
+        Sql("UPDATE tbl_inventah SET FechaHora = NOW() - INTERVAL 3 DAY WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", Parametro("@v", v1))
         Linea(1, "Ingreso", 1, v1 + 1, 1, art, 5D, 2D)
         Using frm As New StockFecha()
             frm.Show()
             Application.DoEvents()
-            Ctl(Of DateTimePicker)(frm, "TxtHasta").Value = Now.AddDays(-2)
+            Miembro(Of DateTimePicker)(frm, "TxtHasta").Value = Now.AddDays(-2)
             frm.BuscarStock()
-            Dim fila = Ctl(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(2).Text = art)
+            Dim fila = Miembro(Of ListView)(frm, "LstDetalle").Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(2).Text = art)
             Assert.Equal(8D, CDec(fila.SubItems(5).Text))
         End Using
         Assert.Equal(13D, Stock(1, art))
@@ -246,52 +202,52 @@ Public Class P10Tests
     Public Sub ConteoFisico_SeRegistraSeIniciaYCompara()
         Dim art = Articulo("ACEITE CONTEO")
         Linea(1, "Ingreso", 1, Voucher(1, "Ingreso"), 1, art, 10D, 3D)
-        Dim toma = Predeterminado(Of Tomaconteofisico)()
+        Dim toma = PorDefecto(Of Tomaconteofisico)()
         toma.Show()
         toma.LoadChecks()
         Application.DoEvents()
-        Ctl(Of ComboBox)(toma, "DtAlmacen").SelectedValue = 1
-        Ctl(Of ComboBox)(toma, "DtZona").SelectedValue = 1
-        Ctl(Of TextBox)(toma, "TxtDescripción").Text = "conteo mensual zona a"
-        Ctl(Of TextBox)(toma, "TxtResponsable").Text = "jefe de almacen"
+        Miembro(Of ComboBox)(toma, "DtAlmacen").SelectedValue = 1
+        Miembro(Of ComboBox)(toma, "DtZona").SelectedValue = 1
+        Miembro(Of TextBox)(toma, "TxtDescripción").Text = "conteo mensual zona a"
+        Miembro(Of TextBox)(toma, "TxtResponsable").Text = "jefe de almacen"
         Llamar(toma, "CmdAceptar_Click", toma, EventArgs.Empty)
         Dim id = Convert.ToInt32(Sql("SELECT MAX(id_inventario) FROM tbl_tomainventah WHERE Comentario='CONTEO MENSUAL ZONA A'"))
-        Assert.Equal(1, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", P("@i", id))))
+        Assert.Equal(1, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", Parametro("@i", id))))
 
         Using frm As New TomaInventarios()
             frm.Show()
             Application.DoEvents()
             Llamar(frm, "btnBuscar_Click", frm, EventArgs.Empty)
-            Dim lst = Ctl(Of ListView)(frm, "LstDetalle")
+            Dim lst = Miembro(Of ListView)(frm, "LstDetalle")
             lst.Items.Cast(Of ListViewItem)().Single(Function(i) CInt(i.Text) = id).Selected = True
             ConDialogos(Sub() Llamar(frm, "BtnIniciar_Click", frm, EventArgs.Empty), AddressOf Si)
         End Using
-        Assert.Equal(2, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", P("@i", id))))
+        Assert.Equal(2, Convert.ToInt32(Sql("SELECT Estado FROM tbl_tomainventah WHERE id_inventario=@i", Parametro("@i", id))))
         ' El equipo de conteo registra 9 de las 10 que dice el sistema.
-        Sql("INSERT INTO tbl_tomainventad (id_inventario, id_articulo, Cantidad) VALUES (@i, @a, 9)", P("@i", id), P("@a", art))
-        Assert.Equal(-3D, Convert.ToDecimal(Sql("SELECT Valor_diferencia FROM vw_tomainventario WHERE id_inventario=@i", P("@i", id))))
-        Assert.Equal("Salida", Sql("SELECT Clase FROM vw_toma_ajustes_inventario WHERE id_inventario=@i", P("@i", id)))
+        Sql("INSERT INTO tbl_tomainventad (id_inventario, id_articulo, Cantidad) VALUES (@i, @a, 9)", Parametro("@i", id), Parametro("@a", art))
+        Assert.Equal(-3D, Convert.ToDecimal(Sql("SELECT Valor_diferencia FROM vw_tomainventario WHERE id_inventario=@i", Parametro("@i", id))))
+        Assert.Equal("Salida", Sql("SELECT Clase FROM vw_toma_ajustes_inventario WHERE id_inventario=@i", Parametro("@i", id)))
     End Sub
 
     ' J41: un tipo de movimiento nuevo se guarda y el ingreso manual lo ofrece.
     <Fact>
     Public Sub TipoMovimiento_NuevoSeGuardaYSeOfreceEnElIngreso()
         Dim id = 500 + (Now.Second Mod 50) * 10 + _sec Mod 10
-        Sql("DELETE FROM tbl_tipmov WHERE id=@i", P("@i", id))
+        Sql("DELETE FROM tbl_tipmov WHERE id=@i", Parametro("@i", id))
         Using frm As New frmEditarTipoMovimiento(Nothing, Nothing)
-            Ctl(Of TextBox)(frm, "_txtId").Text = id.ToString()
-            Ctl(Of TextBox)(frm, "_txtDescripcion").Text = "DONACION RECIBIDA"
-            Ctl(Of TextBox)(frm, "_txtSunat").Text = "99"
-            Ctl(Of ComboBox)(frm, "_cboClase").SelectedItem = "Ingreso"
+            Miembro(Of TextBox)(frm, "_txtId").Text = id.ToString()
+            Miembro(Of TextBox)(frm, "_txtDescripcion").Text = "DONACION RECIBIDA"
+            Miembro(Of TextBox)(frm, "_txtSunat").Text = "99"
+            Miembro(Of ComboBox)(frm, "_cboClase").SelectedItem = "Ingreso"
             Llamar(frm, "Guardar")
             Assert.Equal(DialogResult.OK, frm.DialogResult)
         End Using
         Using lista As New frmTiposMovimiento()
-            Assert.Contains(Ctl(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)(), Function(i) i.Text = id.ToString() AndAlso i.SubItems(1).Text = "DONACION RECIBIDA")
+            Assert.Contains(Miembro(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)(), Function(i) i.Text = id.ToString() AndAlso i.SubItems(1).Text = "DONACION RECIBIDA")
         End Using
         Dim ofrecidos = BDTools.CargaDS("select id,descripcion from  tbl_tipmov where estado=1 and reservado=0 and guia=0 and clase='Ingreso'").Tables(0)
         Assert.Contains(ofrecidos.Rows.Cast(Of DataRow)(), Function(r) CInt(r("id")) = id)
-        Sql("DELETE FROM tbl_tipmov WHERE id=@i", P("@i", id))
+        Sql("DELETE FROM tbl_tipmov WHERE id=@i", Parametro("@i", id))
     End Sub
 
     ' J49: un ingreso sin orden de compra entra al almacén descontando la merma y fija el costo.
@@ -301,11 +257,11 @@ Public Class P10Tests
         Using frm As New frmIngresoAlmacen()
             frm.Show()
             Application.DoEvents()
-            Dim alm = Ctl(Of ComboBox)(frm, "cboAlmacen")
+            Dim alm = Miembro(Of ComboBox)(frm, "cboAlmacen")
             alm.SelectedIndex = alm.Items.Cast(Of Object)().ToList().FindIndex(Function(o) o.ToString() = "ALMACEN PRINCIPAL")
-            Ctl(Of ComboBox)(frm, "cboOrigen").SelectedIndex = 1
-            Ctl(Of TextBox)(frm, "txtProvNombre").Text = "BODEGA DON PEPE"
-            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Miembro(Of ComboBox)(frm, "cboOrigen").SelectedIndex = 1
+            Miembro(Of TextBox)(frm, "txtProvNombre").Text = "BODEGA DON PEPE"
+            Dim grid = Miembro(Of DataGridView)(frm, "grid")
             Dim i = grid.Rows.Add()
             grid.Rows(i).Cells("Articulo").Value = art
             Llamar(frm, "grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("Articulo").Index, i))
@@ -315,7 +271,7 @@ Public Class P10Tests
             Llamar(frm, "btnGuardar_Click", frm, EventArgs.Empty)
         End Using
         Assert.Equal(18D, Stock(1, art))
-        Assert.Equal(3.2D, Convert.ToDecimal(Sql("SELECT costo_ultimo FROM tbl_articulos WHERE id=@i", P("@i", art))))
+        Assert.Equal(3.2D, Convert.ToDecimal(Sql("SELECT costo_ultimo FROM tbl_articulos WHERE id=@i", Parametro("@i", art))))
         Assert.Equal(1, Convert.ToInt32(Sql("SELECT estado FROM tbl_ingresos_almacen WHERE id=(SELECT MAX(id) FROM tbl_ingresos_almacen)")))
     End Sub
 
@@ -324,15 +280,15 @@ Public Class P10Tests
     Public Sub Tabla10_SeEditaYLaListaLoMuestra()
         Sql("INSERT IGNORE INTO tbl_sunat_tabla10 (codigo, descripcion_corta, descripcion, vigente) VALUES ('91','OTROS','Comprobante no domiciliado',1)")
         Using frm As New frmEditarTabla10("91")
-            Ctl(Of TextBox)(frm, "_txtDescCorta").Text = "NO DOMICILIADO"
-            Ctl(Of CheckBox)(frm, "_chkVigente").Checked = False
+            Miembro(Of TextBox)(frm, "_txtDescCorta").Text = "NO DOMICILIADO"
+            Miembro(Of CheckBox)(frm, "_chkVigente").Checked = False
             Llamar(frm, "Guardar", frm, EventArgs.Empty)
             Assert.Equal(DialogResult.OK, frm.DialogResult)
         End Using
         Using lista As New frmTablaSunat10()
-            Ctl(Of CheckBox)(lista, "_chkSoloVigentes").Checked = False
-            Ctl(Of TextBox)(lista, "_txtFiltro").Text = "no domiciliado"
-            Dim it = Ctl(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)().Single()
+            Miembro(Of CheckBox)(lista, "_chkSoloVigentes").Checked = False
+            Miembro(Of TextBox)(lista, "_txtFiltro").Text = "no domiciliado"
+            Dim it = Miembro(Of ListView)(lista, "_lv").Items.Cast(Of ListViewItem)().Single()
             Assert.Equal("91", it.Text)
             Assert.Equal("NO", it.SubItems(3).Text)
         End Using
@@ -342,17 +298,17 @@ Public Class P10Tests
     <Fact>
     Public Sub TipoCambio_SeTraeDelServicioYQuedaGuardado()
         Dim mes = New Date(2024, 2, 1)
-        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", P("@d", mes), P("@h", mes.AddMonths(1).AddDays(-1)))
+        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", Parametro("@d", mes), Parametro("@h", mes.AddMonths(1).AddDays(-1)))
         Using api As New TipoCambioApi.TipoCambioApiServer("http://127.0.0.1:18093/")
             api.Start()
             Using frm As New frmTipoCambio()
-                Ctl(Of DateTimePicker)(frm, "_desde").Value = mes
-                Ctl(Of DateTimePicker)(frm, "_hasta").Value = mes.AddMonths(1).AddDays(-1)
+                Miembro(Of DateTimePicker)(frm, "_desde").Value = mes
+                Miembro(Of DateTimePicker)(frm, "_hasta").Value = mes.AddMonths(1).AddDays(-1)
                 Llamar(frm, "SincronizarSunat")
             End Using
         End Using
         ' Febrero de 2024 tiene 21 días hábiles; cada uno con la cotización que el servicio da para su fecha.
-        Assert.Equal(21L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND origen='SUNAT' AND Fecha BETWEEN @d AND @h", P("@d", mes), P("@h", mes.AddMonths(1).AddDays(-1)))))
+        Assert.Equal(21L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND origen='SUNAT' AND Fecha BETWEEN @d AND @h", Parametro("@d", mes), Parametro("@h", mes.AddMonths(1).AddDays(-1)))))
         Dim esperado = TipoCambioApi.TipoCambioApiServer.Cotizacion(New Date(2024, 2, 15))
         Dim r = TipoCambioService.Obtener(New Date(2024, 2, 15))
         Assert.Equal(TipoCambioService.Fuente.Guardado, r.Origen)
@@ -366,22 +322,22 @@ Public Class P10Tests
         Using frm As New Promocion()
             frm.Show()
             Application.DoEvents()
-            Ctl(Of ComboBox)(frm, "CboTipo").SelectedValue = 1
-            Ctl(Of TextBox)(frm, "TxtCodigo").Text = art
-            Ctl(Of TextBox)(frm, "TxtCant").Text = "3.50"
-            Ctl(Of TextBox)(frm, "TxtComentarios").Text = "precio especial yogurt"
-            Ctl(Of DateTimePicker)(frm, "TxtDesde").Value = Now.Date.AddDays(-1)
-            Ctl(Of DateTimePicker)(frm, "TxtHasta").Value = Now.Date.AddDays(7)
+            Miembro(Of ComboBox)(frm, "CboTipo").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtCodigo").Text = art
+            Miembro(Of TextBox)(frm, "TxtCant").Text = "3.50"
+            Miembro(Of TextBox)(frm, "TxtComentarios").Text = "precio especial yogurt"
+            Miembro(Of DateTimePicker)(frm, "TxtDesde").Value = Now.Date.AddDays(-1)
+            Miembro(Of DateTimePicker)(frm, "TxtHasta").Value = Now.Date.AddDays(7)
             Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
-            Assert.NotEqual("Id", Ctl(Of Label)(frm, "LblId").Text)
+            Assert.NotEqual("Id", Miembro(Of Label)(frm, "LblId").Text)
         End Using
-        Using lista = Predeterminado(Of Promociones)()
+        Using lista = PorDefecto(Of Promociones)()
             lista.Show()
             Application.DoEvents()
-            Ctl(Of DateTimePicker)(lista, "TxtDesde").Value = Now.Date.AddDays(-1)
-            Ctl(Of DateTimePicker)(lista, "TxtHasta").Value = Now.Date.AddDays(7)
+            Miembro(Of DateTimePicker)(lista, "TxtDesde").Value = Now.Date.AddDays(-1)
+            Miembro(Of DateTimePicker)(lista, "TxtHasta").Value = Now.Date.AddDays(7)
             lista.Buscar()
-            Dim fila = Ctl(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Last(Function(i) i.SubItems(7).Text = "PRECIO ESPECIAL YOGURT")
+            Dim fila = Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Last(Function(i) i.SubItems(7).Text = "PRECIO ESPECIAL YOGURT")
             Assert.Equal("1", fila.SubItems(1).Text)
             lista.Close()
         End Using
@@ -391,21 +347,21 @@ Public Class P10Tests
     <Fact>
     Public Sub Almacen_NuevoSeGuardaYSeLista()
         Dim nombre = Codigo("ALM ")
-        Dim frm = Predeterminado(Of Almacen)()
+        Dim frm = PorDefecto(Of Almacen)()
         frm.Tag = "Nuevo"
-        Ctl(Of Label)(frm, "LblId").Text = ""
-        Ctl(Of TextBox)(frm, "TxtAlm").Text = nombre.ToLower()
-        Ctl(Of TextBox)(frm, "TxtDir").Text = "av. los olivos 300"
-        Ctl(Of CheckBox)(frm, "ChkEstado").Checked = True
+        Miembro(Of Label)(frm, "LblId").Text = ""
+        Miembro(Of TextBox)(frm, "TxtAlm").Text = nombre.ToLower()
+        Miembro(Of TextBox)(frm, "TxtDir").Text = "av. los olivos 300"
+        Miembro(Of CheckBox)(frm, "ChkEstado").Checked = True
         Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
-        Dim id = CInt(Ctl(Of Label)(frm, "LblId").Text)
+        Dim id = CInt(Miembro(Of Label)(frm, "LblId").Text)
         frm.Close()
         Using lista As New Almacenes()
-            Ctl(Of TextBox)(lista, "TxtNom").Text = nombre
+            Miembro(Of TextBox)(lista, "TxtNom").Text = nombre
             lista.Buscar()
-            Assert.Equal(id.ToString(), Ctl(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Single().Text)
+            Assert.Equal(id.ToString(), Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Single().Text)
         End Using
-        Assert.Equal("AV. LOS OLIVOS 300", Sql("SELECT Direccion FROM tbl_almacenes WHERE id=@i", P("@i", id)))
+        Assert.Equal("AV. LOS OLIVOS 300", Sql("SELECT Direccion FROM tbl_almacenes WHERE id=@i", Parametro("@i", id)))
     End Sub
 
     ' J68–J74: cada catálogo guarda desde su propio diálogo lo que el artículo luego valida.
@@ -415,30 +371,30 @@ Public Class P10Tests
         Dim guardar = Sub(frm As Form, campos As String())
                           frm.Show()
                           For Each c In campos
-                              Ctl(Of TextBox)(frm, c.Split("="c)(0)).Text = c.Split("="c)(1)
+                              Miembro(Of TextBox)(frm, c.Split("="c)(0)).Text = c.Split("="c)(1)
                           Next
                           ConDialogos(Sub() Llamar(frm, "Guardar", frm, EventArgs.Empty), AddressOf Si)
                           frm.Dispose()
                       End Sub
         Dim tipo = (n.GetHashCode() And &HF).ToString("X") & "Z"
-        Sql("DELETE FROM tbl_tipart WHERE id=@i", P("@i", tipo))
-        Sql("DELETE FROM tbl_umedida WHERE id=@i OR Abreviatura=@i", P("@i", tipo))
+        Sql("DELETE FROM tbl_tipart WHERE id=@i", Parametro("@i", tipo))
+        Sql("DELETE FROM tbl_umedida WHERE id=@i OR Abreviatura=@i", Parametro("@i", tipo))
         guardar(New TipoArticulo(), {"txtCod=" & tipo, "txtDesc=tipo " & n})
         guardar(New Categoria(), {"txtDesc=cat " & n})
         guardar(New Subcategoria(), {"txtDesc=sub " & n})
         guardar(New Marca(), {"txtDesc=mar " & n})
         Dim modelo As New Modelo()
         modelo.Show()
-        Ctl(Of ComboBox)(modelo, "cboMarca").SelectedIndex = 0
+        Miembro(Of ComboBox)(modelo, "cboMarca").SelectedIndex = 0
         guardar(modelo, {"txtDesc=mod " & n})
         guardar(New Umedida(), {"txtCod=" & tipo, "txtMedida=med " & n, "txtAbrev=" & tipo})
         guardar(New Impuesto(), {"txtDesc=imp " & n, "txtFactor=10"})
-        Assert.Equal("TIPO " & n, Sql("SELECT Descripcion FROM tbl_tipart WHERE id=@i", P("@i", tipo)))
+        Assert.Equal("TIPO " & n, Sql("SELECT Descripcion FROM tbl_tipart WHERE id=@i", Parametro("@i", tipo)))
         For Each t In {"categorias:CAT", "subcategorias:SUB", "marcas:MAR", "modelos:MOD", "tax:IMP"}
-            Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion=@d", P("@d", t.Split(":"c)(1) & " " & n))))
+            Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion=@d", Parametro("@d", t.Split(":"c)(1) & " " & n))))
         Next
-        Assert.Equal("med " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", P("@i", tipo)))
-        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", P("@d", "IMP " & n))))
+        Assert.Equal("med " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", Parametro("@i", tipo)))
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", Parametro("@d", "IMP " & n))))
     End Sub
 
     ' ── reglas y errores ───────────────────────────────────────────────
@@ -450,7 +406,7 @@ Public Class P10Tests
         Linea(1, "Ingreso", 1, Voucher(1, "Ingreso"), 1, art, 2D, 4D)
         Dim idAj = AjustePendiente(art, 0, "5")
         Aprobar(idAj)
-        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", P("@i", idAj)))
+        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", Parametro("@i", idAj)))
         Assert.Equal(2D, Stock(1, art))
     End Sub
 
@@ -461,33 +417,33 @@ Public Class P10Tests
         Dim v = Voucher(1, "Ingreso")
         Linea(1, "Ingreso", 1, v, 1, art, 10D, 5D)
         Linea(1, "Ingreso", 1, v + 1, 1, art, 10D, 7D)
-        Assert.Equal(6D, Convert.ToDecimal(Sql("SELECT c_Promedio FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", P("@i", art))))
+        Assert.Equal(6D, Convert.ToDecimal(Sql("SELECT c_Promedio FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", Parametro("@i", art))))
         Linea(1, "Salida", 30, Voucher(1, "Salida"), 1, art, 4D, 0D)
-        Assert.Equal(96D, Convert.ToDecimal(Sql("SELECT c_total FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", P("@i", art))))
+        Assert.Equal(96D, Convert.ToDecimal(Sql("SELECT c_total FROM tbl_stock WHERE id_almacen=1 AND id_articulo=@i", Parametro("@i", art))))
     End Sub
 
     ' Un ingreso por compra exige costo: sin él la línea no se registra.
     <Fact>
     Public Sub IngresoPorCompra_SinCostoNoRegistraLaLinea()
         Dim art = Articulo("ARROZ SIN COSTO")
-        Dim inv = Predeterminado(Of Inventario)()
+        Dim inv = PorDefecto(Of Inventario)()
         Try
             inv.Tag = "Nuevo"
             inv.Show()
             Application.DoEvents()
-            Ctl(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
-            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
-            Ctl(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
-            Ctl(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
+            Miembro(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
+            Miembro(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
             Dim aviso As String = Nothing
             ConDialogos(Sub() Llamar(inv, "NuevoItem"),
                         Function(f)
                             If TypeOf f Is RegInventarioItem Then
                                 f.BeginInvoke(Sub()
-                                                  Ctl(Of TextBox)(f, "TxtCodigo").Text = art
-                                                  Ctl(Of TextBox)(f, "TxtCantidad").Text = "3"
-                                                  Ctl(Of TextBox)(f, "TxtCosto").Text = "0"
-                                                  Ctl(Of Button)(f, "CmdAceptar").PerformClick()
+                                                  Miembro(Of TextBox)(f, "TxtCodigo").Text = art
+                                                  Miembro(Of TextBox)(f, "TxtCantidad").Text = "3"
+                                                  Miembro(Of TextBox)(f, "TxtCosto").Text = "0"
+                                                  Miembro(Of Button)(f, "CmdAceptar").PerformClick()
                                                   f.Close()
                                               End Sub)
                             Else
@@ -500,7 +456,7 @@ Public Class P10Tests
         Finally
             inv.Close()
         End Try
-        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventad WHERE id_articulo=@i", P("@i", art))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventad WHERE id_articulo=@i", Parametro("@i", art))))
     End Sub
 
     ' Un artículo con una categoría que no existe no se guarda.
@@ -510,15 +466,15 @@ Public Class P10Tests
         Using frm As New Articulo()
             frm.Tag = "Nuevo"
             Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
-            Ctl(Of TextBox)(frm, "TxtCodigo").Text = cod
-            Ctl(Of TextBox)(frm, "TxtDescripcion").Text = "producto huerfano"
+            Miembro(Of TextBox)(frm, "TxtCodigo").Text = cod
+            Miembro(Of TextBox)(frm, "TxtDescripcion").Text = "producto huerfano"
             For Each c In {"TxtTipo:01", "TxtUmedida:01", "TxtCategoria:999", "TxtSubcategoria:1", "TxtMarca:1", "TxtModelo:1", "TxtTax:1"}
-                Ctl(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
+                Miembro(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
             Next
             Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
         End Using
         Assert.Contains("LA CATEGORÍA SELECCIONADA NO EXISTE", Mensaje())
-        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos WHERE id=@i", P("@i", cod))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos WHERE id=@i", Parametro("@i", cod))))
     End Sub
 
     ' Anular un ingreso cuya mercadería ya salió está bloqueado; uno libre se anula y el stock vuelve.
@@ -543,7 +499,7 @@ Public Class P10Tests
         Using frm As New frmIngresoAlmacen()
             frm.Show()
             Application.DoEvents()
-            Dim grid = Ctl(Of DataGridView)(frm, "grid")
+            Dim grid = Miembro(Of DataGridView)(frm, "grid")
             Dim i = grid.Rows.Add()
             grid.Rows(i).Cells("Articulo").Value = "NO-EXISTE-" & Codigo("X")
             grid.Rows(i).Cells("Cantidad").Value = "1"
@@ -557,7 +513,7 @@ Public Class P10Tests
     <Fact>
     Public Sub TipoCambio_FinDeSemanaArrastraElViernes()
         Dim viernes = New Date(2024, 3, 8)
-        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", P("@d", viernes), P("@h", viernes.AddDays(2)))
+        Sql("DELETE FROM tbl_tc WHERE id_moneda=2 AND Fecha BETWEEN @d AND @h", Parametro("@d", viernes), Parametro("@h", viernes.AddDays(2)))
         Using api As New TipoCambioApi.TipoCambioApiServer("http://127.0.0.1:18093/")
             api.Start()
             Assert.True(TipoCambioService.Obtener(viernes).Hay)
@@ -566,6 +522,6 @@ Public Class P10Tests
             Assert.Equal(viernes, domingo.Fecha)
             Assert.Equal(TipoCambioApi.TipoCambioApiServer.Cotizacion(viernes).Venta, domingo.Venta)
         End Using
-        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND Fecha=@f", P("@f", viernes.AddDays(2)))))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND Fecha=@f", Parametro("@f", viernes.AddDays(2)))))
     End Sub
 End Class

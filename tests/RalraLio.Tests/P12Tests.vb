@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports RalraLio
@@ -11,8 +10,6 @@ Imports RalraLio
 ''' </summary>
 <Collection("DB")>
 Public Class P12Tests
-    Private Shared ReadOnly Asm As Assembly = GetType(PDFComisiones).Assembly
-    Private Shared _n As Integer = 0
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-PE")
@@ -33,22 +30,11 @@ Public Class P12Tests
 
     ' ── apoyo ──────────────────────────────────────────────────────────
 
-    Private Shared Function Miembro(obj As Object, nombre As String) As Object
-        Const F As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p = obj.GetType().GetProperty(nombre, F)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return obj.GetType().GetField(nombre, F).GetValue(obj)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
-    End Function
-
     ''' <summary>Un vendedor nuevo con correo; devuelve su código.</summary>
     Private Shared Function Vendedor(ByRef nombre As String) As String
-        Dim id = "P12V" & Nuevo()
+        Dim id = "P12V" & NumeroNuevo()
         nombre = "VENDEDOR " & id
-        Sql("INSERT INTO tbl_vendedores (id, Nombres, Email) VALUES (@i, @n, @e)", Par("@i", id), Par("@n", nombre), Par("@e", id.ToLower() & "@empresa.demo"))
+        Sql("INSERT INTO tbl_vendedores (id, Nombres, Email) VALUES (@i, @n, @e)", Parametro("@i", id), Parametro("@n", nombre), Parametro("@e", id.ToLower() & "@empresa.demo"))
         Return id
     End Function
 
@@ -72,19 +58,6 @@ Public Class P12Tests
         Return srv
     End Function
 
-    Private Shared Function Sql(q As String, ParamArray p As MySqlParameter()) As Object
-        Return DatabaseHelper.ExecuteScalar(q, p)
-    End Function
-
-    Private Shared Function Par(n As String, v As Object) As MySqlParameter
-        Return New MySqlParameter(n, v)
-    End Function
-
-    Private Shared Function Nuevo() As Integer
-        _n += 1
-        Return CInt(Now.TimeOfDay.TotalSeconds Mod 80000) * 10 + _n
-    End Function
-
     Private Shared Function Carpeta(nombre As String) As String
         Dim d = Path.Combine(Path.GetTempPath(), "p12_" & nombre)
         If Directory.Exists(d) Then Directory.Delete(d, True)
@@ -105,17 +78,17 @@ Public Class P12Tests
     ''' <summary>Pedido de la serie 1 por 123.45 (2 × 50.00 y 1 × 23.45, vendedor V01) a un cliente nuevo,
     ''' facturado (01) como lo factura el programa (sp_pedidotofac_V2). Devuelve el número de la factura.</summary>
     Private Shared Function Factura(ByRef ruc As String, Optional vendedor As String = "V01", Optional condPago As Integer = 1) As Integer
-        Dim nro As Integer = Nuevo()
+        Dim nro As Integer = NumeroNuevo()
         ruc = "20" & nro.ToString().PadLeft(9, "0"c)
         Sql("INSERT INTO tbl_clientes (ruc, Nombre, Comercial, Direccion, id_tipdoc, id_condpago, Telefonos, email, Contacto, contacto1) VALUES (@r, @n, '', 'JR. P12 123', 6, 1, '999000111', 'cliente@p12.test', '', '')",
-            Par("@r", ruc), Par("@n", "CLIENTE P12 " & nro))
+            Parametro("@r", ruc), Parametro("@n", "CLIENTE P12 " & nro))
         Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tax, comision) VALUES (@a, 'CUADERNO P12', 'UN', 1, 5), (@b, 'LAPICERO P12', 'UN', 1, 0)",
-            Par("@a", "P12A" & nro), Par("@b", "P12B" & nro))
+            Parametro("@a", "P12A" & nro), Parametro("@b", "P12B" & nro))
         Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, FechaHora, id_cliente, Cliente, id_vendedor, id_moneda, Id_condPago, Estado, TipDoc) " &
-            "VALUES (1, @v, NOW(), @r, @n, @ve, 1, @cp, 3, 'PD')", Par("@v", nro), Par("@r", ruc), Par("@n", "CLIENTE P12 " & nro), Par("@ve", vendedor), Par("@cp", condPago))
+            "VALUES (1, @v, NOW(), @r, @n, @ve, 1, @cp, 3, 'PD')", Parametro("@v", nro), Parametro("@r", ruc), Parametro("@n", "CLIENTE P12 " & nro), Parametro("@ve", vendedor), Parametro("@cp", condPago))
         Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, id_tax, Cantidad, Precio, PrecioO) " &
-            "VALUES (1, @v, 1, @a, 'P', 1, 2, 50, 50), (1, @v, 2, @b, 'P', 1, 1, 23.45, 23.45)", Par("@v", nro), Par("@a", "P12A" & nro), Par("@b", "P12B" & nro))
-        Return Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 1, @v, 0)", Par("@v", nro)).Rows(0)(0))
+            "VALUES (1, @v, 1, @a, 'P', 1, 2, 50, 50), (1, @v, 2, @b, 'P', 1, 1, 23.45, 23.45)", Parametro("@v", nro), Parametro("@a", "P12A" & nro), Parametro("@b", "P12B" & nro))
+        Return Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 1, @v, 0)", Parametro("@v", nro)).Rows(0)(0))
     End Function
 
     ' ── los trabajos ───────────────────────────────────────────────────
@@ -127,8 +100,8 @@ Public Class P12Tests
         Dim docs = Carpeta("docs")
         Declaraciones.Ruta = Carpeta("tickets")
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Carpeta("prn"))
-        Sql("DELETE FROM tbl_imprinters WHERE td = '01' AND serie = 1 AND terminal = @t", Par("@t", My.Computer.Name))
-        Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('01', 1, @t, 'P12TICKET', 2, 2, 0)", Par("@t", My.Computer.Name))
+        Sql("DELETE FROM tbl_imprinters WHERE td = '01' AND serie = 1 AND terminal = @t", Parametro("@t", My.Computer.Name))
+        Sql("INSERT INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('01', 1, @t, 'P12TICKET', 2, 2, 0)", Parametro("@t", My.Computer.Name))
 
         ' Impresora de tickets con driver: ticket en PDF de 72 mm y la factura A4.
         Using r As New Respondedor()
@@ -145,7 +118,7 @@ Public Class P12Tests
         Assert.Contains("SON:CIENTO VEINTITRES CON 45/100 Soles", ticket)
 
         ' Impresora térmica directa (Driver 1): el ticket va en ESC/POS a la impresora.
-        Sql("UPDATE tbl_imprinters SET Driver = 1 WHERE td = '01' AND serie = 1 AND terminal = @t", Par("@t", My.Computer.Name))
+        Sql("UPDATE tbl_imprinters SET Driver = 1 WHERE td = '01' AND serie = 1 AND terminal = @t", Parametro("@t", My.Computer.Name))
         InvocaImpresiones.MandaImpresionComprobantes("01", 1, nro, docs, False)
         Dim escpos = File.ReadAllText(RawPrinterHelper.ArchivoDe("P12TICKET"), Text.Encoding.GetEncoding(858))
         Assert.Contains("123.45", escpos)
@@ -155,7 +128,7 @@ Public Class P12Tests
     ''' <summary>Espera hasta 20 s a que el trabajo de la cola salga de pendiente/imprimiendo.</summary>
     Private Shared Function EstadoFinal(idJob As Integer) As Integer
         For i = 1 To 100
-            Dim e = Convert.ToInt32(Sql("SELECT estado FROM tbl_print_jobs WHERE id = @j", Par("@j", idJob)))
+            Dim e = Convert.ToInt32(Sql("SELECT estado FROM tbl_print_jobs WHERE id = @j", Parametro("@j", idJob)))
             If e >= 2 Then Return e
             Threading.Thread.Sleep(200)
         Next
@@ -166,10 +139,10 @@ Public Class P12Tests
     Public Sub ServidorDeImpresion_SeActivaEnLaPantallaEImprimeLaColaEncolada()
         Dim ruc As String = Nothing
         Factura(ruc)
-        Dim pedido = Convert.ToInt32(Sql("SELECT MAX(id_venta) FROM tbl_pedidoh WHERE id_cliente = @r", Par("@r", ruc)))
+        Dim pedido = Convert.ToInt32(Sql("SELECT MAX(id_venta) FROM tbl_pedidoh WHERE id_cliente = @r", Parametro("@r", ruc)))
         Environment.SetEnvironmentVariable("RALRALIO_PRINTER_DIR", Carpeta("cola"))
-        Dim bueno = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'PRECUENTA', 1, @v, NULL, 'P12COLA', 1, NULL, 'MESA 4|CAJA', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
-        Dim malo = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'RECIBO', 1, @v, NULL, 'P12COLA', 1, NULL, '', NULL)", Par("@v", pedido)).Rows(0)("id_job"))
+        Dim bueno = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'PRECUENTA', 1, @v, NULL, 'P12COLA', 1, NULL, 'MESA 4|CAJA', NULL)", Parametro("@v", pedido)).Rows(0)("id_job"))
+        Dim malo = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_print_encolar('API', 'RECIBO', 1, @v, NULL, 'P12COLA', 1, NULL, '', NULL)", Parametro("@v", pedido)).Rows(0)("id_job"))
 
         ' "CGen > Servidor de impresión / API": esta máquina pasa a ser el servidor y arranca la cola.
         Dim frm As New frmServidorImpresion()
@@ -210,7 +183,7 @@ Public Class P12Tests
         Assert.Contains("ORDEN 001-" & pedido.ToString().PadLeft(7, "0"c), ticket)
         Assert.Contains("MESA 4", ticket)
         Assert.Matches("TOTAL [^\n]*S/\. +123\.45", ticket)
-        Dim err = DatabaseHelper.ExecuteQuery("SELECT intentos, ultimo_error FROM tbl_print_jobs WHERE id = @j", Par("@j", malo)).Rows(0)
+        Dim err = DatabaseHelper.ExecuteQuery("SELECT intentos, ultimo_error FROM tbl_print_jobs WHERE id = @j", Parametro("@j", malo)).Rows(0)
         Assert.Equal(3, Convert.ToInt32(err("intentos")))
         Assert.Contains("RECIBO", err("ultimo_error").ToString())
     End Sub
@@ -222,7 +195,7 @@ Public Class P12Tests
         Dim ruc As String = Nothing
         Dim nro = Factura(ruc, idV)
         Dim anulada = Factura(ruc, idV)
-        Sql("UPDATE tbl_ventah SET Estado = 99 WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @v", Par("@v", anulada))
+        Sql("UPDATE tbl_ventah SET Estado = 99 WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @v", Parametro("@v", anulada))
 
         Dim exp As New ExploraComisiones()
         Llamar(exp, "ExploraComisiones_Load", exp, EventArgs.Empty)
@@ -269,7 +242,7 @@ Public Class P12Tests
         Dim idV = Vendedor(nomV)
         Dim ruc As String = Nothing
         Dim nro = Factura(ruc, idV, 2)
-        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Par("@v", nro))
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Parametro("@v", nro))
         Using smtp = Correo()
             Dim frm As New reporteCobrarVendedor()
             Llamar(frm, "reporteCobrarVendedor_Load", frm, EventArgs.Empty)
@@ -332,7 +305,7 @@ Public Class P12Tests
     Public Sub AvisoWhatsApp_SeEnviaUnaVezYElCrmLoCuenta()
         Dim ruc As String = Nothing
         Factura(ruc)
-        Sql("UPDATE tbl_clientes SET Telefonos = 'CASA 4401122 / CEL +51 987 654 321' WHERE ruc = @r", Par("@r", ruc))
+        Sql("UPDATE tbl_clientes SET Telefonos = 'CASA 4401122 / CEL +51 987 654 321' WHERE ruc = @r", Parametro("@r", ruc))
         Using wa As New WhatsAppApi.WhatsAppApiServer("http://127.0.0.1:18096/", "clave-avisos-local", "clave-chats-local")
             wa.Start()
             Dim cel = AvisoWhatsApp.ResolverCelular(ruc)

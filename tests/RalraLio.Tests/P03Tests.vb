@@ -37,15 +37,9 @@ Public Class P03Fixture
             BDTools.UpdateRegistrosS(sql)
         Next
 
-        ' A test certificate: openssl makes the key and a self-signed certificate in a .p12
-        ' (legacy algorithms, which every PKCS#12 reader here opens).
-        Dim p12 As String = Path.Combine(Carpeta, "firma.p12")
-        Ejecutar("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN={RUC} -keyout ""{Carpeta}/k.pem"" -out ""{Carpeta}/c.pem""")
-        Ejecutar("openssl", $"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{Carpeta}/c.pem"" -inkey ""{Carpeta}/k.pem"" -out ""{p12}"" -passout pass:clave123")
 
         Declaraciones.RucdeEmpresa = RUC
-        Declaraciones.Certificados = p12
-        Declaraciones.CertPassword = "clave123"
+        TestUi.UsarCertificadoDePrueba(Carpeta, RUC)
         Declaraciones.ModoSunat = True
         Directory.CreateDirectory(Declaraciones.RutaSunatTempo)
 
@@ -53,14 +47,6 @@ Public Class P03Fixture
             Sunat = New SunatSoap.SunatSoapServer(c.Endpoint.Address.Uri.GetLeftPart(UriPartial.Authority) & "/")
         End Using
         Sunat.Start()
-    End Sub
-
-    Private Shared Sub Ejecutar(exe As String, args As String)
-        Using p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True})
-            Dim err As String = p.StandardError.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New InvalidOperationException(exe & ": " & err)
-        End Using
     End Sub
 
     ''' <summary>Builds the document as the sales register does and signs it; the zip path.</summary>

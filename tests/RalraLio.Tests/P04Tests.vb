@@ -125,6 +125,7 @@ Public Class P04Tests
         Dim ruc As String = Nothing, art As String = Nothing
         Dim s As Integer = Preparar(ruc, art)
         TipoPedido("Q9", "GUIA,COMPROBANTE,INVENTARIO")
+        TestUi.UsarCertificadoDePrueba(IO.Path.Combine(IO.Path.GetTempPath(), "p04_cert"), TestDb.RucEmpresa)
         Dim nro As Integer = NuevoPedido(s, ruc, art, "Q9")
         Dim reg = Registro(s)
 

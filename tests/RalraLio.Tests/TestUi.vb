@@ -140,6 +140,25 @@ Friend Module TestUi
         t.Start()
         Return t
     End Function
+    ''' <summary>A signing certificate for the company made for the test: openssl makes the key and a
+    ''' self-signed certificate in a .p12 (legacy algorithms, which every PKCS#12 reader here opens),
+    ''' and the program's session (Declaraciones) takes it as the company's certificate.</summary>
+    Sub UsarCertificadoDePrueba(carpeta As String, ruc As String)
+        IO.Directory.CreateDirectory(carpeta)
+        Dim p12 As String = IO.Path.Combine(carpeta, "firma.p12")
+        Ejecutar("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN={ruc} -keyout ""{carpeta}/k.pem"" -out ""{carpeta}/c.pem""")
+        Ejecutar("openssl", $"pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -in ""{carpeta}/c.pem"" -inkey ""{carpeta}/k.pem"" -out ""{p12}"" -passout pass:clave123")
+        Declaraciones.Certificados = p12
+        Declaraciones.CertPassword = "clave123"
+    End Sub
+
+    Private Sub Ejecutar(exe As String, args As String)
+        Using p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True})
+            Dim err As String = p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New InvalidOperationException(exe & ": " & err)
+        End Using
+    End Sub
 End Module
 
 ''' <summary>

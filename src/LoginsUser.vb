@@ -929,7 +929,7 @@ Public Class LoginsUser
                 logoData.Dispose()
             End If
 
-            Dim rutaDirectorio As String = My.Application.Info.DirectoryPath & "\Logos\"
+            Dim rutaDirectorio As String = Path.Combine(My.Application.Info.DirectoryPath, "Logos") & Path.DirectorySeparatorChar
             If Not Directory.Exists(rutaDirectorio) Then
                 Directory.CreateDirectory(rutaDirectorio)
             End If

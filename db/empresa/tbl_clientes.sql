@@ -11,7 +11,7 @@ CREATE TABLE tbl_clientes (
   ruc VARCHAR(20) NOT NULL,
   Ean VARCHAR(20) NULL,
   Contacto VARCHAR(150) NULL,
-  Telefonos VARCHAR(100) NULL,
+  Telefonos VARCHAR(100) NOT NULL DEFAULT '',
   id_condpago INT NULL DEFAULT 1,
   id_listaprecios INT NOT NULL DEFAULT 1,
   id_listapreciop INT NOT NULL DEFAULT 1,

@@ -35,8 +35,8 @@ Public Class P02Tests
     Private Shared Function PedidoNuevo(cliente As String) As Integer
         Dim n = Convert.ToInt32(Sql("SELECT GREATEST((SELECT IFNULL(MAX(id_venta),0) FROM tbl_pedidoh WHERE id_terminal=1), (SELECT IFNULL(MAX(id_venta),0) FROM tbl_pedidod WHERE id_terminal=1))+1"))
         Dim p = {New MySqlParameter("@n", n), New MySqlParameter("@c", cliente)}
-        DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidoh (id_terminal,id_venta,id_cliente,Cliente,id_almacen,Estado,TipDoc,Id_listaprecios,id_vendedor) " &
-                                       "SELECT 1,@n,ruc,Nombre,1,1,'03',1,'admin' FROM tbl_clientes WHERE ruc=@c", p)
+        DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidoh (id_terminal,id_venta,id_cliente,Cliente,id_almacen,Estado,TipDoc,Id_listaprecios,Id_condPago,id_vendedor) " &
+                                       "SELECT 1,@n,ruc,Nombre,1,1,'03',1,1,'admin' FROM tbl_clientes WHERE ruc=@c", p)
         DatabaseHelper.ExecuteNonQuery("INSERT INTO tbl_pedidod (id_terminal,id_venta,Secuencia,id_articulo,id_padre,Flag,id_tax,Cantidad,Precio,Estado) VALUES " &
                                        "(1,@n,1,'POS001','POS001','P',1,2,3,0),(1,@n,2,'POS003','POS003','P',1,1,1.5,0)", New MySqlParameter("@n", n))
         Return n
@@ -49,6 +49,7 @@ Public Class P02Tests
         CajaAbierta(1)
         Sql("INSERT IGNORE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('03',1,@t,'P02PDF',3,1,0)",
             New MySqlParameter("@t", My.Computer.Name))
+        TestUi.UsarLogoDePrueba()
         Dim pedido = PedidoNuevo("45678912")
         Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : Conexion.TipDoc = "03"
         Dim pos = PorDefecto(Of DocumentoEmis)()
@@ -76,6 +77,9 @@ Public Class P02Tests
         Assert.Equal(1, v.Count)
         Assert.Equal("45678912", v(0)("id_cliente").ToString())
         Assert.Equal(7.5D, Convert.ToDecimal(v(0)("Venta")))
+        ' The ticket is printed to PDF through the document print path.
+        Dim ticket = Directory.GetFiles(Path.Combine(Path.GetTempPath(), "CajaTickets"), $"*-03-B001-{CInt(v(0)("id_venta")):0000000}.pdf").Single()
+        Assert.True(New FileInfo(ticket).Length > 2000, "ticket PDF vacío")
         Dim pago = DatabaseHelper.ExecuteQuery("SELECT id_tpago, Pago, Dinero, Cambio FROM tbl_pagos WHERE TipDoc='03' AND id_terminal=1 AND Id_venta=@v",
                                                New MySqlParameter("@v", v(0)("id_venta"))).Rows
         Assert.Equal(1, pago.Count)

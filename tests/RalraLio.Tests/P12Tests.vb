@@ -16,16 +16,7 @@ Public Class P12Tests
         TestDb.ConectarEmpresa()
         BDTools._usuarioLogueado = "admin"
         Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
-        ' El logo que el ingreso deja en LogoEmpresaPath (LoginsUser lo saca del BLOB de la empresa).
-        Dim logo = Path.Combine(Path.GetTempPath(), "p12_logo.png")
-        If Not File.Exists(logo) Then
-            Using bmp As New Drawing.Bitmap(300, 100), g = Drawing.Graphics.FromImage(bmp)
-                g.Clear(Drawing.Color.White)
-                g.DrawString("EMPRESA DEMO", New Drawing.Font("DejaVu Sans", 20), Drawing.Brushes.Navy, 10, 30)
-                bmp.Save(logo, Drawing.Imaging.ImageFormat.Png)
-            End Using
-        End If
-        Declaraciones.LogoEmpresaPath = logo
+        TestUi.UsarLogoDePrueba()
     End Sub
 
     ' ── apoyo ──────────────────────────────────────────────────────────

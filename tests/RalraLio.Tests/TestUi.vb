@@ -159,6 +159,18 @@ Friend Module TestUi
             If p.ExitCode <> 0 Then Throw New InvalidOperationException(exe & ": " & err)
         End Using
     End Sub
+    ''' <summary>The logo that login leaves in LogoEmpresaPath (LoginsUser takes it from the company's BLOB).</summary>
+    Sub UsarLogoDePrueba()
+        Dim logo = IO.Path.Combine(IO.Path.GetTempPath(), "ralralio_logo.png")
+        If Not IO.File.Exists(logo) Then
+            Using bmp As New Drawing.Bitmap(300, 100), g = Drawing.Graphics.FromImage(bmp)
+                g.Clear(Drawing.Color.White)
+                g.DrawString("EMPRESA DEMO", New Drawing.Font("DejaVu Sans", 20), Drawing.Brushes.Navy, 10, 30)
+                bmp.Save(logo, Drawing.Imaging.ImageFormat.Png)
+            End Using
+        End If
+        Declaraciones.LogoEmpresaPath = logo
+    End Sub
 End Module
 
 ''' <summary>

@@ -13,9 +13,17 @@ if ! locale -a 2>/dev/null | grep -qi '^es_PE.utf8$'; then
 fi
 # The code names some tables in upper case (TBL_EMPRESA...), as on its Windows servers:
 # table names are kept in lower case and compared so.
+# TLS is on, as CambiarPassword connects with SslMode=Required.
 cnf=/etc/mysql/mariadb.conf.d/99-ralralio.cnf
-if [ ! -f "$cnf" ]; then
-  printf '[mysqld]\nlower_case_table_names=1\n' > "$cnf"
+ssl=/etc/mysql/ralralio-ssl
+if [ ! -f "$ssl/cert.pem" ]; then
+  mkdir -p "$ssl"
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=127.0.0.1 -keyout "$ssl/key.pem" -out "$ssl/cert.pem" >/dev/null 2>&1
+  chown -R mysql:mysql "$ssl"
+fi
+want=$(printf '[mysqld]\nlower_case_table_names=1\nssl-cert=%s/cert.pem\nssl-key=%s/key.pem' "$ssl" "$ssl")
+if [ "$(cat "$cnf" 2>/dev/null)" != "$want" ]; then
+  echo "$want" > "$cnf"
   mysqladmin -uroot shutdown >/dev/null 2>&1 || true; sleep 2
 fi
 if ! mysqladmin -uroot status >/dev/null 2>&1; then

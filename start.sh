@@ -6,6 +6,8 @@ set -e
 cd "$(dirname "$0")"
 export LANG=${RALRALIO_LANG:-es_PE.UTF-8} MONO_IOMAP=all
 dotnet build src/RalraLio.vbproj -nologo -v q -clp:NoSummary
+# the printer host (CUPS and its queue PDF, set up by ./test.sh)
+LC_ALL=C lpstat -r 2>/dev/null | grep -qx "scheduler is running" || service cups start >/dev/null 2>&1 || cupsd
 for p in stubs/*/Program.vb; do
   d=$(dirname "$p"); n=$(basename "$d")
   dotnet build "$d/$n.vbproj" -nologo -v q -clp:NoSummary >/dev/null

@@ -5,7 +5,7 @@ set -e
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
 need=""
-for p in mono-complete mariadb-server xvfb xdg-utils locales openssl; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+for p in mono-complete mariadb-server xvfb xdg-utils locales openssl poppler-utils cups cups-client printer-driver-cups-pdf; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
 # The program runs in Spanish (Peru): dd/MM/yyyy dates and UTF-8 text.
 if ! locale -a 2>/dev/null | grep -qi '^es_PE.utf8$'; then
@@ -31,6 +31,12 @@ if ! mysqladmin -uroot status >/dev/null 2>&1; then
   for i in $(seq 1 30); do mysqladmin -uroot status >/dev/null 2>&1 && break; sleep 1; done
 fi
 db/load.sh
+# The printer host: CUPS with the queue PDF (cups-pdf, writes each job as a PDF under ~/PDF), the
+# default printer that the program lists (PrinterSettings.InstalledPrinters reads CUPS under Mono).
+LC_ALL=C lpstat -r 2>/dev/null | grep -qx "scheduler is running" || service cups start >/dev/null 2>&1 || cupsd
+for i in $(seq 1 15); do LC_ALL=C lpstat -r 2>/dev/null | grep -qx "scheduler is running" && break; sleep 1; done
+lpstat -v PDF >/dev/null 2>&1 || lpadmin -p PDF -E -v cups-pdf:/ -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+lpadmin -d PDF
 dotnet build tests/RalraLio.Tests/RalraLio.Tests.vbproj -nologo -v q -clp:NoSummary\;ErrorsOnly
 if [ -z "$DISPLAY" ]; then
   pgrep -f "Xvfb :99" >/dev/null || (Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &)

@@ -42,13 +42,24 @@ Public Class P02Tests
         Return n
     End Function
 
+    ''' <summary>The jobs the CUPS queue PDF has taken so far (lpstat, done or not).</summary>
+    Private Shared Function TrabajosEnCola() As Integer
+        Using p = Process.Start(New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim salida = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return salida.Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Length
+        End Using
+    End Function
+
     ' ── los trabajos ───────────────────────────────────────────────────
 
     <Fact>
     Public Sub PuntoDeVenta_ElMedioDePagoCobraYEmiteElComprobante()
         CajaAbierta(1)
-        Sql("INSERT IGNORE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('03',1,@t,'P02PDF',3,1,0)",
+        ' The series prints its 80 mm ticket (type 2) on the CUPS queue PDF that test.sh installs.
+        Sql("REPLACE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('03',1,@t,'PDF',2,2,0)",
             New MySqlParameter("@t", My.Computer.Name))
+        Dim trabajos = TrabajosEnCola()
         TestUi.UsarLogoDePrueba()
         Dim pedido = PedidoNuevo("45678912")
         Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : Conexion.TipDoc = "03"
@@ -80,6 +91,7 @@ Public Class P02Tests
         ' The ticket is printed to PDF through the document print path.
         Dim ticket = Directory.GetFiles(Path.Combine(Path.GetTempPath(), "CajaTickets"), $"*-03-B001-{CInt(v(0)("id_venta")):0000000}.pdf").Single()
         Assert.True(New FileInfo(ticket).Length > 2000, "ticket PDF vacío")
+        Assert.Equal(trabajos + 1, TrabajosEnCola())
         Dim pago = DatabaseHelper.ExecuteQuery("SELECT id_tpago, Pago, Dinero, Cambio FROM tbl_pagos WHERE TipDoc='03' AND id_terminal=1 AND Id_venta=@v",
                                                New MySqlParameter("@v", v(0)("id_venta"))).Rows
         Assert.Equal(1, pago.Count)

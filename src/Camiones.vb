@@ -54,8 +54,10 @@ Public Class Camiones
     End Sub
 
     Private Sub btnNuevo_Click(sender As Object, e As EventArgs) Handles btnNuevo.Click
-        Camion.ChkActivo.Checked = True
-        Camion.ShowDialog()
+        Using frm As New Camion
+            frm.ChkActivo.Checked = True
+            frm.ShowDialog()
+        End Using
     End Sub
 
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click

@@ -45,8 +45,10 @@ Public Class Choferes
     End Sub
 
     Private Sub btnNuevo_Click(sender As Object, e As EventArgs) Handles btnNuevo.Click
-        Chofer.ChkActivo.Checked = True
-        Chofer.ShowDialog()
+        Using frm As New Chofer
+            frm.ChkActivo.Checked = True
+            frm.ShowDialog()
+        End Using
     End Sub
 
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click

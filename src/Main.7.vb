@@ -496,7 +496,7 @@ Partial Public Class Main
                 ' A file is deleted only when EmailSend returns True, so unsent reports stay for
                 ' the next run. An exception stops the loop and shows the message in the status
                 ' label.
-                For Each archivo As String In My.Computer.FileSystem.GetFiles(Declaraciones.Email, FileIO.SearchOption.SearchAllSubDirectories, "*.* ")
+                For Each archivo As String In My.Computer.FileSystem.GetFiles(Declaraciones.Email, FileIO.SearchOption.SearchAllSubDirectories, "*.*")
                     If BDTools.EmailSend(archivo, "InformeCaja=1", "NANO Invoice - Reporte de cierre diario de caja", "Correo automático de NANO Invoice con información del cierre de caja.") Then My.Computer.FileSystem.DeleteFile(archivo)
                 Next
             Catch ex As Exception

@@ -394,11 +394,13 @@ Public Class OrderPDF
                             carpetaTemporal As String, nombreArchivo As String) As Boolean
         Try
             Dim pdfPath As String = carpetaTemporal & nombreArchivo & ".pdf"
-            Using pdfDoc As New Document(PageSize.A4, configPDF.MargenIzquierdo, configPDF.MargenDerecho,
+            ' The file is opened with FileShare.None. If it is already open elsewhere, this
+            ' throws and the method returns False. Closing the document leaves the stream open, so
+            ' the Using closes it.
+            Using fs As New FileStream(pdfPath, FileMode.Create, FileAccess.Write, FileShare.None),
+                  pdfDoc As New Document(PageSize.A4, configPDF.MargenIzquierdo, configPDF.MargenDerecho,
                                        configPDF.MargenSuperior, configPDF.MargenInferior)
-                ' The file is opened with FileShare.None. If it is already open elsewhere, this
-                ' throws and the method returns False.
-                Dim writer As PdfWriter = PdfWriter.GetInstance(pdfDoc, New FileStream(pdfPath, FileMode.Create, FileAccess.Write, FileShare.None))
+                Dim writer As PdfWriter = PdfWriter.GetInstance(pdfDoc, fs)
                 Dim eventHandler As New CustomPageEvents(empresaInfo.NombreComercial)
                 writer.PageEvent = eventHandler
                 ' Metadata is added before Open so that it goes into the document information of

@@ -4,7 +4,7 @@ CREATE TABLE tbl_certificados_digitales (
   ruc_empresa VARCHAR(20) NULL,
   nombre VARCHAR(200) NULL,
   contenido LONGBLOB NULL,
-  clave_cifrada VARCHAR(500) NULL,
+  clave_cifrada VARBINARY(500) NULL,
   fecha_emision DATETIME NULL,
   fecha_vencimiento DATETIME NULL,
   huella VARCHAR(100) NULL,

@@ -158,9 +158,38 @@ Public Class P03Tests
     End Sub
 
     ' J22: a dispatched guide (T901-1) is built by Guias21, signed, sent to the GRE API and its
-    ' ticket is read back as accepted.
+    ' ticket is read back as accepted. J23: the certificate is first uploaded in "Certificados
+    ' digitales" (file and password dialogs); signing then takes it, and its password, from there.
     <Fact>
     Public Sub Guia_SeFirmaEnviaYSuTicketEsAceptado()
+        Dim p12 As String = Path.Combine(f.Carpeta, "firma.p12")
+        Dim huella As String = New X509Certificate2(p12, "clave123").Thumbprint
+        Using c As New CertificadosDigitales(), r As New Respondedor(
+                Function(d)
+                    Dim hijos = TodosLosControles(d).ToList()
+                    If d.Text = "Clave del certificado" Then
+                        hijos.OfType(Of Windows.Forms.TextBox)().Single().Text = "clave123"
+                        Respondedor.Pulsar(d, "OK")
+                    Else
+                        hijos.OfType(Of Windows.Forms.ComboBox)().First(Function(x) x.GetType() Is GetType(Windows.Forms.ComboBox) AndAlso x.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = p12
+                        Respondedor.Pulsar(d, "Open")
+                    End If
+                    Return True
+                End Function)
+            Llamar(c, "OnSubir", c, EventArgs.Empty)
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("Certificado cargado y activado"))
+        End Using
+        Declaraciones.Certificados = "" : Declaraciones.CertPassword = ""
+        Try
+            GuiaFirmadaYAceptada()
+            Assert.Equal("clave123", Declaraciones.CertPassword)
+        Finally
+            BDTools.UpdateRegistrosS("DELETE FROM tbl_certificados_digitales WHERE huella='" & huella & "'")
+            Declaraciones.Certificados = p12 : Declaraciones.CertPassword = "clave123"
+        End Try
+    End Sub
+
+    Private Sub GuiaFirmadaYAceptada()
         For Each sql As String In {"DELETE FROM tbl_guiash WHERE id_terminal=901", "DELETE FROM tbl_guiasd WHERE id_terminal=901", "DELETE FROM tbl_monitor_sunat_gre WHERE serie=901",
                 "INSERT INTO tbl_transportistas (id, Nombres, Apellidos, Licencia, Identificacion, Tipo) VALUES (901,'ANA','P03','Q9010001','49010001','1') ON DUPLICATE KEY UPDATE Licencia='Q9010001'",
                 "INSERT INTO tbl_movilidades (id, Placa, Descripcion, id_chofer) VALUES (901,'P03-901','CAMION P03',901) ON DUPLICATE KEY UPDATE id_chofer=901",

@@ -100,6 +100,18 @@ Public Class P04Tests
         Llamar(reg, "Comprometer", "C")
         Assert.Equal("Reservado", fila.SubItems(3).Text)
         Assert.Equal(90D, Stock(art & "A"))
+        ' "Stock comprometido" lista las dos líneas reservadas del pedido.
+        Dim lineas As New List(Of String)
+        Using r As New Respondedor(Function(f)
+                                       If Not TypeOf f Is frmStockComprometido Then Return False
+                                       lineas.AddRange(Miembro(Of ListView)(f, "_lv").Items.Cast(Of ListViewItem)().Where(Function(i) i.Text = s.ToString()).Select(Function(i) i.SubItems(4).Text & "=" & i.SubItems(5).Text))
+                                       f.BeginInvoke(New Action(AddressOf f.Close))
+                                       Return True
+                                   End Function)
+            Clic(reg, "btnStockComprometido_Click")
+        End Using
+        Assert.Equal({art & "A=10", art & "B=5"}, lineas.ToArray())
+        fila = reg.LstDetalle.Items(0) : fila.Selected = True               ' al cerrar, el registro se recarga
 
         Dim fac As New PedidoFacturador()
         fac.Show()
@@ -317,45 +329,50 @@ Public Class P04Tests
         Assert.Equal(nombre, Miembro(Of TextBox)(otro, "TxtDato1").Text)           ' lectura por posición de tbl_clientes
     End Sub
 
+    ''' <summary>"Nuevo" de la lista abre cada vez una ficha vacía: dos camiones seguidos son dos filas.</summary>
     <Fact>
-    Public Sub Camion_SeGuardaYSeLista()
-        Dim n As Integer = NumeroNuevo()
-        Dim placa As String = "C" & (n Mod 100).ToString("00") & "-" & (n Mod 1000).ToString("000")
+    Public Sub Camion_DosNuevosSeguidosSeGuardanYSeListan()
         Dim chofer = Sql("INSERT INTO tbl_transportistas (Nombres, Apellidos, Licencia) VALUES ('ANA', 'P04', 'Q1'); SELECT LAST_INSERT_ID();")
-        Dim cam As New Camion()
-        Clic(cam, "Camion_Load")
-        Miembro(Of TextBox)(cam, "txtChofer").Text = chofer.ToString()
-        Miembro(Of TextBox)(cam, "TxtPlaca").Text = placa
-        Miembro(Of TextBox)(cam, "TxtDescripcion").Text = "FURGON P04"
-        Miembro(Of TextBox)(cam, "Txtpeso").Text = "2500"
-        Miembro(Of CheckBox)(cam, "ChkActivo").Checked = True
-        Using r As New Respondedor()
-            Clic(cam, "BtnGuardar_Click")
-            Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
-        End Using
+        Dim placas = {0, 1}.Select(Function(i) NumeroNuevo()).Select(Function(n) "C" & (n \ 1000 Mod 100).ToString("00") & "-" & (n Mod 1000).ToString("000")).ToArray()
         Dim lista As New Camiones()
-        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtPlaca").Text = placa
+        For Each placa In placas
+            Using r As New Respondedor(Function(f)
+                                           Miembro(Of TextBox)(f, "txtChofer").Text = chofer.ToString()
+                                           Miembro(Of TextBox)(f, "TxtPlaca").Text = placa
+                                           Miembro(Of TextBox)(f, "TxtDescripcion").Text = "FURGON P04 " & placa
+                                           Miembro(Of TextBox)(f, "Txtpeso").Text = "2500"
+                                           Respondedor.Pulsar(f, "btnGuardar")
+                                           Return True
+                                       End Function)
+                Clic(lista, "btnNuevo_Click")
+                Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
+            End Using
+        Next
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtPlaca").Text = String.Join(",", placas)
         Clic(lista, "btnBuscar_Click")
-        Assert.Equal("FURGON P04", Miembro(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
+        Assert.Equal(placas.Select(Function(p) "FURGON P04 " & p), Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
     End Sub
 
     <Fact>
-    Public Sub Chofer_SeGuardaYSeLista()
-        Dim dni As String = (40000000 + NumeroNuevo() Mod 9999999).ToString()
-        Dim ch As New Chofer()
-        Miembro(Of TextBox)(ch, "TxtNombres").Text = "MARCO"
-        Miembro(Of TextBox)(ch, "TxtApellidos").Text = "CHOFER P04"
-        Miembro(Of TextBox)(ch, "TxtLicencia").Text = "Q" & dni
-        Miembro(Of TextBox)(ch, "txtDNI").Text = dni
-        Miembro(Of CheckBox)(ch, "ChkActivo").Checked = True
-        Using r As New Respondedor()
-            Clic(ch, "BtnGuardar_Click")
-            Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
-        End Using
+    Public Sub Chofer_DosNuevosSeguidosSeGuardanYSeListan()
+        Dim dnis = {0, 1}.Select(Function(i) (40000000 + NumeroNuevo() Mod 9999999).ToString()).ToArray()
         Dim lista As New Choferes()
-        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtLicencia").Text = dni
+        For Each dni In dnis
+            Using r As New Respondedor(Function(f)
+                                           Miembro(Of TextBox)(f, "TxtNombres").Text = "MARCO"
+                                           Miembro(Of TextBox)(f, "TxtApellidos").Text = "CHOFER P04 " & dni
+                                           Miembro(Of TextBox)(f, "TxtLicencia").Text = "Q" & dni
+                                           Miembro(Of TextBox)(f, "txtDNI").Text = dni
+                                           Respondedor.Pulsar(f, "btnGuardar")
+                                           Return True
+                                       End Function)
+                Clic(lista, "btnNuevo_Click")
+                Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
+            End Using
+        Next
+        Miembro(Of Qios.DevSuite.Components.QTextBox)(lista, "TxtLicencia").Text = String.Join(",", dnis)
         Clic(lista, "btnBuscar_Click")
-        Assert.Equal("CHOFER P04", Miembro(Of ListView)(lista, "LstDetalle").Items(0).SubItems(2).Text)
+        Assert.Equal(dnis.Select(Function(d) "CHOFER P04 " & d).OrderBy(Function(x) x), Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).OrderBy(Function(x) x))
     End Sub
 
     <Fact>

@@ -558,6 +558,8 @@ Public Class P09Tests
             Dim v = Http("POST", "/api/order/item/void", anular.Replace("#PIN", Supervisor("ANULARITEMPEDIDO")))
             Assert.Equal(1, CInt(v.Json("borrado")))
             Assert.Equal(40D, CDec(v.Json("total")))
+            ' La línea anulada sale de la comanda del monitor de cocina; la otra sigue.
+            Assert.Equal({"ARROZ P09"}, ComandasService.ComandasDelMonitor(cocina).Single().Lineas.Select(Function(l) l.Descripcion).ToArray())
         Finally
             Sql("UPDATE tbl_passwords SET Controlar=0 WHERE Tipo='ANULARITEMPEDIDO'")
         End Try

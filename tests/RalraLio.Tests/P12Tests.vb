@@ -29,23 +29,20 @@ Public Class P12Tests
         Return id
     End Function
 
-    ''' <summary>El servidor de correo local en el 587 de 127.0.0.1 (la dirección Hostmail de la empresa y el puerto del programa).</summary>
-    Private Shared Function Correo(Optional conTls As Boolean = False) As SmtpLocal.SmtpLocalServer
+    ''' <summary>El servidor de correo local en el 587 de 127.0.0.1 con STARTTLS, y el correo de la empresa en la
+    ''' sesión como lo deja el ingreso (LoginsUser.VariableEmpresa lee sociedades.tbl_empresas).</summary>
+    Private Shared Function Correo() As SmtpLocal.SmtpLocalServer
         Dim dir = Carpeta("correo")
-        Dim pfx As String = Nothing
-        If conTls Then
-            pfx = Path.Combine(dir, "smtp-local.pfx")
-            SmtpLocal.SmtpLocalServer.CrearCertificado(pfx)
-            Dim huella = New Security.Cryptography.X509Certificates.X509Certificate2(pfx, "").Thumbprint
-            ' Este proceso confía en el certificado del servidor local (la máquina lo haría con cert-sync).
-            Net.ServicePointManager.ServerCertificateValidationCallback = Function(o, c, ch, e) c IsNot Nothing AndAlso New Security.Cryptography.X509Certificates.X509Certificate2(c).Thumbprint = huella
-        End If
+        Dim pfx = Path.Combine(dir, "smtp-local.pfx")
+        SmtpLocal.SmtpLocalServer.CrearCertificado(pfx)
+        Dim huella = New Security.Cryptography.X509Certificates.X509Certificate2(pfx, "").Thumbprint
+        ' Este proceso confía en el certificado del servidor local (la máquina lo haría con cert-sync).
+        Net.ServicePointManager.ServerCertificateValidationCallback = Function(o, c, ch, e) c IsNot Nothing AndAlso New Security.Cryptography.X509Certificates.X509Certificate2(c).Thumbprint = huella
         Dim srv As New SmtpLocal.SmtpLocalServer(587, dir, pfx)
         srv.Start()
-        Declaraciones.HostEmail = "127.0.0.1"
-        Declaraciones.SslEmail = False
-        Declaraciones.UserEmail = "facturacion@empresa.demo"
-        Declaraciones.PassEmail = "clave"
+        Dim ingreso As New LoginsUser()
+        GetType(LoginsUser).GetField("cnUser", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(ingreso, TestDb.Sociedades())
+        ingreso.VariableEmpresa(TestDb.RucEmpresa)
         Return srv
     End Function
 
@@ -274,7 +271,7 @@ Public Class P12Tests
         Directory.CreateDirectory(Path.Combine(raiz, "Documentos", "sin-formato"))
         File.WriteAllText(Path.Combine(raiz, "Documentos", "sin-formato", "x.pdf"), "x")
 
-        Using smtp = Correo(True)
+        Using smtp = Correo()
             Dim servicio As New EnvioCorreosService(BDTools.cnString, Declaraciones.HostEmail, 587, True, Declaraciones.UserEmail, Declaraciones.PassEmail, Path.Combine(raiz, "Enviados"))
             Dim res = servicio.EnviarCorreosPorRuta(Path.Combine(raiz, "Documentos"), True)
             Assert.Equal(1, res.CorreosEnviados)
@@ -290,6 +287,59 @@ Public Class P12Tests
         End Using
         Assert.False(Directory.Exists(dir))
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(raiz, "Enviados"), nombre & ".pdf", SearchOption.AllDirectories))
+    End Sub
+
+    ''' <summary>J14: un cupón emitido con el correo del cliente le llega con su PDF, enviado por la empresa.</summary>
+    <Fact>
+    Public Sub Cupon_ConCorreoDelCliente_LeLlegaConSuPdf()
+        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) SELECT 1, 'admin', CURRENT_DATE, CURRENT_TIME, 0, 0, 'admin' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM tbl_cajah WHERE serie = 1 AND estado = 0)")
+        Conexion.Lblterminal = 1
+        Declaraciones.Ruta = Carpeta("cupon")
+        Using smtp = Correo(), frm As New frmEmitirCupon(), r As New Respondedor()
+            Miembro(Of TextBox)(frm, "txtMonto").Text = "15"
+            Miembro(Of TextBox)(frm, "txtEmail").Text = "ana@p12.test"
+            Llamar(frm, "Emitir", frm, EventArgs.Empty)
+            Dim c = smtp.Recibidos.Single()
+            Assert.Equal("facturacion@empresa.demo", c.Remitente)
+            Assert.Equal({"ana@p12.test"}, c.Destinatarios)
+            Assert.Equal("Su cupón de consumo " & frm.UltimoEmitido.IdCupon, c.Cabecera("Subject"))
+            Assert.Single(c.Adjuntos(), Function(a) a.EndsWith(".pdf"))
+        End Using
+    End Sub
+
+    ''' <summary>J116: la copia de un pedido que deja el POS en la carpeta temporal la envía el temporizador de Main al cliente.</summary>
+    <Fact>
+    Public Sub CopiaDelPedido_LaEnviaElTemporizadorDeMain()
+        Dim ruc As String = Nothing
+        Factura(ruc)
+        Conexion.Lblterminal = 1
+        Conexion.LblCorrelativo = Convert.ToInt32(Sql("SELECT MAX(id_venta) FROM tbl_pedidoh WHERE id_cliente = @r", Parametro("@r", ruc)))
+        Declaraciones.RutaSunatTempo = Carpeta("tempo")
+        Assert.True(New OrderPDF().OrdenPDF())
+        Using smtp = Correo()
+            Llamar(PorDefecto(Of Main)(), "TmVerifica_Tick", Nothing, EventArgs.Empty)
+            Dim c = smtp.Recibidos.Single()
+            Assert.Equal("facturacion@empresa.demo", c.Remitente)
+            Assert.Contains("cliente@p12.test", c.Destinatarios)
+            Assert.Contains(TestDb.RucEmpresa & "-PD-0001-" & Conexion.LblCorrelativo.ToString("0000000") & ".pdf", c.Adjuntos())
+        End Using
+    End Sub
+
+    ''' <summary>J118: al cerrarse la ventana principal, el reporte que espera en la carpeta de correo sale a los
+    ''' destinatarios del informe de caja y se borra.</summary>
+    <Fact>
+    Public Sub ReporteDeCaja_SeEnviaAlCerrarElProgramaYSeBorra()
+        Declaraciones.Email = Carpeta("reportes")
+        Dim reporte = Path.Combine(Declaraciones.Email, "Cierre-P12.pdf")
+        File.WriteAllText(reporte, "%PDF-1.4")
+        Using smtp = Correo()
+            Llamar(PorDefecto(Of Main)(), "Main_FormClosed", Nothing, New FormClosedEventArgs(CloseReason.UserClosing))
+            Dim c = smtp.Recibidos.Single()
+            Assert.Equal("facturacion@empresa.demo", c.Remitente)
+            Assert.Contains("contabilidad@empresa.demo", c.Destinatarios)
+            Assert.Equal({"Cierre-P12.pdf"}, c.Adjuntos())
+        End Using
+        Assert.False(File.Exists(reporte))
     End Sub
 
     <Fact>

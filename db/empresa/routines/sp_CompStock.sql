@@ -25,15 +25,13 @@ BEGIN
       SET vFalta = LEFT(CONCAT('Stock insuficiente para reservar: ', vFalta), 128);
       SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = vFalta;
     END IF;
-    INSERT INTO tbl_compromisostock (id_terminal, id_correlativo, tipdoc, id_almacen, id_articulo, Cantidad)
-    SELECT pSerie, pPedido, pTipo, vAlm, d.id_articulo, SUM(d.Cantidad)
+    INSERT INTO tbl_compromisostock (id_terminal, id_correlativo, tipdoc, id_almacen, id_articulo, item, Cantidad)
+    SELECT pSerie, pPedido, pTipo, vAlm, d.id_articulo, MIN(d.Secuencia), SUM(d.Cantidad)
       FROM tbl_pedidod d
      WHERE d.id_terminal = pSerie AND d.id_venta = pPedido AND d.Inventario = 1 AND d.Estado <> 99
      GROUP BY d.id_articulo;
     UPDATE tbl_pedidod SET Compromiso = IF(Inventario = 1, Cantidad, 0) WHERE id_terminal = pSerie AND id_venta = pPedido;
     UPDATE tbl_pedidoh SET Compromisos = 'Reservado' WHERE id_terminal = pSerie AND id_venta = pPedido;
-    INSERT IGNORE INTO tbl_flujodocumentos (Evento, Fecha, TDPedido, SeriePedido, NumeroPedido, TDAnterior, SerieAnterior, NumeroAnterior, TipDoc, SerieDoc, NumeroDoc)
-    VALUES ('R', NOW(), 'PD', pSerie, pPedido, 'PD', pSerie, pPedido, 'PD', pSerie, pPedido);
   ELSE
     UPDATE tbl_pedidod SET Compromiso = 0 WHERE id_terminal = pSerie AND id_venta = pPedido;
     UPDATE tbl_pedidoh SET Compromisos = 'Sin Reserva' WHERE id_terminal = pSerie AND id_venta = pPedido;

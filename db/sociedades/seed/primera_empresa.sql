@@ -1,8 +1,10 @@
 -- First company (database ralralio_demo) and its administrator: user admin, password admin123
 -- (password_hash = SHA-256 hex of the password, as LoginCentral.Sha256Hex computes it).
+-- Its mail goes out through the local SMTP stand-in (stubs/SmtpLocal: Hostmail 127.0.0.1, port 587
+-- with STARTTLS), sent by and logged in as facturacion@empresa.demo (the EMISOR of tbl_email).
 INSERT INTO tbl_empresas (id, Nombre, BDNom, ServerIPBD, DBPort, estado, Hostmail, PingState, SSLMail, Usermail, Passmail,
                           UserSunat, PassSunat, FormaSunat, CertificadoSunat, PasswordCertSunat)
-VALUES ('20000000001', 'EMPRESA DEMO S.A.C.', 'ralralio_demo', '127.0.0.1', 3306, 1, '127.0.0.1', '127.0.0.1', '0', '', '',
+VALUES ('20000000001', 'EMPRESA DEMO S.A.C.', 'ralralio_demo', '127.0.0.1', 3306, 1, '127.0.0.1', '127.0.0.1', '1', 'facturacion@empresa.demo', 'smtp-local',
         '', '', '0', '', '');
 
 INSERT INTO tbl_usuarios_globales (id, email, nombre, password_hash, is_admin, estado, fecha_creacion, debe_cambiar_password, login_attempts)

@@ -41,6 +41,9 @@ Partial Public Class CajaChica
         ComboCajas.Size = New Size(250, 30)
         ComboCajas.Font = New Font("PROGRAMAS", 14)
         ComboCajas.DropDownStyle = ComboBoxStyle.DropDownList
+        For Each fila As DataRow In CajaChicaOrigen.CajasAbiertas().Rows
+            ComboCajas.Items.Add(New ComboBoxItem("Caja nro " & fila("serie").ToString() & " — " & fila("Usuario").ToString(), CInt(fila("serie"))))
+        Next
 
         Dim TextBoxMonto As New TextBox()
         TextBoxMonto.Location = New Point(320, 70)

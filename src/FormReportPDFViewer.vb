@@ -24,7 +24,7 @@ Public Class FormReportPDFViewer
                 "SOFTWARE\Microsoft\EdgeUpdate\Clients\{F3017226-FE2A-4295-8BDF-00C3A9A7E4C5}",
                 "SOFTWARE\WOW6432Node\Microsoft\EdgeUpdate\Clients\{F3017226-FE2A-4295-8BDF-00C3A9A7E4C5}"
             }
-            For Each ruta In rutasRegistro
+            For Each ruta As String In rutasRegistro
                 Using key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(ruta)
                     If key IsNot Nothing Then
                         Dim version = TryCast(key.GetValue("pv"), String)

@@ -320,7 +320,7 @@ Partial Public Class FormVisorXmlCpe
                 "SOFTWARE\Microsoft\EdgeUpdate\Clients\{F3017226-FE2A-4295-8BDF-00C3A9A7E4C5}",
                 "SOFTWARE\WOW6432Node\Microsoft\EdgeUpdate\Clients\{F3017226-FE2A-4295-8BDF-00C3A9A7E4C5}"
             }
-            For Each ruta In rutasClave
+            For Each ruta As String In rutasClave
                 Using clave As RegistryKey = Registry.LocalMachine.OpenSubKey(ruta)
                     If clave IsNot Nothing Then
                         Dim pv As String = TryCast(clave.GetValue("pv"), String)

@@ -320,7 +320,7 @@ Partial Public Class Main
         Impresoras.ShowDialog()
     End Sub
 
-    Private Sub mnuMonitor_Click(sender As Object, e As EventArgs) Handles mnuMonitor.Click
+    Private Sub mnuMonitor_Click(sender As Object, e As EventArgs) Handles mnuMonitor.Click, MonitorSunatToolStripMenuItem.Click
         Dim frm As New MonitorSunat
         frm.Show(DockPanel, DockState.Document)
     End Sub

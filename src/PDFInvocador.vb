@@ -660,7 +660,8 @@ Module PDFInvocador
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+            Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
             wri.PageEvent = New PDFEstadodecuenta(dates, IdCliente)
             doc_pdf.Open()
 
@@ -747,6 +748,7 @@ Module PDFInvocador
             doc_pdf.Add(TablaDetalle)
 
             doc_pdf.Close()
+            fs.Dispose()
 
             Return nombre
 
@@ -890,7 +892,8 @@ Module PDFInvocador
 
         'Iniciando documento
         Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+        Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
         wri.PageEvent = New VoucherBancario(Doc)
         doc_pdf.Open()
 
@@ -910,6 +913,7 @@ Module PDFInvocador
 
         doc_pdf.Add(TablaDetalle)
         doc_pdf.Close()
+        fs.Dispose()
 
         Return nombre
     End Function

@@ -282,6 +282,8 @@ Public Class RegistrodeVouchers
     End Sub
 
     Private Sub btnNuevo_Click(sender As Object, e As EventArgs) Handles btnNuevo.Click
+        Dim Frm As New Cuentasxcobrar
+        Frm.Show(Me.DockPanel, DockState.Document)
     End Sub
 
 End Class

@@ -36,9 +36,9 @@ Public Class frmSeleccionarOC
                 .GripStyle = ToolStripGripStyle.Hidden
             }
 
-            _toolStrip.Items.Add(BotonBarra("✔ &Seleccionar", Color.FromArgb(13, 110, 106), Sub() btnSeleccionar.PerformClick()))
+            _toolStrip.Items.Add(BotonBarra("✔ &Seleccionar", Color.FromArgb(13, 110, 106), Sub() btnSeleccionar_Click(btnSeleccionar, EventArgs.Empty)))
             _toolStrip.Items.Add(New ToolStripSeparator())
-            _toolStrip.Items.Add(BotonBarra("⟳ &Actualizar", Color.FromArgb(30, 64, 175), Sub() btnActualizar.PerformClick()))
+            _toolStrip.Items.Add(BotonBarra("⟳ &Actualizar", Color.FromArgb(30, 64, 175), Sub() btnActualizar_Click(btnActualizar, EventArgs.Empty)))
             _toolStrip.Items.Add(New ToolStripSeparator())
 
             txtBusquedaToolStrip = New ToolStripTextBox() With {
@@ -51,7 +51,7 @@ Public Class frmSeleccionarOC
             _toolStrip.Items.Add(New ToolStripLabel("Buscar:"))
             _toolStrip.Items.Add(txtBusquedaToolStrip)
             _toolStrip.Items.Add(New ToolStripSeparator())
-            _toolStrip.Items.Add(BotonBarra("🚪 &Cerrar", Color.FromArgb(120, 120, 120), Sub() btnCancelar.PerformClick()))
+            _toolStrip.Items.Add(BotonBarra("🚪 &Cerrar", Color.FromArgb(120, 120, 120), Sub() btnCancelar_Click(btnCancelar, EventArgs.Empty)))
 
             Me.Controls.Add(_toolStrip)
             _toolStrip.BringToFront()

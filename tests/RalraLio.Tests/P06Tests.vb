@@ -114,6 +114,30 @@ Public Class P06Tests
     End Sub
 
     <Fact>
+    Public Sub NuevaRecepcion_SeleccionarDeLaBarraAbreLaRecepcionDeLaOrden()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Dim sel = PorDefecto(Of frmSeleccionarOC)()
+        sel.Show()
+        Dim barra = CType(Miembro(sel, "_toolStrip"), ToolStrip).Items.Cast(Of ToolStripItem)().ToList()
+        barra.OfType(Of ToolStripTextBox)().Single().Text = Sql("SELECT numero_oc FROM tbl_oc_ordenes_compra WHERE id_oc = @o", New MySqlParameter("@o", idOC)).ToString()
+        Dim filas = CType(Miembro(sel, "_dvActual"), DataView).Cast(Of DataRowView)().ToList()
+        CType(Miembro(sel, "sgOC"), SourceGrid.Grid).Selection.Focus(New SourceGrid.Position(filas.FindIndex(Function(f) CInt(f("id_oc")) = idOC) + 1, 0), True)
+        Dim abierta As OrdenCompraH = Nothing
+        Using r As New Respondedor(Function(f)
+                                       If TypeOf f IsNot frmEditarRecepcion Then Return False
+                                       abierta = CType(Miembro(f, "_ordenCompra"), OrdenCompraH)
+                                       f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                                       Return True
+                                   End Function)
+            barra.First(Function(b) b.Text.Contains("Seleccionar")).PerformClick()
+        End Using
+        Assert.Equal(idOC, abierta.IdOC)
+        barra.First(Function(b) b.Text.Contains("Cerrar")).PerformClick()
+        Assert.True(sel.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub ProveedorNuevo_SeGuardaYSeEncuentraPorRuc()
         Dim ruc As String = SunatApi.SunatApiServer.ConDigito("207" & Now.ToString("HHmmssf"))
         Using frm As New frmEditarProveedor()

@@ -31,8 +31,9 @@ Public Class P07Tests
         grid.Rows(i).Cells(10).Value = desc
     End Sub
 
-    ''' <summary>Caja nueva con gestor y moneda, su cabecera guardada y una asignación de 500.</summary>
-    Private Shared Function CajaAbierta(frm As CajaChica, gestor As String) As Integer
+    ''' <summary>Caja nueva con gestor y moneda, su cabecera guardada y una asignación de 500 (o del monto
+    ''' dado, sacado de la caja del día cuyo texto empieza por <paramref name="origen"/>).</summary>
+    Private Shared Function CajaAbierta(frm As CajaChica, gestor As String, Optional monto As String = "500", Optional origen As String = Nothing) As Integer
         frm.Show()
         Application.DoEvents()
         Miembro(Of TextBox)(frm, "TxtUsuario").Text = gestor
@@ -44,9 +45,11 @@ Public Class P07Tests
                     Function(f)
                         If f.Text <> "Nueva Asignación" Then Return Aceptar(f)
                         Dim cajas = f.Controls.OfType(Of TextBox)().ToList()
-                        cajas(0).Text = "500"
+                        cajas(0).Text = monto
                         cajas(1).Text = "Fondo de la semana"
-                        f.Controls.OfType(Of ComboBox)().Single(Function(c) c.Items.Count > 0).SelectedIndex = 2
+                        Dim combos = f.Controls.OfType(Of ComboBox)().ToList()
+                        combos(1).SelectedIndex = 2
+                        If origen IsNot Nothing Then combos(0).SelectedItem = combos(0).Items.Cast(Of Object)().Single(Function(i) i.ToString().StartsWith(origen & " "))
                         Dim guardar = f.Controls.OfType(Of Button)().Single()
                         f.BeginInvoke(New MethodInvoker(AddressOf guardar.PerformClick))
                         Return True
@@ -111,6 +114,23 @@ Public Class P07Tests
         Dim ticket = Encoding.GetEncoding(858).GetString(File.ReadAllBytes(RawPrinterHelper.ArchivoDe("TICKETERA")))
         Assert.Contains("LIBRERIA CENTRAL", ticket)
         Assert.Contains("200.50", ticket)
+    End Sub
+
+    <Fact>
+    Public Sub Asignacion_DesdeUnaCajaAbierta_AnotaElEgresoDeEsaCaja()
+        Dim serie As Integer = 100000 + NumeroNuevo()
+        Dim idCajah As Integer = Convert.ToInt32(Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total) VALUES (@s, 'p07', CURDATE(), CURTIME(), 0); SELECT LAST_INSERT_ID();", New MySqlParameter("@s", serie)))
+        Sql("INSERT INTO tbl_cajad (id, sec, id_tipmov, Tipo, Monto, id_medio) VALUES (@c, 1, 1, '03', 1000, 1)", New MySqlParameter("@c", idCajah))
+        Dim id As Integer
+        Using frm As New CajaChica()
+            id = CajaAbierta(frm, "GESTOR P07", "300", "Caja nro " & serie)
+            Assert.Equal("300.00", Miembro(Of TextBox)(frm, "TxtEntregado").Text)
+            frm.Hide()
+        End Using
+        Dim asig = DatabaseHelper.ExecuteQuery("SELECT monto, id_cajah, cajad_sec FROM tbl_cajachica_asignaciones WHERE id_caja=@id", New MySqlParameter("@id", id)).Rows.Cast(Of DataRow)().Single()
+        Assert.Equal(300D, Convert.ToDecimal(asig("monto")))
+        Assert.Equal(idCajah, Convert.ToInt32(asig("id_cajah")))
+        Assert.Equal(-300D, Convert.ToDecimal(Sql("SELECT Monto FROM tbl_cajad WHERE id=@c AND sec=@s AND Tipo='CC'", New MySqlParameter("@c", idCajah), New MySqlParameter("@s", asig("cajad_sec")))))
     End Sub
 
     <Fact>

@@ -216,6 +216,70 @@ Public Class P08Tests
     End Sub
 
     <Fact>
+    Public Sub EnvioMasivo_CadaClienteRecibeSuEstadoDeCuentaEnPdf()
+        Dim rucs(1) As String
+        Dim nros = {FacturaCredito(300D, rucs(0)), FacturaCredito(120D, rucs(1))}
+        Sql("UPDATE tbl_clientes SET email = CONCAT(ruc, '@p08.test') WHERE ruc IN (@a, @b)", Parametro("@a", rucs(0)), Parametro("@b", rucs(1)))
+        Dim dir = Path.Combine(Path.GetTempPath(), "p08_correo")
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Using smtp As New SmtpLocal.SmtpLocalServer(587, dir)
+            smtp.Start()
+            Declaraciones.HostEmail = "127.0.0.1" : Declaraciones.SslEmail = False : UsarLogoDePrueba()
+            Using r As New Respondedor()
+                Clic(New Registrodecuentasporcobrar(), "btnSend_Click")
+            End Using
+            For i = 0 To 1
+                Dim c = smtp.Recibidos.Single(Function(m) m.Destinatarios.Contains(rucs(i) & "@p08.test"))
+                Dim pdf = $"Estado_de_cuenta_al_{Now:dd-MM-yyyy}-{rucs(i)}.pdf"
+                Assert.Equal({pdf}, c.Adjuntos())
+                Dim lector As New iTextSharp.text.pdf.PdfReader(c.Adjunto(pdf))
+                Assert.Contains(nros(i).ToString().PadLeft(7, "0"c), Text.Encoding.GetEncoding(1252).GetString(lector.GetPageContent(1)))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MovimientoDeBanco_NuevoDesdeElRegistroSeCobraYSeLista()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(90D, ruc)
+        ' El área de documentos de la ventana principal, en un marco visible (sin el arranque y su login).
+        Dim principal = PorDefecto(Of Main)()
+        principal.DockPanel.Theme = New WeifenLuo.WinFormsUI.Docking.VS2015BlueTheme()
+        Dim marco As New Form With {.Size = New Drawing.Size(1000, 700)}
+        marco.Controls.Add(principal.DockPanel)
+        marco.Show()
+        Dim reg As New RegistrodeVouchers()
+        reg.Show(principal.DockPanel, WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        Clic(reg, "btnNuevo_Click")
+        Dim cxc = principal.DockPanel.Contents.OfType(Of Cuentasxcobrar)().Single()
+        Texto(cxc, "TxtClie", ruc)
+        Fila(CType(Miembro(cxc, "LstDetalle"), ListView), 2, nro.ToString()).Checked = True
+        Using r As New Respondedor(Function(f)
+                                       If f.Name <> "CobrarCliente" Then Return False
+                                       Texto(f, "TxtAbono", "90") : Texto(f, "TxtReferencia", "DEP-" & nro)
+                                       Respondedor.Pulsar(f, "CmdSave")
+                                       Return True
+                                   End Function)
+            Clic(cxc, "CmdSave_Click")
+        End Using
+        cxc.Close()
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & nro)
+        Clic(reg, "btnBuscar_Click")
+        Dim lst = CType(Miembro(reg, "LstDetalle"), ListView)
+        Assert.Equal("DEP-" & nro, Fila(lst, 5, nro.ToString()).SubItems(12).Text)
+
+        ' Su PDF se ve dos veces seguidas: cada vez se genera y se abre en el visor.
+        Declaraciones.Ruta = Path.GetTempPath() : UsarLogoDePrueba()
+        lst.Items(0).Selected = True
+        For vez = 1 To 2
+            Clic(reg, "btnPdfExportar_Click")
+            Application.DoEvents()
+            Assert.Equal(vez, principal.DockPanel.Contents.OfType(Of FormReportPDFViewer)().Count(Function(v) File.Exists(CStr(v.Tag))))
+        Next
+        reg.Close()
+    End Sub
+
+    <Fact>
     Public Sub CuentaPorPagar_SePagaYQuedaPagada()
         Dim nro As Integer = NumeroNuevo()
         Dim idCompra As Integer = Convert.ToInt32(Sql(

@@ -995,6 +995,12 @@ Public Class Articulo
         ArticuloComp.ShowDialog()
     End Sub
 
+    Private Sub btnAddComponente_Click(sender As Object, e As EventArgs) Handles btnAddComponente.Click
+        ' A new component of this item: ArticuloComp starts empty and saves it under Padre.
+        ArticuloComp.Padre = Me
+        ArticuloComp.ShowDialog()
+    End Sub
+
     Private Sub DtListas_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs) Handles DtListas.CurrentCellDirtyStateChanged
         ' Commits a checkbox click at once. Without this, the X cell's Value keeps its old state
         ' until the cell loses focus, and CmdSave_Click would read the stale value.
@@ -1011,11 +1017,11 @@ Public Class Articulo
         Select Case Me.TabControl1.SelectedIndex
             ' Cases use positions in TabControl1.TabPages, which ReorganizarLayout rebuilds.
             ' Reordering the tabs changes which buttons each case enables.
-            Case 3
+            Case 4
                 Me.btnAddImagen.Enabled = True
                 Me.btnDeleteImagen.Enabled = True
 
-            Case 4
+            Case 2
                 ' Verificar si el artículo existe antes de habilitar botones
                 Dim existe As Integer = CInt(Conexion.BuscarDato("select count(id) from tbl_articulos where id='" & MySqlHelper.EscapeString(Me.TxtCodigo.Text) & "'", 0))
                 ' Components can be added only once the article is saved in tbl_articulos.
@@ -1208,6 +1214,14 @@ Public Class Articulo
             MessageBoxEffects.MessageType.Success)
             End If
         End If
+    End Sub
+
+    Private Sub btneliminarZona_Click(sender As Object, e As EventArgs) Handles btneliminarZona.Click
+        If Me.lstZona.SelectedItems.Count = 0 Then Exit Sub
+        ' The zone list shows id_Almacen as the item text and id_Zona in its third column.
+        DatabaseHelper.ExecuteNonQuery("DELETE FROM tbl_articulos_logistica WHERE id_material=@m AND id_almacen=@a AND id_zona=@z",
+            New MySqlParameter("@m", Me.TxtCodigo.Text), New MySqlParameter("@a", Me.lstZona.SelectedItems(0).Text), New MySqlParameter("@z", Me.lstZona.SelectedItems(0).SubItems(2).Text))
+        ModListview.ListViewLS(lstZona, $"SELECT id_Almacen, Almacen, id_Zona, Zona from vw_articulo_zona WHERE id_material='{MySqlHelper.EscapeString(Me.TxtCodigo.Text)}'", False, "", 0, -1)
     End Sub
 
     Private Sub Txtlargo_LostFocus(sender As Object, e As EventArgs) Handles Txtlargo.LostFocus

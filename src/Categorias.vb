@@ -48,7 +48,7 @@ Public Class Categorias
     ''' </summary>
     Private Sub Editar(id As Integer)
         Dim f As New Categoria : If id >= 0 Then f.Cargar(id)
-        f.ShowDialog(Me) : Buscar()
+        f.ShowDialog(Me) : f.Dispose() : Buscar()
     End Sub
 End Class
 

@@ -57,6 +57,7 @@ Public Class Impuestos
         Dim d As New Impuesto()
         If id >= 0 Then d.Cargar(id)
         d.ShowDialog(Me)
+        d.Dispose()
         Buscar()
     End Sub
 

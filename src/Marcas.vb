@@ -65,6 +65,7 @@ Public Class Marcas
         Dim marcas As New Marca()
         If id >= 0 Then marcas.Cargar(id)
         marcas.ShowDialog(Me)
+        marcas.Dispose()
         ' The list is reloaded after the dialog closes, whether or not anything was saved.
         Buscar()
     End Sub

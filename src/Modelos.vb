@@ -65,6 +65,7 @@ Public Class Modelos
         Dim f As New Modelo
         If id >= 0 Then f.Cargar(id)
         f.ShowDialog(Me)
+        f.Dispose()
         ' Reloads after the dialog closes, whether or not anything changed.
         Buscar()
     End Sub

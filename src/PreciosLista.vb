@@ -100,6 +100,9 @@ Public Class PreciosLista
             ' Editing the article code adds an item to the list. It is inserted only if it is not
             ' already in this list and it exists in vw_articulos; otherwise the row is dropped.
             If e.ColumnIndex = 1 Then
+                ' A code typed in the grid's new row: under Mono that row is committed only after
+                ' this event, and until then its cells read empty, so the code is taken once it is.
+                If DgList.Rows(e.RowIndex).IsNewRow Then BeginInvoke(Sub() DgList_CellEndEdit(sender, e)) : Exit Sub
                 Dim row() As String
                 ' The combo text starts with the list id followed by " - " (see the query in
                 ' Load), so the part before the first "-" is the list id.
@@ -114,15 +117,18 @@ Public Class PreciosLista
                         DgList.Rows(e.RowIndex).Cells(3).Value = dsa.Tables(0).Rows(0)(1).ToString.Trim
                         DgList.Rows(e.RowIndex).Cells(4).Value = 0
                         DgList.Rows(e.RowIndex).Cells(5).Value = FactorIGV
-                        DgList.Rows(e.RowIndex).Cells(6).Value = 0
-                        DgList.Rows(e.RowIndex).Cells(7).Value = 0
+                        ' Price and discount are typed into; they hold text like the rows Buscar
+                        ' loads, because Mono parses a typed value by the type of the cell's current
+                        ' value, and an Integer 0 would refuse a price such as 2.36.
+                        DgList.Rows(e.RowIndex).Cells(6).Value = "0"
+                        DgList.Rows(e.RowIndex).Cells(7).Value = "0"
                         DgList.Rows(e.RowIndex).Cells(8).Value = 0
                         DgList.Rows(e.RowIndex).Cells(9).Value = 0
                         DgList.Rows(e.RowIndex).Cells(10).Value = 1
                         ' The values are positional, so they must follow the column order of
                         ' tbl_listadepreciosdn. The item starts with zero prices and the current
                         ' IGV.
-                        BDTools.UpdateRegistrosS("insert into tbl_listadepreciosdn values(" & CInt(DgList.Rows(e.RowIndex).Cells(0).Value) & ",'" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'," & CDbl(DgList.Rows(e.RowIndex).Cells(4).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(5).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(7).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(8).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(9).Value) & ",1,0)")
+                        BDTools.UpdateRegistrosS("insert into tbl_listadepreciosdn values(" & CInt(DgList.Rows(e.RowIndex).Cells(0).Value) & ",'" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'," & CDbl(DgList.Rows(e.RowIndex).Cells(4).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(5).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(7).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(8).Value) & "," & CDbl(DgList.Rows(e.RowIndex).Cells(9).Value) & ",1,0)")
                     Else
                         DgList.Rows.RemoveAt(e.RowIndex)
                         MsgBox("Este código no existe en la maestra", vbInformation + vbOKOnly, "COMERCIAL ANDES")
@@ -146,7 +152,7 @@ Public Class PreciosLista
                 If CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) > 0 And e.ColumnIndex = 6 Then
                     DgList.Rows(e.RowIndex).Cells(4).Value = CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) / Factor
                 ElseIf (CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) < 0 And e.ColumnIndex = 6) Then
-                    DgList.Rows(e.RowIndex).Cells(6).Value = 0
+                    DgList.Rows(e.RowIndex).Cells(6).Value = "0"
                     MsgBox("Ingrese un número correcto", vbInformation, "Nano Invoice")
                 End If
                 Dim Descuento As Double = CDbl(DgList.Rows(e.RowIndex).Cells(7).Value)
@@ -158,7 +164,7 @@ Public Class PreciosLista
                     DgList.Rows(e.RowIndex).Cells(9).Value = CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) - (CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) * (Descuento / 100))
                     DgList.Rows(e.RowIndex).Cells(8).Value = CDbl(DgList.Rows(e.RowIndex).Cells(9).Value) / Factor
                 Else
-                    DgList.Rows(e.RowIndex).Cells(7).Value = 0
+                    DgList.Rows(e.RowIndex).Cells(7).Value = "0"
                     DgList.Rows(e.RowIndex).Cells(9).Value = 0
                     DgList.Rows(e.RowIndex).Cells(8).Value = 0
                 End If

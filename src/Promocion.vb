@@ -30,7 +30,8 @@ Public Class Promocion
             TxtPrecio.Text = ds.Tables(0).Rows(0).Item("unidades")
             TxtDesde.Value = ds.Tables(0).Rows(0).Item("desde")
             TxtHasta.Value = ds.Tables(0).Rows(0).Item("hasta")
-            TxtHora.Text = ds.Tables(0).Rows(0).Item("hora").ToString
+            ' The stored TIME comes back as a TimeSpan; the picker takes it as a value, not as text.
+            TxtHora.Value = TxtHora.Value.Date + CType(ds.Tables(0).Rows(0).Item("hora"), TimeSpan)
         End If
         ds.Dispose()
 
@@ -435,18 +436,18 @@ Public Class Promocion
     Private _barra As System.Windows.Forms.ToolStrip
 
     ''' <summary>
-    ''' This builds the visible toolbar. Each button forwards to a designer button, so the Click
-    ''' handlers on those buttons remain the only place the work is done. The designer buttons are
-    ''' hidden.
+    ''' This builds the visible toolbar. Each button calls the Click handler of a designer button,
+    ''' so those handlers remain the only place the work is done. The designer buttons are hidden,
+    ''' and PerformClick does nothing on a hidden button.
     ''' </summary>
     Private Sub ArmarBarra()
         _barra = New System.Windows.Forms.ToolStrip() With {.Dock = System.Windows.Forms.DockStyle.Top, .GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden}
 
-        _barra.Items.Add(BotonBarra("&Guardar", "prom_guardar.png", System.Drawing.Color.FromArgb(13, 110, 106), Sub() CmdSave.PerformClick()))
+        _barra.Items.Add(BotonBarra("&Guardar", "prom_guardar.png", System.Drawing.Color.FromArgb(13, 110, 106), Sub() CmdSave_Click(CmdSave, EventArgs.Empty)))
         _barra.Items.Add(New System.Windows.Forms.ToolStripSeparator())
         _barra.Items.Add(BotonBarra("&Anexar lista", "prom_anexar.png", System.Drawing.Color.FromArgb(30, 64, 175), Sub() CmdAnexar.PerformClick()))
         _barra.Items.Add(BotonBarra("&Bonificar", "prom_bonificar.png", System.Drawing.Color.FromArgb(124, 58, 180), Sub() Cmdbonif.PerformClick()))
-        _barra.Items.Add(BotonBarra("E&xportar", "prom_exportar.png", System.Drawing.Color.FromArgb(30, 64, 175), Sub() CmdExportar.PerformClick()))
+        _barra.Items.Add(BotonBarra("E&xportar", "prom_exportar.png", System.Drawing.Color.FromArgb(30, 64, 175), Sub() CmdExportar_Click(CmdExportar, EventArgs.Empty)))
         _barra.Items.Add(New System.Windows.Forms.ToolStripSeparator())
         _barra.Items.Add(BotonBarra("&Cerrar", "prom_cerrar.png", System.Drawing.Color.FromArgb(120, 120, 120), Sub() Me.Close()))
 

@@ -25,7 +25,7 @@ Public Class Promociones
             .Dock = DockStyle.Top,
             .GripStyle = ToolStripGripStyle.Hidden
         }
-        _barra.Items.Add(Boton("&Nueva", "prom_nueva.png", System.Drawing.Color.FromArgb(13, 110, 106), Sub() CmdNuevo.PerformClick()))
+        _barra.Items.Add(Boton("&Nueva", "prom_nueva.png", System.Drawing.Color.FromArgb(13, 110, 106), Sub() CmdNuevo_Click(CmdNuevo, EventArgs.Empty)))
         _barra.Items.Add(Boton("&Editar", "prom_editar.png", System.Drawing.Color.FromArgb(30, 64, 175), AddressOf EditarAccesos))
         _barra.Items.Add(New ToolStripSeparator())
         _barra.Items.Add(Boton("&Buscar", "prom_buscar.png", System.Drawing.Color.FromArgb(30, 64, 175), Sub() Buscar()))
@@ -148,6 +148,9 @@ Public Class Promociones
         If id <= 0 Then Return
         Dim oP As New Promocion
         oP.cargar(id)
+        ' Load binds the type combo and resets the dates, so Tm_Tick loads the record again once
+        ' the form is up; otherwise saving would store today's dates.
+        oP.Tm.Enabled = True
         oP.ShowDialog()
         ' The list reloads after the dialog closes, even when it was cancelled, so edits show at
         ' once.

@@ -42,6 +42,6 @@ Public Class Subcategorias
     Private Sub Editar(id As Integer)
         ' -1 opens an empty dialog for a new row.
         Dim f As New Subcategoria : If id >= 0 Then f.Cargar(id)
-        f.ShowDialog(Me) : Buscar()
+        f.ShowDialog(Me) : f.Dispose() : Buscar()
     End Sub
 End Class

@@ -56,6 +56,7 @@ Public Class TipoArticulos
         Dim d As New TipoArticulo()
         If id.Trim().Length > 0 Then d.Cargar(id)
         d.ShowDialog(Me)
+        d.Dispose()
         Buscar()
     End Sub
 

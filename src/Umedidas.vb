@@ -69,6 +69,7 @@ Public Class Umedidas : Inherits DockContent
         Dim f As New Umedida()
         If id.Trim.Length > 0 Then f.Cargar(id)
         f.ShowDialog(Me)
+        f.Dispose()
         ' The list reloads after every close, saved or cancelled, because DialogResult is not
         ' checked.
         Buscar()

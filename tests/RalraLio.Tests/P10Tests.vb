@@ -178,6 +178,81 @@ Public Class P10Tests
         End Using
     End Sub
 
+    ' J67: en la ficha de un artículo guardado se agregan dos componentes desde su pestaña y se
+    ' elimina una de sus dos zonas.
+    <Fact>
+    Public Sub Articulo_AgregaDosComponentesYEliminaUnaZona()
+        Dim padre = Articulo("COMBO DESAYUNO"), pan = Articulo("PAN DEL COMBO"), cafe = Articulo("CAFE DEL COMBO")
+        Sql("INSERT INTO tbl_articulos_logistica (id_material, id_almacen, id_zona) VALUES (@i, 1, 1), (@i, 2, 2)", Parametro("@i", padre))
+        Using frm As New Articulo()
+            frm.Tag = "Editar"
+            Miembro(Of TextBox)(frm, "TxtCodigo").Text = padre
+            frm.Show()
+            Application.DoEvents()
+            Dim boton = Miembro(Of ToolStripButton)(frm, "btnAddComponente")
+            Dim tabs = Miembro(Of TabControl)(frm, "TabControl1")
+            tabs.SelectedTab = tabs.TabPages.Cast(Of TabPage)().Single(Function(t) TodosLosControles(t).Contains(boton.Owner))
+            Clic(frm, "TabControl1_Click")
+            Assert.True(boton.Enabled)
+            For Each c In {pan & "=2", cafe & "=1"}
+                ConDialogos(Sub() Clic(frm, "btnAddComponente_Click"),
+                            Function(f)
+                                If TypeOf f IsNot ArticuloComp Then Return Si(f)
+                                f.BeginInvoke(Sub()
+                                                  Miembro(Of TextBox)(f, "TxtDato0").Text = c.Split("="c)(0)
+                                                  Miembro(Of TextBox)(f, "TxtDato4").Text = c.Split("="c)(1)
+                                                  Clic(f, "CmdAceptar_Click")
+                                              End Sub)
+                                Return True
+                            End Function)
+            Next
+            Assert.Equal(2, Miembro(Of ListView)(frm, "LstDetalle").Items.Count)
+            Dim zonas = Miembro(Of ListView)(frm, "lstZona")
+            tabs.SelectedTab = CType(zonas.Parent, TabPage)
+            zonas.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "2").Selected = True
+            Clic(frm, "btneliminarZona_Click")
+            Assert.Equal("1", zonas.Items.Cast(Of ListViewItem)().Single().Text)
+        End Using
+        Assert.Equal(3D, Convert.ToDecimal(Sql("SELECT SUM(Cantidad) FROM tbl_artcomponente WHERE id_padre=@i AND id_articulo IN (@p, @c)", Parametro("@i", padre), Parametro("@p", pan), Parametro("@c", cafe))))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos_logistica WHERE id_material=@i AND id_almacen=1", Parametro("@i", padre))))
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos_logistica WHERE id_material=@i", Parametro("@i", padre))))
+    End Sub
+
+    ' J17: en una lista de precios se agregan dos artículos escribiendo su código en la fila nueva y
+    ' luego su precio; un código que no existe se rechaza con el aviso del programa.
+    <Fact>
+    Public Sub ListaPrecios_AgregaDosArticulosYRechazaUnCodigoDesconocido()
+        Dim arts = {Articulo("MANZANA EN LISTA"), Articulo("PERA EN LISTA")}, falso = "NOEXISTE" & Codigo("")
+        Using frm As New PreciosLista(), avisos As New Respondedor()
+            frm.Show()
+            Application.DoEvents()
+            Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
+            frm.Buscar()
+            Dim grid = Miembro(Of DataGridView)(frm, "DgList")
+            Dim escribir = Sub(fila As Integer, col As Integer, texto As String)
+                               grid.CurrentCell = grid.Rows(fila).Cells(col)
+                               grid.BeginEdit(True)
+                               grid.EditingControl.Text = texto
+                               grid.EndEdit()
+                               Application.DoEvents()
+                           End Sub
+            For Each c In {arts(0) & "=2.36", arts(1) & "=5.90", falso}
+                Dim fila = grid.NewRowIndex
+                escribir(fila, 1, c.Split("="c)(0))
+                If c.Contains("=") Then escribir(fila, 6, c.Split("="c)(1))
+            Next
+            Assert.Contains(avisos.Mensajes, Function(m) m.Contains("Este código no existe en la maestra"))
+            Assert.DoesNotContain(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) Convert.ToString(r.Cells(1).Value) = falso)
+            Assert.True(Miembro(Of ToolStripButton)(frm, "btnBuscar").Enabled)
+        End Using
+        For Each a In {arts(0) & "=2.36=2", arts(1) & "=5.90=5"}
+            Dim p = a.Split("="c)
+            Assert.Equal(CDec(p(1)), Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", p(0)))))
+            Assert.Equal(CDec(p(2)), Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", p(0)))))
+        Next
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", falso))))
+    End Sub
+
     ' J42: el stock a una fecha no cuenta lo que entró después.
     <Fact>
     Public Sub StockFecha_ReconstruyeElStockDeUnDiaPasado()
@@ -315,32 +390,45 @@ Public Class P10Tests
         Assert.Equal(esperado.Venta, r.Venta)
     End Sub
 
-    ' J16: una promoción de precio especial se guarda y la lista de promociones vigentes la muestra.
+    ' J16: en Ofertas y promociones, "Nueva" crea dos promociones de precio especial (guardadas con el
+    ' botón Guardar de su barra) y "Editar" abre una, la cambia y la guarda; la lista de vigentes las muestra.
     <Fact>
-    Public Sub Promocion_SeGuardaYApareceEnLasVigentes()
-        Dim art = Articulo("YOGURT FRESA")
-        Using frm As New Promocion()
-            frm.Show()
-            Application.DoEvents()
-            Miembro(Of ComboBox)(frm, "CboTipo").SelectedValue = 1
-            Miembro(Of TextBox)(frm, "TxtCodigo").Text = art
-            Miembro(Of TextBox)(frm, "TxtCant").Text = "3.50"
-            Miembro(Of TextBox)(frm, "TxtComentarios").Text = "precio especial yogurt"
-            Miembro(Of DateTimePicker)(frm, "TxtDesde").Value = Now.Date.AddDays(-1)
-            Miembro(Of DateTimePicker)(frm, "TxtHasta").Value = Now.Date.AddDays(7)
-            Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
-            Assert.NotEqual("Id", Miembro(Of Label)(frm, "LblId").Text)
-        End Using
-        Using lista = PorDefecto(Of Promociones)()
-            lista.Show()
-            Application.DoEvents()
-            Miembro(Of DateTimePicker)(lista, "TxtDesde").Value = Now.Date.AddDays(-1)
-            Miembro(Of DateTimePicker)(lista, "TxtHasta").Value = Now.Date.AddDays(7)
-            lista.Buscar()
-            Dim fila = Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Last(Function(i) i.SubItems(7).Text = "PRECIO ESPECIAL YOGURT")
-            Assert.Equal("1", fila.SubItems(1).Text)
-            lista.Close()
-        End Using
+    Public Sub Promociones_DosNuevasYUnaEditadaSeGuardan()
+        Dim art = Articulo("YOGURT FRESA"), n = Codigo("PROMO ")
+        Dim barra = Function(f As Form, texto As String) Miembro(Of ToolStrip)(f, "_barra").Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = texto)
+        Dim llenar = Function(comentario As String, precio As String) As Func(Of Form, Boolean)
+                         Return Function(f)
+                                    If TypeOf f IsNot Promocion Then Return Si(f)
+                                    If Miembro(Of Timer)(f, "Tm").Enabled Then Return False
+                                    f.BeginInvoke(Sub()
+                                                      If Miembro(Of Label)(f, "LblId").Text = "Id" Then
+                                                          Miembro(Of ComboBox)(f, "CboTipo").SelectedValue = 1
+                                                          Miembro(Of TextBox)(f, "TxtCodigo").Text = art
+                                                          Miembro(Of DateTimePicker)(f, "TxtDesde").Value = Now.Date.AddDays(-1)
+                                                          Miembro(Of DateTimePicker)(f, "TxtHasta").Value = Now.Date.AddDays(7)
+                                                      End If
+                                                      Miembro(Of TextBox)(f, "TxtCant").Text = precio
+                                                      Miembro(Of TextBox)(f, "TxtComentarios").Text = comentario
+                                                      barra(f, "&Guardar").PerformClick()
+                                                      f.Close()
+                                                  End Sub)
+                                    Return True
+                                End Function
+                     End Function
+        Dim lista = PorDefecto(Of Promociones)()
+        lista.Show()
+        Application.DoEvents()
+        Miembro(Of DateTimePicker)(lista, "TxtDesde").Value = Now.Date.AddDays(-1)
+        Miembro(Of DateTimePicker)(lista, "TxtHasta").Value = Now.Date.AddDays(7)
+        ConDialogos(Sub() barra(lista, "&Nueva").PerformClick(), llenar(n & " uno", "3.50"))
+        ConDialogos(Sub() barra(lista, "&Nueva").PerformClick(), llenar(n & " dos", "4.20"))
+        Dim filas = Function() Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Where(Function(i) i.SubItems(7).Text.StartsWith(n.ToUpper())).ToList()
+        filas().Single(Function(i) i.SubItems(7).Text.EndsWith("UNO")).Selected = True
+        ConDialogos(Sub() barra(lista, "&Editar").PerformClick(), llenar(n & " uno rebajada", "3.20"))
+        Assert.Equal({"3.20 " & n.ToUpper() & " UNO REBAJADA", "4.20 " & n.ToUpper() & " DOS"}, filas().Select(Function(i) i.SubItems(3).Text & " " & i.SubItems(7).Text).ToArray())
+        lista.Close()
+        Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ofertas WHERE tipo=1 AND Codigo=@a AND Desde=CURRENT_DATE - INTERVAL 1 DAY", Parametro("@a", art))))
+        Assert.Equal(3.2D, Convert.ToDecimal(Sql("SELECT Factor FROM tbl_ofertas WHERE Descripcion=@d", Parametro("@d", n.ToUpper() & " UNO REBAJADA"))))
     End Sub
 
     ' J75: un almacén nuevo se guarda y la lista de almacenes lo muestra.
@@ -364,37 +452,54 @@ Public Class P10Tests
         Assert.Equal("AV. LOS OLIVOS 300", Sql("SELECT Direccion FROM tbl_almacenes WHERE id=@i", Parametro("@i", id)))
     End Sub
 
-    ' J68–J74: cada catálogo guarda desde su propio diálogo lo que el artículo luego valida.
+    ' J68–J74: cada catálogo crea (Nuevo) y edita (doble clic) desde su lista lo que el artículo luego
+    ' valida, en una sesión que sigue viva: cada diálogo se libera al cerrarse (sin eso, su finalizador
+    ' hacía layout con su fuente ya liberada y el error GDI+ tumbaba el programa).
     <Fact>
-    Public Sub Catalogos_CadaDialogoGuardaSuRegistro()
+    Public Sub Catalogos_CadaListaCreaYEditaSuRegistro()
         Dim n = Codigo("C")
-        Dim guardar = Sub(frm As Form, campos As String())
-                          frm.Show()
-                          For Each c In campos
-                              Miembro(Of TextBox)(frm, c.Split("="c)(0)).Text = c.Split("="c)(1)
-                          Next
-                          ConDialogos(Sub() Llamar(frm, "Guardar", frm, EventArgs.Empty), AddressOf Si)
-                          frm.Dispose()
-                      End Sub
         Dim tipo = (n.GetHashCode() And &HF).ToString("X") & "Z"
         Sql("DELETE FROM tbl_tipart WHERE id=@i", Parametro("@i", tipo))
         Sql("DELETE FROM tbl_umedida WHERE id=@i OR Abreviatura=@i", Parametro("@i", tipo))
-        guardar(New TipoArticulo(), {"txtCod=" & tipo, "txtDesc=tipo " & n})
-        guardar(New Categoria(), {"txtDesc=cat " & n})
-        guardar(New Subcategoria(), {"txtDesc=sub " & n})
-        guardar(New Marca(), {"txtDesc=mar " & n})
-        Dim modelo As New Modelo()
-        modelo.Show()
-        Miembro(Of ComboBox)(modelo, "cboMarca").SelectedIndex = 0
-        guardar(modelo, {"txtDesc=mod " & n})
-        guardar(New Umedida(), {"txtCod=" & tipo, "txtMedida=med " & n, "txtAbrev=" & tipo})
-        guardar(New Impuesto(), {"txtDesc=imp " & n, "txtFactor=10"})
-        Assert.Equal("TIPO " & n, Sql("SELECT Descripcion FROM tbl_tipart WHERE id=@i", Parametro("@i", tipo)))
-        For Each t In {"categorias:CAT", "subcategorias:SUB", "marcas:MAR", "modelos:MOD", "tax:IMP"}
-            Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion=@d", Parametro("@d", t.Split(":"c)(1) & " " & n))))
+        Dim editar = Sub(lista As Form, id As Object, campos As String())
+                         Dim dialogo As Form = Nothing
+                         lista.Show()
+                         ConDialogos(Sub() Llamar(lista, "Editar", id),
+                                     Function(f)
+                                         If f.GetType().Name = "MessageBoxForm" Then Return Si(f)
+                                         dialogo = f
+                                         If TypeOf f Is Modelo Then Miembro(Of ComboBox)(f, "cboMarca").SelectedIndex = 0
+                                         For Each c In campos
+                                             Miembro(Of TextBox)(f, c.Split("="c)(0)).Text = c.Split("="c)(1)
+                                         Next
+                                         f.BeginInvoke(Sub() Llamar(f, "Guardar", f, EventArgs.Empty))
+                                         Return True
+                                     End Function)
+                         Assert.True(dialogo.IsDisposed)
+                         GC.Collect()
+                         GC.WaitForPendingFinalizers()
+                     End Sub
+        Dim idDe = Function(t As String, d As String) CInt(Sql($"SELECT id FROM tbl_{t} WHERE Descripcion=@d", Parametro("@d", d)))
+        Dim listas As New List(Of Form) From {New Categorias(), New Subcategorias(), New Marcas(), New Modelos(), New TipoArticulos(), New Umedidas(), New Impuestos()}
+        For i = 0 To 3
+            Dim t = {"categorias", "subcategorias", "marcas", "modelos"}(i), d = t.Substring(0, 3) & " " & n
+            editar(listas(i), -1, {"txtDesc=" & d})
+            editar(listas(i), idDe(t, d.ToUpper()), {"txtDesc=" & d & " e"})
         Next
-        Assert.Equal("med " & n, Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", Parametro("@i", tipo)))
-        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", Parametro("@d", "IMP " & n))))
+        editar(listas(4), "", {"txtCod=" & tipo, "txtDesc=tipo " & n})
+        editar(listas(4), tipo, {"txtDesc=tipo " & n & " e"})
+        editar(listas(5), "", {"txtCod=" & tipo, "txtMedida=med " & n, "txtAbrev=" & tipo})
+        editar(listas(5), tipo, {"txtMedida=med " & n & " e"})
+        editar(listas(6), -1, {"txtDesc=imp " & n, "txtFactor=10"})
+        editar(listas(6), idDe("tax", "IMP " & n), {"txtDesc=imp " & n & " e", "txtFactor=12"})
+        listas.ForEach(Sub(l) l.Close())
+        Assert.Equal("TIPO " & n & " E", Sql("SELECT Descripcion FROM tbl_tipart WHERE id=@i", Parametro("@i", tipo)))
+        For Each t In {"categorias:CAT", "subcategorias:SUB", "marcas:MAR", "modelos:MOD", "tax:IMP"}
+            Assert.Equal(1L, Convert.ToInt64(Sql($"SELECT COUNT(*) FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion LIKE @d", Parametro("@d", t.Split(":"c)(1) & " " & n & "%"))))
+            Assert.Equal(t.Split(":"c)(1) & " " & n & " E", Sql($"SELECT Descripcion FROM tbl_{t.Split(":"c)(0)} WHERE Descripcion LIKE @d", Parametro("@d", t.Split(":"c)(1) & " " & n & "%")))
+        Next
+        Assert.Equal("med " & n & " e", Sql("SELECT Medida FROM tbl_umedida WHERE id=@i", Parametro("@i", tipo)))
+        Assert.Equal(12D, Convert.ToDecimal(Sql("SELECT x.Factor FROM tbl_tax t JOIN tbl_taxes x ON x.id_taxes=t.id WHERE t.Descripcion=@d", Parametro("@d", "IMP " & n & " E"))))
     End Sub
 
     ' ── reglas y errores ───────────────────────────────────────────────

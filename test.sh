@@ -5,7 +5,7 @@ set -e
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
 need=""
-for p in mono-complete mariadb-server xvfb xdg-utils locales openssl poppler-utils cups cups-client printer-driver-cups-pdf; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+for p in mono-complete mariadb-server xvfb xdg-utils locales openssl poppler-utils cups cups-client printer-driver-cups-pdf xdotool; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then apt-get update -q && apt-get install -y -q $need >/dev/null; fi
 # The program runs in Spanish (Peru): dd/MM/yyyy dates and UTF-8 text.
 if ! locale -a 2>/dev/null | grep -qi '^es_PE.utf8$'; then

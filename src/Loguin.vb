@@ -238,7 +238,7 @@ Public Class Loguin
                         MessageBoxButtons.OK, MessageBoxIcon.Information)
         EmailSoftware(versionServidor)
         Dim apt As New Process
-        apt.StartInfo.FileName = "PrirorioPOSUpdate.exe"
+        apt.StartInfo.FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "PrirorioPOSUpdate.exe")
         apt.StartInfo.UseShellExecute = False
         apt.StartInfo.WorkingDirectory = My.Application.Info.DirectoryPath
         apt.Start()

@@ -363,7 +363,13 @@ Partial Public Class Main
             Dim esAdmin As Boolean =
                 (rolActual = "ADMINISTRADOR" OrElse rolActual = "SUPERADMIN") OrElse
                 (LCase(Trim(If(_usuarioLogueado, ""))) = "admin")
-            If Not esAdmin Then Exit Sub
+            If Not esAdmin Then
+                ' Quita los accesos que dejó un administrador en una sesión anterior.
+                For Each clave In {"tsmiActualizarEsquema", "tsmiSimuladorAccesos", "tsmiConfigApisExternas", "tsmiOrquestadorEsquema"}
+                    tsUser.DropDownItems.RemoveByKey(clave)
+                Next
+                Exit Sub
+            End If
 
             ' Evita duplicar si ya se inyectó en este render
             If tsUser.DropDownItems.ContainsKey("tsmiActualizarEsquema") Then Exit Sub

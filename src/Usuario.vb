@@ -882,7 +882,7 @@ Public Class Usuario
         Return False
     End Function
 
-    Private Sub Usuario_FormClosed()
+    Private Sub Usuario_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         MyBase.Dispose()
     End Sub
 

@@ -616,7 +616,7 @@ Friend Class frmCuentasxPagar
         End Try
     End Sub
 
-    Private Sub frmCuentasxPagar_FormClosed()
+    Private Sub frmCuentasxPagar_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         MyBase.Dispose()
     End Sub
 

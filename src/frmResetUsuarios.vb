@@ -97,7 +97,7 @@ Public Class frmResetUsuarios
         _btnQuitarAcceso = New ToolStripButton("✖ Quitar acceso") With {.DisplayStyle = ToolStripItemDisplayStyle.Text,
             .ToolTipText = "Le quita el acceso a esta empresa (no borra al usuario)"}
         _btnReset = New ToolStripButton("🔑 Restablecer contraseña") With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
-        _btnDesbloquear = New ToolStripButton("🔓 Desbloquear") With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
+        _btnDesbloquear = New ToolStripButton("🔓 Desbloquear") With {.DisplayStyle = ToolStripItemDisplayStyle.Text, .Overflow = ToolStripItemOverflow.Never}
         _btnExigirCambio = New ToolStripButton("⚠ Exigir cambio") With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
         _btnActivar = New ToolStripButton("Activar / Desactivar") With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
         _btnUnificar = New ToolStripButton("🔗 Unificar duplicados") With {.DisplayStyle = ToolStripItemDisplayStyle.Text,

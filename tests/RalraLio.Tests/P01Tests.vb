@@ -98,6 +98,58 @@ Public Class P01Tests
         Assert.False(LoginCentral.RequiereCambioPassword(TestDb.Usuario))
     End Sub
 
+    ' J6: la empresa publica una versión más nueva que la del programa: el ingreso avisa y lo
+    ' notifica por correo, corre el actualizador que está junto al programa y el programa termina.
+    ' Como el programa termina (End), corre en su propio proceso y se maneja con xdotool.
+    <Fact>
+    Public Sub VersionNueva_CorreElActualizadorYElProgramaTermina()
+        TestDb.ConectarEmpresa()
+        ConfigServidorMod.GuardarConfigServidor(TestDb.Servidor, TestDb.Puerto, TestDb.Empresa)
+        Dim version = "9.9.9." & NumeroNuevo(), dir = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+        Dim tmp = Path.Combine(Path.GetTempPath(), "p01_" & Guid.NewGuid().ToString("N")), correo = Path.Combine(Path.GetTempPath(), "p01_correo")
+        Directory.CreateDirectory(tmp)
+        Dim antes = Sql("SELECT lastversion FROM tbl_software WHERE software='RalraLio'")
+        Dim restaurar = Sub() If antes Is Nothing Then Sql("DELETE FROM tbl_software WHERE software='RalraLio'") Else Sql("UPDATE tbl_software SET lastversion=@v WHERE software='RalraLio'", Parametro("@v", antes))
+        Dim smtp = Mono("SmtpLocal.exe", "587 """ & correo & """", Nothing), app As Process = Nothing
+        Try
+            smtp.StandardOutput.ReadLine()                                ' escuchando en 127.0.0.1:587
+            app = Mono("RalraLio.exe", "", tmp)
+            Xdotool("search --sync --name ""^Iniciar sesi"" sleep 3 windowfocus --sync %1 type --delay 20 admin")
+            Xdotool("key Tab type --delay 20 admin123")
+            Sql("REPLACE INTO tbl_software (software, lastversion) VALUES ('RalraLio', @v)", Parametro("@v", version))
+            Xdotool("key Return")
+            Xdotool("search --sync --name ""^Nano Invoice$"" windowfocus --sync %1 key Return")
+            restaurar()
+            Assert.True(app.WaitForExit(90000), "el programa no terminó")   ' bajo Mono, a veces tras la espera de 40 s a los finalizadores
+            Assert.Contains("PrirorioPOSUpdate iniciado en " & dir, File.ReadAllText(Path.Combine(tmp, "PrirorioPOSUpdate.log")))
+            Assert.Contains(Directory.GetFiles(correo, "*.eml"), Function(f) File.ReadAllText(f).Contains("Version: " & version))
+        Finally
+            restaurar()
+            If app IsNot Nothing AndAlso Not app.HasExited Then app.Kill()
+            smtp.Kill()
+            Try : Directory.Delete(tmp, True) : Catch : End Try
+        End Try
+    End Sub
+
+    ''' <summary>Un ejecutable de la carpeta de las pruebas, con mono; con <paramref name="tmp"/>, su propia carpeta temporal.</summary>
+    Private Shared Function Mono(exe As String, args As String, tmp As String) As Process
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe) & """ " & args) With {.UseShellExecute = False, .RedirectStandardOutput = tmp Is Nothing}
+        If tmp IsNot Nothing Then psi.EnvironmentVariables("TMPDIR") = tmp
+        Return Process.Start(psi)
+    End Function
+
+    ''' <summary>xdotool con sus argumentos; una ventana que se cierra mientras busca lo hace fallar: entonces se repite.</summary>
+    Private Shared Sub Xdotool(args As String)
+        Dim hasta = Date.Now.AddSeconds(60)
+        Do
+            Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False})
+                If p.WaitForExit(60000) AndAlso p.ExitCode = 0 Then Return
+                If Not p.HasExited Then p.Kill()
+            End Using
+        Loop While Date.Now < hasta
+        Throw New TimeoutException("xdotool " & args)
+    End Sub
+
     ' Las exportaciones a Excel (J30, J34...) escriben un .xlsx que el propio lector abre de nuevo.
     <Fact>
     Public Sub ExportarDataTable_EscribeUnXlsxLegible()

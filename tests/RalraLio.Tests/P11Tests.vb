@@ -599,6 +599,86 @@ Public Class P11Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Usuarios_DosNuevosSeguidosCreanDosUsuarios()
+        Dim ids = {Nuevo("p11n"), Nuevo("p11n")}
+        Dim abiertos As New List(Of String)
+        Declaraciones.LoginCentralActivo = True
+        Using lista = Abierto(New Usuarios())
+            ' Cada "Nuevo" abre la ficha (modal): se llena y se guarda; los avisos se aceptan.
+            Assert.True(ConDialogos(Sub()
+                                        Clic(lista, "btnNuevo_Click")
+                                        Clic(lista, "btnNuevo_Click")
+                                    End Sub,
+                                    Function(f)
+                                        If TypeOf f IsNot Usuario Then Return Aceptar(f)
+                                        abiertos.Add(Miembro(Of TextBox)(f, "TxtId").Text)
+                                        Dim u = ids(abiertos.Count - 1)
+                                        f.BeginInvoke(Sub()
+                                                          Miembro(Of TextBox)(f, "TxtId").Text = u
+                                                          Miembro(Of TextBox)(f, "TxtPass").Text = "clave123"
+                                                          Miembro(Of TextBox)(f, "TxtRepass").Text = "clave123"
+                                                          Miembro(Of TextBox)(f, "TxtNomb").Text = "NUEVO " & u
+                                                          Miembro(Of CheckBox)(f, "ChkEst").Checked = True
+                                                          For Each ck In Miembro(Of GroupBox)(f, "gpbd").Controls.OfType(Of CheckBox)()
+                                                              ck.Checked = Convert.ToString(ck.Tag).StartsWith(TestDb.RucEmpresa & "|")
+                                                          Next
+                                                          For Each it As ListViewItem In Miembro(Of ListView)(f, "lstDetalle").Items
+                                                              it.Checked = it.Text = "03" AndAlso it.SubItems(2).Text = "1"
+                                                          Next
+                                                          Clic(f, "CmdAceptar_Click")
+                                                          f.Close()
+                                                      End Sub)
+                                        Return True
+                                    End Function))
+        End Using
+        Assert.Equal({"", ""}, abiertos)                                 ' el segundo "Nuevo" abre la ficha vacía
+        For Each u In ids
+            Assert.Equal("NUEVO " & u.ToUpper(), Sql("SELECT Nombres FROM tbl_usuarios WHERE id=@u", Parametro("@u", u)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MenuDelAvatar_LosAccesosDeAdministradorSeVanConElAdministrador()
+        Dim main = PorDefecto(Of Main)()
+        Dim items = Function() Miembro(Of ToolStripDropDownButton)(main, "tsUser").DropDownItems.Cast(Of ToolStripItem)().
+                        Where(Function(i) {"tsmiActualizarEsquema", "tsmiSimuladorAccesos", "tsmiConfigApisExternas", "tsmiOrquestadorEsquema"}.Contains(i.Name)).Count()
+        Llamar(main, "AgregarAccesoActualizaciones")                  ' ingreso del administrador
+        Assert.Equal(4, items())
+        Dim u = Nuevo("p11a")
+        CrearUsuario(u, "clave123")
+        Llamar(main, "OcultarAreaTrabajo")                           ' cierre de sesión
+        EntrarComo(u, "Usuario")                                     ' y entra un usuario común
+        Llamar(main, "AgregarAccesoActualizaciones")
+        Assert.Equal(0, items())
+    End Sub
+
+    <Fact>
+    Public Sub AccesosDeUsuarios_TresClavesErradasSeDesbloqueanDesdeLaBarraYElUsuarioEntra()
+        Dim u = Nuevo("p11k"), msg As String = Nothing
+        CrearUsuario(u, "clave123")
+        Dim entra = Function() As Integer
+                        Using cn = TestDb.Sociedades()
+                            Return LoginCentral.ResolverAccesosPOS(cn, u, "clave123", msg).Rows.Count
+                        End Using
+                    End Function
+        Using cn = TestDb.Sociedades()
+            For i = 1 To 3 : LoginCentral.ResolverAccesosPOS(cn, u, "errada" & i, msg) : Next
+        End Using
+        Assert.Equal(0, entra())
+        Assert.Contains("bloqueado", msg)
+        Using frm = Abierto(New frmResetUsuarios()), r As New Respondedor()
+            frm.Width = 760                                           ' una ventana angosta: la barra desborda
+            Application.DoEvents()
+            Dim boton = Miembro(Of ToolStripButton)(frm, "_btnDesbloquear")
+            Assert.Equal(ToolStripItemPlacement.Main, boton.Placement)
+            Assert.False(boton.Bounds.IntersectsWith(Miembro(Of ToolStrip)(frm, "_tool").Items(0).Bounds))   ' no tapa "Empresa:"
+            Miembro(Of ListView)(frm, "_lista").Items.Cast(Of ListViewItem)().First(Function(i) i.SubItems(1).Text = u).Selected = True
+            boton.PerformClick()
+        End Using
+        Assert.Equal(1, entra())
+    End Sub
+
     ' ── reglas ─────────────────────────────────────────────────────────
 
     <Fact>

@@ -222,6 +222,10 @@ Public Class P08Tests
         Sql("UPDATE tbl_clientes SET email = CONCAT(ruc, '@p08.test') WHERE ruc IN (@a, @b)", Parametro("@a", rucs(0)), Parametro("@b", rucs(1)))
         Dim dir = Path.Combine(Path.GetTempPath(), "p08_correo")
         If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        ' The statements go to the program's "\temp\" folder; under Mono (MONO_IOMAP) a "Temp" folder
+        ' that other screens leave there takes the files while "temp" is listed, so it is not kept.
+        Dim otra = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Temp")
+        If Directory.Exists(otra) Then Directory.Delete(otra, True)
         Using smtp As New SmtpLocal.SmtpLocalServer(587, dir)
             smtp.Start()
             Declaraciones.HostEmail = "127.0.0.1" : Declaraciones.SslEmail = False : UsarLogoDePrueba()

@@ -118,7 +118,7 @@ Public Class P01Tests
             Xdotool("key Tab type --delay 20 admin123")
             Sql("REPLACE INTO tbl_software (software, lastversion) VALUES ('RalraLio', @v)", Parametro("@v", version))
             Xdotool("key Return")
-            Xdotool("search --sync --name ""^Nano Invoice$"" windowfocus --sync %1 key Return")
+            Xdotool("search --sync --name ""^[A-Za-z]+ [A-Za-z]+$"" windowfocus --sync %1 key Return")   ' el aviso (título de dos palabras)
             restaurar()
             Assert.True(app.WaitForExit(90000), "el programa no terminó")   ' bajo Mono, a veces tras la espera de 40 s a los finalizadores
             Assert.Contains("PrirorioPOSUpdate iniciado en " & dir, File.ReadAllText(Path.Combine(tmp, "PrirorioPOSUpdate.log")))

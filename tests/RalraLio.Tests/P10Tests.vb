@@ -223,9 +223,10 @@ Public Class P10Tests
     <Fact>
     Public Sub ListaPrecios_AgregaDosArticulosYRechazaUnCodigoDesconocido()
         Dim arts = {Articulo("MANZANA EN LISTA"), Articulo("PERA EN LISTA")}, falso = "NOEXISTE" & Codigo("")
-        Using frm As New PreciosLista(), avisos As New Respondedor()
+        Using frm As New PreciosLista()
             frm.Show()
             Application.DoEvents()
+            Dim avisos As New Respondedor()                                  ' after Show: it closes the windows it sees open
             Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
             frm.Buscar()
             Dim grid = Miembro(Of DataGridView)(frm, "DgList")
@@ -234,7 +235,7 @@ Public Class P10Tests
                                grid.BeginEdit(True)
                                grid.EditingControl.Text = texto
                                grid.EndEdit()
-                               Application.DoEvents()
+                               For i = 1 To 10 : Application.DoEvents() : Threading.Thread.Sleep(10) : Next   ' the grid commits the row and the handler runs again
                            End Sub
             For Each c In {arts(0) & "=2.36", arts(1) & "=5.90", falso}
                 Dim fila = grid.NewRowIndex
@@ -244,6 +245,7 @@ Public Class P10Tests
             Assert.Contains(avisos.Mensajes, Function(m) m.Contains("Este código no existe en la maestra"))
             Assert.DoesNotContain(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) Convert.ToString(r.Cells(1).Value) = falso)
             Assert.True(Miembro(Of ToolStripButton)(frm, "btnBuscar").Enabled)
+            avisos.Dispose()
         End Using
         For Each a In {arts(0) & "=2.36=2", arts(1) & "=5.90=5"}
             Dim p = a.Split("="c)

@@ -27,6 +27,8 @@ Public NotInheritable Class TestDb
         Declaraciones.ServerIPBD = Servidor
         Declaraciones.Puerto = Puerto
         Declaraciones.BDNom = Empresa
+        ' Como al iniciar el programa (LoginsUser.Usuario_Load): la carpeta tmp donde se imprime.
+        Declaraciones.creatmp(Declaraciones.Ruta)
     End Sub
 
     ''' <summary>Abre la BD de la empresa en BDTools.cnMySQL (lo que usan BDTools, Conexion y DatabaseHelper).</summary>

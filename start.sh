@@ -1,7 +1,7 @@
 #!/bin/bash
 # Starts the program under Xvfb (display :99, or the current DISPLAY) against the local MariaDB
 # loaded by ./test.sh, with the local stand-ins of the outside servers (stubs/*/Program.vb) running
-# on 127.0.0.1. On first start the program asks for its server (frmConfigServidor): 127.0.0.1, 3306.
+# on 127.0.0.1. The default server (localhost:3306, schema ralralio) connects, so the login shows at once.
 set -e
 cd "$(dirname "$0")"
 export LANG=${RALRALIO_LANG:-es_PE.UTF-8} MONO_IOMAP=all

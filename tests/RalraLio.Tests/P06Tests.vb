@@ -108,6 +108,40 @@ Public Class P06Tests
         ' La factura del proveedor quedó en el registro de compras, enlazada a la orden.
         Assert.Equal(1, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_compras_cabecera WHERE id_orden_compra = @o", New MySqlParameter("@o", idOC))))
 
+        ' J36/J37: la recepción entró como vale de ingreso de compra: el kardex de cada artículo
+        ' (Stock, en el área de documentos) la imprime y Movimientos lista su vale por 55.00.
+        Dim numRec As String = Sql("SELECT numero_recepcion FROM tbl_oc_recepciones WHERE id_recepcion = @r", New MySqlParameter("@r", idRec)).ToString()
+        Dim numOC As String = Sql("SELECT numero_oc FROM tbl_oc_ordenes_compra WHERE id_oc = @o", New MySqlParameter("@o", idOC)).ToString()
+        Dim principal = PorDefecto(Of Main)()
+        principal.DockPanel.Theme = New WeifenLuo.WinFormsUI.Docking.VS2015BlueTheme()
+        Dim marco As New Form With {.Size = New Drawing.Size(1000, 700)}
+        marco.Controls.Add(principal.DockPanel)
+        marco.Show()
+        Declaraciones.Ruta = Path.GetTempPath() : UsarLogoDePrueba()
+        For Each cod In {codA, codB}
+            Dim stk As New Stock()
+            stk.Show(principal.DockPanel, WeifenLuo.WinFormsUI.Docking.DockState.Document)
+            Miembro(Of ComboBox)(stk, "DtAlm").SelectedValue = 1
+            Miembro(Of TextBox)(stk, "TxtId").Text = cod
+            stk.BuscarStock()
+            Miembro(Of ListView)(stk, "LstDetalle").Items(0).Selected = True
+            Dim antes = principal.DockPanel.Contents.OfType(Of FormReportPDFViewer)().Count()
+            Clic(stk, "btnkardex_Click")
+            Dim visor = principal.DockPanel.Contents.OfType(Of FormReportPDFViewer)().Skip(antes).Single()
+            Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", "-layout """ & CStr(visor.Tag).Replace("\", "/") & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+            Dim pagina As String
+            Using p = Diagnostics.Process.Start(psi) : pagina = p.StandardOutput.ReadToEnd() : End Using
+            Assert.Matches($"Ingreso-\d+ .+ {numRec} +{numOC} +COMPRA +{If(cod = codA, "02.50000 +10.00", "10.00000 +03.00")}", pagina)
+            stk.Close()
+        Next
+        Dim mov As New MovimientodeInventario()
+        mov.Show(principal.DockPanel, WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        mov.BuscarTtrasac()
+        Dim vale = Miembro(Of ListView)(mov, "LstDetalle").Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(8).Text = numRec)
+        Assert.Equal({"1", "Ingreso", "1", "COMPRA", numOC, "PROVEEDOR RECEPCION"}, {vale.Text, vale.SubItems(2).Text, vale.SubItems(3).Text, vale.SubItems(4).Text, vale.SubItems(9).Text, vale.SubItems(11).Text})
+        Assert.Equal(55D, CDec(vale.SubItems(17).Text))
+        mov.Close()
+
         Dim pdf As String = PdfRecepcionDoc.PdfRecepcion(idRec, Path.GetTempPath())
         Assert.True(File.Exists(pdf))
         Assert.Equal("%PDF", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(pdf), 0, 4))
@@ -278,6 +312,9 @@ Public Class P06Tests
         Assert.StartsWith("Orden cancelada. Se extornaron 1", OCEstadosHelper.CancelarOC(idOC, "admin", "Proveedor no cumplió"))
         Assert.Equal("CANCELADA", EstadoOC(idOC))
         Assert.Equal(0D, Stock(codA))
+        ' El extorno es un vale de salida con la recepción por referencia.
+        Assert.Equal(4D, Convert.ToDecimal(Sql("SELECT SUM(d.Cantidad) FROM tbl_inventad d JOIN tbl_inventah h ON h.id_almacen = d.id_almacen AND h.ClaseMov = d.ClaseMov AND h.Voucher = d.Voucher " &
+                                               "JOIN tbl_oc_recepciones r ON r.numero_recepcion = h.Referencia1 WHERE r.id_oc = @o AND h.ClaseMov = 'Salida'", New MySqlParameter("@o", idOC))))
     End Sub
 
     <Fact>

@@ -1,8 +1,10 @@
 -- Enters a verified reception into stock (called by tg_recepcion_contabilizada, and by
--- frmEditarRecepcion.EjecutarEntradaInventario): each received line adds its quantity to the
--- destination warehouse at its cost in soles (line price, or the order price when the line has
--- none, times the reception's exchange rate) plus its share of the order's paid import expenses,
--- and the item's average cost is re-weighted. p_lineas returns the number of items entered.
+-- frmEditarRecepcion.EjecutarEntradaInventario): an entry voucher of type 1 (COMPRA) in the
+-- destination warehouse, Referencia1 the reception, Referencia2 the order, Referencia3 the
+-- supplier's invoice, with one line per received item at its cost in soles (line price, or the
+-- order price when the line has none, times the reception's exchange rate) plus its share of the
+-- order's paid import expenses; tg_inventad moves the stock and re-weights the average cost.
+-- p_lineas returns the number of items entered.
 DROP PROCEDURE IF EXISTS sp_inventario_entrada_recepcion;
 DELIMITER $$
 CREATE PROCEDURE sp_inventario_entrada_recepcion(IN p_id_recepcion INT, OUT p_lineas INT)
@@ -13,6 +15,7 @@ BEGIN
   DECLARE v_valor_oc DECIMAL(18,4) DEFAULT 0;
   DECLARE v_gastos DECIMAL(18,4) DEFAULT 0;
   DECLARE v_factor DECIMAL(18,8) DEFAULT 1;
+  DECLARE v_voucher INT DEFAULT 0;
 
   SET p_lineas = 0;
   SELECT r.id_oc, IFNULL(NULLIF(r.tipo_cambio, 0), 1),
@@ -31,23 +34,30 @@ BEGIN
       FROM tbl_oc_gastos_importacion g WHERE g.id_oc = v_oc AND g.estado_gasto = 'PAGADO';
     IF v_valor_oc > 0 THEN SET v_factor = 1 + v_gastos / v_valor_oc; END IF;
 
-    INSERT INTO tbl_stock (id_almacen, id_articulo, Stock_Dispo, c_Promedio, c_total)
-    SELECT v_alm, x.articulo, x.cant, x.valor / x.cant, x.valor
-      FROM (SELECT CAST(COALESCE(d.id_producto, d.codigo_producto) AS CHAR) AS articulo,
-                   SUM(dr.cantidad_recibida) AS cant,
-                   SUM(dr.cantidad_recibida * IFNULL(NULLIF(dr.precio_unitario, 0), IFNULL(d.precio_unitario, 0))) * v_tc * v_factor AS valor
-              FROM tbl_oc_detalles_recepcion dr
-              JOIN tbl_oc_detalles d ON d.id_detalle = dr.id_detalle_oc
-             WHERE dr.id_recepcion = p_id_recepcion AND dr.cantidad_recibida > 0
-             GROUP BY articulo) x
-    ON DUPLICATE KEY UPDATE
-      c_Promedio = IF(Stock_Dispo > 0, (Stock_Dispo * c_Promedio + VALUES(c_total)) / (Stock_Dispo + VALUES(Stock_Dispo)), VALUES(c_Promedio)),
-      Stock_Dispo = Stock_Dispo + VALUES(Stock_Dispo),
-      c_total = Stock_Dispo * c_Promedio;
-
     SELECT COUNT(DISTINCT COALESCE(d.id_producto, d.codigo_producto)) INTO p_lineas
       FROM tbl_oc_detalles_recepcion dr JOIN tbl_oc_detalles d ON d.id_detalle = dr.id_detalle_oc
      WHERE dr.id_recepcion = p_id_recepcion AND dr.cantidad_recibida > 0;
+
+    IF p_lineas > 0 THEN
+      CALL sp_siguiente_voucher(v_alm, 'Ingreso', v_voucher);
+      INSERT INTO tbl_inventah (id_almacen, ClaseMov, Voucher, id_tipmov, FechaHora, Referencia1, Referencia2, Referencia3, Socio, Estado, Usuario, Comentarios)
+      SELECT v_alm, 'Ingreso', v_voucher, 1, NOW(), r.numero_recepcion, o.numero_oc, r.numero_factura, p.nombre, 1,
+             IFNULL(r.usuario_verificacion, IFNULL(@app_user, SUBSTRING_INDEX(USER(), '@', 1))),
+             CONCAT('Recepción ', r.numero_recepcion, ' de la orden de compra ', IFNULL(o.numero_oc, r.id_oc))
+        FROM tbl_oc_recepciones r
+        LEFT JOIN tbl_oc_ordenes_compra o ON o.id_oc = r.id_oc
+        LEFT JOIN tbl_oc_proveedores p ON p.id_proveedor = o.id_proveedor
+       WHERE r.id_recepcion = p_id_recepcion;
+      INSERT INTO tbl_inventad (id_almacen, ClaseMov, id_tipmov, Voucher, Secuencia, id_articulo, Cantidad, CostoCompra, id_moneda, estado)
+      SELECT v_alm, 'Ingreso', 1, v_voucher, ROW_NUMBER() OVER (ORDER BY x.primera), x.articulo, x.cant, x.valor / x.cant, 1, 1
+        FROM (SELECT CAST(COALESCE(d.id_producto, d.codigo_producto) AS CHAR) AS articulo, MIN(d.id_detalle) AS primera,
+                     SUM(dr.cantidad_recibida) AS cant,
+                     SUM(dr.cantidad_recibida * IFNULL(NULLIF(dr.precio_unitario, 0), IFNULL(d.precio_unitario, 0))) * v_tc * v_factor AS valor
+                FROM tbl_oc_detalles_recepcion dr
+                JOIN tbl_oc_detalles d ON d.id_detalle = dr.id_detalle_oc
+               WHERE dr.id_recepcion = p_id_recepcion AND dr.cantidad_recibida > 0
+               GROUP BY articulo) x;
+    END IF;
   END IF;
 END$$
 DELIMITER ;

@@ -205,6 +205,7 @@ Public Class OrdenCompraRepository
             .ReferenciaPI = If(row.IsNull("referencia_pi"), String.Empty, row("referencia_pi").ToString()),
             .PlazoEntregaDias = If(row.IsNull("plazo_entrega_dias"), 0, Convert.ToInt32(row("plazo_entrega_dias"))),
             .IdProveedor = Convert.ToInt32(row("id_proveedor")),
+            .Proveedor = ObtenerProveedorPorId(Convert.ToInt32(row("id_proveedor"))),
             .IdIncoterm = If(row.IsNull("id_incoterm"), 0, Convert.ToInt32(row("id_incoterm"))),
     .IdCondicionPago = If(dt.Columns.Contains("id_condicion_pago") AndAlso Not row.IsNull("id_condicion_pago"), Convert.ToInt32(row("id_condicion_pago")), 0),
     .Moneda = row("moneda").ToString(),

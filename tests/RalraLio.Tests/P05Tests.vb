@@ -78,6 +78,7 @@ Public Class P05Tests
         Dim idOC As Integer = repo.GuardarOrdenCompra(oc)
         Dim leida = repo.ObtenerOrdenCompraPorId(idOC)
         Assert.Equal("BORRADOR", leida.Estado)
+        Assert.Equal($"PROVEEDOR PRUEBA {_sec}", leida.Proveedor?.Nombre)
         Assert.Equal(2, leida.Detalles.Count)
         Assert.Equal(29.5D, leida.Detalles.Single(Function(d) d.CodigoProducto = "T05-A").TotalLinea.Value)
         Assert.Equal(49.324D, leida.Total.Value)

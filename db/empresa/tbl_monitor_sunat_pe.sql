@@ -15,6 +15,7 @@ CREATE TABLE tbl_monitor_sunat_pe (
   cdr_respuesta_base64 LONGTEXT NULL,
   estado_firmado VARCHAR(20) NULL DEFAULT 'PENDIENTE',
   estado_envio_sunat VARCHAR(20) NULL DEFAULT 'PENDIENTE',
+  estado_respuesta VARCHAR(20) NULL DEFAULT 'PROCESADO',
   estado_comprobante VARCHAR(20) NULL DEFAULT 'PENDIENTE',
   codigo_respuesta_sunat VARCHAR(20) NULL,
   observaciones TEXT NULL,

@@ -105,6 +105,15 @@ Public Class P03Tests
             Assert.True(CBool(t.GetMethod("ConsultarEstadoSunatEnBackground", flags).Invoke(m, New Object() {id})))
         End Using
         Assert.Equal("ACEPTADO|0", f.Dato($"SELECT CONCAT(estado_comprobante,'|',codigo_respuesta_sunat) FROM tbl_monitor_sunat_pe WHERE id={id}"))
+
+        ' J19: the credit-note check (as Registro de ventas calls it) reads the monitor: the accepted
+        ' invoice passes without a notice; one the monitor does not hold is "not found".
+        Using r As New Respondedor()
+            Assert.True(ValidacionComprobanteBase.PuedeEmitirNota(Nothing, "01", "901", "45"))
+            Assert.True(r.Mensajes.Count = 0, String.Join(" | ", r.Mensajes))
+            Assert.True(ValidacionComprobanteBase.PuedeEmitirNota(Nothing, "01", "901", "99"))
+            Assert.True(r.Mensajes.Count = 1 AndAlso r.Mensajes(0).StartsWith("Comprobante no encontrado en el monitor"), String.Join(" | ", r.Mensajes))
+        End Using
     End Sub
 
     ' A document altered after signing is rejected (CDR code above 0): SendSunat reports

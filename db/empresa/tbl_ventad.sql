@@ -1,4 +1,6 @@
 -- Sales document lines. Flag P = sold item, B/R/V = free (bonus) lines, S = component of a set.
+-- Glosa: the free text of a line that has no item (manual credit and debit notes); it is not named
+-- Descripcion so that the joins of tbl_ventad with tbl_articulos keep one Descripcion.
 CREATE TABLE tbl_ventad (
   id_terminal INT NOT NULL,
   id_venta INT NOT NULL,
@@ -16,7 +18,7 @@ CREATE TABLE tbl_ventad (
   Subtotal DECIMAL(14,2) NOT NULL DEFAULT 0,
   Impuestos DECIMAL(14,2) NOT NULL DEFAULT 0,
   Venta DECIMAL(14,2) NOT NULL DEFAULT 0,
-  Descripcion VARCHAR(250) NULL,
+  Glosa VARCHAR(250) NULL,
   Saldo DECIMAL(14,3) NULL,
   Devolver DECIMAL(14,3) NOT NULL DEFAULT 0,
   id_oferta INT NOT NULL DEFAULT 0,

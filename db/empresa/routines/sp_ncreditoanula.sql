@@ -8,10 +8,10 @@ BEGIN
   SET vFactor = GREATEST(0, 1 - IFNULL((SELECT SUM(factor) FROM tbl_ncfactor WHERE tdo = pTipo AND serieo = pSerie AND correlativoo = pDoc), 0));
   SET vNum = fn_siguiente_nota('07', pSerie);
   INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Cantidad, Precio, Costo,
-                          Total, Subtotal, Impuestos, Venta, Descripcion, Saldo)
+                          Total, Subtotal, Impuestos, Venta, Glosa, Saldo)
   SELECT pSerie, vNum, '07', Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Saldo, Precio, Costo,
          ROUND(Total * Saldo / Cantidad, 2), ROUND(Subtotal * Saldo / Cantidad, 2), ROUND(Impuestos * Saldo / Cantidad, 2), ROUND(Venta * Saldo / Cantidad, 2),
-         Descripcion, Saldo
+         Glosa, Saldo
   FROM tbl_ventad WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Saldo > 0 AND Cantidad > 0;
   INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
                           SubTotal, SubTotalB, Impuestos, Total, Venta, Comentarios, Estado, Usuario)

@@ -16,7 +16,7 @@ BEGIN
          vSub, vSub, pMonto - vSub, pMonto, pMonto,
          CONCAT(IF(pTipo = '03', 'B', 'F'), LPAD(pSerie, 3, '0'), '-', LPAD(pDoc, 8, '0'), ':', pMotivo), 0, Usuario
   FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc;
-  INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, Flag, Inventario, Cantidad, Precio, Total, Subtotal, Impuestos, Venta, Descripcion, Saldo)
+  INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, Flag, Inventario, Cantidad, Precio, Total, Subtotal, Impuestos, Venta, Glosa, Saldo)
   VALUES (pSerie, vNum, '07', 1, 'P', 0, 1, pMonto, pMonto, vSub, pMonto - vSub, pMonto, pDescripcion, 1);
   INSERT INTO tbl_ncfactor (td, serie, correlativo, tdo, serieo, correlativoo, factor)
   VALUES ('07', pSerie, vNum, pTipo, pSerie, pDoc, IF(IFNULL(vVenta, 0) = 0, 0, pMonto / vVenta));

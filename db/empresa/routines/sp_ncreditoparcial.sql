@@ -7,10 +7,10 @@ BEGIN
   DECLARE vVenta DECIMAL(14,2);
   SET vNum = fn_siguiente_nota('07', pSerie);
   INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Cantidad, Precio, Costo,
-                          Total, Subtotal, Impuestos, Venta, Descripcion, Saldo)
+                          Total, Subtotal, Impuestos, Venta, Glosa, Saldo)
   SELECT pSerie, vNum, '07', Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Devolver, Precio, Costo,
          ROUND(Total * Devolver / Cantidad, 2), ROUND(Subtotal * Devolver / Cantidad, 2), ROUND(Impuestos * Devolver / Cantidad, 2), ROUND(Venta * Devolver / Cantidad, 2),
-         Descripcion, Devolver
+         Glosa, Devolver
   FROM tbl_ventad WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Devolver > 0 AND Cantidad > 0;
   INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
                           SubTotal, SubTotalB, Impuestos, Total, Venta, Comentarios, Estado, Usuario)

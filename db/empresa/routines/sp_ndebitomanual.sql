@@ -15,7 +15,7 @@ BEGIN
          vSub, vSub, pMonto - vSub, pMonto, pMonto,
          CONCAT(IF(pTipo = '03', 'B', 'F'), LPAD(pSerie, 3, '0'), '-', LPAD(pDoc, 8, '0'), ':', pMotivo), 0, Usuario
   FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc;
-  INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, Flag, Inventario, Cantidad, Precio, Total, Subtotal, Impuestos, Venta, Descripcion, Saldo)
+  INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, Flag, Inventario, Cantidad, Precio, Total, Subtotal, Impuestos, Venta, Glosa, Saldo)
   VALUES (pSerie, vNum, '08', 1, 'P', 0, 1, pMonto, pMonto, vSub, pMonto - vSub, pMonto, pDescripcion, 1);
   INSERT IGNORE INTO tbl_flujodocumentos (Evento, Fecha, TDAnterior, SerieAnterior, NumeroAnterior, TipDoc, SerieDoc, NumeroDoc)
   VALUES ('ND', NOW(), pTipo, pSerie, pDoc, '08', pSerie, vNum);

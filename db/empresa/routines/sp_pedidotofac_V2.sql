@@ -37,7 +37,7 @@ BEGIN
     FROM tbl_pedidoh h WHERE h.id_terminal = pSerie AND h.id_venta = pPedido;
 
   INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario,
-                          Cantidad, Precio, Costo, Total, Subtotal, Impuestos, Venta, Descripcion)
+                          Cantidad, Precio, Costo, Total, Subtotal, Impuestos, Venta, Glosa)
   SELECT pSerie, vDoc, pTipo, d.Secuencia, d.id_articulo, d.id_padre, d.Secu_Padre, d.Flag, d.Inventario,
          d.Cantidad, d.Precio, IFNULL(s.c_Promedio, 0), d.Total, d.SubTotal, d.Impuestos, d.Venta, a.Descripcion
     FROM tbl_pedidod d

@@ -6,7 +6,7 @@ CREATE PROCEDURE sp_reporteunidadesvendidaspormes(IN pDesde DATE, IN pHasta DATE
 BEGIN
   DELETE FROM tbl_tmpreport2;
   INSERT INTO tbl_tmpreport2 (Mes, id_articulo, descripcion, umedida, Unidades, Venta)
-  SELECT DATE_FORMAT(h.Fecha, '%Y-%m'), d.id_articulo, MAX(IFNULL(a.Descripcion, d.Descripcion)), MAX(a.Umedida),
+  SELECT DATE_FORMAT(h.Fecha, '%Y-%m'), d.id_articulo, MAX(IFNULL(a.Descripcion, d.Glosa)), MAX(a.Umedida),
          SUM(d.Cantidad), SUM(d.Venta)
     FROM tbl_ventah h
     JOIN tbl_ventad d ON d.TipDoc = h.TipDoc AND d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta

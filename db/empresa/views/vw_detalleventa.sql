@@ -6,7 +6,7 @@ SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fe
        h.Total AS total, h.Venta AS venta, h.Anticipos AS anticipos, h.Comentarios AS comentarios,
        h.Observaciones AS observaciones, h.OC AS oc, h.Estado AS estado,
        d.Secuencia AS secuencia, IFNULL(d.Secu_Padre, d.Secuencia) AS secu_padre, d.Flag AS flag, d.id_articulo,
-       IFNULL(d.Descripcion, a.Descripcion) AS descripcion, a.Umedida AS umedida, d.Cantidad AS cantidad, d.Precio AS precio,
+       IFNULL(d.Glosa, a.Descripcion) AS descripcion, a.Umedida AS umedida, d.Cantidad AS cantidad, d.Precio AS precio,
        d.Subtotal AS subtot, d.Impuestos AS impuest, d.Venta AS ventad,
        -- what the prints read (PdfFacturas/HeaderFooterPageEvent, the 80 mm tickets, Eprint): the line's
        -- amount (Importe) and list price (precioO), its volume, the client's data and the header's

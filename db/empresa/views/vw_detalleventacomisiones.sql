@@ -5,7 +5,7 @@ CREATE OR REPLACE VIEW vw_detalleventacomisiones AS
 SELECT h.Fecha AS fechavoucher, h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento,
        h.id_cliente, IFNULL(c.Nombre, h.Cliente) AS RazonSocial, c.Comercial AS comercial,
        h.id_vendedor, v.Nombres AS vendedor,
-       d.Secuencia AS secuencia, d.id_articulo, IFNULL(d.Descripcion, a.Descripcion) AS descripcion, d.Cantidad AS cantidad,
+       d.Secuencia AS secuencia, d.id_articulo, IFNULL(d.Glosa, a.Descripcion) AS descripcion, d.Cantidad AS cantidad,
        d.Subtotal AS ValorVenta, IFNULL(a.comision, 0) AS Porcentaje, ROUND(d.Subtotal * IFNULL(a.comision, 0) / 100, 2) AS Comision
 FROM tbl_ventah h
 JOIN tbl_ventad d ON d.TipDoc = h.TipDoc AND d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta

@@ -3,7 +3,7 @@
 CREATE OR REPLACE VIEW vw_detalleventaconsulta AS
 SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fecha AS fecha, h.Hora AS hora,
        h.id_cliente, IFNULL(c.Nombre, h.Cliente) AS RazonSocial, c.Comercial AS comercial,
-       d.Secuencia AS secuencia, d.id_articulo, IFNULL(d.Descripcion, a.Descripcion) AS descripcion, d.Cantidad AS cantidad,
+       d.Secuencia AS secuencia, d.id_articulo, IFNULL(d.Glosa, a.Descripcion) AS descripcion, d.Cantidad AS cantidad,
        d.Precio AS precio, d.Venta AS Totalv, ROUND(d.Cantidad * d.Costo, 2) AS TotalC,
        ROUND(d.Subtotal - d.Cantidad * d.Costo, 2) AS margen, h.Comentarios AS comentarios
 FROM tbl_ventah h

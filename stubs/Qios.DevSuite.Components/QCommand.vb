@@ -7,6 +7,9 @@ Namespace Qios.DevSuite.Components
 
         Private _enabled As Boolean = True
         Private _visible As Boolean = True
+        ' The entry a shown menu holds for this command: it follows Enabled and Visible while the menu is open
+        ' (under Mono the menu opens on the button press, before the form's MouseUp sets the items' state).
+        Friend Shown As ToolStripItem
 
         Public Property ItemName As String = ""
         Public Property Title As String = ""
@@ -20,6 +23,7 @@ Namespace Qios.DevSuite.Components
             End Get
             Set(value As Boolean)
                 _enabled = value
+                If Shown IsNot Nothing Then Shown.Enabled = value
             End Set
         End Property
 
@@ -29,6 +33,7 @@ Namespace Qios.DevSuite.Components
             End Get
             Set(value As Boolean)
                 _visible = value
+                If Shown IsNot Nothing Then Shown.Visible = value
             End Set
         End Property
     End Class
@@ -74,8 +79,9 @@ Namespace Qios.DevSuite.Components
 
         ' Builds the entry a ContextMenuStrip shows for this item, with its sub items.
         Friend Function CreateToolStripItem(activated As Action(Of QMenuItem)) As ToolStripItem
-            If IsSeparator Then Return New ToolStripSeparator With {.Visible = Visible}
+            If IsSeparator Then Shown = New ToolStripSeparator With {.Visible = Visible} : Return Shown
             Dim entry As New ToolStripMenuItem(Title)
+            Shown = entry
             Dim shownIcon As Icon = If(Enabled OrElse DisabledIcon Is Nothing, Icon, DisabledIcon)
             If shownIcon IsNot Nothing Then entry.Image = shownIcon.ToBitmap()
             entry.Enabled = Enabled

@@ -178,7 +178,7 @@ Public Class MonitorSunat
     ''' </summary>
     Private Sub ActualizarEstadoBajaBase(ByVal id As Long, ByVal nuevoValor As String)
         Try
-            Dim sql As String = String.Format("UPDATE tbl_monitor_sunat_pe SET estado_baja = '{0}', usuario_actualizacion = '{1}', fecha_actualizacion = NOW() WHERE id = {2}", MySqlHelper.EscapeString(If(nuevoValor, "")), My.Forms.Usuario, id)
+            Dim sql As String = String.Format("UPDATE tbl_monitor_sunat_pe SET estado_baja = '{0}', usuario_actualizacion = '{1}', fecha_actualizacion = NOW() WHERE id = {2}", MySqlHelper.EscapeString(If(nuevoValor, "")), MySqlHelper.EscapeString(BDTools._usuarioLogueado), id)
             BDTools.UpdateRegistrosS(sql)
 
             Dim rows = monitorTable.Select(String.Format("id = {0}", id))
@@ -846,7 +846,7 @@ Public Class MonitorSunat
                     Return False
                 End If
             End If
-            Dim usuario As String = MySqlHelper.EscapeString(Convert.ToString(My.Forms.Usuario))
+            Dim usuario As String = MySqlHelper.EscapeString(BDTools._usuarioLogueado)
             Dim sql As String = $"UPDATE tbl_monitor_sunat_pe SET estado_baja = '{MySqlHelper.EscapeString(nuevoValor)}', usuario_actualizacion = '{usuario}', fecha_actualizacion = NOW() WHERE id = {id}"
             BDTools.UpdateRegistrosS(sql)
 
@@ -867,7 +867,7 @@ Public Class MonitorSunat
     ''' </summary>
     Private Function ActualizarEstadoNotificacion(ByVal id As Long, ByVal fieldName As String, ByVal nuevoValor As String) As Boolean
         Try
-            Dim usuario As String = MySqlHelper.EscapeString(Convert.ToString(My.Forms.Usuario))
+            Dim usuario As String = MySqlHelper.EscapeString(BDTools._usuarioLogueado)
             Dim sql As String = $"UPDATE tbl_monitor_sunat_pe SET {fieldName} = '{MySqlHelper.EscapeString(nuevoValor)}', usuario_actualizacion = '{usuario}', fecha_actualizacion = NOW() WHERE id = {id}"
             BDTools.UpdateRegistrosS(sql)
 

@@ -72,6 +72,7 @@ Public Class RegistrodeVentas
             mnuNDebito.Enabled = True
         End If
         mnuanular.Enabled = True
+        mnuAnularReemitir.Enabled = True
         btnanular.Enabled = True
         mnuXmlFactura.Enabled = True
         ' This is the first letter of the first colon-separated part of comentarios, the same
@@ -86,6 +87,7 @@ Public Class RegistrodeVentas
         End If
         mnuCuentasxcobrar.Enabled = True
         mnuVerPDF.Enabled = True
+        mnuVerXmlCpe.Enabled = True
         btnPdfExportar.Enabled = True
         mnumail.Enabled = True
         btnExcel.Enabled = True
@@ -1108,7 +1110,7 @@ Public Class RegistrodeVentas
 
     Private Sub btnPrint_Click(sender As Object, e As EventArgs) Handles btnPrint.Click
         Dim dtCliente As DataSet = New Data.DataSet
-        dtCliente = BDTools.CargaDS(String.Format("SELECT * from vw_creditoutilizado WHERE id_cliente='{0}'", Esc(Me.LstDetalle.SelectedItems(0).SubItems(2).Text)))
+        dtCliente = BDTools.CargaDS(String.Format("SELECT * from vw_creditoutilizado WHERE id_cliente='{0}'", Esc(Me.LstDetalle.SelectedItems(0).SubItems(5).Text)))
         ' The print is stopped only when exactly one credit row exists and its Estado is
         ' "Bloqueado".
         If dtCliente.Tables(0).Rows.Count = 1 Then

@@ -40,6 +40,8 @@ Partial Public Class FormVisorXmlCpe
     Private _pendingHtml As String = ""
     Private _webviewReady As Boolean = False
     Private _initIntentada As Boolean = False
+    ' Sin el runtime de WebView2 el XML se muestra como texto plano aquí.
+    Private _txtPlano As TextBox
 
     ' =========================================================================
     ' API publica
@@ -273,6 +275,12 @@ Partial Public Class FormVisorXmlCpe
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, _
                 "WebView2 Runtime no está instalado; no se puede mostrar el visor coloreado.", _
                 MessageBoxEffects.MessageType.ErrorType)
+            ' Without the runtime the WebView2 shows nothing (under Mono its painting fails): it is hidden.
+            WebView.Visible = False
+            _txtPlano = New TextBox With {.Multiline = True, .ReadOnly = True, .WordWrap = False, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Font = New Font(FontFamily.GenericMonospace, 9)}
+            Controls.Add(_txtPlano)
+            _txtPlano.BringToFront()
+            MostrarPane(_paneActual)
             Return
         End If
 
@@ -337,6 +345,7 @@ Partial Public Class FormVisorXmlCpe
         _paneActual = p
         ActualizarBotones()
         Dim html As String = If(p = Pane.Cdr, _htmlCdr, _htmlXml)
+        If _txtPlano IsNot Nothing Then _txtPlano.Text = FormatearXml(If(p = Pane.Cdr, _rawCdr, _rawXml))
         If _webviewReady AndAlso WebView.CoreWebView2 IsNot Nothing Then
             WebView.CoreWebView2.NavigateToString(html)
         Else

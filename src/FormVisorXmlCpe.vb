@@ -269,8 +269,8 @@ Partial Public Class FormVisorXmlCpe
         If _initIntentada Then Return
         _initIntentada = True
 
-        ' Without the runtime, _webviewReady stays False. Tab clicks then only update the buttons
-        ' and buffer the HTML.
+        ' Without the runtime, _webviewReady stays False. Tab clicks then update the buttons, buffer
+        ' the HTML and show the pane's XML as plain text.
         If String.IsNullOrEmpty(WebView2RuntimeInstalado()) Then
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, _
                 "WebView2 Runtime no está instalado; no se puede mostrar el visor coloreado.", _

@@ -65,7 +65,7 @@ Public Class NotaDebitoManual
                 ' The number returned here identifies the new note for the receivable and the
                 ' printout.
                 corre = Conexion.BuscarDato("CALL sp_ndebitomanual('" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(LblTdoc.Text) & "', " & LblSerie.Text & ", " & LblDoc.Text & ", " & CDbl(TxtMonto.Text) & ", '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(TxtDescripcion.Text.ToUpper) & "', '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(CboMotanula.SelectedValue & "-" & CboMotanula.Text) & "')", 0)
-                BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(" & LblSerie.Text & ", " & corre & ", '07');")
+                BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(" & LblSerie.Text & ", " & corre & ", '08');")
                 ' A printing failure is only logged and reported, so the note and receivable
                 ' already recorded stay in place.
                 Try

@@ -10,9 +10,10 @@ BEGIN
     FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc;
   SET vSub = IFNULL(vSub, pMonto);
   SET vNum = fn_siguiente_nota('07', pSerie);
-  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
+  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, FechaVenc, Moneda,
                           SubTotal, SubTotalB, Impuestos, Total, Venta, Comentarios, Estado, Usuario)
-  SELECT pSerie, vNum, '07', CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
+  SELECT pSerie, vNum, '07', CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), id_cliente, Cliente, id_vendedor, id_caja, id_condpago,
+         CURDATE() + INTERVAL IFNULL((SELECT Dias FROM tbl_condpago WHERE id = tbl_ventah.id_condpago), 0) DAY, Moneda,
          vSub, vSub, pMonto - vSub, pMonto, pMonto,
          CONCAT(IF(pTipo = '03', 'B', 'F'), LPAD(pSerie, 3, '0'), '-', LPAD(pDoc, 8, '0'), ':', pMotivo), 0, Usuario
   FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc;

@@ -12,9 +12,10 @@ BEGIN
          ROUND(Total * Devolver / Cantidad, 2), ROUND(Subtotal * Devolver / Cantidad, 2), ROUND(Impuestos * Devolver / Cantidad, 2), ROUND(Venta * Devolver / Cantidad, 2),
          Glosa, Devolver
   FROM tbl_ventad WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pDoc AND Devolver > 0 AND Cantidad > 0;
-  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, Moneda,
+  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, FechaVenc, Moneda,
                           SubTotal, SubTotalB, Impuestos, Total, Venta, Comentarios, Estado, Usuario)
-  SELECT pSerie, vNum, '07', CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.id_caja, h.id_condpago, h.Moneda,
+  SELECT pSerie, vNum, '07', CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.id_caja, h.id_condpago,
+         CURDATE() + INTERVAL IFNULL((SELECT Dias FROM tbl_condpago WHERE id = h.id_condpago), 0) DAY, h.Moneda,
          d.sub, d.sub, d.imp, d.tot, d.ven,
          CONCAT(IF(pTipo = '03', 'B', 'F'), LPAD(pSerie, 3, '0'), '-', LPAD(pDoc, 8, '0'), ':', pMotivo), 0, h.Usuario
   FROM tbl_ventah h,

@@ -1,6 +1,7 @@
 -- Issues the sales document (pTipo 01/03) of an order: the next number of the order's series for
--- that type (or pDocumento when given), header and lines copied from the order, the order marked
--- invoiced (Estado 5) and the step recorded in the document flow (event F). Returns the number.
+-- that type (or pDocumento when given), header and lines copied from the order (due FechaVenc: the payment
+-- term's Dias after issue), the order marked invoiced (Estado 5) and the step recorded in the document
+-- flow (event F). Returns the number.
 -- A void or already invoiced order, or a series without that document type, is refused.
 DROP PROCEDURE IF EXISTS sp_pedidotofac_V2;
 DELIMITER $$
@@ -29,9 +30,10 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = vMsg;
   END IF;
 
-  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_condpago,
+  INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_condpago, FechaVenc,
                           Moneda, SubTotal, Impuestos, Total, Venta, Comentarios, OC, Estado, Usuario)
   SELECT pSerie, vDoc, pTipo, CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.Id_condPago,
+         CURDATE() + INTERVAL IFNULL((SELECT Dias FROM tbl_condpago WHERE id = h.Id_condPago), 0) DAY,
          IFNULL(h.id_moneda, 1), h.SubTotal, h.Impuestos, h.Total, h.Venta,
          CONCAT('Pedido:', fn_lpad_min(h.id_terminal, 3), '-', fn_lpad_min(h.id_venta, 6)), h.OC, 1, h.id_usuario
     FROM tbl_pedidoh h WHERE h.id_terminal = pSerie AND h.id_venta = pPedido;

@@ -1,4 +1,5 @@
--- Voids a sales document locally (Estado 99). Liberar is kept for the callers that pass it.
+-- Voids a sales document locally (Estado 99) and takes it out of receivables. Liberar is kept for
+-- the callers that pass it.
 -- Returns one row: 'Exito: ...' or 'Error: ...'.
 DELIMITER $$
 CREATE PROCEDURE sp_anulardoc(IN Tipo VARCHAR(2), IN Serie INT, IN Documento INT, IN Liberar INT)
@@ -11,6 +12,7 @@ BEGIN
     SELECT CONCAT('Error: el documento ', Tipo, ' ', Serie, '-', Documento, ' ya estaba anulado') AS resultado;
   ELSE
     UPDATE tbl_ventah SET Estado = 99 WHERE TipDoc = Tipo AND id_terminal = Serie AND id_venta = Documento;
+    DELETE FROM tbl_cuentasxcobrarh WHERE tipdoc = Tipo AND id_terminal = Serie AND id_venta = Documento;
     SELECT CONCAT('Exito: Se anuló el documento ', Tipo, ' ', Serie, '-', Documento) AS resultado;
   END IF;
 END $$

@@ -84,6 +84,6 @@ Public Class Cuentasxcobrar
     End Sub
 
     Private Sub Cuentasxcobrar_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ToolStrip.BackColor = Main.DockPanel.ActivePane.BackColor
+        ToolStrip.BackColor = If(Main.DockPanel.ActivePane?.BackColor, ToolStrip.BackColor)
     End Sub
 End Class

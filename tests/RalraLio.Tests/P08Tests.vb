@@ -6,8 +6,9 @@ Imports RalraLio
 
 ''' <summary>
 ''' P08, caja y cuentas: un cierre de caja con dos ventas y dos gastos (ticket y PDF), una cuenta
-''' por cobrar cobrada en parte y del todo, el voucher de cobranza corregido y una cuenta por pagar
-''' pagada, todo por los formularios de la parte; luego las reglas y errores en que se apoyan.
+''' por cobrar cobrada en parte y del todo, el voucher de cobranza corregido, una cuenta por pagar
+''' pagada, y las notas de crédito y débito, el vencimiento y la anulación de una factura a crédito en
+''' las cuentas por cobrar, todo por los formularios de la parte; luego las reglas y errores en que se apoyan.
 ''' Los diálogos modales los contesta <see cref="Respondedor"/>.
 ''' </summary>
 <Collection("DB")>
@@ -72,6 +73,53 @@ Public Class P08Tests
         Dim frm As New caja()
         Clic(frm, "caja_Load")
         Return frm
+    End Function
+
+    ''' <summary>Una factura (01) de 118.00 (2 × 50.00 y 1 × 18.00) emitida desde un pedido de la serie 1 como la emite
+    ''' el programa (sp_pedidotofac_V2) y cargada en cuentas por cobrar (sp_Cuentasxcobrar); las notas 07 y 08 de la
+    ''' serie se imprimen en la cola PDF de CUPS.</summary>
+    Private Shared Function FacturaDePedido(ByRef ruc As String, Optional condPago As Integer = 2) As Integer
+        Dim nro As Integer = NumeroNuevo()
+        ruc = "20" & nro.ToString().PadLeft(9, "0"c)
+        Sql("INSERT INTO tbl_clientes (ruc, Nombre, Direccion, id_tipdoc, id_condpago) VALUES (@r, @n, 'JR. P08 1', 6, @cp)",
+            Parametro("@r", ruc), Parametro("@n", "CLIENTE P08 " & nro), Parametro("@cp", condPago))
+        Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_tax) VALUES (@a, 'CUADERNO P08', 'UN', 1), (@b, 'FOLDER P08', 'UN', 1)",
+            Parametro("@a", "P08A" & nro), Parametro("@b", "P08B" & nro))
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, FechaHora, id_cliente, Cliente, id_vendedor, id_moneda, Id_condPago, Estado, TipDoc) " &
+            "VALUES (1, @v, NOW(), @r, @n, 'V01', 1, @cp, 3, 'PD')", Parametro("@v", nro), Parametro("@r", ruc), Parametro("@n", "CLIENTE P08 " & nro), Parametro("@cp", condPago))
+        Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, id_tax, Cantidad, Precio, PrecioO) " &
+            "VALUES (1, @v, 1, @a, 'P', 1, 2, 50, 50), (1, @v, 2, @b, 'P', 1, 1, 18, 18)", Parametro("@v", nro), Parametro("@a", "P08A" & nro), Parametro("@b", "P08B" & nro))
+        Dim fac = Convert.ToInt32(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 1, @v, 0)", Parametro("@v", nro)).Rows(0)(0))
+        Sql("CALL sp_Cuentasxcobrar(1, @f, '01')", Parametro("@f", fac))
+        Sql("REPLACE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('07', 1, @t, 'PDF', 2, 2, 0), ('08', 1, @t, 'PDF', 2, 2, 0)",
+            Parametro("@t", My.Computer.Name))
+        Declaraciones.RucdeEmpresa = TestDb.RucEmpresa : UsarLogoDePrueba()
+        Dim notas = Path.Combine(Path.GetTempPath(), "NotasTickets")
+        If Directory.Exists(notas) Then Directory.Delete(notas, True)
+        Return fac
+    End Function
+
+    ''' <summary>El formulario de nota <typeparamref name="T"/> abierto sobre una factura a crédito nueva, como lo abre Registro de ventas.</summary>
+    Private Shared Function NotaDeFactura(Of T As {Form, New})(ByRef ruc As String, ByRef fac As Integer) As T
+        fac = FacturaDePedido(ruc)
+        Dim frm As New T()
+        Llamar(frm, "Carga", "01", 1, fac)
+        Return frm
+    End Function
+
+    Private Shared Function Cxc(td As String, doc As Integer, columna As String) As Object
+        Return Sql($"SELECT {columna} FROM vw_cuentasxcobrar WHERE tipdoc = @t AND serie = 1 AND documento = @d", Parametro("@t", td), Parametro("@d", doc))
+    End Function
+
+    ''' <summary>La nota (07/08) de la serie 1 hecha sobre la factura <paramref name="fac"/>.</summary>
+    Private Shared Function NotaSobre(td As String, fac As Integer) As Integer
+        Return Convert.ToInt32(Sql("SELECT NumeroDoc FROM tbl_flujodocumentos WHERE TipDoc = @t AND SerieDoc = 1 AND TDAnterior = '01' AND SerieAnterior = 1 AND NumeroAnterior = @f",
+                                   Parametro("@t", td), Parametro("@f", fac)))
+    End Function
+
+    ''' <summary>El PDF A4 de la nota, que los formularios de notas dejan en NotasTickets al imprimirla.</summary>
+    Private Shared Function PdfNota(td As String, nota As Integer) As String
+        Return Directory.GetFiles(Path.Combine(Path.GetTempPath(), "NotasTickets"), $"*-{td}-F001-{nota:0000000}.pdf").Single()
     End Function
 
     ' ── los trabajos ───────────────────────────────────────────────────
@@ -310,7 +358,135 @@ Public Class P08Tests
         Assert.Equal("PAGADO", it.SubItems(11).Text)
     End Sub
 
+    <Fact>
+    Public Sub NotaDeCreditoPorAnulacion_SeAbonaALaFacturaEnDocumentosPorCobrar()
+        Dim ruc As String = Nothing, fac As Integer
+        Dim frm = NotaDeFactura(Of NotasCredito)(ruc, fac)
+        Using r As New Respondedor()
+            Clic(frm, "CmdSave_Click")
+            Assert.Equal({"NANO Invoice: Desea generar e imprimir el documento de todas maneras?"}, r.Mensajes)
+        End Using
+        Dim nota = NotaSobre("07", fac)
+        Assert.True(New FileInfo(PdfNota("07", nota)).Length > 2000)
+
+        ' Documentos por cobrar, todos los documentos del cliente: la factura cobrada por la nota.
+        Dim reg As New Registrodecuentasporcobrar()
+        reg.Show()
+        CType(Miembro(reg, "dtModo"), ToolStripComboBox).SelectedIndex = 2
+        CType(Miembro(reg, "TxtHasta"), DateTimePicker).Value = Date.Today.AddDays(60)
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & ruc.Substring(2).TrimStart("0"c))
+        Llamar(reg, "Cobrar")
+        Dim lst = CType(Miembro(reg, "LstDetalle"), ListView)
+        Dim factura = lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "01")
+        Assert.Equal({118D, 118D, 0D}, {9, 10, 11}.Select(Function(c) CDec(factura.SubItems(c).Text)).ToArray())
+        Dim abono = lst.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "07")
+        Assert.Equal({CDec(nota), 0D}, {CDec(abono.SubItems(2).Text), CDec(abono.SubItems(11).Text)})
+        Assert.Equal("NC 07 1-" & nota, Sql("SELECT referencia FROM vw_cuentasxcobrarabonos WHERE tipdoc = '01' AND serie = 1 AND documento = @f", Parametro("@f", fac)))
+        reg.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NotaDeCreditoPorDevolucion_ListaLasLineasDevuelveUnaYSeImprime()
+        Dim ruc As String = Nothing, fac As Integer
+        Dim frm = NotaDeFactura(Of NotaCreditoParcial)(ruc, fac)
+        Dim grid = CType(Miembro(frm, "Lstorden"), DataGridView)
+        Assert.Equal({"CUADERNO P08", "FOLDER P08"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(f) CStr(f.Cells(2).Value)).ToArray())
+        grid.Rows(1).Cells(4).Value = "1"
+        Llamar(frm, "Lstorden_CellEndEdit", grid, New DataGridViewCellEventArgs(4, 1))
+        CType(Miembro(frm, "CboMotanula"), ComboBox).SelectedValue = "07"
+        Using r As New Respondedor()
+            Clic(frm, "CmdSave_Click")
+            Assert.Equal({"NANO Invoice: Desea generar e imprimir el documento de todas maneras?"}, r.Mensajes)
+        End Using
+        Dim nota = NotaSobre("07", fac)
+        Dim linea = DatabaseHelper.ExecuteQuery("SELECT Secuencia, Cantidad, Venta FROM tbl_ventad WHERE TipDoc = '07' AND id_terminal = 1 AND id_venta = @n", Parametro("@n", nota)).Rows.Cast(Of DataRow)().Single()
+        Assert.Equal({2D, 1D, 18D}, linea.ItemArray.Select(Function(x) Convert.ToDecimal(x)).ToArray())
+        Assert.True(New FileInfo(PdfNota("07", nota)).Length > 2000)
+        Assert.Equal(100D, Convert.ToDecimal(Cxc("01", fac, "Saldo")))          ' 118 − 18
+    End Sub
+
+    <Fact>
+    Public Sub NotaDeDebito_EntraEnDocumentosPorCobrarAlMomento()
+        Dim ruc As String = Nothing, fac As Integer
+        Dim frm = NotaDeFactura(Of NotaDebitoManual)(ruc, fac)
+        Texto(frm, "TxtMonto", "25.50") : Texto(frm, "TxtDescripcion", "interes por mora")
+        CType(Miembro(frm, "CboMotanula"), ComboBox).SelectedValue = "01"
+        Using r As New Respondedor()
+            Clic(frm, "CmdSave_Click")
+        End Using
+        Dim nota = NotaSobre("08", fac)
+        Assert.True(New FileInfo(PdfNota("08", nota)).Length > 2000)
+        Dim cobranza As New Cuentasxcobrar()
+        Texto(cobranza, "TxtClie", ruc)
+        Dim doc = Fila(CType(Miembro(cobranza, "LstDetalle"), ListView), 2, nota.ToString())
+        Assert.Equal({"08", "25.50"}, {doc.Text, CDec(doc.SubItems(7).Text).ToString("0.00")})
+    End Sub
+
+    <Fact>
+    Public Sub FacturaACreditoDeUnPedido_VenceA30DiasYSuXmlYElDeSuNotaSeRehacen()
+        Dim ruc As String = Nothing
+        Dim fac = FacturaDePedido(ruc)
+        Dim vence = Date.Today.AddDays(30)
+        Assert.Equal(vence, CDate(Sql("SELECT FechaVenc FROM tbl_ventah WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @f", Parametro("@f", fac))))
+        Assert.Equal(vence, CDate(Cxc("01", fac, "Vence")))
+
+        ' "Rehacer documento XML" de Registro de ventas, sobre la factura y sobre una nota de crédito de ella.
+        Dim ruta As String = Invocador.Creararchivo(TestDb.RucEmpresa, "Documentos", "")
+        Assert.True(Invocador.MakeFileXMLSignPrint("01", 1, fac, ruta, False))
+        Assert.Contains($"<cbc:PaymentDueDate>{vence:yyyy-MM-dd}</cbc:PaymentDueDate>", File.ReadAllText(ConstantesDE.Formatos.xmlFilename))
+        Dim nota = Convert.ToInt32(Sql("CALL sp_ncreditoanula('01', 1, @f, '01-ANULACION DE LA OPERACION')", Parametro("@f", fac)))
+        Assert.True(Invocador.MakeFileXMLSignPrint("07", 1, nota, ruta, False))
+        Assert.Contains("<cbc:PaymentDueDate>", File.ReadAllText(ConstantesDE.Formatos.xmlFilename))
+    End Sub
+
+    <Fact>
+    Public Sub FacturaACreditoAnulada_SaleDeDocumentosPorCobrar()
+        Dim ruc As String = Nothing
+        Dim fac = FacturaDePedido(ruc)
+        Assert.StartsWith("Exito", CStr(Llamar(New RegistrodeVentas(), "AnularDocumentos", "01", 1, fac, 0)))
+        Dim cobranza As New Cuentasxcobrar()
+        Texto(cobranza, "TxtClie", ruc)
+        Assert.Empty(CType(Miembro(cobranza, "LstDetalle"), ListView).Items)
+    End Sub
+
+    <Fact>
+    Public Sub Cobranza_SeAbreSinPanelActivoEnLaVentanaPrincipal()
+        Dim errores As New List(Of Exception)
+        Dim alFallar As Threading.ThreadExceptionEventHandler = Sub(o, e) errores.Add(e.Exception)
+        AddHandler Application.ThreadException, alFallar
+        Using cobranza As New Cuentasxcobrar()
+            cobranza.Show()
+            Application.DoEvents()
+        End Using
+        RemoveHandler Application.ThreadException, alFallar
+        Assert.Empty(errores)
+    End Sub
+
     ' ── reglas y errores ───────────────────────────────────────────────
+
+    <Fact>
+    Public Sub NotaDeCredito_DeUnaVentaAlContadoNoTocaCuentasPorCobrar()
+        Dim ruc As String = Nothing
+        Dim fac = FacturaDePedido(ruc, 1)
+        Dim nota = Convert.ToInt32(Sql("CALL sp_ncreditoanula('01', 1, @f, '01-ANULACION DE LA OPERACION')", Parametro("@f", fac)))
+        Sql("CALL sp_Cuentasxcobrar(1, @n, '07')", Parametro("@n", nota))
+        Sql("CALL sp_ncreditoabona(1, @n)", Parametro("@n", nota))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_cuentasxcobrard WHERE id_terminal = 1 AND ((tipdoc = '07' AND id_venta = @n) OR (tipdoc = '01' AND id_venta = @f))",
+                                            Parametro("@n", nota), Parametro("@f", fac))))
+    End Sub
+
+    <Fact>
+    Public Sub NotaDeCredito_SoloAbonaLoQueLaFacturaAunDebe()
+        Dim ruc As String = Nothing
+        Dim fac = FacturaDePedido(ruc)
+        Sql("INSERT INTO tbl_cuentasxcobrard (voucher, sec, id_terminal, id_venta, tipdoc, fecha, tippag, referencia, Monto) VALUES (0, @f, 1, @f, '01', CURDATE(), 1, 'EFECTIVO', 100)",
+            Parametro("@f", fac))
+        Dim nota = Convert.ToInt32(Sql("CALL sp_ncreditoanula('01', 1, @f, '01-ANULACION DE LA OPERACION')", Parametro("@f", fac)))
+        Sql("CALL sp_Cuentasxcobrar(1, @n, '07')", Parametro("@n", nota))
+        Sql("CALL sp_ncreditoabona(1, @n)", Parametro("@n", nota))
+        Assert.Equal(0D, Convert.ToDecimal(Cxc("01", fac, "Saldo")))
+        Assert.Equal(-100D, Convert.ToDecimal(Cxc("07", nota, "Saldo")))      ' a favor del cliente
+    End Sub
 
     <Fact>
     Public Sub Caja_NoCierraConPedidosAbiertos()

@@ -489,6 +489,18 @@ Public Class P08Tests
     End Sub
 
     <Fact>
+    Public Sub NotaDeCreditoAnulada_LaFacturaVuelveADeber()
+        Dim ruc As String = Nothing
+        Dim fac = FacturaDePedido(ruc)
+        Dim nota = Convert.ToInt32(Sql("CALL sp_ncreditoanula('01', 1, @f, '01-ANULACION DE LA OPERACION')", Parametro("@f", fac)))
+        Sql("CALL sp_Cuentasxcobrar(1, @n, '07')", Parametro("@n", nota))
+        Sql("CALL sp_ncreditoabona(1, @n)", Parametro("@n", nota))
+        Assert.StartsWith("Exito", CStr(Llamar(New RegistrodeVentas(), "AnularDocumentos", "07", 1, nota, 0)))
+        Assert.Equal(118D, Convert.ToDecimal(Cxc("01", fac, "Saldo")))
+        Assert.Null(Cxc("07", nota, "Saldo"))
+    End Sub
+
+    <Fact>
     Public Sub Caja_NoCierraConPedidosAbiertos()
         Dim serie As Integer = 100000 + NumeroNuevo()
         PrepararCajero(serie)

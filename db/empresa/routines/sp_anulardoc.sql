@@ -1,5 +1,6 @@
--- Voids a sales document locally (Estado 99) and takes it out of receivables. Liberar is kept for
--- the callers that pass it.
+-- Voids a sales document locally (Estado 99) and takes it out of receivables, with the compensations
+-- it was part of (a credit note applied to its document: sp_ncreditoabona). Liberar is kept for the
+-- callers that pass it.
 -- Returns one row: 'Exito: ...' or 'Error: ...'.
 DELIMITER $$
 CREATE PROCEDURE sp_anulardoc(IN Tipo VARCHAR(2), IN Serie INT, IN Documento INT, IN Liberar INT)
@@ -12,6 +13,9 @@ BEGIN
     SELECT CONCAT('Error: el documento ', Tipo, ' ', Serie, '-', Documento, ' ya estaba anulado') AS resultado;
   ELSE
     UPDATE tbl_ventah SET Estado = 99 WHERE TipDoc = Tipo AND id_terminal = Serie AND id_venta = Documento;
+    DELETE d FROM tbl_cuentasxcobrard d JOIN tbl_cuentasxcobrard x ON x.voucher = d.voucher
+     WHERE x.tipdoc = Tipo AND x.id_terminal = Serie AND x.id_venta = Documento
+       AND x.tippag = (SELECT id FROM tbl_metodospago WHERE nombre = 'COMPENSACION');
     DELETE FROM tbl_cuentasxcobrarh WHERE tipdoc = Tipo AND id_terminal = Serie AND id_venta = Documento;
     SELECT CONCAT('Exito: Se anuló el documento ', Tipo, ' ', Serie, '-', Documento) AS resultado;
   END IF;

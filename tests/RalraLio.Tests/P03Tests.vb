@@ -234,4 +234,125 @@ Public Class P03Tests
             Assert.True(r.LstDetalle.Items.Count >= 1)
         End Using
     End Sub
+    ' ── Anular y reemitir (poner en cero) ──────────────────────────────
+
+    ''' <summary>An invoice of series 903 as the POS leaves it: issued from an order (sp_pedidotofac_V2) in the open
+    ''' cash box, paid in cash (118 with 120), its goods taken out of stock and, on credit, in receivables; the
+    ''' outside sender's monitor row says its send was rejected. Returns its number.</summary>
+    Private Function FacturaRechazada(Optional condPago As Integer = 1) As Integer
+        Dim pedido As Integer = NumeroNuevo()
+        Dim p = {Parametro("@p", pedido), Parametro("@c", condPago), Parametro("@t", My.Computer.Name)}
+        For Each q As String In {
+                "INSERT IGNORE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (903,'01','P03 F903'), (903,'07','P03 F903')",
+                "INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Estado) SELECT 903,'admin',CURDATE(),CURTIME(),0 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM tbl_cajah WHERE serie=903 AND Estado=0)",
+                "REPLACE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver) VALUES ('01',903,@t,'PDF',2,2,0), ('07',903,@t,'PDF',2,2,0)",
+                "INSERT INTO tbl_pedidoh (id_terminal,id_venta,FechaHora,id_cliente,Cliente,id_almacen,Estado,TipDoc,Id_condPago,id_vendedor) VALUES (903,@p,NOW(),'20690000002','CLIENTE P03 SAC',1,3,'PD',@c,'admin')",
+                "INSERT INTO tbl_pedidod (id_terminal,id_venta,Secuencia,id_articulo,id_padre,Flag,id_tax,Cantidad,Precio,Estado,Inventario) VALUES (903,@p,1,'P03A1','P03A1','P',1,2,59,0,1)"}
+            Sql(q, p)
+        Next
+        Dim doc As Integer = CInt(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 903, @p, 0)", Parametro("@p", pedido)).Rows(0)(0))
+        p = {Parametro("@p", pedido), Parametro("@c", condPago), Parametro("@r", P03Fixture.RUC), Parametro("@d", doc)}
+        For Each q As String In {
+                "UPDATE tbl_ventah SET id_caja=(SELECT MAX(id) FROM tbl_cajah WHERE serie=903 AND Estado=0) WHERE TipDoc='01' AND id_terminal=903 AND id_venta=@d",
+                "INSERT INTO tbl_pagos VALUES (903,@d,1,118,1,118,120,2,'',1,0,0,'01')",
+                "CALL sp_inventario_salida_pedido(903,@p,1,@c,1,'VENTA',903,@d,'01')",
+                "CALL sp_Cuentasxcobrar(903,@d,'01')",
+                "INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante, codigo_respuesta_sunat) " &
+                "VALUES (@r,'F','01',903,@d,NOW(),'FIRMADO','RECHAZADO','RECHAZADO','2335')"}
+            Sql(q, p)
+        Next
+        Return doc
+    End Function
+
+    ''' <summary>Registro de ventas → "Anular y reemitir (poner en cero)" on the document, as the admin answers it:
+    ''' Yes to the confirmation and the admin's PIN. Returns the messages shown and, last, the status bar's text.</summary>
+    Private Function ReemitirDesdeElRegistro(td As String, numero As Integer) As List(Of String)
+        AutorizacionService.GuardarPinUsuario("admin", "9030")
+        Sql("INSERT IGNORE INTO tbl_controlaccess (id, id_user, Permiso) VALUES ('AUT_ANULARDOCUMENTO','admin',1)")
+        BDTools.SesionAutenticada = True
+        TestUi.UsarLogoDePrueba()
+        Using r As New RegistrodeVentas(), resp As New Respondedor(
+                Function(dlg)
+                    If TypeOf dlg IsNot frmAutorizacion Then Return False
+                    For Each d As Char In "9030" : Llamar(dlg, "Digito", d.ToString()) : Next
+                    Llamar(dlg, "Validar")
+                    Return True
+                End Function)
+            r.TxtDesde.Value = Today : r.TxtHasta.Value = Today
+            Dim h = r.TxtDesde.Handle : h = r.TxtHasta.Handle
+            h = r.LstDetalle.Handle
+            r.dtModo.SelectedIndex = 0 : r.TxtIdSerie.Text = "903" : r.TxtIdDocumento.Text = numero.ToString()
+            Llamar(r, "Documentos")
+            r.LstDetalle.Items.Cast(Of Windows.Forms.ListViewItem)().Single(Function(i) i.Text = td).Selected = True
+            Llamar(r, "AnularYReemitir")
+            resp.Mensajes.Add(Miembro(Of Windows.Forms.ToolStripStatusLabel)(PorDefecto(Of Main)(), "LblMensaje").Text)
+            Return resp.Mensajes
+        End Using
+    End Function
+
+    ''' <summary>The jobs the CUPS queue PDF has taken so far.</summary>
+    Private Shared Function TrabajosEnCola() As Integer
+        Using lpstat = Process.Start(New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return lpstat.StandardOutput.ReadToEnd().Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Length
+        End Using
+    End Function
+
+    ' Issue 32 §1: a rejected invoice is put in zero and replaced with the series' next number, the same lines,
+    ' payment and cash box; its goods come back and go out again, and the replacement's ticket prints.
+    <Fact>
+    Public Sub AnularYReemitir_DesdeElRegistro_ReemplazaLaFacturaRechazadaYLaImprime()
+        Dim doc As Integer = FacturaRechazada()
+        Dim stock As String = f.Dato("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=1 AND id_articulo='P03A1'")
+        Dim trabajos As Integer = TrabajosEnCola()
+
+        Dim mensajes = ReemitirDesdeElRegistro("01", doc)
+
+        Dim nuevo As Integer = doc + 1
+        Assert.EndsWith($"REEMITIDO. NUEVO N° 903-{nuevo:000000}.", mensajes.Last())
+        Assert.Contains(mensajes, Function(m) m.Contains("Se PONDRÁ EN CERO el comprobante 01 903-" & doc))
+        Assert.Equal("99|0.00|0", f.Dato($"SELECT CONCAT(Estado,'|',Venta,'|',(SELECT COUNT(*) FROM tbl_pagos WHERE TipDoc='01' AND id_terminal=903 AND Id_venta={doc})) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=903 AND id_venta={doc}"))
+        Assert.Equal($"{Today:yyyy-MM-dd}|118.00|1|P03A1 2.000 118.00", f.Dato($"SELECT CONCAT(h.Fecha,'|',h.Venta,'|',h.id_caja=o.id_caja,'|',GROUP_CONCAT(d.id_articulo,' ',d.Cantidad,' ',d.Venta)) FROM tbl_ventah h JOIN tbl_ventad d ON d.TipDoc=h.TipDoc AND d.id_terminal=h.id_terminal AND d.id_venta=h.id_venta JOIN tbl_ventah o ON o.TipDoc='01' AND o.id_terminal=903 AND o.id_venta={doc} WHERE h.TipDoc='01' AND h.id_terminal=903 AND h.id_venta={nuevo}"))
+        Assert.Equal("1|118.00000|120.00000", f.Dato($"SELECT CONCAT(id_tpago,'|',Pago,'|',Dinero) FROM tbl_pagos WHERE TipDoc='01' AND id_terminal=903 AND Id_venta={nuevo}"))
+        Assert.Equal("ANULADO", f.Dato($"SELECT estado_comprobante FROM tbl_monitor_sunat_pe WHERE tipo_documento='01' AND serie=903 AND numero={doc}"))
+        ' Back in under the original and out again under the replacement: the stock is as before.
+        Assert.Equal("Ingreso 2.0000|Salida 2.0000", f.Dato($"SELECT GROUP_CONCAT(h.ClaseMov,' ',d.Cantidad ORDER BY h.ClaseMov SEPARATOR '|') FROM tbl_inventah h JOIN tbl_inventad d ON d.id_almacen=h.id_almacen AND d.ClaseMov=h.ClaseMov AND d.Voucher=h.Voucher WHERE h.Referencia1 IN ('01 903-{doc:000000}','01 903-{nuevo:000000}') AND h.Usuario='admin'"))
+        Assert.Equal(stock, f.Dato("SELECT Stock_Dispo FROM tbl_stock WHERE id_almacen=1 AND id_articulo='P03A1'"))
+        ' The replacement's ticket went to the printer and its PDF was written.
+        Assert.Single(Directory.GetFiles(Path.Combine(Path.GetTempPath(), "ReemisionTickets"), $"*-01-F903-{nuevo:0000000}.pdf"))
+        Assert.Equal(trabajos + 1, TrabajosEnCola())
+    End Sub
+
+    ' Issue 32 §1: a rejected credit note is reissued with the next note number; its link to the invoice and its
+    ' receivable move to the new number, and the new note prints.
+    <Fact>
+    Public Sub AnularYReemitir_NotaDeCredito_SusEfectosPasanAlNuevoNumero()
+        Dim factura As Integer = FacturaRechazada(condPago:=2)
+        Dim nota As Integer = CInt(f.Dato($"CALL sp_ncreditoanula('01', 903, {factura}, '01-ANULACION')"))
+        Sql($"CALL sp_Cuentasxcobrar(903, {nota}, '07')")
+        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{P03Fixture.RUC}','F','07',903,{nota},NOW(),'FIRMADO','RECHAZADO','RECHAZADO')")
+
+        Dim mensajes = ReemitirDesdeElRegistro("07", nota)
+
+        Dim nueva As Integer = CInt(f.Dato("SELECT MAX(id_venta) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903"))
+        Assert.EndsWith($"REEMITIDO. NUEVO N° 903-{nueva:000000}.", mensajes.Last())
+        Assert.Equal("99|0.00", f.Dato($"SELECT CONCAT(Estado,'|',Venta) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903 AND id_venta={nota}"))
+        Assert.Equal($"118.00|F903-{factura:00000000}:01-ANULACION", f.Dato($"SELECT CONCAT(Venta,'|',Comentarios) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903 AND id_venta={nueva}"))
+        Assert.Equal($"{factura}|{factura}|{factura}", f.Dato($"SELECT CONCAT((SELECT docuo FROM tbl_ventanc WHERE td='07' AND serie=903 AND docu={nueva}),'|',(SELECT correlativoo FROM tbl_ncfactor WHERE td='07' AND serie=903 AND correlativo={nueva}),'|',(SELECT NumeroAnterior FROM tbl_flujodocumentos WHERE TipDoc='07' AND SerieDoc=903 AND NumeroDoc={nueva}))"))
+        Assert.Equal("-118.00|0", f.Dato($"SELECT CONCAT(Total,'|',(SELECT COUNT(*) FROM tbl_cuentasxcobrarh WHERE tipdoc='07' AND id_terminal=903 AND id_venta={nota})) FROM tbl_cuentasxcobrarh WHERE tipdoc='07' AND id_terminal=903 AND id_venta={nueva}"))
+        Assert.Single(Directory.GetFiles(Path.Combine(Path.GetTempPath(), "ReemisionTickets"), $"*-07-F903-{nueva:0000000}.pdf"))
+    End Sub
+
+    ' What the reissue rests on: a document SUNAT accepted is not reissued locally (a credit note is due), and one
+    ' already put in zero is refused by the routine, which leaves the series as it was.
+    <Fact>
+    Public Sub AnularYReemitir_AceptadoSeBloqueaYYaAnuladoSeRechaza()
+        Dim doc As Integer = FacturaRechazada()
+        Sql($"UPDATE tbl_monitor_sunat_pe SET estado_envio_sunat='ACEPTADO', estado_comprobante='ACEPTADO' WHERE tipo_documento='01' AND serie=903 AND numero={doc}")
+        Assert.StartsWith("Este comprobante fue ACEPTADO por SUNAT", ReemisionLocal.MotivoBloqueoReemision("01", 903, doc))
+
+        Sql($"UPDATE tbl_ventah SET Estado=99 WHERE TipDoc='01' AND id_terminal=903 AND id_venta={doc}")
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() ReemisionLocal.EjecutarReemision("01", 903, doc, "admin"))
+        Assert.Contains("ya está anulado", ex.Message)
+        Assert.Equal("0", f.Dato($"SELECT COUNT(*) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=903 AND id_venta>{doc}"))
+    End Sub
 End Class

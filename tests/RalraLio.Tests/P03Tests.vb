@@ -264,20 +264,25 @@ Public Class P03Tests
         Return doc
     End Function
 
-    ''' <summary>Registro de ventas → "Anular y reemitir (poner en cero)" on the document, as the admin answers it:
-    ''' Yes to the confirmation and the admin's PIN. Returns the messages shown and, last, the status bar's text.</summary>
-    Private Function ReemitirDesdeElRegistro(td As String, numero As Integer) As List(Of String)
+    ''' <summary>The admin (the session's user) with a PIN and the authorization that the reissue asks for; a
+    ''' dialog answerer that types that PIN in frmAutorizacion (other dialogs: Yes/OK).</summary>
+    Private Shared Function AdminConPin() As Respondedor
         AutorizacionService.GuardarPinUsuario("admin", "9030")
         Sql("INSERT IGNORE INTO tbl_controlaccess (id, id_user, Permiso) VALUES ('AUT_ANULARDOCUMENTO','admin',1)")
         BDTools.SesionAutenticada = True
         TestUi.UsarLogoDePrueba()
-        Using r As New RegistrodeVentas(), resp As New Respondedor(
-                Function(dlg)
-                    If TypeOf dlg IsNot frmAutorizacion Then Return False
-                    For Each d As Char In "9030" : Llamar(dlg, "Digito", d.ToString()) : Next
-                    Llamar(dlg, "Validar")
-                    Return True
-                End Function)
+        Return New Respondedor(Function(dlg)
+                                   If TypeOf dlg IsNot frmAutorizacion Then Return False
+                                   For Each d As Char In "9030" : Llamar(dlg, "Digito", d.ToString()) : Next
+                                   Llamar(dlg, "Validar")
+                                   Return True
+                               End Function)
+    End Function
+
+    ''' <summary>Registro de ventas → "Anular y reemitir (poner en cero)" on the document, answered by the admin.
+    ''' Returns the messages shown and, last, the status bar's text.</summary>
+    Private Function ReemitirDesdeElRegistro(td As String, numero As Integer) As List(Of String)
+        Using r As New RegistrodeVentas(), resp As Respondedor = AdminConPin()
             r.TxtDesde.Value = Today : r.TxtHasta.Value = Today
             Dim h = r.TxtDesde.Handle : h = r.TxtHasta.Handle
             h = r.LstDetalle.Handle
@@ -287,6 +292,22 @@ Public Class P03Tests
             Llamar(r, "AnularYReemitir")
             resp.Mensajes.Add(Miembro(Of Windows.Forms.ToolStripStatusLabel)(PorDefecto(Of Main)(), "LblMensaje").Text)
             Return resp.Mensajes
+        End Using
+    End Function
+
+    ''' <summary>Monitor SUNAT → "♻ Anular y reemitir" on the document's row, answered by the admin. Returns the
+    ''' monitor's status line.</summary>
+    Private Function ReemitirDesdeElMonitor(td As String, numero As Integer) As String
+        Dim id As String = f.Dato($"SELECT id FROM tbl_monitor_sunat_pe WHERE tipo_documento='{td}' AND serie=903 AND numero={numero}")
+        Using m As New MonitorSunat()
+            m.Show()
+            Dim tabla = Miembro(Of DataTable)(m, "monitorTable")
+            Dim grid As Object = Miembro(m, "GridDetalle")
+            grid.Selection.Focus(Activator.CreateInstance(grid.GetType().Assembly.GetType("SourceGrid.Position"), tabla.Rows.IndexOf(tabla.Select("id=" & id)(0)) + 1, 2), True)
+            Using AdminConPin()
+                Clic(m, "btnAnularReemitir_Click")
+            End Using
+            Return Miembro(Of Windows.Forms.Label)(m, "lblStatus").Text
         End Using
     End Function
 
@@ -322,8 +343,8 @@ Public Class P03Tests
         Assert.Equal(trabajos + 1, TrabajosEnCola())
     End Sub
 
-    ' Issue 32 §1: a rejected credit note is reissued with the next note number; its link to the invoice and its
-    ' receivable move to the new number, and the new note prints.
+    ' Issue 32 §1, from Monitor SUNAT: a rejected credit note is reissued with the next note number; its link to
+    ' the invoice and its receivable move to the new number, and the new note prints.
     <Fact>
     Public Sub AnularYReemitir_NotaDeCredito_SusEfectosPasanAlNuevoNumero()
         Dim factura As Integer = FacturaRechazada(condPago:=2)
@@ -331,10 +352,10 @@ Public Class P03Tests
         Sql($"CALL sp_Cuentasxcobrar(903, {nota}, '07')")
         Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{P03Fixture.RUC}','F','07',903,{nota},NOW(),'FIRMADO','RECHAZADO','RECHAZADO')")
 
-        Dim mensajes = ReemitirDesdeElRegistro("07", nota)
+        Dim estado As String = ReemitirDesdeElMonitor("07", nota)
 
         Dim nueva As Integer = CInt(f.Dato("SELECT MAX(id_venta) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903"))
-        Assert.EndsWith($"REEMITIDO. NUEVO N° 903-{nueva:000000}.", mensajes.Last())
+        Assert.Equal($"✓ 07 903-{nota} anulado y reemitido como 07 903-{nueva}", estado)
         Assert.Equal("99|0.00", f.Dato($"SELECT CONCAT(Estado,'|',Venta) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903 AND id_venta={nota}"))
         Assert.Equal($"118.00|F903-{factura:00000000}:01-ANULACION", f.Dato($"SELECT CONCAT(Venta,'|',Comentarios) FROM tbl_ventah WHERE TipDoc='07' AND id_terminal=903 AND id_venta={nueva}"))
         Assert.Equal($"{factura}|{factura}|{factura}", f.Dato($"SELECT CONCAT((SELECT docuo FROM tbl_ventanc WHERE td='07' AND serie=903 AND docu={nueva}),'|',(SELECT correlativoo FROM tbl_ncfactor WHERE td='07' AND serie=903 AND correlativo={nueva}),'|',(SELECT NumeroAnterior FROM tbl_flujodocumentos WHERE TipDoc='07' AND SerieDoc=903 AND NumeroDoc={nueva}))"))

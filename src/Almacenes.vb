@@ -62,7 +62,7 @@ Public Class Almacenes
         End If
     End Sub
     Private Sub Almacenes_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        ToolStrip.BackColor = Main.DockPanel.ActivePane.BackColor
+        ToolStrip.BackColor = If(Main.DockPanel.ActivePane?.BackColor, ToolStrip.BackColor)
         ' Filling at load lets the list take the space below the search panel.
         LstDetalle.Dock = Windows.Forms.DockStyle.Fill
         HtmlString.FormBaccolor(Me)

@@ -19,8 +19,8 @@ Public Class Venta
             LblRs.Text = SourceTableP.Tables(0).Rows(0).Item(0).ToString
             LblDir.Text = SourceTableP.Tables(0).Rows(0).Item(1).ToString
             LblDir.BackColor = Color.Yellow
-            DtCondPago.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(2).ToString
-            dtlistaprec.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(3).ToString
+            DtCondPago.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(2)
+            dtlistaprec.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(3)
         Else
             LblRs.Text = ""
             LblDir.Text = ""
@@ -48,6 +48,7 @@ Public Class Venta
             DtAlm.Enabled = False
             Bonifica = "P"
             Cargar()
+            VentaItem.Venta = Me
             VentaItem.ShowDialog()
         End If
     End Sub
@@ -69,7 +70,7 @@ Public Class Venta
     End Sub
 
     Private Sub Venta_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ToolStrip.BackColor = Main.DockPanel.ActivePane.BackColor
+        ToolStrip.BackColor = If(Main.DockPanel.ActivePane?.BackColor, ToolStrip.BackColor)
         LstDetalle.Dock = DockStyle.Fill
         If TxtDato3.Text.Trim.Length = 0 Then
             Bloqueos(False)
@@ -177,6 +178,7 @@ Public Class Venta
 
     Private Sub CmdBonificar_MenuItemActivated(ByVal sender As Object, ByVal e As Qios.DevSuite.Components.QMenuEventArgs) Handles CmdBonificar.MenuItemActivated
         Bonifica = "B"
+        VentaItem.Venta = Me
         VentaItem.ShowDialog()
     End Sub
 
@@ -190,6 +192,7 @@ Public Class Venta
         If LstDetalle.SelectedItems.Count = 0 Then
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Seleccione un ítem para modificar.", MessageBoxEffects.MessageType.Warning)
         Else
+            VentaItem.Venta = Me
             VentaItem.CmdAceptar.Text = "Modificar"
             VentaItem.TxtCodigo.Text = LstDetalle.SelectedItems(0).SubItems(2).Text
             VentaItem.TxtCantidad.Text = LstDetalle.SelectedItems(0).SubItems(1).Text
@@ -216,15 +219,15 @@ Public Class Venta
             TxtDesde.Text = Format(CDate(SourceTableP.Tables(0).Rows(0).Item(3).ToString), "dd/MM/yyyy")
             TxtDato3.Text = SourceTableP.Tables(0).Rows(0).Item(4).ToString
             LblRs.Text = SourceTableP.Tables(0).Rows(0).Item(12).ToString
-            DtCondPago.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(6).ToString
-            DtAlm.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(5).ToString
+            DtCondPago.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(6)
+            DtAlm.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(5)
             LblSub.Text = Format(CDbl(SourceTableP.Tables(0).Rows(0).Item(7).ToString), "##,##0.00")
             LblDesc.Text = Format(CDbl(SourceTableP.Tables(0).Rows(0).Item(8).ToString), "##,##0.00")
             LblIgv.Text = Format(CDbl(SourceTableP.Tables(0).Rows(0).Item(9).ToString), "##,##0.00")
             LblTotal.Text = Format(CDbl(SourceTableP.Tables(0).Rows(0).Item(10).ToString), "##,##0.00")
             dtvendedor.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(13).ToString
-            dtmoneda.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(14).ToString
-            dtlistaprec.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(15).ToString
+            dtmoneda.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(14)
+            dtlistaprec.SelectedValue = SourceTableP.Tables(0).Rows(0).Item(15)
             TxtComent.Text = SourceTableP.Tables(0).Rows(0).Item(16).ToString
             CboTipDoc.Enabled = False
             If Val(SourceTableP.Tables(0).Rows(0).Item(11).ToString) <= 2 Then

@@ -14,6 +14,8 @@ Public Class VentaItem
     Dim FacInventario As Integer = 0
     Dim Id_Tax As Integer = 0
     Dim MedidaVenta As Double = 0.00
+    ' The sale form that opened the dialog: the register and the flow viewer open their own Venta.
+    Friend Venta As Venta
 
     ''' <summary>
     ''' Only escapes the text; callers must still wrap the result in single quotes.
@@ -48,7 +50,7 @@ Public Class VentaItem
         rsd = BDTools.CargaDS("select id,0,0,id_tax, inventariable, 0,descripcion,Umedida from vw_articulos where id='" & SqlTexto(TxtCodigo.Text) & "' ")
         If rsd.Tables(0).Rows.Count = 1 Then
             id_articulo = rsd.Tables(0).Rows(0).ItemArray(0).ToString
-            LblStock.Text = Conexion.BuscarRegistro("select Stock_Dispo from tbl_stock where id_almacen=" & If(Pedido.DtAlm.Tag, 0).ToString & " and id_articulo='" & SqlTexto(id_articulo) & "'", LblStock)
+            LblStock.Text = Conexion.BuscarRegistro("select Stock_Dispo from tbl_stock where id_almacen=" & Venta.DtAlm.SelectedValue & " and id_articulo='" & SqlTexto(id_articulo) & "'", LblStock)
             ' An empty lookup becomes "0.00" so that later CDbl calls on LblStock do not fail on
             ' empty text.
             If LblStock.Text.Trim.Length = 0 Then LblStock.Text = "0.00"

@@ -1,4 +1,5 @@
--- Sales documents (header): type TipDoc, series id_terminal, number id_venta.
+-- Sales documents (header): type TipDoc, series id_terminal, number id_venta; id_almacen and
+-- id_listaprecios are the warehouse and price list the sale form (Venta) shows and keeps.
 CREATE TABLE tbl_ventah (
   id_terminal INT NOT NULL,
   id_venta INT NOT NULL,
@@ -10,10 +11,12 @@ CREATE TABLE tbl_ventah (
   Cliente VARCHAR(250) NULL,
   id_vendedor VARCHAR(20) NULL,
   id_caja INT NULL,
+  id_almacen INT NOT NULL DEFAULT 1,
   id_condpago INT NULL,
   FechaVenc DATE NULL,
   Moneda INT NOT NULL DEFAULT 1,
   id_moneda INT NOT NULL DEFAULT 1,
+  id_listaprecios INT NOT NULL DEFAULT 1,
   SubTotal DECIMAL(14,2) NOT NULL DEFAULT 0,
   SubTotalB DECIMAL(14,2) NOT NULL DEFAULT 0,
   Impuestos DECIMAL(14,2) NOT NULL DEFAULT 0,

@@ -9,7 +9,9 @@ Imports RalraLio
 ''' P02, punto de venta: un pedido se cobra desde los medios de pago del POS y termina en un
 ''' comprobante guardado con sus pagos (J11); un cupón prepagado se emite, se cobra en caja y se
 ''' imprime (J14) y el reporte de cupones muestra su situación (J15). Luego las reglas del cupón y
-''' del cobro en que se apoyan esos trabajos.
+''' del cobro en que se apoyan esos trabajos. Además el formulario de venta (J13): el registro abre un
+''' comprobante con sus líneas y su Nuevo abre el formulario con sus listas, y el diálogo de tarjeta o
+''' cupón del POS lista sus marcas; Almacenes abre y lista los almacenes.
 ''' </summary>
 Public Class P02Tests
     Public Sub New()
@@ -49,6 +51,54 @@ Public Class P02Tests
             p.WaitForExit()
             Return salida.Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Length
         End Using
+    End Function
+
+    ''' <summary>El panel de Main en un marco, donde el registro de ventas abre sus documentos.</summary>
+    Private Shared Function Panel() As WeifenLuo.WinFormsUI.Docking.DockPanel
+        Dim principal = PorDefecto(Of Main)()
+        If principal.DockPanel.FindForm() Is principal Then
+            principal.DockPanel.Theme = New WeifenLuo.WinFormsUI.Docking.VS2015BlueTheme()
+            Dim marco As New Form With {.Size = New Drawing.Size(1000, 700)}
+            marco.Controls.Add(principal.DockPanel)
+            marco.Show()
+        End If
+        Return principal.DockPanel
+    End Function
+
+    ''' <summary>Registro de ventas en el panel, filtrado a la boleta 1-numero y con su fila elegida.</summary>
+    Private Shared Function Registro(numero As Integer) As RegistrodeVentas
+        Dim reg As New RegistrodeVentas()
+        reg.Show(Panel(), WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        reg.Dttipo.SelectedValue = "03"
+        reg.TxtIdSerie.Text = "1" : reg.TxtIdDocumento.Text = numero.ToString()
+        Llamar(reg, "Documentos")
+        reg.LstDetalle.Items(0).Selected = True
+        Return reg
+    End Function
+
+    ''' <summary>Boleta emitida de un pedido nuevo (POS001 × 2, POS003 × 1) abierta con doble clic en el registro.</summary>
+    Private Shared Function VentaAbierta() As Venta
+        Dim boleta = Conexion.ComprobantePedido("03", 1, PedidoNuevo("45678912"), 0)
+        TestUi.Clic(Registro(boleta), "LstDetalle_DoubleClick")
+        Return Panel().Contents.OfType(Of Venta)().Last()
+    End Function
+
+    ''' <summary>Nuevo ítem en la venta: el diálogo recibe código y cantidad y se guarda; devuelve los mensajes.</summary>
+    Private Shared Function AgregarItem(v As Venta, codigo As String, cantidad As String) As List(Of String)
+        Dim mensajes As New List(Of String)
+        ConDialogos(Sub() TestUi.Clic(v, "CmdNuevo_Click"),
+                    Function(f)
+                        If TypeOf f IsNot VentaItem Then Return Aceptar(f, mensajes)
+                        Dim item = CType(f, VentaItem)
+                        item.TxtCodigo.Text = codigo
+                        item.TxtCantidad.Text = cantidad
+                        f.BeginInvoke(New MethodInvoker(Sub()
+                                                            item.CmdAceptar.PerformClick()
+                                                            f.Close()
+                                                        End Sub))
+                        Return True
+                    End Function)
+        Return mensajes
     End Function
 
     ' ── los trabajos ───────────────────────────────────────────────────
@@ -132,7 +182,67 @@ Public Class P02Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub RegistroDeVentas_DobleClicAbreLaVentaConSusLineas()
+        Dim v = VentaAbierta()
+        Assert.Equal({"POS001", "POS003"}, v.LstDetalle.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).ToArray())
+        Assert.Equal("45678912", Miembro(Of TextBox)(v, "TxtDato3").Text)
+        Assert.Equal({"ALMACEN PRINCIPAL", "LISTA GENERAL", "CONTADO"}, {v.DtAlm.Text, v.dtlistaprec.Text, v.DtCondPago.Text})
+        Assert.Equal("7.50", v.LblTotal.Text)
+    End Sub
+
+    <Fact>
+    Public Sub RegistroDeVentas_NuevoAbreLaVentaConSusListas()
+        Dim reg = Registro(Conexion.ComprobantePedido("03", 1, PedidoNuevo("45678912"), 0))
+        TestUi.Clic(reg, "btnNuevo_Click")
+        Dim v = Panel().Contents.OfType(Of Venta)().Last()
+        Assert.Equal("Nuevo", v.Tag)
+        Assert.All({v.DtAlm, v.DtCondPago, v.dtlistaprec, v.dtmoneda, Miembro(Of ComboBox)(v, "CboTipDoc"), Miembro(Of ComboBox)(v, "dtvendedor")},
+                   Sub(c) Assert.NotEqual(0, c.Items.Count))
+    End Sub
+
+    <Fact>
+    Public Sub ValidarTarjeta_ListaMarcasDeTarjetaYCupones()
+        Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = PedidoNuevo("45678912")
+        Using f As New ValidarTarjeta()
+            f.Show()
+            Dim marcas = Function() f.dtCupon.Items.Cast(Of Object)().Select(Function(i) f.dtCupon.GetItemText(i)).ToArray()
+            Assert.Equal({"VISA", "MASTERCARD", "AMERICAN EXPRESS", "DINERS CLUB"}, marcas())
+            f.optCupon.Checked = True
+            Assert.Equal({"CUPON DE TIENDA"}, marcas())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Almacenes_AbreYListaLosAlmacenes()
+        Dim f As New Almacenes()
+        f.Show(Panel(), WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        Assert.Equal(DockStyle.Fill, f.LstDetalle.Dock)                     ' su Load llegó al final
+        f.Buscar()
+        Assert.Contains(f.LstDetalle.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems(1).Text = "ALMACEN PRINCIPAL")
+        f.Close()
+    End Sub
+
     ' ── reglas y errores ───────────────────────────────────────────────
+
+    <Fact>
+    Public Sub Venta_NuevoItemAgregaLaLineaALaVentaAbierta()
+        Dim v = VentaAbierta()
+        Dim mensajes = AgregarItem(v, "POS002", "3")
+        Assert.Empty(mensajes)
+        Assert.Equal(3, v.LstDetalle.Items.Count)
+        Assert.Equal("13.50", v.LblTotal.Text)
+        Assert.Equal(13.5D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_ventah WHERE TipDoc='03' AND id_terminal=1 AND id_venta=@v",
+                                                  New MySqlParameter("@v", Miembro(Of TextBox)(v, "TxtDato2").Text))))
+    End Sub
+
+    <Fact>
+    Public Sub Venta_NuevoItemSinStockSuficienteNoSeAgrega()
+        Dim v = VentaAbierta()
+        Dim mensajes = AgregarItem(v, "POS002", "100000")
+        Assert.Contains(mensajes, Function(m) m.Contains("No hay disponibilidad suficiente"))
+        Assert.Equal(2, v.LstDetalle.Items.Count)
+    End Sub
 
     <Fact>
     Public Sub Cupon_SeRedimeUnaSolaVezHastaElConsumoYNoVencido()

@@ -16,6 +16,8 @@ BEGIN
   UPDATE tbl_ventanc SET docu = vNum WHERE td = pTipo AND serie = pSerie AND docu = pNumero;
   UPDATE tbl_ncfactor SET correlativo = vNum WHERE td = pTipo AND serie = pSerie AND correlativo = pNumero;
   UPDATE tbl_flujodocumentos SET NumeroDoc = vNum WHERE TipDoc = pTipo AND SerieDoc = pSerie AND NumeroDoc = pNumero;
+  UPDATE tbl_cuentasxcobrard SET referencia = CONCAT('NC 07 ', pSerie, '-', vNum)
+   WHERE pTipo = '07' AND referencia = CONCAT('NC 07 ', pSerie, '-', pNumero);
   UPDATE tbl_inventah SET Referencia1 = CONCAT(pTipo, ' ', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(vNum, 6))
    WHERE Referencia1 = CONCAT(pTipo, ' ', fn_lpad_min(pSerie, 3), '-', fn_lpad_min(pNumero, 6));
   COMMIT;

@@ -77,10 +77,10 @@ BEGIN
 
   SET pNuevo = fn_siguiente_nota(pTipo, pSerie);
   INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_caja, id_condpago, FechaVenc,
-                          Moneda, id_moneda, SubTotal, SubTotalB, Impuestos, Total, Venta, Anticipos, Descuentos, Pago, Comentarios, Observaciones,
+                          id_almacen, id_listaprecios, Moneda, id_moneda, SubTotal, SubTotalB, Impuestos, Total, Venta, Anticipos, Descuentos, Pago, Comentarios, Observaciones,
                           OC, Estado, Usuario)
   SELECT id_terminal, pNuevo, TipDoc, CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), id_cliente, Cliente, id_vendedor, id_caja, id_condpago,
-         CURDATE() + INTERVAL DATEDIFF(FechaVenc, Fecha) DAY, Moneda, id_moneda, SubTotal, SubTotalB, Impuestos, Total, Venta, Anticipos,
+         CURDATE() + INTERVAL DATEDIFF(FechaVenc, Fecha) DAY, id_almacen, id_listaprecios, Moneda, id_moneda, SubTotal, SubTotalB, Impuestos, Total, Venta, Anticipos,
          Descuentos, Pago, Comentarios, Observaciones, OC, Estado, Usuario
     FROM tbl_ventah WHERE TipDoc = pTipo AND id_terminal = pSerie AND id_venta = pNumero;
   INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, id_padre, Secu_Padre, Flag, Inventario, Cantidad, Precio, Costo,

@@ -31,9 +31,9 @@ BEGIN
   END IF;
 
   INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Hora, FechaHora, id_cliente, Cliente, id_vendedor, id_condpago, FechaVenc,
-                          Moneda, SubTotal, Impuestos, Total, Venta, Comentarios, OC, Estado, Usuario)
+                          id_almacen, id_listaprecios, Moneda, SubTotal, Impuestos, Total, Venta, Comentarios, OC, Estado, Usuario)
   SELECT pSerie, vDoc, pTipo, CURDATE(), DATE_FORMAT(NOW(), '%H:%i:%s'), NOW(), h.id_cliente, h.Cliente, h.id_vendedor, h.Id_condPago,
-         CURDATE() + INTERVAL IFNULL((SELECT Dias FROM tbl_condpago WHERE id = h.Id_condPago), 0) DAY,
+         CURDATE() + INTERVAL IFNULL((SELECT Dias FROM tbl_condpago WHERE id = h.Id_condPago), 0) DAY, IFNULL(h.id_almacen, 1), IFNULL(h.Id_listaprecios, 1),
          IFNULL(h.id_moneda, 1), h.SubTotal, h.Impuestos, h.Total, h.Venta,
          CONCAT('Pedido:', fn_lpad_min(h.id_terminal, 3), '-', fn_lpad_min(h.id_venta, 6)), h.OC, 1, h.id_usuario
     FROM tbl_pedidoh h WHERE h.id_terminal = pSerie AND h.id_venta = pPedido;

@@ -45,7 +45,8 @@ Public Class PDFCupon
         ' The margins are 6 pt left and right, 10 top and 6 bottom, leaving 192.09 pt of
         ' width. The 160 pt QR and the logo, at most 120 pt wide, fit inside it.
         Dim doc As New Document(New iTextSharp.text.Rectangle(anchoRollo, altoTicket), 6, 6, 10, 6)
-        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(archivo, FileMode.Create))
+        Dim fs As New FileStream(archivo, FileMode.Create)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fs)
         doc.Open()
 
         ' Logo (opcional)
@@ -96,6 +97,7 @@ Public Class PDFCupon
         ' The document must be closed before printing, because closing is what finishes
         ' writing the PDF file.
         doc.Close()
+        fs.Dispose()
 
         ' ---- impresión con el motor interno, a la impresora elegida ----
         If imprimir Then

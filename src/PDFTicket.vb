@@ -91,7 +91,8 @@ Module PDFTicket
             Dim rect As New Rectangle(136.5F, Fullalto)
             Dim doc As New Document(rect, 0, 0, 2, 0)
             ' FileMode.Create overwrites an earlier PDF for the same RUC, type and number.
-            Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(FileName, FileMode.Create))
+            Dim fs As New FileStream(FileName, FileMode.Create)
+            Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fs)
 
             'Open the document to ready it for processing
             Dim dest As PdfDestination = New PdfDestination(0, 0.0F, doc.PageSize.Height, 1.0F)
@@ -655,6 +656,7 @@ Module PDFTicket
 
             'Close the document
             doc.Close()
+            fs.Dispose()
 
             ' Copies default to 1 when this serie, type and machine name have no printer row.
             Dim nump As Integer = CInt(Conexion.BuscarDato("SELECT IFNULL((SELECT Copias FROM tbl_imprinters INNER JOIN tbl_imppaper ON papel=id WHERE serie=" & Serie & " and td='" & tipdocSql & "' and terminal='" & My.Computer.Name & "'),1)", 0))

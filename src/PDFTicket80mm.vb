@@ -74,7 +74,8 @@ Module PDFTicket80mm
         '*********************************************************************
         Dim doc As New Document(ps, 6, 6, 10, 6)
         'Indico donde va a quedar el archivo
-        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New IO.FileStream(nompdf, IO.FileMode.Create))
+        Dim fs As New IO.FileStream(nompdf, IO.FileMode.Create)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fs)
         'abro el documento 
         Dim pdfDest = New PdfDestination(PdfDestination.XYZ, 0, doc.PageSize.Height, 1.0F)
         doc.Open()
@@ -829,6 +830,7 @@ Module PDFTicket80mm
         doc.Add(mCellQR)
         doc.Add(tableQR)
         doc.Close()
+        fs.Dispose()
         Dim copias = 1
         Impresora = Impresora
         If Prin = True Then

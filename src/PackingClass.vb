@@ -12,10 +12,12 @@ Public Class PackingClass
     Public Function GenerarPdf(ByVal filePath As String) As Boolean
         ' The 10-point margins are about 3.5 mm on each side.
         Dim document As New Document(pageSize, 10, 10, 10, 10)
+        Dim fs As FileStream = Nothing
 
         Try
             ' Crear el escritor de PDF
-            Dim writer As PdfWriter = PdfWriter.GetInstance(document, New FileStream(filePath, FileMode.Create))
+            fs = New FileStream(filePath, FileMode.Create)
+            Dim writer As PdfWriter = PdfWriter.GetInstance(document, fs)
 
             ' Abrir el documento
             document.Open()
@@ -98,6 +100,7 @@ Public Class PackingClass
             ' This runs on both the success and error paths, after the Return value is set, so the
             ' PDF is finished either way.
             document.Close()
+            fs?.Dispose()
         End Try
     End Function
 

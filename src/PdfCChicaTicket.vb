@@ -58,14 +58,15 @@ Module PdfCChicaTicket
             Dim ColSpan As Integer = 20
             Dim wi As Double = 5000
             ' FileMode.Create overwrites an earlier PDF of the same serie; for example, serie 7
-            ' always writes "...-0007.pdf". Doc.Close also closes this stream.
+            ' always writes "...-0007.pdf". The stream is closed after Doc.Close.
             Dim Filepath As String = RutaEnviadosCliente + RucdeEmpresa + "-" + Documento + ".pdf"
             ' The page is 136.5 points wide (136.5 / 72 ≈ 1.9 in, about 48 mm) to match a narrow
             ' ticket roll. The 5000-point height keeps a long list of expenses on a single page.
             Dim pagesize As New iTextSharp.text.Rectangle(136.5F, CSng(wi))
 
             Dim Doc As New iTextSharp.text.Document(pagesize, 0, 0, 2, 0)
-            Dim writer As PdfWriter = PdfWriter.GetInstance(Doc, New FileStream(Filepath, FileMode.Create))
+            Dim fs As New FileStream(Filepath, FileMode.Create)
+            Dim writer As PdfWriter = PdfWriter.GetInstance(Doc, fs)
             ' The open action shows page 1 from its top at 100% zoom. It is set after Open, once
             ' the writer is ready.
             Dim destination As New PdfDestination(PdfDestination.XYZ, 0, Doc.PageSize.Height, 1.0F)
@@ -382,6 +383,7 @@ Module PdfCChicaTicket
             Tablep.AddCell(celldrn)
             Doc.Add(Tablep)
             Doc.Close()
+            fs.Dispose()
 
 
             ' The printer is looked up again here and replaces the Impresora argument, so the

@@ -103,7 +103,8 @@ Module PdfCajaChicaA4
         Dim doc As New Document(PageSize.A4, 36, 36, 110, 50)
         ' FileMode.Create overwrites an earlier PDF for the same fund, so regenerating replaces
         ' the file.
-        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(archivoPdf, FileMode.Create))
+        Dim fs As New FileStream(archivoPdf, FileMode.Create)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fs)
         Dim rutaLogo As String = If(String.IsNullOrEmpty(Declaraciones.LogoEmpresaPath), My.Application.Info.DirectoryPath & "\Logos\logo.png", Declaraciones.LogoEmpresaPath)
 
         writer.PageEvent = New CajaChicaPageEvents() With {
@@ -304,6 +305,7 @@ Module PdfCajaChicaA4
         doc.Add(tFirmas)
 
         doc.Close()
+        fs.Dispose()
 
         Return archivoPdf
 

@@ -108,7 +108,8 @@ Module PdfCajaChicaTicket80
         ' _anchoMM80 is 80 mm in points: 80 / 25.4 × 72 ≈ 226.77.
         Dim pageSize80 As New Rectangle(_anchoMM80, altoPt)
         Dim doc As New Document(pageSize80, 6, 6, 8, 8)
-        PdfWriter.GetInstance(doc, New FileStream(nombreArchivo, FileMode.Create))
+        Dim fs As New FileStream(nombreArchivo, FileMode.Create)
+        PdfWriter.GetInstance(doc, fs)
         doc.Open()
 
         AgregarParrafoCentrado(doc, razonSocial, _fEmp)
@@ -249,6 +250,7 @@ Module PdfCajaChicaTicket80
         AgregarParrafoCentrado(doc, Now.ToString("dd/MM/yyyy HH:mm") & " — RalraLio", _fPie)
 
         doc.Close()
+        fs.Dispose()
 
         Return nombreArchivo
     End Function

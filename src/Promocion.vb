@@ -778,12 +778,13 @@ Public Class Promocion
 
     ''' <summary>
     ''' The PDF is built from the database, not from the form, so unsaved edits do not appear.
-    ''' FileMode.Create overwrites an earlier export with the same name, and closing the document
-    ''' also closes the file stream through the writer.
+    ''' FileMode.Create overwrites an earlier export with the same name; the file stream is closed
+    ''' after the document.
     ''' </summary>
     Private Sub GenerarPdfPromocion(ByVal rutaPdf As String)
         Dim doc As New Document(PageSize.A4)
-        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(rutaPdf, FileMode.Create))
+        Dim fs As New FileStream(rutaPdf, FileMode.Create)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(doc, fs)
         doc.Open()
         Try
             Dim borde As Double = 0.2
@@ -998,6 +999,7 @@ Public Class Promocion
             ' on disk.
             If doc.IsOpen() Then doc.Close()
             doc.Dispose()
+            fs.Dispose()
         End Try
 
     End Sub

@@ -209,7 +209,28 @@ Public Class P04Tests
         Dim mon = DatabaseHelper.ExecuteQuery("SELECT Code, mensaje FROM tbl_monitor_sunat_gre WHERE Serie=@s AND Correlativo=1", Parametro("@s", s)).Rows(0)
         Assert.Equal("0", mon("Code").ToString())
         Assert.Contains("ha sido aceptada", mon("mensaje").ToString())
+
+        ' Aceptada, su PDF (Registro de guías → Ver PDF) lleva la dirección del cliente con su ubigeo y, en
+        ' el QR, el enlace de consulta que dejó la respuesta de SUNAT en el monitor.
+        TestUi.UsarLogoDePrueba()
+        Dim pdf = PDFInvocador.PdfGuia(s, 1, Path.GetTempPath(), False).Replace("\", "/")   ' PdfGuia junta la carpeta y el nombre con "\"
+        Assert.Contains("AV. P04 100 - SAN ISIDRO - LIMA - LIMA", Salida("pdftotext", "-layout """ & pdf & """ -"))
+        Dim img = Path.Combine(Path.GetTempPath(), "p04_guia_" & s)
+        Salida("pdfimages", """" & pdf & """ """ & img & """")
+        Dim url = Sql("SELECT urlQuery FROM tbl_monitor_sunat_gre WHERE Serie=@s AND Correlativo=1", Parametro("@s", s)).ToString()
+        Dim qr = New iTextSharp.text.pdf.BarcodeQRCode(url, 150, 150, Nothing).GetImage().RawData
+        ' pdfimages escribe cada imagen como PPM (cabecera de 15 bytes, 3 bytes por punto).
+        Assert.Contains(Directory.GetFiles(Path.GetTempPath(), "p04_guia_" & s & "*.ppm"), Function(f) File.ReadAllBytes(f).Skip(15).Where(Function(b, i) i Mod 3 = 0).SequenceEqual(qr))
     End Sub
+
+    ''' <summary>Lo que escribe un programa de la máquina (pdftotext, pdfimages).</summary>
+    Private Shared Function Salida(exe As String, args As String) As String
+        Using p = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim texto = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return texto
+        End Using
+    End Function
 
     ''' <summary>El zip de una guía tal como lo arma el firmado: RUC-09-TSSS-NNNNNNN con su DespatchAdvice.</summary>
     Private Shared Function ZipGuia(s As Integer, nro As Integer, lineas As Integer) As String

@@ -289,11 +289,54 @@ Public Class P12Tests
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(raiz, "Enviados"), nombre & ".pdf", SearchOption.AllDirectories))
     End Sub
 
+    ''' <summary>Imprimir dos veces el mismo comprobante en una sesión (Registro de ventas → Imprimir, con impresora de
+    ''' tickets): el ticket de 72 mm se escribe otra vez, sin el archivo de la primera aún abierto.</summary>
+    <Fact>
+    Public Sub TicketDelComprobante_SeImprimeDosVecesEnLaMismaSesion()
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc)
+        Declaraciones.Ruta = Carpeta("reimpresion")
+        PDFTicket80mm.PdfTickets80mm(1, nro, "01", "P12TICKET", 2, False)
+        Dim pdf = PDFTicket80mm.PdfTickets80mm(1, nro, "01", "P12TICKET", 2, False).Replace("\", "/")
+        Assert.Matches("TOTAL +S/ 123\.45", TextoPdf(pdf))
+    End Sub
+
+    ''' <summary>El ticket de 80 mm y el PDF A4 de una caja chica se generan otra vez en la misma sesión.</summary>
+    <Fact>
+    Public Sub CajaChica_SuTicketYSuPdfSeRehacenEnLaMismaSesion()
+        Dim id = Convert.ToInt32(Sql("INSERT INTO tbl_cajachicah (Fecha, id_Usuario, Gestor, Motivo) VALUES (CURDATE(), 'admin', 'GESTOR P12', 'MOVILIDAD'); SELECT LAST_INSERT_ID();"))
+        Declaraciones.RutaEnviadosCliente = Carpeta("cajachica") & "/"
+        For i = 1 To 2
+            Assert.Contains("GESTOR P12", TextoPdf(PdfCajaChicaTicket80.PdfCajaChicaTicket80Gen(id)))
+            Assert.Contains("GESTOR P12", TextoPdf(PdfCajaChicaA4.PdfCajaChicaA4Gen(id)))
+        Next
+    End Sub
+
+    ''' <summary>Un cupón emitido (e impreso) se reimprime desde la misma ventana.</summary>
+    <Fact>
+    Public Sub Cupon_SeReimprimeTrasEmitirlo()
+        CajaAbierta()
+        Declaraciones.Ruta = Carpeta("cupon_reimpreso")
+        Using frm As New frmEmitirCupon(), r As New Respondedor()
+            Miembro(Of TextBox)(frm, "txtMonto").Text = "20"
+            Llamar(frm, "Emitir", frm, EventArgs.Empty)
+            Llamar(frm, "Reimprimir")
+            Assert.Empty(r.Mensajes)
+            Assert.Equal("Cupón reimpreso: " & frm.UltimoEmitido.IdCupon, Miembro(Of Label)(frm, "lblResultado").Text)
+            Assert.Contains(frm.UltimoEmitido.IdCupon, TextoPdf(Directory.GetFiles(Declaraciones.Ruta, "*.pdf").Single()))
+        End Using
+    End Sub
+
+    ''' <summary>La caja del día abierta en la serie 1 (la que exige emitir un cupón).</summary>
+    Private Shared Sub CajaAbierta()
+        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) SELECT 1, 'admin', CURRENT_DATE, CURRENT_TIME, 0, 0, 'admin' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM tbl_cajah WHERE serie = 1 AND estado = 0)")
+        Conexion.Lblterminal = 1
+    End Sub
+
     ''' <summary>J14: un cupón emitido con el correo del cliente le llega con su PDF, enviado por la empresa.</summary>
     <Fact>
     Public Sub Cupon_ConCorreoDelCliente_LeLlegaConSuPdf()
-        Sql("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) SELECT 1, 'admin', CURRENT_DATE, CURRENT_TIME, 0, 0, 'admin' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM tbl_cajah WHERE serie = 1 AND estado = 0)")
-        Conexion.Lblterminal = 1
+        CajaAbierta()
         Declaraciones.Ruta = Carpeta("cupon")
         Using smtp = Correo(), frm As New frmEmitirCupon(), r As New Respondedor()
             Miembro(Of TextBox)(frm, "txtMonto").Text = "15"
@@ -367,6 +410,75 @@ Public Class P12Tests
             Assert.Equal(1, crm.SinAsignar)
             Assert.StartsWith("http://127.0.0.1:18096/", AvisoWhatsApp.UrlPanelCrm())
         End Using
+    End Sub
+
+    ''' <summary>Lo que hace el ingreso de un administrador (OrquestadorEsquema.OfrecerSiHayPendientesAdmin): aplica los
+    ''' correctores de esquema que publica el sitio de actualizaciones (stubs/ActualizacionesRepo en 127.0.0.1:18101).</summary>
+    Private Shared Sub EsquemaComoAlIngresarElAdministrador()
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        Using repo As New ActualizacionesRepo.ActualizacionesRepoServer("http://127.0.0.1:18101/", Path.Combine(dir, "repo"), Path.Combine(dir, "app"))
+            repo.Start()
+            Assert.All(OrquestadorEsquema.Orquestar(Nothing, False), Sub(x) Assert.True(x.Ok, x.Esquema & ": " & x.Detalle))
+        End Using
+    End Sub
+
+    ''' <summary>Un cliente nuevo (DNI) con celular y dirección en San Isidro; devuelve su documento.</summary>
+    Private Shared Function ClienteConCelular() As String
+        Dim ruc = "4" & NumeroNuevo().ToString().PadLeft(7, "0"c)
+        Sql("INSERT INTO tbl_clientes (ruc, Nombre, Direccion, id_tipdoc, id_ubigeo, id_condpago, Telefonos) VALUES (@r, @n, 'JR. P12 123', 1, '150131', 1, '987654321')",
+            Parametro("@r", ruc), Parametro("@n", "CLIENTE WA " & ruc))
+        Return ruc
+    End Function
+
+    ''' <summary>"💬 WA" en la tarjeta de un pedido del POS: el cliente acaba de aceptar (Sí), su consentimiento queda
+    ''' registrado y el aviso llega al servicio de WhatsApp.</summary>
+    <Fact>
+    Public Sub BotonWA_RegistraElConsentimientoYEnviaElAviso()
+        EsquemaComoAlIngresarElAdministrador()
+        Dim ruc = ClienteConCelular()
+        Dim nro = NumeroNuevo()
+        Sql("INSERT INTO tbl_pedidoh (id_terminal, id_venta, FechaHora, id_cliente, Cliente, id_moneda, Estado, TipDoc) VALUES (1, @v, NOW(), @r, @n, 1, 0, 'PD')",
+            Parametro("@v", nro), Parametro("@r", ruc), Parametro("@n", "CLIENTE WA " & ruc))
+        Conexion.Lblterminal = 1
+        BDTools.OrdenesLoad("CLIENTE WA " & ruc)
+        Dim wa = TodosLosControles(PorDefecto(Of DocumentoEmis)().FLPOrdenes).OfType(Of Button)().Single(Function(b) b.Text = "💬 WA")
+        Using srv As New WhatsAppApi.WhatsAppApiServer("http://127.0.0.1:18096/", "clave-avisos-local", "clave-chats-local"), r As New Respondedor()
+            srv.Start()
+            GetType(BDTools).GetMethod("BtnWhatsApp_Click", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, {wa, EventArgs.Empty})
+            Dim hasta = Date.Now.AddSeconds(20)
+            Do While wa.Text <> "✔ Avisado" AndAlso Date.Now < hasta
+                Application.DoEvents()
+            Loop
+            Assert.Equal("✔ Avisado", wa.Text)
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("no tiene registrado que acepta avisos"))
+            Assert.Equal("987654321", srv.Mensajes.Single().Telefono)
+        End Using
+        Dim c = DatabaseHelper.ExecuteQuery("SELECT acepta_whatsapp, acepta_whatsapp_por FROM tbl_clientes WHERE ruc = @r", Parametro("@r", ruc)).Rows(0)
+        Assert.Equal(1, Convert.ToInt32(c(0)))
+        Assert.Equal("admin", c(1).ToString())
+    End Sub
+
+    ''' <summary>La ficha del cliente (ClienteAdd) muestra la casilla de consentimiento de WhatsApp y la guarda.</summary>
+    <Fact>
+    Public Sub FichaDelCliente_MuestraYGuardaElConsentimientoDeWhatsApp()
+        EsquemaComoAlIngresarElAdministrador()
+        Dim ruc = ClienteConCelular()
+        Using frm As New ClienteAdd()
+            frm.Show()
+            frm.TxtRuc.Text = ruc
+            Dim chk = Miembro(Of CheckBox)(frm, "chkWA")
+            Assert.True(chk.Visible)
+            Assert.False(chk.Checked)
+            chk.Checked = True
+            Using r As New Respondedor()
+                Clic(frm, "CmdSave_Click")
+                Assert.Empty(r.Mensajes)
+            End Using
+        End Using
+        Assert.Equal(1, Convert.ToInt32(Sql("SELECT acepta_whatsapp FROM tbl_clientes WHERE ruc = @r", Parametro("@r", ruc))))
+        Dim detalle = AvisoWhatsApp.DetalleConsentimiento(ruc)
+        Assert.StartsWith("Registrado el " & Now.ToString("dd/MM/yyyy"), detalle)
+        Assert.EndsWith(" por admin", detalle)
     End Sub
 
     <Fact>

@@ -122,6 +122,7 @@ Module Declaraciones
                 IO.Directory.CreateDirectory(rutaFinal)
                 Return rutaFinal
             End If
+            IO.Directory.CreateDirectory(rutaDefault)
         Catch
             ' Si falla el registro, usar default
         End Try

@@ -277,7 +277,8 @@ Module PDFInvocador
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+            Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
             wri.PageEvent = New HeaderKardexPageEvent(IdAlmacen, IdArticulo)
             doc_pdf.Open()
 
@@ -374,6 +375,7 @@ Module PDFInvocador
             doc_pdf.Add(TablaDetalle)
 
             doc_pdf.Close()
+            fs.Dispose()
 
             Return nombre
 
@@ -406,7 +408,8 @@ Module PDFInvocador
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 130.0F, 90.0F)
-            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+            Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+            Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
             wri.PageEvent = New PDFComisiones(dates, Vende, Vista, Campo)
             doc_pdf.Open()
 
@@ -478,6 +481,7 @@ Module PDFInvocador
             doc_pdf.Add(TablaDetalle)
 
             doc_pdf.Close()
+            fs.Dispose()
 
             Return nombre
 
@@ -772,7 +776,8 @@ Module PDFInvocador
 
         'Iniciando documento
         Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+        Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
         wri.PageEvent = New HeaderPedidoPageEvent(Ser, Doc)
         doc_pdf.Open()
 
@@ -792,6 +797,7 @@ Module PDFInvocador
 
         doc_pdf.Add(TablaDetalle)
         doc_pdf.Close()
+        fs.Dispose()
 
         Return nombre
     End Function
@@ -810,7 +816,8 @@ Module PDFInvocador
 
         'Iniciando documento
         Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+        Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
         wri.PageEvent = New HeaderGuiasPageEvent(Ser, Doc)
         doc_pdf.Open()
 
@@ -830,6 +837,7 @@ Module PDFInvocador
 
         doc_pdf.Add(TablaDetalle)
         doc_pdf.Close()
+        fs.Dispose()
 
         Dim numeroCopias As Integer = BuscarDato("SELECT IFNULL((SELECT Copias FROM tbl_imprinters INNER JOIN tbl_imppaper ON papel=id WHERE td='09' and terminal='" + My.Computer.Name + "' LIMIT 1),1)", 0)
         Impresora = BuscarDato("SELECT Impresora FROM tbl_imprinters INNER JOIN tbl_imppaper ON papel=id WHERE td='09' and terminal='" + My.Computer.Name + "' LIMIT 1", 0)
@@ -856,7 +864,8 @@ Module PDFInvocador
 
         'Iniciando documento
         Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
-        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, New FileStream(nombre, FileMode.Create, FileAccess.Write))
+        Dim fs As New FileStream(nombre, FileMode.Create, FileAccess.Write)
+        Dim wri As PdfWriter = PdfWriter.GetInstance(doc_pdf, fs)
         wri.PageEvent = New HeaderVarios(tipdoc, Alm, Vou, Now.ToString)
         doc_pdf.Open()
 
@@ -876,6 +885,7 @@ Module PDFInvocador
 
         doc_pdf.Add(TablaDetalle)
         doc_pdf.Close()
+        fs.Dispose()
 
         Return nombre
     End Function

@@ -85,7 +85,8 @@ Public Class PagosApp
         Dim sPath = Ruta & "\" & guid & ".pdf"
         ' A4 landscape with 1-point margins gives room for the 14 columns of the payment table.
         doc = New Document(PageSize.A4.Rotate, 1, 1, 1, 1)
-        Dim pdfwrite As PdfWriter = PdfWriter.GetInstance(doc, New System.IO.FileStream(sPath, System.IO.FileMode.Create))
+        Dim fs As New System.IO.FileStream(sPath, System.IO.FileMode.Create)
+        Dim pdfwrite As PdfWriter = PdfWriter.GetInstance(doc, fs)
         doc.Open()
         ' The header table must be added first because the payment table goes into the same
         ' document after it.
@@ -215,6 +216,7 @@ Public Class PagosApp
         doc.Add(tblHeader)
         ' The document is closed before the viewer opens the file, so the PDF is complete on disk.
         doc.Close()
+        fs.Dispose()
         FormReportPDFViewer.MostrarPDF(sPath, "Reporte de pagos", Main.DockPanel)
     End Sub
     ''' <summary>

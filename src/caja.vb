@@ -273,8 +273,8 @@ Public Class caja
         If Not bDirExiste Then
             My.Computer.FileSystem.CreateDirectory(txtDirIn)
         End If
-        ' FileMode.Create replaces an existing file of the same name. Doc.Close at the end closes
-        ' this stream through the writer, and the file is complete only after that.
+        ' FileMode.Create replaces an existing file of the same name. The file is complete once Doc.Close
+        ' at the end has run; the stream is disposed after it (the writer leaves it open).
         Dim fs As System.IO.FileStream = New System.IO.FileStream(txtFi, System.IO.FileMode.Create)
         PdfWriter.GetInstance(Doc, fs)
         Doc.Open()
@@ -1661,6 +1661,7 @@ Public Class caja
         ' Close writes the PDF to disk; the path returned below is usable only after this.
         Doc.Close()
         Doc.Dispose()
+        fs.Dispose()
         Return txtFi
     End Function
     Private Sub CmdSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdSalir.Click

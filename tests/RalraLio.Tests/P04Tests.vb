@@ -214,6 +214,8 @@ Public Class P04Tests
         ' el QR, el enlace de consulta que dejó la respuesta de SUNAT en el monitor.
         TestUi.UsarLogoDePrueba()
         Dim pdf = PDFInvocador.PdfGuia(s, 1, Path.GetTempPath(), False).Replace("\", "/")   ' PdfGuia junta la carpeta y el nombre con "\"
+        ' Ver PDF otra vez en la misma sesión rehace el mismo archivo.
+        Assert.Equal(pdf, PDFInvocador.PdfGuia(s, 1, Path.GetTempPath(), False).Replace("\", "/"))
         Assert.Contains("AV. P04 100 - SAN ISIDRO - LIMA - LIMA", Salida("pdftotext", "-layout """ & pdf & """ -"))
         Dim img = Path.Combine(Path.GetTempPath(), "p04_guia_" & s)
         Salida("pdfimages", """" & pdf & """ """ & img & """")

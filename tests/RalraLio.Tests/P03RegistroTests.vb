@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports RalraLio
 
 ''' <summary>
-''' Registro de ventas and Monitor SUNAT on series 903: the row's context menu (Ver XML y CDR,
+''' Registro de ventas and Monitor SUNAT on series 904: the row's context menu (Ver XML y CDR,
 ''' Anular y reemitir), the credit-limit stop before Imprimir, Consultar estado en SUNAT with the
 ''' SOL user that the login reads for the demo company, and the user a baja change records.
 ''' </summary>
@@ -20,15 +20,15 @@ Public Class P03RegistroTests
         ingreso.VariableEmpresa(RUC)
         Declaraciones.RucdeEmpresa = RUC
         For Each q As String In {
-            "DELETE FROM tbl_ventah WHERE id_terminal=903", "DELETE FROM tbl_ventad WHERE id_terminal=903",
-            "DELETE FROM tbl_monitor_sunat_pe WHERE serie=903", "DELETE FROM tbl_cuentasxcobrarh WHERE id_terminal=903",
-            "INSERT IGNORE INTO tbl_clientes (ruc, id_tipdoc, Nombre) VALUES ('20690000903','6','CLIENTE P03R SAC')",
+            "DELETE FROM tbl_ventah WHERE id_terminal=904", "DELETE FROM tbl_ventad WHERE id_terminal=904",
+            "DELETE FROM tbl_monitor_sunat_pe WHERE serie=904", "DELETE FROM tbl_cuentasxcobrarh WHERE id_terminal=904",
+            "INSERT IGNORE INTO tbl_clientes (ruc, id_tipdoc, Nombre) VALUES ('20690000904','6','CLIENTE P03R SAC')",
             "INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('P03R1','ARTICULO P03R','UND')",
-            "INSERT IGNORE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (903,'01','P03R')",
-            "REPLACE INTO tbl_cliente_limit_credit (id_cliente, Monto) VALUES ('20690000903', 100)",
+            "INSERT IGNORE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (904,'01','P03R')",
+            "REPLACE INTO tbl_cliente_limit_credit (id_cliente, Monto) VALUES ('20690000904', 100)",
             "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,FechaVenc,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
-                "(903,1,'01',CURDATE(),'10:00:00',NOW(),CURDATE() + INTERVAL 30 DAY,'20690000903','CLIENTE P03R SAC',7,2,1,100,100,18,118,118,'F:PD-1')",
-            "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES (903,1,'01',1,'P03R1','P',2,59,100,18,118)"}
+                "(904,1,'01',CURDATE(),'10:00:00',NOW(),CURDATE() + INTERVAL 30 DAY,'20690000904','CLIENTE P03R SAC',7,2,1,100,100,18,118,118,'F:PD-1')",
+            "INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES (904,1,'01',1,'P03R1','P',2,59,100,18,118)"}
             BDTools.UpdateRegistrosS(q)
         Next
         Directory.CreateDirectory(Carpeta)
@@ -42,23 +42,23 @@ Public Class P03RegistroTests
         Return Miembro(Of ToolStripStatusLabel)(PorDefecto(Of Main)(), "LblMensaje").Text
     End Function
 
-    ''' <summary>The register listing series 903 in summary mode, with its only row clicked.</summary>
+    ''' <summary>The register listing series 904 in summary mode, with its only row clicked.</summary>
     Private Shared Function Registro() As RegistrodeVentas
         Dim r As New RegistrodeVentas()
         r.Show()
         r.TxtDesde.Value = Today : r.TxtHasta.Value = Today
-        r.TxtIdSerie.Text = "903"
+        r.TxtIdSerie.Text = "904"
         Llamar(r, "Documentos")
         r.LstDetalle.Items(0).Selected = True
         Llamar(r, "LstDetalle_MouseUp", r.LstDetalle, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
         Return r
     End Function
 
-    ''' <summary>A monitor row for 01-903-1, as the outside sender writes it.</summary>
+    ''' <summary>A monitor row for 01-904-1, as the outside sender writes it.</summary>
     Private Shared Function FilaMonitor(Optional xml As String = Nothing, Optional cdrZip As Byte() = Nothing) As Long
         BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, nombre_archivo, ruta_archivo_xml, cdr_respuesta_base64) VALUES ('" &
-            RUC & "','F','01',903,1,NOW(),'" & RUC & "-01-F903-1.xml','" & If(xml, "") & "','" & If(cdrZip Is Nothing, "", Convert.ToBase64String(cdrZip)) & "')")
-        Return CLng(Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe WHERE serie=903"))
+            RUC & "','F','01',904,1,NOW(),'" & RUC & "-01-F904-1.xml','" & If(xml, "") & "','" & If(cdrZip Is Nothing, "", Convert.ToBase64String(cdrZip)) & "')")
+        Return CLng(Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe WHERE serie=904"))
     End Function
 
     ''' <summary>The monitor on today's rows with the row of <paramref name="id"/> selected.</summary>
@@ -75,10 +75,10 @@ Public Class P03RegistroTests
     ' the first opens the viewer with the XML and the CDR the monitor holds for the document.
     <Fact>
     Public Sub VerXmlYCdr_HabilitadoYAbreElVisor()
-        Dim xml As String = Path.Combine(Carpeta, RUC & "-01-F903-1.xml")
-        File.WriteAllText(xml, "<Invoice><ID>F903-1</ID></Invoice>")
+        Dim xml As String = Path.Combine(Carpeta, RUC & "-01-F904-1.xml")
+        File.WriteAllText(xml, "<Invoice><ID>F904-1</ID></Invoice>")
         Dim cdr As New MemoryStream()
-        Using z As New ZipArchive(cdr, ZipArchiveMode.Create, True), w As New StreamWriter(z.CreateEntry("R-" & RUC & "-01-F903-1.xml").Open())
+        Using z As New ZipArchive(cdr, ZipArchiveMode.Create, True), w As New StreamWriter(z.CreateEntry("R-" & RUC & "-01-F904-1.xml").Open())
             w.Write("<ApplicationResponse><ResponseCode>0</ResponseCode></ApplicationResponse>")
         End Using
         FilaMonitor(xml, cdr.ToArray())
@@ -90,12 +90,12 @@ Public Class P03RegistroTests
         End Using
         Dim visor = Application.OpenForms.OfType(Of FormVisorXmlCpe)().Single()
         Try
-            Assert.Equal("XML/CDR 01-903-1", visor.Text)
-            Assert.Contains("F903-1", Miembro(Of String)(visor, "_rawXml"))
+            Assert.Equal("XML/CDR 01-904-1", visor.Text)
+            Assert.Contains("F904-1", Miembro(Of String)(visor, "_rawXml"))
             Assert.Contains("<ResponseCode>0</ResponseCode>", Miembro(Of String)(visor, "_rawCdr"))
             ' Without the WebView2 runtime (as here) the XML shows as plain text, the CDR on its tab.
             Application.DoEvents()
-            Assert.Contains("<ID>F903-1</ID>", Miembro(Of TextBox)(visor, "_txtPlano").Text)
+            Assert.Contains("<ID>F904-1</ID>", Miembro(Of TextBox)(visor, "_txtPlano").Text)
             Clic(visor, "btnCdr_Click")
             Assert.Contains("<ResponseCode>0</ResponseCode>", Miembro(Of TextBox)(visor, "_txtPlano").Text)
         Finally
@@ -117,8 +117,8 @@ Public Class P03RegistroTests
     ' refused with the program's message.
     <Fact>
     Public Sub Imprimir_ClienteEnSuLimite_EsRechazado()
-        BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(903, 1, '01')")
-        Assert.Equal("Bloqueado", Dato("SELECT Estado FROM vw_creditoutilizado WHERE id_cliente='20690000903'"))
+        BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(904, 1, '01')")
+        Assert.Equal("Bloqueado", Dato("SELECT Estado FROM vw_creditoutilizado WHERE id_cliente='20690000904'"))
         Using r = Registro()
             Clic(r, "btnPrint_Click")
         End Using
@@ -133,7 +133,7 @@ Public Class P03RegistroTests
         Declaraciones.ModoSunat = True
         Directory.CreateDirectory(Declaraciones.RutaSunatTempo)
         Using sunat = SunatLocal()
-            Assert.True(Invocador.MakeFileXMLSignPrint("01", 903, 1, Invocador.Creararchivo(RUC, "Documentos", ""), False))
+            Assert.True(Invocador.MakeFileXMLSignPrint("01", 904, 1, Invocador.Creararchivo(RUC, "Documentos", ""), False))
             Dim zip As String = New firmadoCE.firmado().SignedXML()
             Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
             Dim id As Long = FilaMonitor()

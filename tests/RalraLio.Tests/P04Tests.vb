@@ -37,7 +37,7 @@ Public Class P04Tests
     ''' <summary>Serie propia (pedidos, guías, facturas y boletas) con almacén 1, un cliente a crédito
     ''' con dirección en una zona de reparto, y dos artículos con stock 100 y 50.</summary>
     Private Shared Function Preparar(ByRef ruc As String, ByRef art As String) As Integer
-        Dim s As Integer = 400 + NumeroNuevo() Mod 9000
+        Dim s As Integer = 1000 + NumeroNuevo() Mod 8000   ' las series 900-999 son de P03
         For Each td In {"PD", "09", "01", "03"}
             Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion, Correlativo, id_almacen, Estado) VALUES (@s, @t, 'SERIE P04', 0, 1, 1)", Parametro("@s", s), Parametro("@t", td))
         Next

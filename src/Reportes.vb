@@ -18,8 +18,9 @@ Public Class Reportes
          "SELECT h.id_vendedor AS Vendedor, COUNT(*) AS Documentos, SUM(h.Total) AS Total " &
          "  FROM tbl_ventah h WHERE h.Fecha BETWEEN @desde AND @hasta AND h.Estado <> 99 GROUP BY h.id_vendedor ORDER BY Total DESC"},
         {"Ventas por artículo",
-         "SELECT d.id_articulo AS Articulo, MAX(d.Descripcion) AS Descripcion, SUM(d.Cantidad) AS Cantidad, SUM(d.Total) AS Total " &
+         "SELECT d.id_articulo AS Articulo, MAX(IFNULL(a.Descripcion, d.Glosa)) AS Descripcion, SUM(d.Cantidad) AS Cantidad, SUM(d.Total) AS Total " &
          "  FROM tbl_ventad d INNER JOIN tbl_ventah h ON h.TipDoc = d.TipDoc AND h.id_terminal = d.id_terminal AND h.id_venta = d.id_venta " &
+         "  LEFT JOIN tbl_articulos a ON a.id = d.id_articulo " &
          " WHERE h.Fecha BETWEEN @desde AND @hasta AND h.Estado <> 99 AND d.Flag = 'P' GROUP BY d.id_articulo ORDER BY Total DESC"}}
 
     Private ReadOnly _cboReporte As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200}

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports RalraLio
 
@@ -148,6 +149,36 @@ Public Class P01Tests
             End Using
         Loop While Date.Now < hasta
         Throw New TimeoutException("xdotool " & args)
+    End Sub
+
+    ' J89, Reportes varios: los cuatro reportes del formulario listan la venta de un periodo, y "Ventas por
+    ' artículo" da el artículo con su descripción, cantidad y total.
+    <Fact>
+    Public Sub ReportesVarios_ListanLasVentasDelPeriodo()
+        TestDb.ConectarEmpresa()
+        Dim nro = NumeroNuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, Total) VALUES (801, @n, '03', '2001-02-03', 5)", Parametro("@n", nro))
+        Sql("INSERT INTO tbl_ventad (id_terminal, id_venta, TipDoc, Secuencia, id_articulo, Cantidad, Total) VALUES (801, @n, '03', 1, 'POS001', 2, 5)", Parametro("@n", nro))
+        Try
+            Using f As New Reportes()
+                Miembro(Of DateTimePicker)(f, "_dtpDesde").Value = New Date(2001, 2, 1)
+                Miembro(Of DateTimePicker)(f, "_dtpHasta").Value = New Date(2001, 2, 28)
+                Dim cbo = Miembro(Of ComboBox)(f, "_cboReporte"), grid = Miembro(Of DataGridView)(f, "_grid")
+                For i = 0 To cbo.Items.Count - 1
+                    cbo.SelectedIndex = i
+                    grid.DataSource = Nothing
+                    Llamar(f, "Cargar")
+                    Dim dt = TryCast(grid.DataSource, DataTable)
+                    Assert.True(dt IsNot Nothing AndAlso dt.Rows.Count = 1, cbo.Text)
+                Next
+                Dim fila = CType(grid.DataSource, DataTable).Rows(0)
+                Assert.Equal("Ventas por artículo", cbo.Text)
+                Assert.Equal({"POS001", "GASEOSA 500 ML", "2.000", "5.00"}, fila.ItemArray.Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
+            End Using
+        Finally
+            Sql("DELETE FROM tbl_ventad WHERE TipDoc = '03' AND id_terminal = 801 AND id_venta = @n", Parametro("@n", nro))
+            Sql("DELETE FROM tbl_ventah WHERE TipDoc = '03' AND id_terminal = 801 AND id_venta = @n", Parametro("@n", nro))
+        End Try
     End Sub
 
     ' Las exportaciones a Excel (J30, J34...) escriben un .xlsx que el propio lector abre de nuevo.

@@ -14,7 +14,9 @@ SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fe
        d.Venta AS Importe, d.Precio AS precioO, 0 AS porc_descuento, IFNULL(a.volumen, 0) * d.Cantidad AS Volumen,
        h.Descuentos AS descuentos, h.id_usuario, h.id_vendedor, h.FechaHora AS fechahora,
        IFNULL(NULLIF(h.Cliente, ''), c.Nombre) AS RazonSocial, IFNULL(c.ruc, h.id_cliente) AS ruc,
-       c.Direccion AS direccion, c.id_ubigeo, cp.Descripcion AS CondPago, '' AS tramo2
+       c.Direccion AS direccion, c.id_ubigeo, cp.Descripcion AS CondPago, '' AS tramo2,
+       -- what the cash closing's detail reads (caja, CierredeCaja): the register and the header's comment.
+       h.id_caja, h.Comentarios AS compedido
 FROM tbl_ventah h
 JOIN tbl_ventad d ON d.TipDoc = h.TipDoc AND d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta
 LEFT JOIN tbl_articulos a ON a.id = d.id_articulo

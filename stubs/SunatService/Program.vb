@@ -4,11 +4,25 @@
 ' lists, it runs the program's own builder, signer and SOAP client against the SunatSoap stand-in.
 ' usage: mono SunatService.exe [seconds]     (default 5)
 Imports System
+Imports MySql.Data.MySqlClient
+Imports RalraLio
 
 Namespace SunatService
     Module Program
+        ' The program's login screen, used for its company look-up (VariableEmpresa) only.
+        Private login As LoginsUser
+
         Sub Main(args As String())
             Dim pausa As Integer = If(args.Length > 0, CInt(args(0)), 5)
+            ' As the program's start does (LoginsUser.Usuario_Load): its tmp folder, the server of
+            ' its registry settings and the connection of its company look-up; and the folder
+            ' where SendSunat unpacks SUNAT's answers.
+            Declaraciones.creatmp(Declaraciones.Ruta)
+            Declaraciones.creatmp(Declaraciones.RutaSunatTempo)
+            Declaraciones.VariableGlobales()
+            login = New LoginsUser()
+            login.ConUser(Declaraciones.ServerIPBD, "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, Declaraciones.BDNom)
+            Console.WriteLine("SunatService: servidor " & Declaraciones.ServerIPBD & ":" & Declaraciones.Puerto & ", cada " & pausa & " s")
             Do
                 For Each empresa As String In Empresas()
                     Try
@@ -24,14 +38,45 @@ Namespace SunatService
             Loop
         End Sub
 
-        ''' <summary>The companies that sociedades lists.</summary>
+        ''' <summary>The companies that sociedades lists (active ones), on the server of the program's settings.</summary>
         Private Function Empresas() As Collections.Generic.List(Of String)
-            Return New Collections.Generic.List(Of String)
+            Dim lista As New Collections.Generic.List(Of String)
+            Try
+                ' Each pass reads the registry again: a company opened before set ServerIPBD to its own.
+                Declaraciones.VariableGlobales()
+                Using cn As New MySqlConnection(LoginCentral.CadenaSociedades()),
+                      cmd As New MySqlCommand("SELECT id FROM tbl_empresas WHERE estado=1 ORDER BY id", cn)
+                    cn.Open()
+                    Using r As MySqlDataReader = cmd.ExecuteReader()
+                        While r.Read()
+                            lista.Add(r.GetString(0))
+                        End While
+                    End Using
+                End Using
+            Catch ex As Exception
+                Console.WriteLine("sociedades: " & ex.Message)
+            End Try
+            Return lista
         End Function
 
         ''' <summary>Opens the company as the program's login does; False when it can't be opened.</summary>
         Private Function AbrirEmpresa(empresa As String) As Boolean
-            Return False
+            ' LoginsUser.IngresarEmpresaCentral: the company's settings from sociedades, then its database.
+            login.VariableEmpresa(empresa)
+            If BDTools.cnMySQL IsNot Nothing Then BDTools.cnMySQL.Close()
+            If Not BDTools.Conectar(Declaraciones.ServerIPBD, "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, Declaraciones.BDNom, CInt(Val(Declaraciones.Puerto)), False) Then
+                Console.WriteLine(empresa & ": " & BDTools.LastConnectErrorMsg)
+                Return False
+            End If
+            ' Loguin.CompletarIngresoEmpresa: the company's RUC and tax factor, and its signing certificate.
+            Declaraciones.RucdeEmpresa = Conexion.BuscarDato("SELECT id FROM tbl_empresa", 0)
+            Conexion.FactorIGV = Conexion.BuscarDato("SELECT factor FROM tbl_taxes d INNER JOIN tbl_tax t ON d.id=t.id WHERE defecto=1", 0)
+            Declaraciones.Certificados = My.Application.Info.DirectoryPath & "\certificado\" & Declaraciones.CertName
+            Try : CertificadoFirma.AsegurarCertificadoLocal() : Catch : End Try
+            ' SendSunat has only the production client (SunatProduccion), which the settings point
+            ' at; the service sends every document through it.
+            Declaraciones.ModoSunat = True
+            Return True
         End Function
     End Module
 End Namespace

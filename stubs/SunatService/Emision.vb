@@ -75,9 +75,15 @@ Namespace SunatService
             m("fecha_envio_sunat") = DateTime.Now
             Dim ok As Boolean = New SendSunat().SendDocumentEnhanced(zip, cdrZip)
             If Not File.Exists(cdrZip) Then
-                ' No CDR: a SUNAT fault is in the send log (tbl_logsunverificador), any other failure in LogsSunat.
-                m("observaciones") = "Sin respuesta de SUNAT (ver LogsSunat de SunatService)."
-                If Not ok Then Return
+                ' No CDR: a handled SUNAT fault is in the send log (tbl_logsunverificador), any other failure
+                ' with its message in SendSunat's LogsSunat file.
+                If Not ok Then
+                    Dim log As String = Path.Combine(Path.GetDirectoryName(Declaraciones.RutaSunatErrores), "LogsSunat", $"logs_sunat_{DateTime.Now:yyyyMMdd}.txt")
+                    Dim linea As String = If(File.Exists(log), File.ReadLines(log).LastOrDefault(Function(l) l.Contains(Path.GetFileName(zip))), Nothing)
+                    m("observaciones") = If(linea Is Nothing, "Sin respuesta de SUNAT.", linea.Substring(linea.IndexOf("Mensaje: ") + 9))
+                    Return
+                End If
+                m("observaciones") = "Sin respuesta de SUNAT."
                 Using cmd As New MySqlCommand("SELECT codigo, envio FROM tbl_logsunverificador WHERE tip=@td AND serie=@serie AND documento=@numero", BDTools.cnMySQL)
                     cmd.Parameters.AddWithValue("@td", td)
                     cmd.Parameters.AddWithValue("@serie", serie)

@@ -14,14 +14,11 @@ Namespace SunatService
 
         Sub Main(args As String())
             Dim pausa As Integer = If(args.Length > 0, CInt(args(0)), 5)
-            ' As the program's start does (LoginsUser.Usuario_Load): its tmp folder, the server of
-            ' its registry settings and the connection of its company look-up; and the folder
-            ' where SendSunat unpacks SUNAT's answers.
+            ' As the program's start does (LoginsUser.Usuario_Load): its tmp folder and the server of
+            ' its registry settings; and the folder where SendSunat unpacks SUNAT's answers.
             Declaraciones.creatmp(Declaraciones.Ruta)
             Declaraciones.creatmp(Declaraciones.RutaSunatTempo)
             Declaraciones.VariableGlobales()
-            login = New LoginsUser()
-            login.ConUser(Declaraciones.ServerIPBD, "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, Declaraciones.BDNom)
             Console.WriteLine("SunatService: servidor " & Declaraciones.ServerIPBD & ":" & Declaraciones.Puerto & ", cada " & pausa & " s")
             Do
                 For Each empresa As String In Empresas()
@@ -62,6 +59,11 @@ Namespace SunatService
         ''' <summary>Opens the company as the program's login does; False when it can't be opened.</summary>
         Private Function AbrirEmpresa(empresa As String) As Boolean
             ' LoginsUser.IngresarEmpresaCentral: the company's settings from sociedades, then its database.
+            ' The look-up's connection (ConUser) is opened once the server answered, as its failure shows a dialog.
+            If login Is Nothing Then
+                login = New LoginsUser()
+                login.ConUser(Declaraciones.ServerIPBD, "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, Declaraciones.BDNom)
+            End If
             login.VariableEmpresa(empresa)
             If BDTools.cnMySQL IsNot Nothing Then BDTools.cnMySQL.Close()
             If Not BDTools.Conectar(Declaraciones.ServerIPBD, "nanouser", ConstantesDE.EspacioNombres.PassowrdRoot, Declaraciones.BDNom, CInt(Val(Declaraciones.Puerto)), False) Then

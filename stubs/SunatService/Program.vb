@@ -75,10 +75,8 @@ Namespace SunatService
             Conexion.FactorIGV = Conexion.BuscarDato("SELECT factor FROM tbl_taxes d INNER JOIN tbl_tax t ON d.id=t.id WHERE defecto=1", 0)
             Declaraciones.Certificados = My.Application.Info.DirectoryPath & "\certificado\" & Declaraciones.CertName
             Try : CertificadoFirma.AsegurarCertificadoLocal() : Catch : End Try
-            ' SendSunat has only the production client (SunatProduccion), which the settings point
-            ' at; the service sends every document through it.
-            Declaraciones.ModoSunat = True
-            Return True
+            ' A company that does not send to SUNAT (FormaSunat 0: SendSunat has no client) is left alone.
+            Return Declaraciones.ModoSunat
         End Function
     End Module
 End Namespace

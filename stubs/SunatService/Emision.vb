@@ -40,25 +40,30 @@ Namespace SunatService
                 {"ruta_cdr_xml", DBNull.Value}, {"cdr_respuesta_base64", DBNull.Value}, {"codigo_respuesta_sunat", DBNull.Value}}
             Dim archivos As New Dictionary(Of String, Byte())
             Dim ruta As String = Invocador.Creararchivo(Declaraciones.RucdeEmpresa, "Documentos", "")
-            If Not File.Exists(Declaraciones.Certificados) Then
-                m("observaciones") = "Sin certificado de firma: cárguelo en Configuración > General > Certificados digitales."
-            ElseIf Not Invocador.MakeFileXMLSignPrint(td, serie, numero, ruta, False) Then
-                m("observaciones") = "No se pudo generar el XML del comprobante (ver logs/app.log de SunatService)."
-            Else
-                Dim zip As String = New firmadoCE.firmado().SignedXML()
-                Dim nombre As String = ConstantesDE.Formatos.DocumentoElectronico
-                m("nombre_archivo") = nombre
-                If String.IsNullOrEmpty(zip) OrElse Not File.Exists(zip) Then
-                    m("observaciones") = "No se pudo firmar el XML con el certificado activo (archivo o clave)."
+            ' A document that fails on the way (e.g. its builder throws) gets its row with the reason too.
+            Try
+                If Not File.Exists(Declaraciones.Certificados) Then
+                    m("observaciones") = "Sin certificado de firma: cárguelo en Configuración > General > Certificados digitales."
+                ElseIf Not Invocador.MakeFileXMLSignPrint(td, serie, numero, ruta, False) Then
+                    m("observaciones") = "No se pudo generar el XML del comprobante (ver logs/app.log de SunatService)."
                 Else
-                    m("estado_firmado") = "FIRMADO"
-                    m("ruta_archivo_xml") = ConstantesDE.Formatos.xmlSignedFilename
-                    archivos("XML") = File.ReadAllBytes(ConstantesDE.Formatos.xmlSignedFilename)
-                    Dim pdf As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".pdf")
-                    If File.Exists(pdf) Then archivos("PDF") = File.ReadAllBytes(pdf)
-                    Enviar(zip, ruta, nombre, td, serie, numero, m, archivos)
+                    Dim zip As String = New firmadoCE.firmado().SignedXML()
+                    Dim nombre As String = ConstantesDE.Formatos.DocumentoElectronico
+                    m("nombre_archivo") = nombre
+                    If String.IsNullOrEmpty(zip) OrElse Not File.Exists(zip) Then
+                        m("observaciones") = "No se pudo firmar el XML con el certificado activo (archivo o clave)."
+                    Else
+                        m("estado_firmado") = "FIRMADO"
+                        m("ruta_archivo_xml") = ConstantesDE.Formatos.xmlSignedFilename
+                        archivos("XML") = File.ReadAllBytes(ConstantesDE.Formatos.xmlSignedFilename)
+                        Dim pdf As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".pdf")
+                        If File.Exists(pdf) Then archivos("PDF") = File.ReadAllBytes(pdf)
+                        Enviar(zip, ruta, nombre, td, serie, numero, m, archivos)
+                    End If
                 End If
-            End If
+            Catch ex As Exception
+                m("observaciones") = "No se pudo procesar el comprobante: " & ex.Message
+            End Try
             Dim id As Long = Insertar(td, serie, numero, fecha, prefijo, m)
             For Each a In archivos
                 Guardar(id, a.Key, a.Value)

@@ -25,7 +25,7 @@ Public Class P03Fixture
             "DELETE FROM tbl_logsunverificador WHERE serie=901", "DELETE FROM tbl_logsunat WHERE id LIKE '%-_901-%'",
             "DELETE FROM tbl_ventafirmas WHERE id_terminal=901", "DELETE FROM tbl_monitor_sunat_pe WHERE serie=901",
             "INSERT IGNORE INTO tbl_clientes (ruc, id_tipdoc, Nombre, email) VALUES ('20690000002','6','CLIENTE P03 SAC','c@x.pe'), ('46900001','1','JUAN PEREZ','')",
-            "INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('P03A1','ARTICULO UNO','UND')",
+            "INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida) VALUES ('P03A1','ARTICULO UNO','01')",
             "INSERT IGNORE INTO tbl_terminales (id, tipdoc, Descripcion) VALUES (901,'01','P03'), (901,'03','P03')",
             "INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES " &
                 "(901,45,'01',CURDATE(),'10:00:00',NOW(),'20690000002','CLIENTE P03 SAC',7,1,1,100,100,18,118,118,'F:PD-1'), " &
@@ -87,6 +87,8 @@ Public Class P03Tests
         Dim cert As New X509Certificate2(Declaraciones.Certificados, Declaraciones.CertPassword)
         Assert.True(firma.CheckSignature(cert, True))
         Assert.Equal("F901-0000045", xml.GetElementsByTagName("ID", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0).InnerText)
+        ' The item stores its unit's id, as the article form does; the line carries that unit's SUNAT code.
+        Assert.Equal("NIU", DirectCast(xml.GetElementsByTagName("InvoicedQuantity", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")(0), XmlElement).GetAttribute("unitCode"))
 
         Assert.True(New SendSunat().SendDocumentEnhanced(zip, Path.ChangeExtension(zip, Nothing) & "_resp.zip"))
         Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=901 AND documento=45"))

@@ -8,9 +8,9 @@ VALUES ('0', 'CLIENTES VARIOS', '', '-', '0', '', '', '', 1, 1, 1, 1),
        ('6', 'COMERCIAL ANDINA S.A.C.', 'ANDINA', 'JR. HUALLAGA 350', '20512345678', 'ROSA QUISPE', '014567890', 'ventas@andina.example.com', 1, 1, 1, 1);
 
 INSERT IGNORE INTO tbl_articulos (id, Descripcion, Umedida, id_categorias, id_tax, Inventariable, estado)
-VALUES ('POS001', 'GASEOSA 500 ML', 'NIU', 2, 1, 1, 1),
-       ('POS002', 'AGUA MINERAL 625 ML', 'NIU', 2, 1, 1, 1),
-       ('POS003', 'GALLETA VAINILLA', 'NIU', 1, 1, 1, 1);
+VALUES ('POS001', 'GASEOSA 500 ML', '01', 2, 1, 1, 1),
+       ('POS002', 'AGUA MINERAL 625 ML', '01', 2, 1, 1, 1),
+       ('POS003', 'GALLETA VAINILLA', '01', 1, 1, 1, 1);
 
 INSERT IGNORE INTO tbl_listadepreciosdn (id, Id_Articulo, Valv, Precio, Igv, dscto)
 VALUES (1, 'POS001', 2.54237, 3.00000, 18, 0),

@@ -16,12 +16,13 @@ SELECT g.id_terminal AS serie, g.id_venta AS documento, d.Secuencia AS secuencia
        t.Nombres, t.Apellidos, t.Licencia, t.Identificacion, IFNULL(t.Tipo, '1') AS Tipo,
        IF(e.tipo IN ('T', 'A'), '01', '02') AS TransportModeCode,
        e.RUC AS RucTransportista, e.RazonSocial AS RazonSocialTransportista,
-       d.id_articulo AS id_Articulo, IFNULL(a.Descripcion, '') AS descripcion, IFNULL(a.Umedida, '') AS umedida,
+       d.id_articulo AS id_Articulo, IFNULL(a.Descripcion, '') AS descripcion, COALESCE(u.Abreviatura, a.Umedida, '') AS umedida,
        d.Cantidad AS cantidad, d.Comentarios AS comentarios
   FROM tbl_guiash g
   JOIN tbl_guiasd d ON d.id_terminal = g.id_terminal AND d.id_venta = g.id_venta
   LEFT JOIN tbl_clientes c ON c.ruc = g.id_cliente
   LEFT JOIN tbl_articulos a ON a.id = d.id_articulo
+  LEFT JOIN tbl_umedida u ON u.id = a.Umedida
   LEFT JOIN tbl_movilidades m ON m.id = g.id_camion
   LEFT JOIN tbl_transportistas t ON t.id = g.id_chofer
   LEFT JOIN tbl_transp_empresas e ON e.id = m.id_transp_emp;

@@ -12,7 +12,7 @@ SELECT IFNULL(h.TipDoc, 'PD') AS tipdoc, h.id_terminal AS serie, h.id_venta AS d
        h.Id_condPago AS condiciones_pago, h.OC,
        h.SubTotal, h.Impuestos, h.Descuentos, h.Total, h.Venta,
        d.Secuencia AS secuencia, IFNULL(d.Secu_Padre, d.Secuencia) AS secu_padre, d.Flag AS flag,
-       d.id_articulo, IFNULL(a.Descripcion, d.id_articulo) AS Descripcion, a.Umedida AS umedida,
+       d.id_articulo, IFNULL(a.Descripcion, d.id_articulo) AS Descripcion, IFNULL(u.Abreviatura, a.Umedida) AS umedida,
        d.Cantidad AS cantidad, d.Precio AS precio, d.PrecioO AS precioO, d.Porc_Descuento AS porc_descuento,
        d.Descuentos AS Descuentod, d.Venta AS Importe, IFNULL(d.Comentarios, '') AS observaciones,
        IFNULL(d.Comentarios, '') AS comentarios
@@ -21,4 +21,5 @@ JOIN tbl_pedidod d ON d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta
 LEFT JOIN tbl_clientes c ON c.ruc = h.id_cliente
 LEFT JOIN tbl_monedas mo ON mo.id = h.id_moneda
 LEFT JOIN tbl_articulos a ON a.id = d.id_articulo
+LEFT JOIN tbl_umedida u ON u.id = a.Umedida
 WHERE d.Estado <> 99;

@@ -6,7 +6,7 @@ SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fe
        h.Total AS total, h.Venta AS venta, h.Anticipos AS anticipos, h.Comentarios AS comentarios,
        h.Observaciones AS observaciones, h.OC AS oc, h.Estado AS estado,
        d.Secuencia AS secuencia, IFNULL(d.Secu_Padre, d.Secuencia) AS secu_padre, d.Flag AS flag, d.id_articulo,
-       IFNULL(d.Glosa, a.Descripcion) AS descripcion, a.Umedida AS umedida, d.Cantidad AS cantidad, d.Precio AS precio,
+       IFNULL(d.Glosa, a.Descripcion) AS descripcion, IFNULL(u.Abreviatura, a.Umedida) AS umedida, d.Cantidad AS cantidad, d.Precio AS precio,
        d.Subtotal AS subtot, d.Impuestos AS impuest, d.Venta AS ventad,
        -- what the prints read (PdfFacturas/HeaderFooterPageEvent, the 80 mm tickets, Eprint): the line's
        -- amount (Importe) and list price (precioO), its volume, the client's data and the header's
@@ -20,5 +20,6 @@ SELECT h.TipDoc AS tipdoc, h.id_terminal AS serie, h.id_venta AS documento, h.Fe
 FROM tbl_ventah h
 JOIN tbl_ventad d ON d.TipDoc = h.TipDoc AND d.id_terminal = h.id_terminal AND d.id_venta = h.id_venta
 LEFT JOIN tbl_articulos a ON a.id = d.id_articulo
+LEFT JOIN tbl_umedida u ON u.id = a.Umedida
 LEFT JOIN tbl_clientes c ON c.ruc = h.id_cliente
 LEFT JOIN tbl_condpago cp ON cp.id = h.id_condpago;

@@ -132,10 +132,13 @@ Public Module AccesoDiscoverer
         If c.Contains("TRANSPEMPRESAS") OrElse c.Contains("TIPOSMOVIMIENTO") Then Return "LOGISTICA"
         ' Ventas (los Ventas* y Administrar* relacionados con pedidos tambien entran aqui)
         If c.Contains("VENTASPOS") OrElse c.Contains("VENTASERP") OrElse c.Contains("REGISTROVENTAS") OrElse c.Contains("ADMINISTRARPEDIDOS") OrElse c.Contains("PEDIDO") Then Return "VENTAS"
+        If c.Contains("CONFIGAPROBACIONESOC") Then Return "SEGURIDAD"
         ' Abastecimiento
         If c.Contains("ABASTECIMIENTO") OrElse c.Contains("OCOMPRA") OrElse c.Contains("APROBACIONESOC") OrElse c.Contains("DASHBOARDOC") OrElse c.Contains("INGRESOOC") OrElse c.Contains("TRACKINGIMPORTACION") OrElse c.Contains("IMPRESIONQR") OrElse c.Contains("PROVEEDORESOC") OrElse c.Contains("CONFIGOC") OrElse c.Contains("RECEPCION") Then Return "COMPRAS"
         ' Finanzas
         If c.Contains("FINANZAS") OrElse c.Contains("REGISTROCOMPRAS") OrElse c.Contains("MONITORCOMPROBANTES") OrElse c.Contains("CUENTASXPAGAR") OrElse c.Contains("DOCUMENTOSPORCOBRAR") OrElse c.Contains("MOVIMIENTODEBANCOS") OrElse c.Contains("ENTREGASARENDIR") OrElse c.Contains("GESTORES") OrElse c.Contains("CAJACHICA") OrElse c.Contains("CASHER") OrElse c.Contains("SIRE") OrElse c.Contains("CENTROSCOSTO") OrElse c.Contains("TABLASUNAT") Then Return "FINANZAS"
+        If c.Contains("COBRARVENDEDOR") OrElse c.Contains("REGENERARSTOCK") OrElse c.Contains("COMISIONESVENDEDORES") Then Return "REPORTES"
+        If c.Contains("STOCKTIENDAS") Then Return "MAESTROS"
         ' Almacen & Logistica
         If c.Contains("STOCK") OrElse c.Contains("MOVIMIENTOS") OrElse c.Contains("CONTEOFISICO") OrElse c.Contains("GUIASREMISION") OrElse c.Contains("CONTROLCARGA") OrElse c.Contains("PLANIFICADORRUTAS") OrElse c.Contains("CAMIONES") OrElse c.Contains("CHOFERES") OrElse c.Contains("LOGISTICA") OrElse c.Contains("WAREHOUSE") Then Return "LOGISTICA"
         ' Recetas & Produccion

@@ -53,9 +53,9 @@ Public Module AccesoUI
             AplicarATag(Convert.ToString(item.Tag), claveBase,
                         Sub(visible As Boolean) item.Visible = visible,
                         Sub(habil As Boolean) item.Enabled = habil)
-            Dim mnu As ToolStripMenuItem = TryCast(item, ToolStripMenuItem)
-            ' Only ToolStripMenuItem children are walked. Other item types are checked at their
-            ' own level, but their drop-down items are not.
+            Dim mnu As ToolStripDropDownItem = TryCast(item, ToolStripDropDownItem)
+            ' Children of any drop-down item (menu item, drop-down button, split button) are
+            ' walked too.
             If mnu IsNot Nothing AndAlso mnu.HasDropDownItems Then RecorrerItems(mnu.DropDownItems, claveBase)
         Next
     End Sub

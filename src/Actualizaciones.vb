@@ -415,8 +415,8 @@ Partial Public Class frmOrquestadorEsquema
                 ' without the cap. Iniciar still asks for confirmation again.
                 _sinTope = True
                 Iniciar(Nothing, Nothing)
-                ' Leaves Iniciar disabled because a new run has just started.
-                Exit Sub
+                ' Leaves Iniciar disabled when a new run has just started.
+                If _corriendo Then Exit Sub
             End If
         End If
         _btnIniciar.Enabled = True

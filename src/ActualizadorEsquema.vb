@@ -220,9 +220,23 @@ Public Module ActualizadorEsquema
                 IdentidadSesion.Aplicar(con)
             Catch
             End Try
-            Dim sc As New MySqlScript(con, sql)
-            sc.Execute()
+            EjecutarSaltandoYaEstaba(New MySqlScript(con, sql))
         End Using
+    End Sub
+
+    ''' <summary>A «ya existe» error skips only its statement; the rest of the script still runs,
+    ''' and the first such error is raised at the end so the caller records it as «ya estaba».</summary>
+    Friend Sub EjecutarSaltandoYaEstaba(sc As MySqlScript)
+        Dim yaEstaba As MySqlException = Nothing
+        AddHandler sc.Error, Sub(sender As Object, e As MySqlScriptErrorEventArgs)
+                                 Dim mex = TryCast(e.Exception, MySqlException)
+                                 If mex IsNot Nothing AndAlso {1022, 1050, 1060, 1061, 1826}.Contains(mex.Number) Then
+                                     If yaEstaba Is Nothing Then yaEstaba = mex
+                                     e.Ignore = True
+                                 End If
+                             End Sub
+        sc.Execute()
+        If yaEstaba IsNot Nothing Then Throw yaEstaba
     End Sub
 
     Private Sub Registrar(s As ScriptRemoto, resultado As String, duracion As Long, mensaje As String)

@@ -405,7 +405,13 @@ Public Module ApiServer
             End Using
         End If
         Dim comandado As Boolean = agregar AndAlso comandarAlEmpujar
-        If comandado Then RegistrarComandas(emp, terminal, idVenta, Str(d, "mesa"))
+        If comandado Then
+            Try
+                RegistrarComandas(emp, terminal, idVenta, Str(d, "mesa"))
+            Catch ex As Exception
+                comandado = False
+            End Try
+        End If
         Responder(res, 200, New With {.ok = True, .empresa = emp.Id, .id_terminal = terminal,
             .id_venta = idVenta, .creado = recienCreada, .agregado = agregar, .comandado = comandado})
     End Sub
@@ -625,6 +631,7 @@ Public Module ApiServer
             Next
         Catch ex As Exception
             EventLogHelper.LogError("ApiServer.RegistrarComandas", ex, emp.BDNom)
+            Throw
         End Try
     End Sub
 
@@ -1365,7 +1372,7 @@ Public Module ApiServer
             Dim items As New List(Of Object)
             For Each r As DataRow In idt.Rows
                 items.Add(New With {
-                    .cantidad = CInt(Convert.ToDecimal(r("Cantidad"))),
+                    .cantidad = Convert.ToDecimal(r("Cantidad")),
                     .descripcion = Convert.ToString(r("descripcion")).Trim(),
                     .nota = Convert.ToString(r("nota")).Trim()})
             Next

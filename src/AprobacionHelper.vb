@@ -193,6 +193,26 @@ Public Class AprobacionHelper
         End Using
     End Function
 
+    ''' <summary>
+    ''' True when the user is an active member of the central access list for the active company,
+    ''' with the same filter the approver combo uses.
+    ''' </summary>
+    Private Shared Function UsuarioActivoEnLoginCentral(usuario As String) As Boolean
+        If String.IsNullOrWhiteSpace(usuario) Then Return False
+        If Not Declaraciones.UsarLoginCentral OrElse String.IsNullOrWhiteSpace(Declaraciones.RucdeEmpresa) Then Return False
+        Using cn As New MySqlConnection(LoginCentral.CadenaSociedades())
+            cn.Open()
+            Using cmd As New MySqlCommand(
+                "SELECT COUNT(*) FROM tbl_accesos a" &
+                " JOIN tbl_usuarios_globales g ON g.id = a.id_usuario_global" &
+                " WHERE a.id_empresa = @ruc AND a.id_usuario_local = @u AND a.estado = 1 AND g.estado = 1", cn)
+                cmd.Parameters.AddWithValue("@ruc", Declaraciones.RucdeEmpresa)
+                cmd.Parameters.AddWithValue("@u", usuario)
+                Return Convert.ToInt32(cmd.ExecuteScalar()) > 0
+            End Using
+        End Using
+    End Function
+
     ' ============================================
     ' OBTENER CONFIGURACIÓN DE APROBACIÓN PARA UNA OC
     ' ============================================
@@ -336,10 +356,11 @@ Public Class AprobacionHelper
                                         $"Compras › Configurar aprobaciones.")
                                 End If
 
-                                ' Checked inside the transaction on the same connection. Only
-                                ' tbl_usuarios with Estado = 1 counts, so a user the combo offers
-                                ' only from the central access list fails here.
-                                If Not UsuarioExisteActivo(usuarioAprobador, conn, transaction) Then
+                                ' Checked inside the transaction on the same connection against
+                                ' tbl_usuarios with Estado = 1, and then against the central access
+                                ' list that the combo also offers.
+                                If Not UsuarioExisteActivo(usuarioAprobador, conn, transaction) AndAlso
+                                   Not UsuarioActivoEnLoginCentral(usuarioAprobador) Then
                                     Throw New InvalidOperationException(
                                         $"El nivel {nivel} quedó asignado al usuario '{usuarioAprobador}', " &
                                         $"que no existe o está inactivo.{vbCrLf}{vbCrLf}" &
@@ -462,7 +483,7 @@ Public Class AprobacionHelper
             ' Validar permiso
             If Not UsuarioPuedeAprobar(idAprobacion, usuarioActual) Then
                 ' UsuarioPuedeAprobar runs on its own connection before this transaction opens.
-                ' The UPDATE below matches the row by id alone.
+                ' The UPDATE below matches the row by id and by its PENDIENTE state.
                 Throw New UnauthorizedAccessException("El usuario no tiene permiso para aprobar esta solicitud")
             End If
 
@@ -489,7 +510,8 @@ Public Class AprobacionHelper
                                 fecha_aprobacion = NOW(),
                                 comentarios = @comentarios,
                                 usuario_aprobador = @usuario_actual
-                            WHERE id_aprobacion = @id_aprobacion"
+                            WHERE id_aprobacion = @id_aprobacion
+                            AND estado_aprobacion = 'PENDIENTE'"
 
                         Dim rowsAffected As Integer
                         Using cmd As New MySqlCommand(sqlUpdate, conn, transaction)
@@ -501,9 +523,13 @@ Public Class AprobacionHelper
                             ' assigned to 'admin' and approved by user x ends up holding x.
                             cmd.Parameters.AddWithValue("@usuario_actual", usuarioActual)
 
-                            ' The count is only logged; zero matched rows does not stop the flow.
+                            ' Zero matched rows means the row is no longer PENDIENTE, and the
+                            ' approval stops.
                             rowsAffected = cmd.ExecuteNonQuery()
                             System.Diagnostics.Debug.WriteLine($"Aprobación actualizada: {rowsAffected} filas")
+                            If rowsAffected = 0 Then
+                                Throw New InvalidOperationException("La solicitud ya no está pendiente de aprobación")
+                            End If
                         End Using
 
                         ' Registrar en historial
@@ -612,7 +638,8 @@ Public Class AprobacionHelper
                                 fecha_aprobacion = NOW(),
                                 comentarios = @motivo,
                                 usuario_aprobador = @usuario_actual
-                            WHERE id_aprobacion = @id_aprobacion"
+                            WHERE id_aprobacion = @id_aprobacion
+                            AND estado_aprobacion = 'PENDIENTE'"
 
                         ' This row is updated first so it keeps its own motive and acting user.
                         ' The bulk update below then finds it no longer PENDIENTE and leaves it
@@ -626,6 +653,9 @@ Public Class AprobacionHelper
 
                             Dim rowsAffected As Integer = cmd.ExecuteNonQuery()
                             System.Diagnostics.Debug.WriteLine($"Aprobación rechazada: {rowsAffected} filas")
+                            If rowsAffected = 0 Then
+                                Throw New InvalidOperationException("La solicitud ya no está pendiente de aprobación")
+                            End If
                         End Using
 
                         ' Marcar todas las aprobaciones pendientes de esta OC como rechazadas
@@ -957,18 +987,24 @@ Public Class AprobacionHelper
                     UNION ALL
                     SELECT t.id_usuario, 2
                       FROM (
+                        SELECT u.id_usuario, u.modulo,
+                               IF(MIN(u.v)<0, 0, MAX(u.v)) AS v,
+                               IF(MIN(u.e)<0, 0, MAX(u.e)) AS e
+                          FROM (
                             -- -1 es una quita expresa: anula lo que conceda el perfil.
                             SELECT id_usuario, UPPER(TRIM(modulo)) AS modulo,
-                                   IF(MIN(IFNULL(puede_ver,0))<0,   0, MAX(IFNULL(puede_ver,0)))    AS v,
-                                   IF(MIN(IFNULL(puede_editar,0))<0,0, MAX(IFNULL(puede_editar,0))) AS e
+                                   IF(MIN(IFNULL(puede_ver,0))<0,  -1, MAX(IFNULL(puede_ver,0)))    AS v,
+                                   IF(MIN(IFNULL(puede_editar,0))<0,-1, MAX(IFNULL(puede_editar,0))) AS e
                               FROM tbl_permisos_modulo
                              GROUP BY id_usuario, UPPER(TRIM(modulo))
                             UNION ALL
                             SELECT up.id_usuario, UPPER(TRIM(pm.modulo)),
-                                   MAX(IFNULL(pm.puede_ver,0)), MAX(IFNULL(pm.puede_editar,0))
+                                   GREATEST(MAX(IFNULL(pm.puede_ver,0)),0), GREATEST(MAX(IFNULL(pm.puede_editar,0)),0)
                               FROM tbl_usuarios_perfil up
                              INNER JOIN tbl_perfiles_modulo pm ON pm.id_perfil = up.id_perfil
                              GROUP BY up.id_usuario, UPPER(TRIM(pm.modulo))
+                               ) u
+                         GROUP BY u.id_usuario, u.modulo
                            ) t
                      WHERE (@rol = 'COMPRAS'        AND t.e = 1 AND t.modulo IN ('OC','MNUOCOMPRA','OC_PROV','MNUPROVEEDORESOC'))
                         OR (@rol = 'ABASTECIMIENTO' AND t.e = 1 AND t.modulo IN ('RECEP','EXPLORADORDERECEPCIONES','MNUINGRESOOC'))

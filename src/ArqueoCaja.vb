@@ -166,8 +166,10 @@ Public Module ArqueoCaja
             f.DialogResult = DialogResult.OK : f.Close()
         End Sub
 
-        If f.ShowDialog(owner) <> DialogResult.OK Then Return False
+        Dim resultado As DialogResult = f.ShowDialog(owner)
         Dim declarado As Decimal = If(lblTotal.Tag Is Nothing, 0D, CDec(lblTotal.Tag))
+        f.Dispose()
+        If resultado <> DialogResult.OK Then Return False
         Try
             DatabaseHelper.ExecuteNonQuery(
                 "UPDATE tbl_cajah SET EfectivoDeclarado = @m WHERE id = @id",

@@ -27,7 +27,8 @@ Public Class ArticuloComp
             If TxtDato4.Text.Trim.Length = 0 Then
                 MessageBox.Show(Main, "Ingrese la cantidad válida", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
-                If CDbl(TxtDato4.Text) <= 0 Then
+                Dim Cantidad As Double = 0
+                If Not Double.TryParse(TxtDato4.Text, Cantidad) OrElse Cantidad <= 0 Then
                     MessageBox.Show(Main, "Ingrese la cantidad válida", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
                     If Padre.TxtCodigo.Text = TxtDato0.Text Then
@@ -36,7 +37,7 @@ Public Class ArticuloComp
                         ' When the parent and component pair hits a duplicate key, only the
                         ' quantity is replaced, so editing an existing line also goes through
                         ' here.
-                        UpdateRegistrosS("INSERT INTO tbl_artcomponente (id_padre, id_articulo, Cantidad) VALUES ('" & SqlTexto(Padre.TxtCodigo.Text) & "', '" & SqlTexto(TxtDato0.Text) & "', " & CDbl(TxtDato4.Text) & ") ON DUPLICATE KEY UPDATE cantidad=" & CDbl(TxtDato4.Text) & "")
+                        UpdateRegistrosS("INSERT INTO tbl_artcomponente (id_padre, id_articulo, Cantidad) VALUES ('" & SqlTexto(Padre.TxtCodigo.Text) & "', '" & SqlTexto(TxtDato0.Text) & "', " & Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") ON DUPLICATE KEY UPDATE cantidad=" & Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & "")
                         Padre.CargaDetalles()
                         Me.Close()
                     End If
@@ -53,7 +54,8 @@ Public Class ArticuloComp
 
     Private Sub TxtDato4_TextChanged(sender As Object, e As EventArgs) Handles TxtDato4.TextChanged
         If TxtDato4.Text.Trim.Length > 0 Then
-            If (CDbl(TxtDato4.Text) > 0) And LblDesc.Text.Trim.Length > 0 Then
+            Dim Cantidad As Double = 0
+            If Double.TryParse(TxtDato4.Text, Cantidad) AndAlso (Cantidad > 0) And LblDesc.Text.Trim.Length > 0 Then
                 CmdAceptar.Enabled = True
             Else
                 CmdAceptar.Enabled = False

@@ -77,6 +77,7 @@ Public Class Articulos
         ' Fill docking replaces the designer's fixed list size, so the list takes the space below
         ' the toolbar and search panel.
         LstDetalle.Dock = DockStyle.Fill
+        Me.KeyPreview = True
         HtmlString.FormBaccolor(Me)
     End Sub
 

@@ -39,7 +39,7 @@ Module AuditoriaAnulaciones
                 idCliente = dtCab.Rows(0)("cli").ToString()
                 nombreCliente = dtCab.Rows(0)("nom").ToString()
                 ' Two fixed decimals, for example a total of 12.5 is stored as "12.50".
-                monto = Convert.ToDecimal(dtCab.Rows(0)("total")).ToString("0.00")
+                monto = Convert.ToDecimal(dtCab.Rows(0)("total")).ToString("0.00", CultureInfo.InvariantCulture)
                 condPagoId = dtCab.Rows(0)("cp").ToString()
             End If
 
@@ -102,7 +102,7 @@ Module AuditoriaAnulaciones
             If dtCab IsNot Nothing AndAlso dtCab.Rows.Count > 0 Then
                 idCliente = dtCab.Rows(0)("cli").ToString()
                 nombreCliente = dtCab.Rows(0)("nom").ToString()
-                monto = Convert.ToDecimal(dtCab.Rows(0)("total")).ToString("0.00")
+                monto = Convert.ToDecimal(dtCab.Rows(0)("total")).ToString("0.00", CultureInfo.InvariantCulture)
                 condPagoId = dtCab.Rows(0)("cp").ToString()
             End If
 

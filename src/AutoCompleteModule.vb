@@ -45,6 +45,7 @@ Module AutoCompleteModule
     Private dictSoloEnter As New Dictionary(Of TextBox, Boolean)
     Private dictSeleccionando As New Dictionary(Of TextBox, Boolean)
     Private dictParams As New Dictionary(Of TextBox, AutoCompleteParams)
+    Private dictDesconectar As New Dictionary(Of TextBox, Action)
 
     ''' <summary>
     ''' Configura el control de autocompletado para un TextBox
@@ -265,9 +266,11 @@ Module AutoCompleteModule
         dictTimers(txt) = timer
         dictFocusLock(txt) = False
         dictSeleccionando(txt) = False ' Variable para controlar cuando se está seleccionando un item
+        RemoveHandler txt.Disposed, AddressOf LiberarTextBox
+        AddHandler txt.Disposed, AddressOf LiberarTextBox
 
         ' Presionar teclas especiales en el TextBox
-        AddHandler txt.PreviewKeyDown, Sub(sender, e)
+        Dim alPreviewKeyDown As PreviewKeyDownEventHandler = Sub(sender, e)
                                            If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down Then
                                                ' Marking these keys as input keys lets them reach
                                                ' KeyDown instead of being used for form-level
@@ -275,6 +278,7 @@ Module AutoCompleteModule
                                                e.IsInputKey = True
                                            End If
                                        End Sub
+        AddHandler txt.PreviewKeyDown, alPreviewKeyDown
 
         ' Presionar teclas especiales en el ListView
         AddHandler lst.PreviewKeyDown, Sub(sender, e)
@@ -301,7 +305,7 @@ Module AutoCompleteModule
                                End Sub
 
         ' Evento de cambio en TextBox
-        AddHandler txt.TextChanged, Sub(sender, e)
+        Dim alTextChanged As EventHandler = Sub(sender, e)
                                         ' No hacer nada si estamos en proceso de selección
                                         If dictSeleccionando.ContainsKey(txt) AndAlso dictSeleccionando(txt) Then
                                             ' SeleccionarItem and EstablecerTextoSilencioso set
@@ -326,6 +330,7 @@ Module AutoCompleteModule
                                             lst.Visible = False
                                         End If
                                     End Sub
+        AddHandler txt.TextChanged, alTextChanged
 
         ' Configurar eventos del ListView
         AddHandler lst.MouseDown, Sub(sender, e)
@@ -345,11 +350,12 @@ Module AutoCompleteModule
                                     End Sub
 
         ' Configurar eventos de focus
-        AddHandler txt.Leave, Sub(s, e)
+        Dim alLeave As EventHandler = Sub(s, e)
                                   If Not dictFocusLock(txt) Then
                                       lst.Visible = False
                                   End If
                               End Sub
+        AddHandler txt.Leave, alLeave
         AddHandler lst.Leave, Sub(s, e)
                                   If Not dictFocusLock(txt) Then
                                       lst.Visible = False
@@ -362,7 +368,7 @@ Module AutoCompleteModule
                               End Sub
 
         ' Eventos de teclado en TextBox
-        AddHandler txt.KeyDown, Sub(sender, e)
+        Dim alKeyDown As KeyEventHandler = Sub(sender, e)
                                     Select Case e.KeyCode
                                         Case Keys.Enter
                                             ' Prevenir que se bloquee el evento y mostrar sugerencias
@@ -376,6 +382,8 @@ Module AutoCompleteModule
                                                 lst.Focus()
                                                 lst.Items(0).Selected = True
                                                 lst.Items(0).Focused = True
+                                            Else
+                                                dictFocusLock(txt) = False
                                             End If
 
                                             e.Handled = True
@@ -426,6 +434,7 @@ Module AutoCompleteModule
                                             e.Handled = True
                                     End Select
                                 End Sub
+        AddHandler txt.KeyDown, alKeyDown
 
         ' Eventos de teclado en ListView
         AddHandler lst.KeyDown, Sub(sender, e)
@@ -478,10 +487,20 @@ Module AutoCompleteModule
                                 End Sub
 
         ' txt.Parent must not be Nothing when this runs, or adding the handler throws.
-        AddHandler txt.Parent.Resize, Sub(s, e)
+        Dim padre As Control = txt.Parent
+        Dim alRedimensionar As EventHandler = Sub(s, e)
                                           ' Reposicionar el ListView relativo al TextBox
                                           ReposicionarListView(txt, lst)
                                       End Sub
+        AddHandler padre.Resize, alRedimensionar
+
+        dictDesconectar(txt) = Sub()
+                                   RemoveHandler txt.PreviewKeyDown, alPreviewKeyDown
+                                   RemoveHandler txt.TextChanged, alTextChanged
+                                   RemoveHandler txt.Leave, alLeave
+                                   RemoveHandler txt.KeyDown, alKeyDown
+                                   RemoveHandler padre.Resize, alRedimensionar
+                               End Sub
     End Sub
 
     ''' <summary>
@@ -541,6 +560,7 @@ Module AutoCompleteModule
         ' Obtener parámetros de la tabla
         Dim campoTexto As String = params.CampoTexto
 
+        Dim enActualizacion As Boolean = False
         ' Filtrar sugerencias
         Try
             ' Crear filtro mejorado que incluya todos los campos visibles
@@ -569,14 +589,14 @@ Module AutoCompleteModule
                         ' other types, such as dates or booleans, never match typed text.
                         If tipoColumno Is GetType(String) Then
                             ' Para strings, buscar texto parcial
-                            condiciones.Add($"[{campoLimpio}] LIKE '%{textoSeguro}%'")
+                            condiciones.Add($"[{campoLimpio}] LIKE '%{EscaparLike(textoSeguro)}%'")
                         ElseIf tipoColumno Is GetType(Integer) OrElse tipoColumno Is GetType(Long) OrElse
                                tipoColumno Is GetType(Decimal) OrElse tipoColumno Is GetType(Double) OrElse
                                tipoColumno Is GetType(Short) OrElse tipoColumno Is GetType(Single) Then
                             ' Para números, verificar si el texto ingresado es numérico
                             Dim num As Decimal
                             If Decimal.TryParse(textoSeguro, num) Then
-                                condiciones.Add($"[{campoLimpio}] = {num}")
+                                condiciones.Add($"[{campoLimpio}] = {num.ToString(System.Globalization.CultureInfo.InvariantCulture)}")
                             End If
                         End If
                     End If
@@ -635,6 +655,7 @@ Module AutoCompleteModule
 
             ' Actualizar lista con una optimización para rendimiento
             lst.BeginUpdate()
+            enActualizacion = True
             lst.Items.Clear() ' Limpiar elementos anteriores
 
             ' Verificar si hay resultados
@@ -663,15 +684,15 @@ Module AutoCompleteModule
                 lst.Items.Add(item)
             Next
 
-            ' Reposicionar el ListView antes de calcular su altura 
-            ReposicionarListView(txt, lst)
-
             ' Calcular altura óptima para mostrar elementos (hasta 10 elementos) + padding
             Dim alturaItem As Integer = 25  ' Altura estimada por elemento
             Dim maxElementos As Integer = Math.Min(10, totalMostrado)
 
             ' Calcular la altura total (añadimos un poco de espacio extra)
             lst.Height = maxElementos * alturaItem + 50 ' Añadimos padding para asegurar visualización completa
+
+            ' Reposicionar el ListView después de calcular su altura
+            ReposicionarListView(txt, lst)
 
             ' Ajustar columnas
             AutoAjustarColumnas(lst, camposVista)
@@ -690,6 +711,7 @@ Module AutoCompleteModule
 
         Catch ex As Exception
             Console.WriteLine($"Error al filtrar: {ex.Message}")
+            If enActualizacion Then lst.EndUpdate()
             lst.Visible = False
         End Try
     End Sub
@@ -870,6 +892,7 @@ Module AutoCompleteModule
         ' The list goes above only when it fits there completely. Otherwise below is preferred.
         If espacioDisponibleAbajo < alturaIdeal AndAlso espacioDisponibleArriba >= alturaIdeal Then
             ' No hay suficiente espacio abajo, pero sí hay arriba
+            lst.Height = alturaIdeal
             posY = posRel.Y - alturaIdeal - 2
             mostrarArriba = True
         ElseIf espacioDisponibleAbajo < alturaIdeal Then
@@ -947,10 +970,43 @@ Module AutoCompleteModule
         Return Nothing ' No hay padre común (no debería ocurrir)
     End Function
 
+    Private Function EscaparLike(texto As String) As String
+        Dim sb As New System.Text.StringBuilder()
+        For Each c As Char In texto
+            If c = "["c OrElse c = "]"c OrElse c = "*"c OrElse c = "%"c Then
+                sb.Append("["c).Append(c).Append("]"c)
+            Else
+                sb.Append(c)
+            End If
+        Next
+        Return sb.ToString()
+    End Function
+
+    Private Sub LiberarTextBox(sender As Object, e As EventArgs)
+        Dim txt As TextBox = DirectCast(sender, TextBox)
+        If dictDesconectar.ContainsKey(txt) Then dictDesconectar(txt).Invoke()
+        If dictTimers.ContainsKey(txt) Then dictTimers(txt).Dispose()
+        dictDesconectar.Remove(txt)
+        dictListViews.Remove(txt)
+        dictTimers.Remove(txt)
+        dictColumnWidths.Remove(txt)
+        dictFocusLock.Remove(txt)
+        dictMinCaracteres.Remove(txt)
+        dictSoloEnter.Remove(txt)
+        dictSeleccionando.Remove(txt)
+        dictParams.Remove(txt)
+    End Sub
+
     ''' <summary>
     ''' Limpia la configuración previa de un TextBox
     ''' </summary>
     Private Sub LimpiarConfiguracionPrevia(txt As TextBox, contenedor As Control)
+        ' Desconectar eventos previos del TextBox y su contenedor
+        If dictDesconectar.ContainsKey(txt) Then
+            dictDesconectar(txt).Invoke()
+            dictDesconectar.Remove(txt)
+        End If
+
         ' Eliminar ListView previo si existe
         If dictListViews.ContainsKey(txt) Then
             contenedor.Controls.Remove(dictListViews(txt))

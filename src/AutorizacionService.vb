@@ -29,21 +29,23 @@ Public Module AutorizacionService
     End Function
 
     ''' <summary>
-    ''' Control is on only when Controlar is 1 and Password is non-blank. A missing row, a blank
-    ''' password or any error all read as not required.
+    ''' Control is on when Controlar is 1 and Password is non-blank, or when the query fails. A
+    ''' missing row or a blank password reads as not required.
     ''' </summary>
     Public Function Requiere(tipo As String) As Boolean
         Try
             Dim ds = BDTools.CargaDS("SELECT IFNULL(Controlar,0) AS c, IFNULL(Password,'') AS p " &
                                      "  FROM tbl_passwords WHERE Tipo = '" & Escapar(tipo) & "' LIMIT 1")
-            If ds Is Nothing OrElse ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return False
+            ' CargaDS returns Nothing when the query fails: that also requires the control.
+            If ds Is Nothing Then Return True
+            If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return False
             Dim fila = ds.Tables(0).Rows(0)
             ' Val reads the leading number of the text, so non-numeric content gives 0 and
             ' counts as off.
             Return Val(fila("c").ToString()) = 1 AndAlso fila("p").ToString().Trim().Length > 0
         Catch ex As Exception
             EventLogHelper.LogError("AutorizacionService.Requiere", ex, tipo)
-            Return False
+            Return True
         End Try
     End Function
 

@@ -103,10 +103,10 @@ Module AutorizacionesPedido
         ' instead of adding a row.
         BDTools.UpdateRegistrosS(
             "INSERT INTO tbl_autorizaciones (Serie, Pedido, Sec, id, tipo, via, Estado, Comentario, Cantidad, Precio, solicitante) " &
-            $"VALUES ({serie}, {pedido}, {sec}, {idVal}, '{tipo}', '{viaVal}', 'Pendiente', '{titulo.Replace("'", "''")}', " &
+            $"VALUES ({serie}, {pedido}, {sec}, {idVal}, '{tipo}', '{viaVal}', 'Pendiente', '{titulo.Replace("\", "\\").Replace("'", "''")}', " &
             $"{cant.ToString(Globalization.CultureInfo.InvariantCulture)}, {precio.ToString(Globalization.CultureInfo.InvariantCulture)}, '{BDTools._usuarioLogueado.Replace("'", "''")}') " &
             "ON DUPLICATE KEY UPDATE Estado='Pendiente', autorizado=NULL, id=" & idVal & ", tipo='" & tipo & "', via='" & viaVal & "', " &
-            "Comentario='" & titulo.Replace("'", "''") & "', Cantidad=" & cant.ToString(Globalization.CultureInfo.InvariantCulture) & ", " &
+            "Comentario='" & titulo.Replace("\", "\\").Replace("'", "''") & "', Cantidad=" & cant.ToString(Globalization.CultureInfo.InvariantCulture) & ", " &
             "Precio=" & precio.ToString(Globalization.CultureInfo.InvariantCulture) & ", fecha_resolucion=NULL"
         )
     End Sub
@@ -180,7 +180,7 @@ Module AutorizacionesPedido
         If nuevoEstado <> "Autorizado" AndAlso nuevoEstado <> "Denegado" Then Return
 
         ' The row is matched on Serie, Pedido and Sec only, so tipo does not narrow the update.
-        BDTools.UpdateRegistrosS($"UPDATE tbl_autorizaciones SET Estado='{nuevoEstado}', autorizado='{autorizadoPor.Replace("'", "''")}', fecha_resolucion=NOW() WHERE Serie={serie} AND Pedido={pedido} AND Sec={sec}")
+        BDTools.UpdateRegistrosS($"UPDATE tbl_autorizaciones SET Estado='{nuevoEstado}', autorizado='{autorizadoPor.Replace("\", "\\").Replace("'", "''")}', fecha_resolucion=NOW() WHERE Serie={serie} AND Pedido={pedido} AND Sec={sec}")
 
         ' Because tipo is trimmed and uppercased, "eliminacion " still matches. REBAJA, REGALO and
         ' any unknown type all fall to Case Else.
@@ -202,7 +202,7 @@ Module AutorizacionesPedido
                 BDTools.UpdateRegistrosS($"UPDATE tbl_pedidod SET estado={et} WHERE id_terminal={serie} AND id_venta={pedido} AND secuencia={sec}")
         End Select
 
-        BDTools.UpdateRegistrosS("insert into tbl_eventos (Evento) values('Autorización " & tipo & " " & nuevoEstado & " pedido " & serie & "-" & pedido & " sec " & sec & " por " & autorizadoPor.Replace("'", "''") & "')")
+        BDTools.UpdateRegistrosS("insert into tbl_eventos (Evento) values('Autorización " & tipo & " " & nuevoEstado & " pedido " & serie & "-" & pedido & " sec " & sec & " por " & autorizadoPor.Replace("\", "\\").Replace("'", "''") & "')")
     End Sub
 
     Public Function HayPendientes(serie As Integer, pedido As Integer) As Boolean
@@ -213,9 +213,9 @@ Module AutorizacionesPedido
     Public Function ValidarAprobadorLocal(usuario As String, clave As String, ByRef mensajeError As String) As Boolean
         mensajeError = ""
         Try
-            Dim usr As String = usuario.Trim().Replace("'", "''")
+            Dim usr As String = usuario.Trim().Replace("\", "\\").Replace("'", "''")
             ' The trimmed user name is used for both the credential check and the role lookup.
-            Dim exists As Integer = CInt(Val(Conexion.BuscarDato("select count(*) from mysql.user where user='" & usr & "' and password=Password('" & clave.Replace("'", "''") & "')", 0)))
+            Dim exists As Integer = CInt(Val(Conexion.BuscarDato("select count(*) from mysql.user where user='" & usr & "' and password=Password('" & clave.Replace("\", "\\").Replace("'", "''") & "')", 0)))
             If exists = 0 Then
                 mensajeError = "Usuario o clave incorrectos."
                 Return False

@@ -42,6 +42,7 @@ Module BDTools
             ' dates come back as DateTime.MinValue instead of failing, and @variables are allowed
             ' in SQL text.
             DBconnSTR = String.Format("Server={0};Database={1};Port={2};UserID={3};Password={4};SslMode=None;Convert Zero Datetime=True;Allow User Variables=True;default command timeout=10;Charset=utf8mb4;", Servidor, BD, Puerto, Usuario, Password)
+            Dim cnAnterior As MySql.Data.MySqlClient.MySqlConnection = cnMySQL
             cnMySQL = New MySql.Data.MySqlClient.MySqlConnection(DBconnSTR)
 
             ' --- Diagnóstico ping ---
@@ -53,6 +54,9 @@ Module BDTools
 
             If cnMySQL.State = ConnectionState.Open Then
                 bConected = True
+                ' The previous session's connection is released only once the new one is open: a
+                ' caller whose attempt fails (CambiarPassword) goes back to it.
+                If cnAnterior IsNot Nothing Then cnAnterior.Dispose()
                 _usuarioLogueado = Usuario
                 MenuSecurityHelper.LimpiarCache()   ' Permisos del usuario anterior ya no aplican
                 PermisosHelper.LimpiarCache()       ' Privilegios específicos del usuario anterior, tampoco
@@ -213,7 +217,7 @@ Module BDTools
             ds.Dispose()
         Catch ex As Exception
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, String.Format("Error al verificar el dato en la tabla {0}: {1}", tabla, ex.Message), MessageBoxEffects.MessageType.ErrorType)
-            Return False
+            Return Nothing
         End Try
     End Function
     Public Sub LiberarMesaDePedido(ByVal terminal As String, ByVal venta As String, Optional ByVal estadoPedidoMesa As Integer = 0)
@@ -314,6 +318,7 @@ Module BDTools
             _anSet = CargaDS(_sql)
             ' The list is cleared only after the query. If CargaDS returned Nothing, the next line
             ' throws and the Catch leaves the list empty.
+            LiberarControles(DocumentoEmis.FLPOrdenes)
             DocumentoEmis.FLPOrdenes.Controls.Clear()
             DocumentoEmis.FLPOrdenes.AutoScroll = True
 
@@ -789,7 +794,7 @@ Module BDTools
 
             ' Actualizar base de datos
             Dim mySQL As String = "UPDATE tbl_pedidoh SET estado=" & newEstado & " WHERE id_terminal=" & parts(0) & " AND id_venta=" & parts(1)
-            UpdateRegistrosS(mySQL)
+            If Not UpdateRegistrosS(mySQL) Then Return
 
             ' Cambiar apariencia del botón
             If newEstado = 7 Then
@@ -893,6 +898,17 @@ Module BDTools
         DocumentoEmis.FLPOrdenes.Controls.Add(cmdOculto)
     End Sub
 
+    ' Libera los controles hijos y las fuentes propias (no heredadas del contenedor).
+    Private Sub LiberarControles(ByVal contenedor As Control)
+        For i As Integer = contenedor.Controls.Count - 1 To 0 Step -1
+            Dim c As Control = contenedor.Controls(i)
+            LiberarControles(c)
+            Dim f As Font = If(c.Font IsNot contenedor.Font, c.Font, Nothing)
+            c.Dispose()
+            If f IsNot Nothing Then f.Dispose()
+        Next
+    End Sub
+
     Private Sub PanelOrden_MouseEnter(ByVal sender As Object, ByVal e As EventArgs)
         ' Efecto hover simple para el panel principal
         Dim panelTemp As Panel = ObtenerPanelPrincipal(sender)
@@ -981,11 +997,17 @@ Module BDTools
     Private Sub RestablecerAparienciaOrden(ByVal panelPrincipal As Panel)
         If panelPrincipal.Controls.Count > 0 AndAlso TypeOf panelPrincipal.Controls(0) Is Panel Then
             Dim panelBorde As Panel = DirectCast(panelPrincipal.Controls(0), Panel)
-            panelBorde.BackColor = Color.FromArgb(224, 224, 224)
+            Dim listo As Boolean = False
+            If panelBorde.Controls.Count > 0 Then
+                For Each c As Control In panelBorde.Controls(0).Controls
+                    If TypeOf c Is Button AndAlso c.Text.Contains("Listo") AndAlso c.BackColor = Color.FromArgb(39, 174, 96) Then listo = True
+                Next
+            End If
+            panelBorde.BackColor = If(listo, Color.FromArgb(39, 174, 96), Color.FromArgb(224, 224, 224))
 
             If panelBorde.Controls.Count > 0 AndAlso TypeOf panelBorde.Controls(0) Is Panel Then
                 Dim panelInterior As Panel = DirectCast(panelBorde.Controls(0), Panel)
-                panelInterior.BackColor = Color.White
+                panelInterior.BackColor = If(listo, Color.FromArgb(240, 255, 240), Color.White)
             End If
         End If
     End Sub
@@ -1053,13 +1075,15 @@ Module BDTools
     ''' </summary>
     Public Function EmailSend(ByVal Ruta As String, ByVal Filtro As String, ByVal Titulo As String, ByVal Cuerpo As String) As Boolean
         Dim resultado As Boolean
+        Dim correo As System.Net.Mail.MailMessage = Nothing
+        Dim smtp As System.Net.Mail.SmtpClient = Nothing
 
         Try
             ' Sin conexión a la base de datos no se pueden leer los destinatarios
             If cnMySQL.State <> ConnectionState.Open Then
                 Return False
             End If
-            Dim correo As New System.Net.Mail.MailMessage()
+            correo = New System.Net.Mail.MailMessage()
             Dim correoemisor As String = ""
 
             correo.Subject = Titulo
@@ -1091,7 +1115,7 @@ Module BDTools
                 correo.IsBodyHtml = True
                 correo.BodyEncoding = System.Text.Encoding.UTF8
             End If
-            Dim smtp As New System.Net.Mail.SmtpClient
+            smtp = New System.Net.Mail.SmtpClient
             smtp.Host = HostEmail
             smtp.Port = 587
             smtp.EnableSsl = SslEmail
@@ -1102,6 +1126,9 @@ Module BDTools
             resultado = True
         Catch ex As Exception
             resultado = False
+        Finally
+            If smtp IsNot Nothing Then smtp.Dispose()
+            If correo IsNot Nothing Then correo.Dispose()
         End Try
 
         Return resultado
@@ -1109,7 +1136,7 @@ Module BDTools
 
     ''' <summary>
     ''' Same recipient and sender rules as EmailSend. It has no open-connection check, the body is
-    ''' always HTML, the attachment is typed application/html, and every error is swallowed.
+    ''' always HTML, the attachment is typed application/html, and any error returns False.
     ''' </summary>
     Public Function EmailSimple(ByVal Ruta As String, ByVal Filtro As String, ByVal Titulo As String, ByVal Cuerpo As String) As Boolean
         Try
@@ -1140,8 +1167,9 @@ Module BDTools
             smtp.EnableSsl = SslEmail
             smtp.Credentials = New System.Net.NetworkCredential(UserEmail, PassEmail)
             smtp.Send(correo)
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
     ' Flag de re-entrancia para la carga de detalle
@@ -1381,6 +1409,7 @@ AbrirWaWebManual:
         DocumentoEmis.LblCor.Text = Right(dato, 6)
         ' Ocultar las ordenes de pedido
         If ModoTrabajo = 0 Then
+            LiberarControles(DocumentoEmis.FLPOrdenes)
             DocumentoEmis.FLPOrdenes.Controls.Clear()
         End If
         'Cargar Pedido
@@ -1431,12 +1460,11 @@ AbrirWaWebManual:
                     DocumentoEmis.TxtDis.Text = _lista(1)
                 End If
                 DocumentoEmis.TxtDesde.Checked = True
-                ' Once this line runs, On Error Resume Next stays in force until the end of the
-                ' procedure. Any later error in the item loop, the totals or the edit setup is
-                ' then skipped instead of raised. The branch without exactly one header row never
-                ' turns it on.
+                ' On Error Resume Next covers only the date assignment below; On Error GoTo 0
+                ' right after it restores normal error raising for the rest of the procedure.
                 On Error Resume Next
                 DocumentoEmis.TxtDesde.Value = Format(IIf(_DSdirecciones.Tables(0).Rows(0).Item(1).ToString = "", Now, CType(_DSdirecciones.Tables(0).Rows(0).Item(1).ToString, Date)), "dd/MM/yyyy")
+                On Error GoTo 0
             Else
                 DocumentoEmis.TxtDesde.Checked = False
             End If
@@ -1484,7 +1512,7 @@ AbrirWaWebManual:
             DocumentoEmis.Lstorden.Columns(3).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
             DocumentoEmis.Lstorden.Columns(4).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
             DocumentoEmis.Lstorden.Columns(5).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            If DocumentoEmis.Lstorden.Rows.Count > 0 Then
+            If DocumentoEmis.Lstorden.CurrentRow IsNot Nothing Then
                 DocumentoEmis.Lstorden.CurrentRow.Selected = True
             End If
             DocumentoEmis.HabilitaEdicion(True)

@@ -67,7 +67,7 @@ Module Baja
         BajarXML += " <cbc:ID>" & RucEmpresa & "</cbc:ID>" & vbCrLf
         BajarXML += "</cac:PartyIdentification>" & vbCrLf
         BajarXML += " <cac:PartyName>" & vbCrLf
-        BajarXML += " <cbc:Name>" & NomEmpresa & "</cbc:Name>" & vbCrLf
+        BajarXML += " <cbc:Name>" & System.Security.SecurityElement.Escape(NomEmpresa) & "</cbc:Name>" & vbCrLf
         BajarXML += " </cac:PartyName>" & vbCrLf
         BajarXML += "</cac:SignatoryParty>" & vbCrLf
         BajarXML += "<cac:DigitalSignatureAttachment>" & vbCrLf
@@ -82,7 +82,7 @@ Module Baja
         BajarXML += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" & vbCrLf
         BajarXML += " <cac:Party>" & vbCrLf
         BajarXML += " <cac:PartyLegalEntity>" & vbCrLf
-        BajarXML += " <cbc:RegistrationName>" & NomEmpresa & "</cbc:RegistrationName>" & vbCrLf
+        BajarXML += " <cbc:RegistrationName>" & System.Security.SecurityElement.Escape(NomEmpresa) & "</cbc:RegistrationName>" & vbCrLf
         BajarXML += " </cac:PartyLegalEntity>" & vbCrLf
         BajarXML += "</cac:Party>" & vbCrLf
         BajarXML += " </cac:AccountingSupplierParty>" & vbCrLf
@@ -191,7 +191,7 @@ Module Baja
         BajarXML += " <cbc:ID>" & RucEmpresa & "</cbc:ID>" & vbCrLf
         BajarXML += "</cac:PartyIdentification>" & vbCrLf
         BajarXML += " <cac:PartyName>" & vbCrLf
-        BajarXML += " <cbc:Name>" & NomEmpresa & "</cbc:Name>" & vbCrLf
+        BajarXML += " <cbc:Name>" & System.Security.SecurityElement.Escape(NomEmpresa) & "</cbc:Name>" & vbCrLf
         BajarXML += " </cac:PartyName>" & vbCrLf
         BajarXML += "</cac:SignatoryParty>" & vbCrLf
         BajarXML += "<cac:DigitalSignatureAttachment>" & vbCrLf
@@ -206,7 +206,7 @@ Module Baja
         BajarXML += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" & vbCrLf
         BajarXML += " <cac:Party>" & vbCrLf
         BajarXML += " <cac:PartyLegalEntity>" & vbCrLf
-        BajarXML += " <cbc:RegistrationName>" & NomEmpresa & "</cbc:RegistrationName>" & vbCrLf
+        BajarXML += " <cbc:RegistrationName>" & System.Security.SecurityElement.Escape(NomEmpresa) & "</cbc:RegistrationName>" & vbCrLf
         BajarXML += " </cac:PartyLegalEntity>" & vbCrLf
         BajarXML += "</cac:Party>" & vbCrLf
         BajarXML += " </cac:AccountingSupplierParty>" & vbCrLf

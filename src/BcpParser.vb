@@ -73,7 +73,7 @@ Public Class BcpParser
             ' number.
             If sep > 0 Then numero = raw.Substring(0, sep).Trim()
 
-            ' The holder comes from column 3, not from the text after " - ". Any type not starting
+            ' The holder is the text after " - " in column 2. Any type not starting
             ' with "C", including an empty one, becomes Ahorro.
             Dim cta As New CuentaBancariaImport With {
                 .IdBanco = "02",
@@ -81,11 +81,11 @@ Public Class BcpParser
                 .MonedaTexto = TesoreriaCsv.Col(f, 1),
                 .IdMoneda = TesoreriaCsv.IdMonedaDe(TesoreriaCsv.Col(f, 1)),
                 .Numero = numero,
-                .Titular = TesoreriaCsv.Col(f, 3),
-                .Estado = TesoreriaCsv.Col(f, 4),
-                .SaldoLiquido = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 5)),
-                .SaldoNoDisp = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 6)),
-                .SaldoContable = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 7))}
+                .Titular = If(sep > 0, raw.Substring(sep + 3).Trim(), ""),
+                .Estado = TesoreriaCsv.Col(f, 3),
+                .SaldoLiquido = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 4)),
+                .SaldoNoDisp = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 5)),
+                .SaldoContable = TesoreriaCsv.ParseMonto(TesoreriaCsv.Col(f, 6))}
             r.Cuenta = cta
         Next
 
@@ -170,7 +170,7 @@ Public Class BcpParser
                 Dim u = franjas(iHdr).Trim().ToUpperInvariant()
                 If u = "FECHA" Then
                     iFecha = iHdr
-                ElseIf u.Contains("VALUTA") Then
+                ElseIf u.Contains("VALUTA") OrElse u.StartsWith("FECHA V") Then
                     iFechaV = iHdr
                 ElseIf u.Contains("DESCRIPCI") Then
                     iDesc = iHdr

@@ -271,7 +271,7 @@ Module Boleta21
                     dp.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = tdoc, .Value = pre}
                     ' The amount is rounded to two decimals. With at least two integer digits, 5
                     ' is formatted as 05.00 and read back as 5.00.
-                    dp.PaidAmount = New UblLarsen.Ubl2.Udt.AmountType With {.Value = CDec(Format(row.Item("monto"), "###,##00.00"))}
+                    dp.PaidAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(row.Item("monto"), "###,##00.00"))}
                     dp.InstructionID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "6", .Value = FacturaTransferenciaGratuitaCompleta.RucEmpresa}
                     dpre.Add(dp)
                 Next
@@ -296,7 +296,7 @@ Module Boleta21
 
             oTaxSubTotal.TaxCategory = New UblLarsen.Ubl2.Cac.TaxCategoryType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5305", .schemeName = "Tax Category Identifier",
                                                 .schemeAgencyName = "United Nations Economic Commission for Europe", .Value = "S"},
-                                                    .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5305", .schemeAgencyID = "6",
+                                                    .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5153", .schemeAgencyID = "6",
                                                         .Value = "1000"}, .Name = "IGV", .TaxTypeCode = "VAT"}}
             Dim oTaxSTGra, oTaxSTntas As UblLarsen.Ubl2.Cac.TaxSubtotalType
             ' oTaxSTGra keeps the taxed IGV subtotal, because oTaxSubTotal is reused below for the
@@ -310,12 +310,12 @@ Module Boleta21
                 sumant = SubTotal / ((Conexion.FactorIGV / 100) + 1)
 
                 oTaxSubTotal = New UblLarsen.Ubl2.Cac.TaxSubtotalType
-                oTaxSubTotal.TaxableAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(SubTotal, "###,##00.00"))}
+                oTaxSubTotal.TaxableAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(sumant, "###,##00.00"))}
                 oTaxSubTotal.TaxAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(sumant * (Conexion.FactorIGV / 100), "###,##00.00"))}
 
                 oTaxSubTotal.TaxCategory = New UblLarsen.Ubl2.Cac.TaxCategoryType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5305", .schemeName = "Tax Category Identifier",
-                                                .schemeAgencyName = "United Nations Economic Commission for Europe", .Value = "S"},
-                                                    .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5305", .schemeAgencyID = "6",
+                                                .schemeAgencyName = "United Nations Economic Commission for Europe", .Value = "Z"},
+                                                    .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5153", .schemeAgencyID = "6",
                                                         .Value = "9996"}, .Name = "GRA", .TaxTypeCode = "FRE"}}
                 oTaxSTntas = oTaxSubTotal
             End If
@@ -339,7 +339,7 @@ Module Boleta21
             End If
 
             'CONSTRUIMOS LA CABECERA MONETARIA
-            NuevoInvoice.LegalMonetaryTotal = New UblLarsen.Ubl2.Cac.MonetaryTotalType With {.TaxExclusiveAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(ds.Tables(0).Rows(0).Item("impuestos")), "###,##00.00"))},
+            NuevoInvoice.LegalMonetaryTotal = New UblLarsen.Ubl2.Cac.MonetaryTotalType With {.TaxExclusiveAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(ds.Tables(0).Rows(0).Item("subtotal")), "###,##00.00"))},
                         .TaxInclusiveAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(ds.Tables(0).Rows(0).Item("venta")), "###,##00.00"))},
                         .LineExtensionAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(ds.Tables(0).Rows(0).Item("subtotal")), "###,##00.00"))},
                         .AllowanceTotalAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(0), "###,##00.00"))},
@@ -356,17 +356,16 @@ Module Boleta21
             NuevoInvoice.LineCountNumeric = ds.Tables(0).Rows.Count
             For Each row2 As DataRow In ds.Tables(0).Rows
                 ' Rows flagged B, R or V are free transfers: code 31, category Z, tribute GRA/FRE
-                ' and an alternative price of 0. Every other flag is taxed: code 10, category S,
-                ' tribute IGV/VAT, and its price is rounded to two decimals.
-                If row2("flag").ToString = "B" Or row2("flag").ToString = "R" Or row2("flag").ToString = "V" Then tafe = "31" : gravado = "GRA" : vfor = "FRE" : vaf = "Z" : iuni = 0 Else tafe = "10" : gravado = "IGV" : vfor = "VAT" : vaf = "S" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00"))
+                ' and a unit price of 0. Every other flag is taxed: code 10, category S,
+                ' tribute IGV/VAT. Both take the price rounded to two decimals as alternative price.
+                If row2("flag").ToString = "B" Or row2("flag").ToString = "R" Or row2("flag").ToString = "V" Then tafe = "31" : gravado = "GRA" : vfor = "FRE" : vaf = "Z" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00")) Else tafe = "10" : gravado = "IGV" : vfor = "VAT" : vaf = "S" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00"))
                 If tafe = "31" Then tafa = "02" Else tafa = "01"
                 If tafa = "01" Then codaf = "1000" Else codaf = "9996"
                 igy = igy + 1
                 Dim monv As Double
                 ' monv is the unit price without IGV. With precio 59 and FactorIGV 18, monv is
-                ' 50.00. It is computed for free lines too, even though their alternative price is
-                ' 0.
-                monv = row2("precio") / ((Conexion.FactorIGV / 100) + 1)
+                ' 50.00. Free lines get 0: their value goes in the alternative price.
+                monv = If(tafe = "31", 0, row2("precio") / ((Conexion.FactorIGV / 100) + 1))
                 ' If the unit abbreviation has no SUNAT code, ifnull returns a single space, which
                 ' becomes the unitCode.
                 n4 = Conexion.BuscarDato("select ifnull((select sunat from tbl_umedida where abreviatura='" & SqlTexto(row2("umedida").ToString) & "'),' ')", 0)

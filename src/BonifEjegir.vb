@@ -18,6 +18,7 @@ Public Class BonifEjegir
         If MessageBox.Show(Me, "¿Está seguro de agregar la bonificación?", "Confirmar bonificación", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
             ' Tag "EligePromo" just records the selected row as the sale's offer; any other Tag is
             ' the parent article code (cod_padre).
+            If LstDetalle.SelectedItems.Count = 0 Then Exit Sub
             If Me.Tag = "EligePromo" Then
                 DocumentoEmis.id_ofer = LstDetalle.SelectedItems.Item(0).Text
             Else

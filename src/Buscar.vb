@@ -83,7 +83,7 @@ Public Class Buscar
                 End While
                 MostrarAviso($"mostrando los primeros {TOPE}, escriba más para acotar")
             ElseIf LstDetalle.Items.Count = 0 AndAlso termino.Length > 0 Then
-                MostrarAviso($"sin resultados para ""{termino}"" — pruebe con menos letras o por código")
+                MostrarAviso($"sin resultados para ""{TxtBuscar.Text.Trim()}"" — pruebe con menos letras o por código")
             Else
                 MostrarAviso("")
             End If
@@ -213,7 +213,7 @@ Public Class Buscar
     End Sub
 
     Private Sub Buscar_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Escape Then
+        If e.KeyCode = Keys.Escape AndAlso Not LstDetalle.Focused Then
             Me.AlSeleccionar = Nothing
             Me.DialogResult = DialogResult.Cancel
             Me.Close()

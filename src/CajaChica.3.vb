@@ -638,6 +638,7 @@ Partial Public Class CajaChica
                 End If
             Next
         Catch ex As Exception
+            EventLogHelper.LogError("CajaChica: error al cargar proveedores frecuentes", ex)
         End Try
     End Sub
 

@@ -31,12 +31,12 @@ Partial Public Class CajaChica
         ' Construimos la query en pasos
         ' ====================================================
 
-        Dim safeValue As String = valorPersistido.Replace("'", "''")
+        Dim safeValue As String = valorPersistido.Replace("\", "\\").Replace("'", "''")
         ' The query ranks candidates and LIMIT 1 keeps only the best one: an exact id match comes
         ' first (0), then an exact name match ignoring case (1), then any name that starts with
         ' the value (2). A partial value such as "JU" can therefore resolve to the first gestor
-        ' whose name starts with JU. Apostrophes are doubled before the value is placed inside the
-        ' quoted literals.
+        ' whose name starts with JU. Backslashes and apostrophes are doubled before the value is
+        ' placed inside the quoted literals.
         Dim SQL_FINAL As String = "SELECT id, Nombres " &
                               "FROM tbl_gestores " &
                               "WHERE id = '" & safeValue & "' " &
@@ -91,8 +91,8 @@ Partial Public Class CajaChica
         ' 3) Fallback: resolver por nombre exacto por si escribieron manual
         Try
             Dim ds As DataSet = BDTools.CargaDS("SELECT id FROM tbl_gestores " &
-                                            "WHERE id = '" & texto.Replace("'", "''") & "' " &
-                                            "   OR Nombres = '" & texto.Replace("'", "''") & "' LIMIT 1")
+                                            "WHERE id = '" & texto.Replace("\", "\\").Replace("'", "''") & "' " &
+                                            "   OR Nombres = '" & texto.Replace("\", "\\").Replace("'", "''") & "' LIMIT 1")
             If ds IsNot Nothing AndAlso ds.Tables(0).Rows.Count = 1 Then
                 Return ds.Tables(0).Rows(0)("id").ToString()
             End If

@@ -220,19 +220,20 @@ Partial Public Class CajaChica
         ' Confirmar eliminación
         Dim resultado As MsgBoxResult = MsgBox("¿Desea eliminar el registro seleccionado?", MsgBoxStyle.YesNo, "Confirmar")
 
-        ' The grid row is removed whenever the user confirms, even if the database delete fails or
-        ' is skipped.
+        ' The grid row is removed whenever the user confirms, even if the database delete is
+        ' skipped. A failed database delete keeps the row.
         If resultado = MsgBoxResult.Yes Then
             ' Si el registro existe en la base de datos, eliminarlo
             If LblNumero.Text <> "" Then
                 Dim idRegistro As String = ObtenerValorCelda(rowIndex, 0)
                 If Not String.IsNullOrEmpty(idRegistro) Then
                     Try
-                        BDTools.UpdateRegistrosS("DELETE FROM tbl_cajachicad WHERE id=" & CLng(LblNumero.Text) & " AND seq=" & CLng(idRegistro))
+                        DatabaseHelper.ExecuteNonQuery("DELETE FROM tbl_cajachicad WHERE id=" & CLng(LblNumero.Text) & " AND seq=" & CLng(idRegistro))
                         ' Recalcular totales después de la eliminación
                         Calculos(CInt(LblNumero.Text))
                     Catch ex As Exception
                         MessageBox.Show("Error al eliminar de la base de datos: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
                     End Try
                 End If
             End If

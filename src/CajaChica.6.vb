@@ -256,15 +256,23 @@ Partial Public Class CajaChica
                           currentRow + 1)
 
         ' Inserting fires RowsAdded, which already fills the sequence and placeholder for this
-        ' empty row. The assignments below write the same values again.
+        ' empty row. Below, the sequence is raised past every other grid row and the
+        ' placeholder is written again.
         MGrid.Rows.Insert(posInsert, 1)
 
 
 
         If LblNumero.Text <> "" Then
-            ' IFNULL makes the first line of a caja get 1. The query reads only saved lines.
+            ' IFNULL makes the first line of a caja get 1. The query reads only saved lines, so
+            ' the grid's unsaved rows are checked too.
             Dim seqMax As String = Conexion.BuscarDato("select IFNULL((SELECT max(seq) FROM tbl_cajachicad WHERE id=" & CLng(Val(LblNumero.Text)) & "),0) +1", 0)
-            EstablecerValorCelda(posInsert, 0, seqMax) ' Columna de Secuencia
+            Dim seqSig As Integer = SafeInteger(seqMax)
+            For Each r As DataGridViewRow In MGrid.Rows
+                If Not r.IsNewRow AndAlso r.Index <> posInsert Then
+                    seqSig = Math.Max(seqSig, SafeInteger(ObtenerValorCelda(r.Index, 0)) + 1)
+                End If
+            Next
+            EstablecerValorCelda(posInsert, 0, seqSig) ' Columna de Secuencia
         End If
 
         ' Establecer Descripción por defecto
@@ -449,6 +457,9 @@ Partial Public Class CajaChica
 #End Region
     Private Sub MontoTextBox_KeyPress(sender As Object, e As KeyPressEventArgs)
         Dim tb As TextBox = CType(sender, TextBox)
+
+        ' La coma se escribe como punto decimal
+        If e.KeyChar = ","c Then e.KeyChar = "."c
 
         ' Permitir solo números, punto decimal y teclas de control
         If Not Char.IsControl(e.KeyChar) AndAlso

@@ -241,7 +241,7 @@ Partial Public Class CajaChica
                                                 chkIncluirCerradas.Checked = True
 
                                                 ' Mostrar información inicial con el total
-                                                lblSaldoInfo.Text = "Saldo disponible: S/ " & resultado.Item2.ToString("C2")
+                                                lblSaldoInfo.Text = "Saldo disponible: S/ " & (resultado.Item2 / 100).ToString("C2")
                                             End Sub
 
         ' Actualizar label cuando cambia el combo de origen
@@ -271,7 +271,7 @@ Partial Public Class CajaChica
                                                             If chkIncluirCerradas.Checked AndAlso resultado.Item1 > 0 Then
                                                                 ' Mostrar información incluyendo cajas cerradas
                                                                 lblConCerradas.Visible = True
-                                                                lblConCerradas.Text = "Saldo pendiente: S/ " & resultado.Item2.ToString("C2")
+                                                                lblConCerradas.Text = "Saldo pendiente: S/ " & (resultado.Item2 / 100).ToString("C2")
                                                             Else
                                                                 ' Ocultar información adicional
                                                                 lblConCerradas.Visible = False
@@ -305,7 +305,7 @@ Partial Public Class CajaChica
 
                                          ' Fix truncates toward zero, so "12.349" becomes 1234
                                          ' centavos, not 1235.
-                                         Dim montoRequerido As Integer = Fix(CDbl(montoTxt) * 100)
+                                         Dim montoRequerido As Integer = Fix(CDec(montoTxt) * 100)
                                          ' This only warns. Answering Yes records an amount larger
                                          ' than the available balance.
                                          If montoRequerido > totalDisponible Then
@@ -327,7 +327,7 @@ Partial Public Class CajaChica
                                          Try
                                              ' Recomputed from the same text, so it equals the
                                              ' amount already checked against the balance.
-                                             Dim centavos As Integer = Fix(CDbl(montoTxt) * 100)
+                                             Dim centavos As Integer = Fix(CDec(montoTxt) * 100)
                                              ' The dialog closes before any write. Later errors,
                                              ' including a missing expense box, appear in the main
                                              ' status label and the dialog is not reopened.
@@ -385,6 +385,11 @@ Partial Public Class CajaChica
 
         ' Modal with this window as owner; the call returns once the dialog closes.
         frmAsig.ShowDialog(Me)
+        Dim fuenteNegrita As Font = lblConCerradas.Font
+        Dim fuenteDialogo As Font = frmAsig.Font
+        frmAsig.Dispose()
+        fuenteNegrita.Dispose()
+        fuenteDialogo.Dispose()
     End Sub
 
     Private Sub btnimprimir_Click(sender As System.Object, e As EventArgs) Handles btnimprimir.Click

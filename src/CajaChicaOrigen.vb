@@ -420,16 +420,24 @@ Public Module CajaChicaOrigen
 
         ' Destino elegido: caja chica existente (itemCC>0) o nueva (0)
         Dim itemCC = 0
-        Select Case frmDecision.ShowDialog(owner)
-            Case DialogResult.Cancel
-                Return False
-            Case DialogResult.OK
-                Dim rowSel = TryCast(cboDestino.SelectedItem, DataRowView)
-                ' If nothing is selected, itemCC stays 0 and a new caja chica is created.
-                If rowSel IsNot Nothing Then itemCC = Convert.ToInt32(rowSel("id"))
-            Case Else
-                Return True
-        End Select
+        Try
+            Select Case frmDecision.ShowDialog(owner)
+                Case DialogResult.Cancel
+                    Return False
+                Case DialogResult.OK
+                    Dim rowSel = TryCast(cboDestino.SelectedItem, DataRowView)
+                    ' If nothing is selected, itemCC stays 0 and a new caja chica is created.
+                    If rowSel IsNot Nothing Then itemCC = Convert.ToInt32(rowSel("id"))
+                Case Else
+                    Return True
+            End Select
+        Finally
+            Dim fuentes As Font() = {frmDecision.Font, lblTitulo.Font, txtMonto.Font}
+            frmDecision.Dispose()
+            For Each f As Font In fuentes
+                f.Dispose()
+            Next
+        End Try
 
         ' Resolver el rubro interno donde se rotula la entrega (fuera de la tx)
         Dim idMedioRubro = IdMedioEntrega()

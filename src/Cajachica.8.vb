@@ -557,12 +557,13 @@ Partial Public Class CajaChica
                 MySqlParameterHelper.CreateDecimalParameter("@mlim", vMontoLimite)
             )
             ' LAST_INSERT_ID is read on the same transaction, so it returns this INSERT's id. It
-            ' is stored in LblNumero, which IdCajaActual reads from then on.
-            LblNumero.Text = Convert.ToString(EjecutarScalarTx(tx, "SELECT LAST_INSERT_ID()"))
+            ' is stored in LblNumero after the commit, and IdCajaActual reads it from then on.
+            Dim nuevoId As String = Convert.ToString(EjecutarScalarTx(tx, "SELECT LAST_INSERT_ID()"))
             ' A new box is editable, so migration and sync are allowed for it.
             _estadoCargado = 0
             DatabaseHelper.CommitTransaction(tx)
             tx = Nothing
+            LblNumero.Text = nuevoId
         Catch ex As Exception
             If tx IsNot Nothing Then
                 Try : DatabaseHelper.RollbackTransaction(tx) : Catch : End Try

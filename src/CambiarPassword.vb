@@ -97,8 +97,8 @@ Public Class CambiarPassword
 
         ' --- Cambiar contraseña ---
         Try
-            Dim nuevaPass As String = TxtNueva.Text.Trim()
-            Dim actualPass As String = TxtActual.Text.Trim()
+            Dim nuevaPass As String = TxtNueva.Text
+            Dim actualPass As String = TxtActual.Text
 
             ' 1) MySQL (solo si la sesión está conectada a la BD).
             If claveActualOk Then

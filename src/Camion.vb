@@ -60,7 +60,7 @@ Public Class Camion
                 End Using
             End Using
         Catch ex As Exception
-            MessageBox.Show("Error al insertar el camión: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw New Exception("Error al insertar el camión: " & ex.Message, ex)
         End Try
     End Sub
 
@@ -408,7 +408,7 @@ Public Class Camion
     End Sub
 
     'Calcular Volumen
-    Private Sub TxtAncho_TextChanged(sender As Object, e As EventArgs) Handles TxtAncho.TextChanged
+    Private Sub TxtAncho_TextChanged(sender As Object, e As EventArgs) Handles TxtAncho.TextChanged, txtAlto.TextChanged, Txtlargo.TextChanged
         InvocarCalculo()
     End Sub
 

@@ -66,6 +66,7 @@ Public Class Categoria
     Private ReadOnly btnImg As New Button With {.Text = "Imagen…"}
     Private ReadOnly btnQuit As New Button With {.Text = "Quitar"}
     Private ReadOnly btnSave As New Button With {.Text = "Guardar"}
+    Private bytesCargados As Byte()
 
     Sub New()
         Text = "Categoría" : FormBorderStyle = FormBorderStyle.FixedDialog : StartPosition = FormStartPosition.CenterParent : MaximizeBox = False : MinimizeBox = False
@@ -85,9 +86,11 @@ Public Class Categoria
     End Sub
 
     ''' <summary>
-    ''' No picture is sent as a zero-length array rather than Nothing.
+    ''' No picture is sent as a zero-length array rather than Nothing. A stored picture that
+    ''' could not be shown is sent back unchanged.
     ''' </summary>
     Private Function BytesImagen() As Byte()
+        If pic.Image Is Nothing AndAlso bytesCargados IsNot Nothing Then Return bytesCargados
         Dim bytes = Imagen_Bytes(pic.Image) : Return If(bytes Is Nothing, New Byte() {}, bytes)
     End Function
 
@@ -97,7 +100,7 @@ Public Class Categoria
             Dim dr = ds.Tables(0).Rows(0) : lblId.Text = dr("id").ToString : txtDesc.Text = dr("Descripcion").ToString : txtCom.Text = dr("Comentarios").ToString
             ' An undecodable picture is ignored so the rest of the record still loads.
             Try
-                Dim bytesX = TryCast(dr("Imagen"), Byte())
+                Dim bytesX = TryCast(dr("Imagen"), Byte()) : bytesCargados = bytesX
                 If bytesX IsNot Nothing AndAlso bytesX.Length > 0 Then pic.Image = Bytes_Imagen(bytesX)
             Catch
             End Try
@@ -142,6 +145,6 @@ Public Class Categoria
     End Sub
 
     Private Sub QuitarImagen()
-        pic.Image = Nothing
+        pic.Image = Nothing : bytesCargados = Nothing
     End Sub
 End Class

@@ -175,15 +175,17 @@ Partial Public Class CertificadosDigitales
             Dim claveCifrada() As Byte = CertCrypto.CifrarTexto(clave)
             If BDTools.cnMySQL IsNot Nothing AndAlso BDTools.cnMySQL.State <> ConnectionState.Open Then _
                 BDTools.cnMySQL.Open()
+            Dim rucCarga As String = RucEmpresa()
+            Using tx As MySqlTransaction = BDTools.cnMySQL.BeginTransaction()
             ' desactivar los demás
-            Using cmdOff As New MySqlCommand("UPDATE tbl_certificados_digitales SET estado=0", BDTools.cnMySQL)
+            Using cmdOff As New MySqlCommand("UPDATE tbl_certificados_digitales SET estado=0", BDTools.cnMySQL, tx)
                 cmdOff.ExecuteNonQuery()
             End Using
             Using cmd As New MySqlCommand(
                 "INSERT INTO tbl_certificados_digitales (ruc_empresa,nombre,contenido,clave_cifrada," &
                 "fecha_emision,fecha_vencimiento,huella,estado,usuario_carga) " &
-                "VALUES (@ruc,@nom,@cont,@clave,@fe,@fv,@h,1,@u)", BDTools.cnMySQL)
-                cmd.Parameters.AddWithValue("@ruc", RucEmpresa())
+                "VALUES (@ruc,@nom,@cont,@clave,@fe,@fv,@h,1,@u)", BDTools.cnMySQL, tx)
+                cmd.Parameters.AddWithValue("@ruc", rucCarga)
                 cmd.Parameters.AddWithValue("@nom", nombre)
                 cmd.Parameters.Add("@cont", MySqlDbType.LongBlob).Value = certCifrado
                 cmd.Parameters.Add("@clave", CType(753, MySqlDbType)).Value = claveCifrada
@@ -193,6 +195,8 @@ Partial Public Class CertificadosDigitales
                 cmd.Parameters.AddWithValue("@h", If(huella, ""))
                 cmd.Parameters.AddWithValue("@u", If(BDTools._usuarioLogueado, ""))
                 cmd.ExecuteNonQuery()
+            End Using
+            tx.Commit()
             End Using
             ' también deja la fecha de vencimiento en extensiones
             Try

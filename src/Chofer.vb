@@ -47,7 +47,7 @@ Public Class Chofer
                 End Using
             End Using
         Catch ex As Exception
-            MessageBox.Show("Error al insertar transportista: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw New Exception("Error al insertar transportista: " & ex.Message, ex)
         End Try
     End Sub
 
@@ -63,7 +63,7 @@ Public Class Chofer
                 End Using
             End Using
         Catch ex As Exception
-            MessageBox.Show("Error al actualizar transportista: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw New Exception("Error al actualizar transportista: " & ex.Message, ex)
         End Try
     End Sub
 

@@ -42,7 +42,7 @@ Public Module CierreFlujo
                 "   AND NOT EXISTS (SELECT 1 FROM tbl_inventah i " &
                 "        WHERE i.Referencia1 = CONCAT(v.TipDoc,' ',LPAD(v.id_terminal,3,'0'),'-',LPAD(v.id_venta,6,'0')) " &
                 "           OR (v.Comentarios LIKE 'Pedido:%' " &
-                "               AND i.Referencia1 = CONCAT('PD ', SUBSTRING_INDEX(v.Comentarios,':',-1)))) " &
+                "               AND i.Referencia1 = CONCAT('PD ', TRIM(SUBSTRING_INDEX(v.Comentarios,':',-1))))) " &
                 " ORDER BY v.id_venta",
                 New MySqlParameter() {MySqlParameterHelper.CreateParameter("@c", idCaja, Nothing)})
             If documentos Is Nothing Then Return r

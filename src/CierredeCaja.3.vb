@@ -325,7 +325,7 @@ Partial Public Class CierredeCaja
                 ' Credit notes ('07') subtract, and the other types add.
                 Dim ventaHoy As DataSet = BDTools.CargaDS(
                     "SELECT IFNULL(SUM(CASE WHEN v.tipdoc='07' THEN -v.Total ELSE v.Total END),0) total" &
-                    String.Format(" FROM tbl_ventah v WHERE v.id_caja = {0} AND v.tipdoc IN ('01','03','07','08')", idCaja))
+                    String.Format(" FROM tbl_ventah v WHERE v.id_caja = {0} AND v.estado<>99 AND v.tipdoc IN ('01','03','07','08')", idCaja))
                 Dim ventasHoy As Double = If(ventaHoy Is Nothing, 0, Convert.ToDouble(ventaHoy.Tables(0).Rows(0)("total")))
                 Dim pctHoy As Double = If(ventasHoy > 0, (efeCajaHoy / ventasHoy) * 100, 0)
                 Dim comp As String

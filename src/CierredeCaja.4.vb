@@ -160,7 +160,7 @@ Partial Public Class CierredeCaja
                         and c.id<={2}
                         and cast(Fecha as date) >= DATE_ADD('{3:yyyy-MM-dd}', INTERVAL -6 Month) 
                     
-                    union 
+                    union all 
                     
                     SELECT year(Fecha) Ejercicio, Ucase(Left(monthname(Fecha),3)) Mes, monto Venta, 
                            concat(year(Fecha),'-',lpad(Month(Fecha),2,'0')) MesNum 

@@ -43,11 +43,11 @@ Partial Public Class CierredeCaja
                 Next
 
                 Dim fuenteTotales = FontFactory.GetFont("Helvetica-Bold", 7)
-                ' This total uses the database server's current date rather than fechaCaja. It
+                ' This total uses fechaCaja as the day. It
                 ' counts every order of the terminal for that day except those with estado 99,
                 ' whether invoiced or not. ifnull turns "no orders" into 0 so CDbl never sees a
                 ' null.
-                Dim totalPedidos As Double = CDbl(Conexion.BuscarDato($"select ifnull((select sum(Venta) Total from tbl_pedidoh p where CAST(fechahora AS DATE)= current_date and id_terminal={Conexion.Lblterminal} and estado<>99),0)", 0))
+                Dim totalPedidos As Double = CDbl(Conexion.BuscarDato($"select ifnull((select sum(Venta) Total from tbl_pedidoh p where CAST(fechahora AS DATE)= '{fechaCaja:yyyy-MM-dd}' and id_terminal={Conexion.Lblterminal} and estado<>99),0)", 0))
                 ' Each row must add up to the table's column count, because iTextSharp does not
                 ' draw an unfinished last row. The label spans 5 columns, so the amount lands
                 ' under Saldo.
@@ -108,7 +108,7 @@ Partial Public Class CierredeCaja
         ' Ranked by amount sold, not by quantity. Year and month are both compared, so the same
         ' month of other years is excluded. Grouping by id_articulo and descripcion gives one row
         ' per pair, so an article with two descriptions takes two of the ten places.
-        Dim sql As String = $"select id_articulo, descripcion, Sum(Cantidad) Cantidad, sum(Importe) Venta from vw_detalleventa where year(Fecha)= year('{fechaCaja:yyyy-MM-dd}') and month(Fecha)= month('{fechaCaja:yyyy-MM-dd}') group by id_articulo, descripcion order by Venta desc limit 10"
+        Dim sql As String = $"select id_articulo, descripcion, Sum(Cantidad) Cantidad, sum(Importe) Venta from vw_detalleventa where estado<99 and year(Fecha)= year('{fechaCaja:yyyy-MM-dd}') and month(Fecha)= month('{fechaCaja:yyyy-MM-dd}') group by id_articulo, descripcion order by Venta desc limit 10"
         Using dsDatos As DataSet = BDTools.CargaDS(sql)
             If dsDatos.Tables(0).Rows.Count > 0 Then
                 Dim fuenteDetalle = FontFactory.GetFont("Courier", 6)
@@ -145,7 +145,7 @@ Partial Public Class CierredeCaja
         Me.AgregarCeldaConFormato(tablaMovimientos, "Cantidad", fuenteEncabezado, BaseColor.LightGray, 2, 1)
 
         ' Only movements dated exactly fechaCaja are included.
-        Dim sqlInventario As String = $"select clasemov, tipmov, concat(umedida,'-',descripcion) descripcion, sum(cantidad) Cantidad from vw_inventad where fecha='{fechaCaja:yyyy-MM-dd}' group by clasemov, tipmov, descripcion order by clasemov, tipmov, descripcion"
+        Dim sqlInventario As String = $"select clasemov, tipmov, concat(umedida,'-',descripcion) descripcion, sum(cantidad) Cantidad from vw_inventad where fecha='{fechaCaja:yyyy-MM-dd}' group by clasemov, tipmov, concat(umedida,'-',descripcion) order by clasemov, tipmov, descripcion"
         Using dsDatos As DataSet = BDTools.CargaDS(sqlInventario)
             If dsDatos.Tables(0).Rows.Count > 0 Then
                 Dim fuenteDetalle = FontFactory.GetFont("Courier", 6)

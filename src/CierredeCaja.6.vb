@@ -80,7 +80,7 @@ Partial Public Class CierredeCaja
             AgregarFilaResultado(tp, "Ingresos brutos (todos los métodos)", m.VentaBruta, False, False, False)
             AgregarFilaResultado(tp, "− Descuentos otorgados", -m.Descuentos, False, True, False)
             AgregarFilaResultado(tp, "= Venta neta", m.VentaNeta, True, False, False)
-            AgregarFilaResultado(tp, "− Gastos del día", -m.GastosCaja, False, True, False)
+            AgregarFilaResultado(tp, "− Gastos del día", -System.Math.Abs(m.GastosCaja), False, True, False)
             ' Expenses are subtracted by magnitude, so a stored 150 or −150 gives the same result:
             ' net sale 1,000.00 and expenses 150.00 give 850.00.
             AgregarFilaResultado(tp, "= Resultado del día", m.VentaNeta - System.Math.Abs(m.GastosCaja), True, False, False)

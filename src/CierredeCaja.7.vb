@@ -33,7 +33,7 @@ Partial Public Class CierredeCaja
         If Math.Abs(m.DiferenciaArqueo) > 0.5D Then
             Dim estado = If(m.DiferenciaArqueo > 0, "sobrante", "faltante")
             rojas.Add($"Diferencia de arqueo: S/ {m.DiferenciaArqueo:N2} ({estado} en caja)")
-        ElseIf m.EfectivoNetoCalc > 0 Then
+        ElseIf m.EfectivoNetoCalc > 0 AndAlso ArqueoDeclarado(idCaja) Then
             verdes.Add($"Arqueo declarado coincide con calculado (S/ {m.EfectivoNetoCalc:N2})")
         End If
 
@@ -73,6 +73,19 @@ Partial Public Class CierredeCaja
         tbl.AddCell(celda)
         doc.Add(tbl)
     End Sub
+
+    ' Indica si la caja tiene un efectivo declarado registrado.
+    Private Function ArqueoDeclarado(idCaja As Integer) As Boolean
+        If Not ArqueoCaja.SoportaArqueo() Then Return False
+        Try
+            Dim dt As DataTable = DatabaseHelper.ExecuteQuery("SELECT EfectivoDeclarado FROM tbl_cajah WHERE id = @id",
+                                                              New MySqlParameter() {MySqlParameterHelper.CreateParameter("@id", idCaja, Nothing)})
+            Return dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso Not IsDBNull(dt.Rows(0)("EfectivoDeclarado"))
+        Catch ex As Exception
+            RegistrarError("ArqueoDeclarado", ex)
+            Return False
+        End Try
+    End Function
 
     ' Fila usada en el bloque de resultado de caja: total = renglón destacado,
     ' esNegativo = monto en paréntesis (en rojo si no es bold).
@@ -303,10 +316,10 @@ Partial Public Class CierredeCaja
 
             ' Comparación con el día anterior.
             Try
-                ' This sums every register opened the previous day, while VentaNeta covers only
-                ' this register.
+                ' This sums the shifts of the same terminal opened the previous day, matching
+                ' VentaNeta, which covers only this register.
                 Dim ventaAyer As Decimal = CDec(Val(Conexion.BuscarDato("SELECT IFNULL(SUM(venta),0) FROM tbl_ventah v INNER JOIN tbl_cajah c ON c.id=v.id_caja " &
-                                                                        $"WHERE DATE(c.fecha)='{fechaCaja.AddDays(-1):yyyy-MM-dd}' AND v.estado<>99", 0)))
+                                                                        $"WHERE DATE(c.fecha)='{fechaCaja.AddDays(-1):yyyy-MM-dd}' AND v.estado<>99 AND c.serie=(SELECT serie FROM tbl_cajah WHERE id={idCaja})", 0)))
                 Dim ticketsAyer As Integer
                 If ventaAyer > 0 Then
                     ' Example: 1100 today against 1000 yesterday gives 10, shown as "↑ 10% vs
@@ -316,7 +329,7 @@ Partial Public Class CierredeCaja
                     metricas.VarVentaColor = If(variacion >= 0, New BaseColor(59, 109, 17), New BaseColor(163, 45, 45))
                 End If
                 ticketsAyer = CInt(Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_ventah v INNER JOIN tbl_cajah c ON c.id=v.id_caja " &
-                                                           $"WHERE DATE(c.fecha)='{fechaCaja.AddDays(-1):yyyy-MM-dd}' AND v.estado<>99", 0)))
+                                                           $"WHERE DATE(c.fecha)='{fechaCaja.AddDays(-1):yyyy-MM-dd}' AND v.estado<>99 AND c.serie=(SELECT serie FROM tbl_cajah WHERE id={idCaja})", 0)))
                 If ticketsAyer > 0 Then
                     Dim diferencia As Integer = metricas.CantTickets - ticketsAyer
                     ' Only "+" is added, because a negative difference carries its own sign.

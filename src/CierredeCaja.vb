@@ -15,9 +15,9 @@ Partial Public Class CierredeCaja
     Public Function GenerarReporteCierreCaja(idCaja As Integer, Optional carpetaSalida As String = "") As String
         Try
             Dim fechaCaja As DateTime = BuscarDato($"SELECT FECHA FROM tbl_cajah WHERE ID={idCaja}", 0)
-            ' The suffix is hours followed by seconds. For example, 14:05:37 gives 1437, so two
+            ' The suffix is hours, minutes and seconds. For example, 14:05:37 gives 140537, so two
             ' runs for the same box usually get different names.
-            Dim nombreOp As String = $"{RucdeEmpresa}-DI-{idCaja}-{fechaCaja:dd-MM-yyyy}-{Now:HHss}"
+            Dim nombreOp As String = $"{RucdeEmpresa}-DI-{idCaja}-{fechaCaja:dd-MM-yyyy}-{Now:HHmmss}"
 
             ' Determinar directorio de salida
             Dim directorioSalida As String
@@ -80,6 +80,7 @@ Partial Public Class CierredeCaja
     End Function
     Private Sub InicializarControlChart()
         ' Configurar control Chart para gráficos
+        If Ch IsNot Nothing Then Ch.Dispose()
         Ch = New Chart()
         Ch.Size = New Size(800, 400)
 
@@ -328,7 +329,7 @@ Partial Public Class CierredeCaja
     ''' </summary>
     Private Function ObtenerQueryTicketPromedioOriginal(idCaja As Integer) As String
         ' The numerator sums SubTotal only for lines with venta > 0, excluding the two listed
-        ' articles and limited to the current terminal. The denominator counts every tbl_ventah
+        ' articles, across all terminals. The denominator counts every tbl_ventah
         ' row of the cash box on any terminal. NULLIF turns zero documents into NULL, and the
         ' outer IFNULL then yields 0. Example: 1500.00 over 12 documents gives 125.00.
         Return $"
@@ -354,7 +355,6 @@ SELECT
                 WHERE h.id_caja = {idCaja}
                   AND d.venta > 0
                   AND d.id_articulo NOT IN ('000000A','6190000001')
-                  AND d.id_terminal = {Conexion.Lblterminal}
             ) t
         ), 0
     ) AS TickProm
@@ -374,9 +374,9 @@ SELECT
     ''' </summary>
     Private Function ObtenerQueryAcumuladoSemanaOriginal(fecha As DateTime, idCaja As Integer) As String
         ' Only closed boxes (estado=1) with an id up to this one are summed. Reprinting an old box
-        ' therefore shows the week as it stood then. A week spanning New Year only counts the days
-        ' in the same calendar year as fechaCaja.
-        Return $"select ifnull((SELECT sum(total) TotSemana from tbl_cajah where YEAR(fecha)=YEAR('{fecha:yyyy-MM-dd}') and WEEKOFYEAR(Fecha)=WEEKOFYEAR('{fecha:yyyy-MM-dd}') and id<={idCaja} and estado=1),0) b"
+        ' therefore shows the week as it stood then. A week spanning New Year counts its days
+        ' in both calendar years.
+        Return $"select ifnull((SELECT sum(total) TotSemana from tbl_cajah where YEARWEEK(Fecha,3)=YEARWEEK('{fecha:yyyy-MM-dd}',3) and id<={idCaja} and estado=1),0) b"
     End Function
 
     ''' <summary>

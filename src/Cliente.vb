@@ -261,9 +261,10 @@ Public Class Cliente
             Exit Sub
         End If
 
-        ' The button is enabled again only at the end of this method, so an exception before that
-        ' point leaves it disabled.
+        ' The button is enabled again in the Finally block at the end of this method, so it is
+        ' re-enabled even when an exception occurs.
         CmdSave.Enabled = False
+        Try
 
         ' The choice between insert and update depends only on whether the ID already exists in
         ' tbl_clientes.
@@ -342,7 +343,7 @@ Public Class Cliente
                 .Parameters.AddWithValue("@RucKey", TxtRuc.Text.Trim)
                 .ExecuteNonQuery()
             End With
-            cmd = Nothing
+            cmd.Dispose()
         End If
 
         ' Every save rewrites the fiscal address as id_direccion 0 from the form's address and
@@ -361,7 +362,7 @@ Public Class Cliente
             ' zero or an empty box deletes it, which leaves the client with no limit row.
             If TxtLimite.Text.Trim.Length > 0 Then
                 If CDbl(TxtLimite.Text) > 0.0 Then
-                    UpdateRegistrosS(String.Format("REPLACE INTO tbl_cliente_limit_credit (id_cliente, Monto) VALUES ('{0}', {1});", MySqlHelper.EscapeString(TxtRuc.Text), CDbl(TxtLimite.Text)))
+                    UpdateRegistrosS(String.Format("REPLACE INTO tbl_cliente_limit_credit (id_cliente, Monto) VALUES ('{0}', {1});", MySqlHelper.EscapeString(TxtRuc.Text), CDbl(TxtLimite.Text).ToString(System.Globalization.CultureInfo.InvariantCulture)))
                 Else
                     UpdateRegistrosS(String.Format("DELETE FROM tbl_cliente_limit_credit WHERE  id_cliente='{0}';", MySqlHelper.EscapeString(TxtRuc.Text)))
                 End If
@@ -374,7 +375,9 @@ Public Class Cliente
         'grabando vendedor
         UpdateRegistrosC("INSERT INTO tbl_cliven (ruc, id_vendedor) VALUES ('" & MySqlHelper.EscapeString(TxtRuc.Text) & "', '" & dtVendedor.SelectedValue & "') ON DUPLICATE KEY UPDATE id_vendedor='" & dtVendedor.SelectedValue & "';")
 
-        CmdSave.Enabled = True
+        Finally
+            CmdSave.Enabled = True
+        End Try
 
     End Sub
 

@@ -12,7 +12,7 @@ Public Class ClienteAdd
         longit = CStr(Len(cadenaTexto))
         If CDbl(longit) > 0 Then
             Dim permitido As String = " 0123456789abcdefghijklmnñopqrstuvwxyzABCDEFGHIJKLMNÑOPQRSTUVWXYZ"
-            For i = 0 To CInt(longit)
+            For i = 0 To CInt(longit) - 1
                 letra = Mid(cadenaTexto, i, 1)
                 If InStr(permitido, letra, CompareMethod.Binary) <> 0 Then
                     ' Only a space, the digits and Latin letters including ñ and Ñ are kept.
@@ -322,7 +322,11 @@ Public Class ClienteAdd
                 MessageBox.Show(Main, "No se pudo identificar al cliente para actualizarlo. Cierre y vuelva a abrir el formulario.", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
-            BDTools.UpdateRegistrosS("UPDATE tbl_clientes SET id_tipdoc='" & SqlTxt(Convert.ToString(CboTipo.SelectedValue)) & "',ruc='" & SqlTxt(TxtRuc.Text) & "',nombre='" & SqlTxt(TxtNom.Text.ToUpper.Trim()) & "',direccion='" & SqlTxt(txtDir.Text.ToUpper()) & "',id_ubigeo='" & SqlTxt(TxtUbigeo.Text) & "', email='" & SqlTxt(TxtEmail.Text) & "', telefonos='" & SqlTxt(TxtTelf.Text) & "' where id_cliente=" & idCliente)
+            Dim exitoUpd = BDTools.UpdateRegistrosS("UPDATE tbl_clientes SET id_tipdoc='" & SqlTxt(Convert.ToString(CboTipo.SelectedValue)) & "',ruc='" & SqlTxt(TxtRuc.Text) & "',nombre='" & SqlTxt(TxtNom.Text.ToUpper.Trim()) & "',direccion='" & SqlTxt(txtDir.Text.ToUpper()) & "',id_ubigeo='" & SqlTxt(TxtUbigeo.Text) & "', email='" & SqlTxt(TxtEmail.Text) & "', telefonos='" & SqlTxt(TxtTelf.Text) & "' where id_cliente=" & idCliente)
+            If Not exitoUpd Then
+                MessageBox.Show(Main, "No se pudo guardar el cliente. Revise los datos e intente de nuevo.", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
         End If
 
         ' Avisos por WhatsApp: persistir el consentimiento del cliente (si cambio).

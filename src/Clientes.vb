@@ -101,6 +101,8 @@ Partial Public Class Clientes
 
     Private Sub btnDirecciones_Click(sender As Object, e As EventArgs) Handles btnDirecciones.Click
         Dim Lc_DataSet As New DataSet
+        Me.btnDirecciones.Enabled = False
+        Try
 
         ' Picks clients whose trimmed ruc is 11 characters and that have no row in
         ' tbl_cliedireciones. Rows with estado 99 are left out.
@@ -130,6 +132,9 @@ Partial Public Class Clientes
 
         Next
         Lc_DataSet.Dispose()
+        Finally
+            Me.btnDirecciones.Enabled = True
+        End Try
     End Sub
 
 End Class

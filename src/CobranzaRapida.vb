@@ -21,7 +21,7 @@ Public Class CobranzaRapida
         BDTools.UpdateRegistrosE("INSERT INTO tbl_cuentaxcobrarv (fecha) VALUES (CURRENT_TIMESTAMP());")
         Dim doc As Integer = Conexion.BuscarDato("select last_insert_id()", 0)
         BDTools.UpdateRegistrosS("Set @numero=0;")
-        BDTools.UpdateRegistrosS("INSERT INTO tbl_cuentasxcobrard (voucher,id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto, otros, cuenta) VALUES (" & CStr(doc) & "," & LblSerie.Text & ", " & LblNumero.Text & ", '" & LblTipo.Tag & "', @numero:=@numero+1, '" & Format(TxtDesde.Value, "yyyy-MM-dd") & "'," & Dtmetodo.SelectedValue & ", '" & TxtReferencia.Text.ToUpper().Replace("\", "\\").Replace("'", "''") & "'," & CDbl(TxtAbono.Text) & ", '" & TxtComentarios.Text.ToUpper().Replace("\", "\\").Replace("'", "''") & "','" & cboBanco.SelectedValue & "' );")
+        BDTools.UpdateRegistrosS("INSERT INTO tbl_cuentasxcobrard (voucher,id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto, otros, cuenta) VALUES (" & CStr(doc) & "," & LblSerie.Text & ", " & LblNumero.Text & ", '" & LblTipo.Tag & "', @numero:=@numero+1, '" & Format(TxtDesde.Value, "yyyy-MM-dd") & "'," & Dtmetodo.SelectedValue & ", '" & TxtReferencia.Text.ToUpper().Replace("\", "\\").Replace("'", "''") & "'," & CDbl(TxtAbono.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & TxtComentarios.Text.ToUpper().Replace("\", "\\").Replace("'", "''") & "','" & cboBanco.SelectedValue & "' );")
         Close()
 
     End Sub
@@ -36,8 +36,9 @@ Public Class CobranzaRapida
 
     Private Sub TxtAbono_TextChanged(sender As Object, e As EventArgs) Handles TxtAbono.TextChanged
         If (TxtAbono.Text.Length > 0) Then
-            If (CDbl(TxtAbono.Text) > 0) Then
-                LblSaldo.Text = CDbl(LblLiquidacion.Text) - CDbl(TxtAbono.Text)
+            Dim monto As Double
+            If (Double.TryParse(TxtAbono.Text, monto) AndAlso monto > 0) Then
+                LblSaldo.Text = CDbl(LblLiquidacion.Text) - monto
                 CmdSave.Enabled = True
             Else
                 LblSaldo.Text = ("0.00")

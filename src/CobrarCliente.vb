@@ -16,28 +16,30 @@ Public Class CobrarCliente
             UpdateRegistrosE("INSERT INTO tbl_cuentaxcobrarv (fecha) VALUES (CURRENT_TIMESTAMP());")
             Dim idvoucher As Integer = BuscarDato("select last_insert_id()", 0)
             UpdateRegistrosS("Set @numero=0;")
+            Dim restante As Double = CDbl(TxtAbono.Text)
             For Each item As ListViewItem In ListviewSaldo.Items
                 If item.Checked = True Then
 
                     Dim montocancelado As Double = 0.0
 
-                    ' Each checked document is capped at its own balance in column 5. TxtAbono is
-                    ' not reduced between documents, so every one is compared against the full
-                    ' amount: 100 against a balance of 60 pays 60; against 150 it pays 100.
-                    If CDbl(TxtAbono.Text) > CDbl(item.SubItems(5).Text) Then
+                    ' Each checked document is capped at its own balance in column 5. The amount
+                    ' left after previous documents is reduced as each one is paid, so every one is
+                    ' compared against what remains: 100 against a balance of 60 pays 60; against 150 it pays 100.
+                    If restante > CDbl(item.SubItems(5).Text) Then
                         montocancelado = item.SubItems(5).Text
-                    ElseIf CDbl(TxtAbono.Text) = CDbl(item.SubItems(5).Text) Then
+                    ElseIf restante = CDbl(item.SubItems(5).Text) Then
                         montocancelado = item.SubItems(5).Text
-                    ElseIf CDbl(TxtAbono.Text) < CDbl(item.SubItems(5).Text) Then
-                        montocancelado = TxtAbono.Text
+                    ElseIf restante < CDbl(item.SubItems(5).Text) Then
+                        montocancelado = restante
                     End If
+                    restante -= montocancelado
 
                     item.SubItems(6).Text = Format(montocancelado, "##,##00.00")
                     ' Column 7 is the new balance: 150 - 100 = 50.00.
                     item.SubItems(7).Text = Format((item.SubItems(5).Text - item.SubItems(6).Text), "##,##00.00")
                     ' The amount is stored as a positive value, and the date comes from TxtDesde,
                     ' not the header's timestamp.
-                    UpdateRegistrosS("INSERT INTO tbl_cuentasxcobrard (voucher,id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto, otros, cuenta) VALUES (" & idvoucher & ",'" & EscaparSql(item.SubItems(1).Text) & "', '" & EscaparSql(item.SubItems(2).Text) & "', '" & EscaparSql(item.Text) & "', @numero:=@numero+1, '" & Format(TxtDesde.Value, "yyyy-MM-dd") & "','" & EscaparSql(Convert.ToString(Dtmetodo.SelectedValue)) & "', '" & EscaparSql(TxtReferencia.Text.ToUpper) & "'," & If(montocancelado < 0, montocancelado * -1, montocancelado) & ", '" & EscaparSql(TxtComentarios.Text.ToUpper) & "','" & EscaparSql(Convert.ToString(cboBanco.SelectedValue)) & "' );")
+                    UpdateRegistrosS("INSERT INTO tbl_cuentasxcobrard (voucher,id_terminal, id_venta, tipdoc, sec, fecha, tippag, referencia, Monto, otros, cuenta) VALUES (" & idvoucher & ",'" & EscaparSql(item.SubItems(1).Text) & "', '" & EscaparSql(item.SubItems(2).Text) & "', '" & EscaparSql(item.Text) & "', @numero:=@numero+1, '" & Format(TxtDesde.Value, "yyyy-MM-dd") & "','" & EscaparSql(Convert.ToString(Dtmetodo.SelectedValue)) & "', '" & EscaparSql(TxtReferencia.Text.ToUpper) & "'," & If(montocancelado < 0, montocancelado * -1, montocancelado).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscaparSql(TxtComentarios.Text.ToUpper) & "','" & EscaparSql(Convert.ToString(cboBanco.SelectedValue)) & "' );")
                     ' Unchecking stops the same document from being paid on a later save.
                     item.Checked = False
                 End If
@@ -71,9 +73,10 @@ Public Class CobrarCliente
     Private Sub TxtAbono_TextChanged(sender As Object, e As EventArgs) Handles TxtAbono.TextChanged
         If TxtAbono.Text.Length > 0 Then
 
-            If TxtAbono.Text > 0 Then
+            Dim monto As Double
+            If Double.TryParse(TxtAbono.Text, monto) AndAlso monto > 0 Then
                 ' Example: 500.00 - 200 shows 300.
-                LblSaldo.Text = LblLiquidacion.Text - TxtAbono.Text
+                LblSaldo.Text = LblLiquidacion.Text - monto
                 CmdSave.Enabled = True
             Else
                 LblSaldo.Text = "0.00"

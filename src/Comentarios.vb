@@ -12,7 +12,9 @@ Public Class Comentarios
     Private Sub CmdAperturar_Click(sender As Object, e As EventArgs) Handles CmdAperturar.Click
         ' The text is upper-cased, then backslashes are doubled (MySQL reads them as escapes) and
         ' quotes doubled, so the note is stored as typed.
-        UpdateRegistrosS("update tbl_pedidod set comentarios='" & TxtComentarios.Text.ToUpper.Replace("\", "\\").Replace("'", "''") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & DocumentoEmis.Lstorden.CurrentRow.Tag & "")
+        If DocumentoEmis.Lstorden.CurrentRow IsNot Nothing Then
+            UpdateRegistrosS("update tbl_pedidod set comentarios='" & TxtComentarios.Text.ToUpper.Replace("\", "\\").Replace("'", "''") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & DocumentoEmis.Lstorden.CurrentRow.Tag & "")
+        End If
         CmdCancelar_Click(sender, e)
     End Sub
 
@@ -61,13 +63,14 @@ Public Class Comentarios
         Try
             ' Radius is clamped to at least 2; radius 10 gives a 20-pixel corner arc.
             Dim d As Integer = Math.Max(2, radio) * 2
-            Dim gp As New System.Drawing.Drawing2D.GraphicsPath()
+            Using gp As New System.Drawing.Drawing2D.GraphicsPath()
             gp.AddArc(0, 0, d, d, 180, 90)
             gp.AddArc(b.Width - d - 1, 0, d, d, 270, 90)
             gp.AddArc(b.Width - d - 1, b.Height - d - 1, d, d, 0, 90)
             gp.AddArc(0, b.Height - d - 1, d, d, 90, 90)
             gp.CloseFigure()
             b.Region = New Region(gp)
+            End Using
         Catch
         End Try
     End Sub

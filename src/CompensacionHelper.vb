@@ -175,11 +175,8 @@ Module CompensacionHelper
             BDTools.UpdateRegistrosS(
                 "INSERT INTO tbl_compras_pago (id_compra, fecha_pago, monto, tipo_pago, referencia, usuario) " &
                 $"VALUES ({idFact}, '{fechaPago}', {montoAplicar.ToString("0.00", inv)}, " &
-                $"'NOTA_CREDITO', 'NC {docNC.Replace("'", "''")}', '{usuarioEsc}')")
-
-            BDTools.UpdateRegistrosS(
-                "INSERT INTO tbl_compras_pago (id_compra, fecha_pago, monto, tipo_pago, referencia, usuario) " &
-                $"VALUES ({idNC}, '{fechaPago}', {montoAplicar.ToString("0.00", inv)}, " &
+                $"'NOTA_CREDITO', 'NC {docNC.Replace("'", "''")}', '{usuarioEsc}'), " &
+                $"({idNC}, '{fechaPago}', {montoAplicar.ToString("0.00", inv)}, " &
                 $"'APLICACION_NC', 'Aplicada a {docRef.Replace("'", "''")} (ID {idFact})', '{usuarioEsc}')")
 
             res.Compensado = True : res.Estado = "COMPENSADO"
@@ -187,7 +184,7 @@ Module CompensacionHelper
             GuardarEstadoComp(idNC, res.Estado, res.Obs)
 
         Catch ex As Exception
-            res.Estado = "ERROR" : res.Obs = ex.Message.Replace("'", "''")
+            res.Estado = "ERROR" : res.Obs = ex.Message
             GuardarEstadoComp(idNC, res.Estado, res.Obs)
         End Try
 
@@ -241,11 +238,11 @@ Module CompensacionHelper
         ' is retried, relying on CompensarNC's own duplicate check.
         If CompEstadoDisponible() Then
             sql = "SELECT id FROM tbl_compras_cabecera " &
-                  "WHERE tipo_doc IN ('07','08') AND (comp_estado IS NULL OR comp_estado <> 'COMPENSADO') " &
+                  "WHERE tipo_doc = '07' AND (comp_estado IS NULL OR comp_estado <> 'COMPENSADO') " &
                   "AND estado <> 'ANULADO'"
         Else
             sql = "SELECT id FROM tbl_compras_cabecera " &
-                  "WHERE tipo_doc IN ('07','08') AND estado <> 'ANULADO'"
+                  "WHERE tipo_doc = '07' AND estado <> 'ANULADO'"
         End If
 
         Dim ds = BDTools.CargaDS(sql)

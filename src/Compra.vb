@@ -27,13 +27,17 @@ Public Class Compra
 
         If TxtFactor.Text.Trim.Length = 0 Then TxtFactor.Text = 0
         If TxtTc.Text.Trim.Length = 0 Then TxtTc.Text = 0
+        If Not IsNumeric(TxtTc.Text) Then
+            TxtTc.Focus()
+            Exit Sub
+        End If
 
         If TxtSerie.Text.Trim.Length = 0 Then
             TxtSerie.Focus()
             Exit Sub
         End If
 
-        If TxtCorre.Text.Trim.Length = 0 Then
+        If TxtCorre.Text.Trim.Length = 0 OrElse Not IsNumeric(TxtCorre.Text) Then
             TxtCorre.Focus()
             Exit Sub
         End If
@@ -45,7 +49,7 @@ Public Class Compra
         If IsDate(TxtfVence.Text) = False Then TxtfVence.Text = "01-01-0001"
         Dim Vencimiento As String = Format(CDate(TxtfVence.Text), "yyyy-MM-dd").ToString
         If IsDate(TxtfVence.Text) = False Then Vencimiento = "0001-01-01"
-        BDTools.UpdateRegistrosS(("INSERT INTO tbl_regcompras (id_proveedor, tipdoc, serie, correlativo, femision, fvencimiento, subtotal, igv, total, facigv,tcambio) VALUES ('" & EscaparSql(TxtRuc.Text) & "', '" & dtTipo.SelectedValue & "', '" & EscaparSql(TxtSerie.Text.ToUpper) & "', " & CInt(TxtCorre.Text) & ", '" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', '" & Vencimiento & "', " & CDbl(LblSubTotal.Text) & ", " & CDbl(LblIgv.Text) & ", " & CDbl(TxtTotal.Text) & "," & CDbl(TxtFactor.Text) & "," & CDbl(TxtTc.Text) & ") ON DUPLICATE KEY UPDATE subtotal=" & CDbl(LblSubTotal.Text) & ",igv=" & CDbl(LblIgv.Text) & ",total=" & CDbl(TxtTotal.Text) & ", femision='" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', fvencimiento='" & Vencimiento & "', facigv=" & CDbl(TxtFactor.Text) & ", tcambio=" & CDbl(TxtTc.Text) & ""))
+        BDTools.UpdateRegistrosS(("INSERT INTO tbl_regcompras (id_proveedor, tipdoc, serie, correlativo, femision, fvencimiento, subtotal, igv, total, facigv,tcambio) VALUES ('" & EscaparSql(TxtRuc.Text) & "', '" & dtTipo.SelectedValue & "', '" & EscaparSql(TxtSerie.Text.ToUpper) & "', " & CInt(TxtCorre.Text) & ", '" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', '" & Vencimiento & "', " & Str(CDbl(LblSubTotal.Text)) & ", " & Str(CDbl(LblIgv.Text)) & ", " & Str(CDbl(TxtTotal.Text)) & "," & Str(CDbl(TxtFactor.Text)) & "," & Str(CDbl(TxtTc.Text)) & ") ON DUPLICATE KEY UPDATE subtotal=" & Str(CDbl(LblSubTotal.Text)) & ",igv=" & Str(CDbl(LblIgv.Text)) & ",total=" & Str(CDbl(TxtTotal.Text)) & ", femision='" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', fvencimiento='" & Vencimiento & "', facigv=" & Str(CDbl(TxtFactor.Text)) & ", tcambio=" & Str(CDbl(TxtTc.Text)) & ""))
 
 
         TxtSerie.Text = ""
@@ -65,7 +69,7 @@ Public Class Compra
             CmdGuardar.Enabled = False
             LblSubTotal.Text = "0.00"
             LblIgv.Text = "0.00"
-        ElseIf CDbl(TxtTotal.Text) = 0 Then
+        ElseIf Not IsNumeric(TxtTotal.Text) OrElse CDbl(TxtTotal.Text) = 0 Then
             CmdGuardar.Enabled = False
             LblSubTotal.Text = "0.00"
             LblIgv.Text = "0.00"

@@ -212,7 +212,7 @@ Module Conexion
                 grView.Columns.Insert(0, colChkDir)
             End If
             If BotonEdicion = True Then
-                If grView.Columns(0).Name = "Formula" Then
+                If grView.Columns.Contains("Formula") Then
                     grView.Columns.Remove("Formula")
                 End If
 
@@ -317,7 +317,7 @@ Module Conexion
 
     Public Function CerrarVentanas()
         Dim frmAbierto As Form
-        For Each frmAbierto In My.Application.OpenForms
+        For Each frmAbierto In New System.Collections.ArrayList(My.Application.OpenForms)
             On Error Resume Next
             ' Every open form except Main and frmMenu is closed. Errors from a single close are
             ' skipped.

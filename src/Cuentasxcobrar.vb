@@ -75,6 +75,7 @@ Public Class Cuentasxcobrar
             CobrarCliente.ShowDialog()
         End If
         CmdSave.Enabled = True
+        TxtClie.Enabled = True
     End Sub
 
     Private Sub LstDetalle_ItemChecked(sender As Object, e As ItemCheckedEventArgs) Handles LstDetalle.ItemChecked

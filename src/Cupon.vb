@@ -18,13 +18,17 @@ Public Class Cupon
         If TxtNumero.Text.Trim().Length = 9 Then
             Dim ds As New DataSet
             ' Estado reads 'Pendiente' for any date up to Hasta, including before Desde.
-            ds = BDTools.CargaDS("SELECT  id_cupon, concat('Desde el ',DATE_FORMAT(Desde,'%d/%m/%Y'),' hasta el ',DATE_FORMAT(Hasta,'%d/%m/%Y')) Vigencia, case when current_date>hasta then 'Vencido' else 'Pendiente' end Estado, Factor from tbl_cuponh where id_cupon='" & MySqlHelper.EscapeString(TxtNumero.Text) & "' ")
+            ds = BDTools.CargaDS("SELECT  id_cupon, concat('Desde el ',DATE_FORMAT(Desde,'%d/%m/%Y'),' hasta el ',DATE_FORMAT(Hasta,'%d/%m/%Y')) Vigencia, case when current_date>hasta then 'Vencido' else 'Pendiente' end Estado, Factor from tbl_cuponh where id_cupon='" & MySqlHelper.EscapeString(TxtNumero.Text.Trim()) & "' ")
 
-            ' With no match or more than one, the labels keep their previous values.
+            ' With no match or more than one, the labels are cleared.
             If ds.Tables(0).Rows.Count = 1 Then
                 LblVigencia.Text = ds.Tables(0).Rows(0)(1).ToString()
                 LblEstado.Text = ds.Tables(0).Rows(0)(2).ToString()
                 LblDscto.Text = ds.Tables(0).Rows(0)(3).ToString()
+            Else
+                LblVigencia.Text = ""
+                LblEstado.Text = ""
+                LblDscto.Text = ""
             End If
             ds.Dispose()
         End If

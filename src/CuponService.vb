@@ -28,7 +28,13 @@ Public Module CuponService
                 MySqlParameterHelper.CreateParameter("@s", nuevo))
         Catch
         End Try
-        Return nuevo
+        ' Sign only with the secret that is actually stored, whichever call stored it.
+        Dim guardado As String = Convert.ToString(
+            Conexion.BuscarDato("SELECT cupon_secret FROM tbl_empresa LIMIT 1", 0)).Trim()
+        If guardado.Length = 0 Then
+            Throw New InvalidOperationException("No se pudo guardar el secreto de los cupones.")
+        End If
+        Return guardado
     End Function
 
     ''' <summary>
@@ -118,8 +124,9 @@ Public Module CuponService
         Dim idCupon As String = GenerarId()
         ' ValidarEntrada signs again from the stored Origen, Limite and Vencimiento. These must
         ' hold the same values signed here.
-        Dim firma As String = Firmar(idCupon, "CORTESIA", valor, venc)
+        Dim firma As String = ""
         Try
+            firma = Firmar(idCupon, "CORTESIA", valor, venc)
             DatabaseHelper.ExecuteNonQuery(
                 "INSERT INTO tbl_cuponh " &
                 "(id_cupon, id_oferta, tipdoc, id_terminal, id_venta, " &
@@ -158,10 +165,11 @@ Public Module CuponService
         End If
         Dim venc As Date = Date.Today.AddDays(If(dias > 0, dias, 90))
         Dim idCupon As String = GenerarId()
-        Dim firma As String = Firmar(idCupon, "PREPAGADO", valor, venc)
+        Dim firma As String = ""
 
         Dim trans As MySql.Data.MySqlClient.MySqlTransaction = Nothing
         Try
+            firma = Firmar(idCupon, "PREPAGADO", valor, venc)
             trans = DatabaseHelper.BeginTransaction()
 
             ' FOR UPDATE locks the newest open register of this terminal until commit or rollback.
@@ -283,9 +291,13 @@ Public Module CuponService
                               Convert.ToDateTime(dt.Rows(0)("Vencimiento")))
         ' Compared case-insensitively, so an uppercase hex signature also matches.
         If firmaRecibida.Length > 0 Then
-            Dim firmaCalculada As String = Firmar(idCupon, res.Origen, res.Valor, venc)
-            res.FirmaValida = String.Equals(firmaCalculada, firmaRecibida,
-                                            StringComparison.OrdinalIgnoreCase)
+            ' Without a stored secret no signature can be checked: FirmaValida stays False.
+            Try
+                Dim firmaCalculada As String = Firmar(idCupon, res.Origen, res.Valor, venc)
+                res.FirmaValida = String.Equals(firmaCalculada, firmaRecibida,
+                                                StringComparison.OrdinalIgnoreCase)
+            Catch ex As InvalidOperationException
+            End Try
         End If
         res.Ok = True
         res.Mensaje = "Cupón encontrado."

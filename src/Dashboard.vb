@@ -48,8 +48,8 @@ Public Class Dashboard
             Call UpdateRegistrosS("truncate tbl_tempbr")
 
             ' MesNum pads the month to two digits so '09' sorts before '10' in the ORDER BY below.
-            Call UpdateRegistrosS("insert into tbl_tempbr select 'VBruta' Tipo ,  Ejercicio,concat(Ejercicio,' ', Mes) Periodo,Sum(Venta) venta, MesNum from (SELECT year(fechahora) Ejercicio, Ucase(Left(monthname(fechahora),3)) Mes, Venta, concat(year(fechahora),'-',lpad(Month(FechaHora),2,'0')) MesNum FROM Tbl_ventah where  cast(fechahora as date) >= DATE_ADD(current_date, INTERVAL -1 year)) t group by Ejercicio ,MesNum")
-            Call UpdateRegistrosS("insert into tbl_tempbr  Select 'VBruta' Tipo,Ejercicio,Periodo,0,MesNum from tbl_tempbr where tipo='VNeta' and mesnum not in(select mesnum from tbl_tempbr where tipo='VBruta')")
+            Call UpdateRegistrosS("insert into tbl_tempbr select 'VBruta' Tipo ,  Ejercicio,concat(Ejercicio,' ', Mes) Periodo,Sum(Venta) venta, MesNum from (SELECT year(fechahora) Ejercicio, Ucase(Left(monthname(fechahora),3)) Mes, Venta, concat(year(fechahora),'-',lpad(Month(FechaHora),2,'0')) MesNum FROM Tbl_ventah where  cast(fechahora as date) >= DATE_ADD(DATE_SUB(current_date, INTERVAL DAYOFMONTH(current_date)-1 DAY), INTERVAL -11 month)) t group by Ejercicio ,MesNum")
+            Call UpdateRegistrosS("insert into tbl_tempbr  Select 'VBruta' Tipo,year(d) Ejercicio,concat(year(d),' ',Ucase(Left(monthname(d),3))) Periodo,0,date_format(d,'%Y-%m') MesNum from (select DATE_ADD(current_date, INTERVAL -n month) d from (select 0 n union select 1 union select 2 union select 3 union select 4 union select 5 union select 6 union select 7 union select 8 union select 9 union select 10 union select 11) m) x where date_format(d,'%Y-%m') not in(select mesnum from tbl_tempbr where tipo='VBruta')")
 
             mensualesDS = CargaDS("select * from tbl_tempbr where tipo='VBruta' order by MesNum")
             If mensualesDS.Tables(0).Rows.Count > 0 Then

@@ -220,30 +220,33 @@ Module Declaraciones
 
         If BDTools.IsDestinationReachable(PingState) Then
 
-            Dim Correo As MailMessage = New MailMessage
-            Correo.From = New MailAddress("soporte@proveedor.example", "NANO Invoice - Error ", System.Text.Encoding.UTF8)
-            Correo.IsBodyHtml = True
+            Using Correo As MailMessage = New MailMessage
+                Correo.From = New MailAddress("soporte@proveedor.example", "NANO Invoice - Error ", System.Text.Encoding.UTF8)
+                Correo.IsBodyHtml = True
 
 
-            Dim mails = "soporte@proveedor.example"
-            Correo.[To].Add("soporte@proveedor.example")
-            Correo.Subject = Title & " " & FacturaTransferenciaGratuitaCompleta.NomEmpresa
-            Dim msg As String
-            msg = mensaje
+                Dim mails = "soporte@proveedor.example"
+                Correo.[To].Add("soporte@proveedor.example")
+                Correo.Subject = Title & " " & FacturaTransferenciaGratuitaCompleta.NomEmpresa
+                Dim msg As String
+                msg = mensaje
 
-            My.Application.DoEvents()
+                My.Application.DoEvents()
 
-            Correo.Body = msg
-            Correo.BodyEncoding = System.Text.Encoding.UTF8
-            Correo.IsBodyHtml = True
+                Correo.Body = msg
+                Correo.BodyEncoding = System.Text.Encoding.UTF8
+                Correo.IsBodyHtml = True
 
-            Dim MSmtpClient As New SmtpClient()
-            MSmtpClient.Host = HostEmail
-            MSmtpClient.Port = 587
-            MSmtpClient.EnableSsl = SslEmail
-            MSmtpClient.Credentials = New System.Net.NetworkCredential(UserEmail, PassEmail)
+                Using MSmtpClient As New SmtpClient()
+                    MSmtpClient.Host = HostEmail
+                    MSmtpClient.Port = 587
+                    MSmtpClient.EnableSsl = SslEmail
+                    MSmtpClient.Credentials = New System.Net.NetworkCredential(UserEmail, PassEmail)
 
-            MSmtpClient.Send(Correo)
+                    MSmtpClient.Send(Correo)
+                    Return True
+                End Using
+            End Using
 
         End If
 
@@ -305,7 +308,7 @@ Module Declaraciones
                             VALUES ('{0}', '{1}', '{2}', '{3}', '{4}');", EscSql(ruc), EscSql(establecimiento("Codigo")), EscSql(establecimiento("Tipo")), EscSql(establecimiento("Direccion")), EscSql(tubigeo)))
 
             Catch ex As Exception
-                Console.WriteLine(String.Format("Error procesando establecimiento: {0}", ex.Message))
+                EventLogHelper.LogError("Declaraciones.ProcesarEstablecimientos", ex)
             End Try
         Next
     End Sub

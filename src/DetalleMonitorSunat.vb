@@ -14,6 +14,14 @@ Public Class DetalleMonitorSunat
 
         ' Only Environment.NewLine separates lines, and texto must not be Nothing.
         Dim lineas As String() = texto.Split({Environment.NewLine}, StringSplitOptions.None)
+        Dim fuenteNegrita As New System.Drawing.Font(caja.Font, System.Drawing.FontStyle.Bold)
+        Dim fuenteNormal As New System.Drawing.Font(caja.Font, System.Drawing.FontStyle.Regular)
+        ' The box keeps drawing its text with these fonts (Mono holds them in the text), so they
+        ' are released with the box.
+        AddHandler caja.Disposed, Sub(s, e)
+                                      fuenteNegrita.Dispose()
+                                      fuenteNormal.Dispose()
+                                  End Sub
 
         For Each linea As String In lineas
             If linea.Contains(":") Then
@@ -22,13 +30,13 @@ Public Class DetalleMonitorSunat
                 Dim partes As String() = linea.Split(New Char() {":"c}, 2)
 
                 ' The font is set before each append so the appended text takes that style.
-                caja.SelectionFont = New System.Drawing.Font(caja.Font, System.Drawing.FontStyle.Bold)
+                caja.SelectionFont = fuenteNegrita
                 caja.AppendText(partes(0).Trim() & ": ")
 
-                caja.SelectionFont = New System.Drawing.Font(caja.Font, System.Drawing.FontStyle.Regular)
+                caja.SelectionFont = fuenteNormal
                 caja.AppendText(partes(1).Trim())
             Else
-                caja.SelectionFont = New System.Drawing.Font(caja.Font, System.Drawing.FontStyle.Regular)
+                caja.SelectionFont = fuenteNormal
                 caja.AppendText(linea)
             End If
 

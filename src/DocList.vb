@@ -9,7 +9,7 @@ Public Class DocList
     Private Function AnularDocumentos(ByVal Tipo As String, ByVal Serie As Integer, ByVal Documento As Integer, Anula As Integer) As String
         Dim cmd As MySqlCommand
         Dim registros As MySqlDataReader
-        cmd = New MySqlCommand("call sp_anulardoc", BDTools.cnMySQL)
+        cmd = New MySqlCommand("sp_anulardoc", BDTools.cnMySQL)
         cmd.CommandType = CommandType.StoredProcedure
         Dim tipodoc2 = New MySqlParameter("?Tipo", MySqlDbType.VarString)
         tipodoc2.Direction = ParameterDirection.InputOutput
@@ -32,6 +32,7 @@ Public Class DocList
             registros.Close()
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+            Return ex.Message
         End Try
         Return ""
     End Function
@@ -248,20 +249,25 @@ Public Class DocList
             ActivaTools(False)
             Dim estado_antes = LstDetalle.SelectedItems(0).SubItems(15).Text
             If optComprobantes.Checked = True Then
+                If LstDetalle.SelectedItems(0).Text = "01" AndAlso Not ValidacionComprobanteBase.PuedeComunicarBaja(
+                        Me,
+                        LstDetalle.SelectedItems(0).Text,
+                        LstDetalle.SelectedItems(0).SubItems(1).Text,
+                        LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then
+                    ActivaTools(True)
+                    Return
+                End If
                 AuditoriaAnulaciones.LogAnulacionVenta(
                     LstDetalle.SelectedItems(0).Text,
                     LstDetalle.SelectedItems(0).SubItems(1).Text,
                     LstDetalle.SelectedItems(0).SubItems(2).Text,
                     estado_antes)
-                AnularDocumentos(LstDetalle.SelectedItems(0).Text, LstDetalle.SelectedItems(0).SubItems(1).Text, LstDetalle.SelectedItems(0).SubItems(2).Text, 0)
+                If AnularDocumentos(LstDetalle.SelectedItems(0).Text, LstDetalle.SelectedItems(0).SubItems(1).Text, LstDetalle.SelectedItems(0).SubItems(2).Text, 0) <> "" Then
+                    ActivaTools(True)
+                    Return
+                End If
                 Select Case LstDetalle.SelectedItems(0).Text
                     Case "01"
-                        If Not ValidacionComprobanteBase.PuedeComunicarBaja(
-                        Me,
-                        LstDetalle.SelectedItems(0).Text,
-                        LstDetalle.SelectedItems(0).SubItems(1).Text,
-                        LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then Return
-
                         Invocador.EnviarBajaFactura(LstDetalle.SelectedItems(0).Text, LstDetalle.SelectedItems(0).SubItems(1).Text, LstDetalle.SelectedItems(0).SubItems(2).Text)
 
                     Case "03"
@@ -384,9 +390,11 @@ Public Class DocList
                 If (regg.Tables(0).Rows.Count = 1) Then
                     If (regg.Tables(0).Rows(0)(0) = 1) Then
                         MsgBox("Ingrese la movil de transporte", MsgBoxStyle.Critical, My.Application.Info.Title)
+                        ActivaTools(True)
                         Return
                     ElseIf (regg.Tables(0).Rows(0)(1) = 1) Then
                         MsgBox("Ingrese un transportista", MsgBoxStyle.Critical, My.Application.Info.Title)
+                        ActivaTools(True)
                         Return
                     End If
                 End If

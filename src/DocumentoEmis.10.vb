@@ -47,11 +47,16 @@ Partial Public Class DocumentoEmis
         ' Cuántas cuentas abiertas tiene la mesa (estado 1 = en pedido)
         Dim cuentas As Integer = 0
         Try
-            ' If the query fails, cuentas stays 0 and the touch falls into the new-order branch,
-            ' as if the table were free. A non-numeric table text also becomes id 0 through Val.
-            cuentas = CInt(Val(Convert.ToString(Conexion.BuscarDato("select count(*) from tbl_particiones where id_mesa=" & CInt(Val(m)) & " and estado=1", 0))))
+            ' If the query fails, the touch stops with a warning and nothing is opened. A
+            ' non-numeric table text also becomes id 0 through Val.
+            ' BuscarDato answers "" when the query fails; count(*) always gives a row.
+            Dim n As String = Convert.ToString(Conexion.BuscarDato("select count(*) from tbl_particiones where id_mesa=" & CInt(Val(m)) & " and estado=1", 0))
+            If n = "" Then Throw New InvalidOperationException("El conteo de cuentas de la mesa " & m & " no respondió.")
+            cuentas = CInt(Val(n))
         Catch ex As Exception
             EventLogHelper.LogError("Mesas: no se pudo leer el estado de la mesa", ex, Nothing)
+            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "No se pudo leer el estado de la mesa. Vuelva a cargar las mesas.", MessageBoxEffects.MessageType.Warning)
+            Return
         End Try
 
         ' The count comes from tbl_particiones, but the account is resolved through
@@ -144,6 +149,9 @@ Partial Public Class DocumentoEmis
 
         ' The panel is cleared even when no rows come back, so a table with no open accounts shows
         ' an empty area.
+        For i As Integer = FLPOrdenes.Controls.Count - 1 To 0 Step -1
+            If TypeOf FLPOrdenes.Controls(i) Is Panel Then FLPOrdenes.Controls(i).Dispose()
+        Next
         FLPOrdenes.Controls.Clear()
 
         If ds.Tables(0).Rows.Count > 0 Then
@@ -239,6 +247,10 @@ Partial Public Class DocumentoEmis
         ' too. Cuenta_Click climbs back to the card.
         For Each ctl As Control In tarjeta.Controls
             AddHandler ctl.Click, AddressOf Cuenta_Click
+            If TypeOf ctl Is Label Then
+                Dim f As Font = ctl.Font
+                AddHandler tarjeta.Disposed, Sub(o, ev) f.Dispose()
+            End If
         Next
 
         Return tarjeta

@@ -26,6 +26,9 @@ Partial Public Class DocumentoEmis
         Dim dts As DataSet = BDTools.CargaDS("select case when LENGTH(ean)>0 then EAN else a.id END EAN, Descripcion, Comentarios, Precio, dscto, Imagen, IFNULL(a.id_categorias,0) id_categorias from (tbl_articulos a inner join tbl_listadepreciosdn p on a.id=p.id_articulo) where p.id=" & Conexion.ListaPrecios & filtroWhere & " and a.id in(select id_articulo from tbl_menurest) order by descripcion")
         ' Suspend layout so the panel is not re-laid out for every card added.
         FLPOrdenes.SuspendLayout()
+        For i As Integer = FLPOrdenes.Controls.Count - 1 To 0 Step -1
+            LiberarTarjeta(FLPOrdenes.Controls(i))
+        Next
         FLPOrdenes.Controls.Clear()
         FLPOrdenes.Padding = New Padding(12)
         FLPOrdenes.BackColor = POS_SAND
@@ -59,6 +62,19 @@ Partial Public Class DocumentoEmis
         s1.Visible = False
         FLPOrdenes.Controls.Add(s1)
         FLPOrdenes.ResumeLayout()
+    End Sub
+
+    ' Libera una tarjeta con sus controles hijos, fuentes de etiquetas e imágenes
+    Private Sub LiberarTarjeta(ByVal c As Control)
+        For i As Integer = c.Controls.Count - 1 To 0 Step -1
+            LiberarTarjeta(c.Controls(i))
+        Next
+        ' A label without its own font shows its parent's, which is not the card's to free.
+        Dim fuente As Font = If(TypeOf c Is Label AndAlso c.Font IsNot c.Parent.Font, c.Font, Nothing)
+        Dim imagen As Image = If(TypeOf c Is PictureBox, DirectCast(c, PictureBox).Image, Nothing)
+        c.Dispose()
+        If Not fuente Is Nothing Then fuente.Dispose()
+        If Not imagen Is Nothing Then imagen.Dispose()
     End Sub
 
     ' Arma una tarjeta tipo POS (panel + caja blanca + título + precio + badge)
@@ -269,12 +285,15 @@ Partial Public Class DocumentoEmis
                 Double.TryParse(dts.Tables(0).Rows(0)(2).ToString(), Venta)
                 If Venta > 0 Then
                     LblMonto.Text = FormatCurrency(Venta, 2)
-                    LblDscto.Text = FormatCurrency(CDbl(dts.Tables(0).Rows(0)(3).ToString()), 2)
+                    Dim Dscto As Double = 0
+                    Double.TryParse(dts.Tables(0).Rows(0)(3).ToString(), Dscto)
+                    LblDscto.Text = FormatCurrency(Dscto, 2)
                     ' ifnull returns 0 when the order has no advance payments, instead of NULL.
                     LblAnticipos.Text = FormatCurrency(CDbl(Conexion.BuscarDato("select ifnull((select sum(monto) Monto from tbl_pagoacuenta where id_terminal=" & Conexion.Lblterminal & " and pedido=" & Conexion.LblCorrelativo & "),0)", 0)), 2)
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(Main, ex.Message, "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If Not dts Is Nothing Then
                 dts.Dispose()

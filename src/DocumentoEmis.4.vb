@@ -29,6 +29,7 @@ Partial Public Class DocumentoEmis
         If ModoTrabajo = 1 Then
             If LblMesa.Text.Trim.Length = 0 Then
                 MessageBox.Show(Main, "Seleccione una mesa para poder continuar", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
             End If
         End If
 
@@ -141,7 +142,7 @@ Partial Public Class DocumentoEmis
             Dim ds2 As New DataSet
             ' Required component stock is the component quantity times the line quantity, for
             ' example 2 per unit × 3 units = 6.
-            ds2 = CargaDS("select id_articulo,Cantidad*" & tmp_cantidad & "  from tbl_artcomponente  where id_padre='" & id_padre & "' group by id_padre")
+            ds2 = CargaDS("select id_articulo,Cantidad*" & tmp_cantidad & "  from tbl_artcomponente  where id_padre='" & id_padre & "' group by id_padre,id_articulo")
             If ds2.Tables(0).Rows.Count > 0 Then
                 For j As Integer = 0 To ds2.Tables(0).Rows.Count() - 1
                     If Val(BuscarDato("select stock_dispo from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & ds2.Tables(0).Rows(j).Item(0).ToString & "'", 0)) < ds2.Tables(0).Rows(j).Item(1) Then

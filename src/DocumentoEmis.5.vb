@@ -31,7 +31,7 @@ Partial Public Class DocumentoEmis
         ' Resyncs the terminal counter to the highest order number already saved for it, or 0 if
         ' none. The next order is that value plus one, so this must run before the query below
         ' reads correlativo.
-        BDTools.UpdateRegistrosS("UPDATE tbl_terminales set correlativo=(Select ifnull((select max(id_venta) from tbl_pedidoh where id_terminal=" & Lblterminal & "),0))  where id=" & Lblterminal & " AND TIPDOC='PD';")
+        BDTools.UpdateRegistrosS("UPDATE tbl_terminales set correlativo=(Select ifnull((select max(id_venta) from tbl_pedidoh where id_terminal=tbl_terminales.id),0))  where id IN (select id_terminal from tbl_usuterminal where id_usuario='" & TextoSql(_usuarioLogueado) & "' and tipdoc='PD') AND TIPDOC='PD';")
 
         Dim Tb2 As New DataSet
 
@@ -393,7 +393,7 @@ Partial Public Class DocumentoEmis
             If LblVendedor.Tag = "Nuevo" Then
 
                 ' From here to the end of the sub, a failing statement is skipped and the next one
-                ' runs. LblVendedor.Tag still becomes Editar.
+                ' runs. If the header insert fails, LblVendedor.Tag stays Nuevo.
                 On Error Resume Next
                 ' Buscamos el id_moneda de la lista para pre-cargarla en la cabecera del pedido y evitar registros mal formados de monedas al momento de transmitir
                 Dim moneda As Integer = BuscarDato("select id_moneda from tbl_listapreciosh where id=" & ListaPrecios & "", 0)
@@ -407,6 +407,10 @@ Partial Public Class DocumentoEmis
                                          "ON DUPLICATE KEY UPDATE id_almacen='" & TextoSql(TxtAlm.Text) & "',ID_CLIENTE='" & TextoSql(TxtRuc.Text) & "',tipdoc='" & TipDoc & "', CLIENTE='" & TextoSql(LblClie.Text.ToUpper) & "',Tramo2='" & TextoSql(TxtDir.Text.ToUpper) & "|" & TextoSql(TxtDis.Text.ToUpper) & "', fechadespacho='" & Format(TxtDesde.Value, "yyyy-MM-dd") & "',id_vendedor=IF(id_vendedor IS NULL OR TRIM(id_vendedor)='' OR id_vendedor='0', '" & TextoSql(TxtIdVen.Text) & "', id_vendedor), diferido=" & IIf(ChkDiferido.Checked, 1, 0) & ", ID_LISTAPRECIOS=" & ListaPrecios & ", id_condpago=" & (IIf(Microsoft.VisualBasic.Left(TxtRuc.Text, 2) = "ND", 989, ConPago)).ToString & "")
 
 
+
+                ' UpdateRegistrosS reports a failed insert and raises nothing, so the saved row is
+                ' looked up.
+                If Not VerificarRegistro("select id_venta from tbl_pedidoh where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo) Then Exit Sub
 
                 ' Runs after the header insert so the table links to a saved order.
                 MesaSeguimiento()

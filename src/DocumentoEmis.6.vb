@@ -345,7 +345,7 @@ Partial Public Class DocumentoEmis
                 Dim DSComp As New DataSet
                 ' The required component quantity is the per-unit Cantidad times the new quantity,
                 ' for example 2 per unit × 3 = 6.
-                DSComp = CargaDS("select id_articulo,Cantidad*" & _valorSql & "  from tbl_artcomponente  where id_padre='" & AlmComp & "' group by id_padre")
+                DSComp = CargaDS("select id_articulo,SUM(Cantidad)*" & _valorSql & "  from tbl_artcomponente  where id_padre='" & AlmComp & "' group by id_articulo")
                 If DSComp.Tables(0).Rows.Count > 0 Then
                     For I As Integer = 0 To DSComp.Tables(0).Rows.Count - 1
                         ' Components and bonuses are checked against stock_dispo plus stock_comp,
@@ -358,7 +358,7 @@ Partial Public Class DocumentoEmis
                 End If
                 ' Verificando stock de artículos de bonificaciones
                 Dim DSBon As New DataSet
-                DSBon = CargaDS("select cod_bonif,Cantidad*" & _valorSql & "  from tbl_bonificaciones  where cod_padre='" & AlmComp & "' group by cod_padre")
+                DSBon = CargaDS("select cod_bonif,Cantidad*" & _valorSql & "  from tbl_bonificaciones  where cod_padre='" & AlmComp & "' group by cod_bonif")
                 If DSBon.Tables(0).Rows.Count > 0 Then
                     For I As Integer = 0 To DSBon.Tables(0).Rows.Count - 1
                         If Val(BuscarDato("select (stock_dispo+stock_comp) from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & DSBon.Tables(0).Rows(I)(0).ToString & "'", 0)) < DSBon.Tables(0).Rows(I)(1) Then

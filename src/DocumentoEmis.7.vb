@@ -10,6 +10,7 @@ Partial Public Class DocumentoEmis
 
     Private Sub Lstorden_KeyDown(sender As Object, e As KeyEventArgs) Handles Lstorden.KeyDown
         If e.KeyCode = Keys.Delete Then
+          If Lstorden.CurrentRow Is Nothing Then Return
           If EstadoPedido() = 2 Then
                 MessageBox.Show(Main, "La cuenta ya está impresa y quedó bloqueada para edición. " & _
                                 "Para modificarla, reábrala o anúlela.", _
@@ -113,7 +114,7 @@ Partial Public Class DocumentoEmis
                 Me.TextBox1.Enabled = True
                 Cabecera()
                 If TxtRuc.Text.Trim().Length > 0 Then
-                    If TxtRuc.Text = 0 Then
+                    If IsNumeric(TxtRuc.Text) AndAlso Val(TxtRuc.Text) = 0 Then
                     Else
                         TextBox1.Focus()
                     End If
@@ -193,6 +194,7 @@ Partial Public Class DocumentoEmis
         Dim rgn As Region = New Region(New Rectangle(0, 0, ClientRectangle.Width, ClientRectangle.Height))
         sizeGripRectangle = New Rectangle(ClientRectangle.Width - tolerance, ClientRectangle.Height - tolerance, tolerance, tolerance)
         rgn.Exclude(sizeGripRectangle)
+        rgn.Dispose()
         Invalidate()
     End Sub
 
@@ -207,7 +209,7 @@ Partial Public Class DocumentoEmis
             ClienteAdd.CboTipo.SelectedValue = 6
         ElseIf TxtRuc.Text.Trim.Length = 8 Then
             ClienteAdd.CboTipo.SelectedValue = 1
-        Else
+        ElseIf dtTipo Is Nothing OrElse dtTipo.Rows.Count = 0 OrElse dtTipo.Rows(0)(0).ToString() = "0" Then
             ClienteAdd.CboTipo.SelectedValue = 0 ' Documento
         End If
         ClienteAdd.ShowDialog()

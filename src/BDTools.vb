@@ -318,7 +318,7 @@ Module BDTools
             _anSet = CargaDS(_sql)
             ' The list is cleared only after the query. If CargaDS returned Nothing, the next line
             ' throws and the Catch leaves the list empty.
-            LiberarControles(DocumentoEmis.FLPOrdenes)
+            DocumentoEmis.LimpiarFLPOrdenes()
             DocumentoEmis.FLPOrdenes.Controls.Clear()
             DocumentoEmis.FLPOrdenes.AutoScroll = True
 
@@ -898,17 +898,6 @@ Module BDTools
         DocumentoEmis.FLPOrdenes.Controls.Add(cmdOculto)
     End Sub
 
-    ' Libera los controles hijos y las fuentes propias (no heredadas del contenedor).
-    Private Sub LiberarControles(ByVal contenedor As Control)
-        For i As Integer = contenedor.Controls.Count - 1 To 0 Step -1
-            Dim c As Control = contenedor.Controls(i)
-            LiberarControles(c)
-            Dim f As Font = If(c.Font IsNot contenedor.Font, c.Font, Nothing)
-            c.Dispose()
-            If f IsNot Nothing Then f.Dispose()
-        Next
-    End Sub
-
     Private Sub PanelOrden_MouseEnter(ByVal sender As Object, ByVal e As EventArgs)
         ' Efecto hover simple para el panel principal
         Dim panelTemp As Panel = ObtenerPanelPrincipal(sender)
@@ -1409,7 +1398,7 @@ AbrirWaWebManual:
         DocumentoEmis.LblCor.Text = Right(dato, 6)
         ' Ocultar las ordenes de pedido
         If ModoTrabajo = 0 Then
-            LiberarControles(DocumentoEmis.FLPOrdenes)
+            DocumentoEmis.LimpiarFLPOrdenes()
             DocumentoEmis.FLPOrdenes.Controls.Clear()
         End If
         'Cargar Pedido

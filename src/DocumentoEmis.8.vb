@@ -66,8 +66,27 @@ Partial Public Class DocumentoEmis
     End Sub
 
     Private Sub btnMenuOrder_Click(sender As Object, e As EventArgs) Handles btnMenuOrder.Click
-        FLPOrdenes.Controls.Clear()
+        LimpiarFLPOrdenes()
         CategoriasLoad()
+    End Sub
+
+    Friend Sub LimpiarFLPOrdenes()
+        Dim fuentes As New List(Of Font)
+        ReunirFuentes(FLPOrdenes, fuentes)
+        For i As Integer = FLPOrdenes.Controls.Count - 1 To 0 Step -1
+            FLPOrdenes.Controls(i).Dispose()
+        Next
+        FLPOrdenes.Controls.Clear()
+        For Each f As Font In fuentes
+            f.Dispose()
+        Next
+    End Sub
+
+    Private Sub ReunirFuentes(ByVal padre As Control, ByVal fuentes As List(Of Font))
+        For Each c As Control In padre.Controls
+            If c.Font IsNot padre.Font AndAlso Not fuentes.Contains(c.Font) Then fuentes.Add(c.Font)
+            ReunirFuentes(c, fuentes)
+        Next
     End Sub
 
     Private Sub btnCloseOrder_Click(sender As Object, e As EventArgs) Handles btnCloseOrder.Click
@@ -85,7 +104,7 @@ Partial Public Class DocumentoEmis
         ' category.
         dts = BDTools.CargaDS("select c.id, c.Descripcion, (select count(*) from tbl_articulos a where a.id_categorias=c.id and a.id in (select id_articulo from tbl_menurest)) as cant from tbl_categorias c where c.id in (select id_categorias from tbl_articulos where id in(select id_articulo from tbl_menurest)) group by c.id, c.Descripcion ORDER BY c.Descripcion")
 
-        FLPOrdenes.Controls.Clear()
+        LimpiarFLPOrdenes()
 
         If dts.Tables(0).Rows.Count > 0 Then
             For i As Integer = 0 To dts.Tables(0).Rows.Count - 1
@@ -245,7 +264,7 @@ Partial Public Class DocumentoEmis
         Catch
         End Try
 
-        FLPOrdenes.Controls.Clear()
+        LimpiarFLPOrdenes()
 
         Dim btnVolver As New Button() With {
             .Text      = "◀  Volver",

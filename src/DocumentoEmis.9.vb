@@ -279,7 +279,7 @@ Partial Public Class DocumentoEmis
         FLPOrdenes.SuspendLayout()
 
         Try
-            FLPOrdenes.Controls.Clear()
+            LimpiarFLPOrdenes()
             FLPOrdenes.Padding = New Padding(12)
             FLPOrdenes.BackColor = POS_SAND
 

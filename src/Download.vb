@@ -57,10 +57,13 @@ Public Class Download
                     Dim cmdLeer As System.IO.StreamReader = cmdComando.StandardOutput
 
                     cmdEscribir.WriteLine("mysql --host=localhost --user=root --password=YOUR_DB_PASSWORD " + Declaraciones.BDNom + " < """ + ArchivoSQL + """")
-                    UpdateRegistrosS("insert ignore into tbl_updatefiles (filename,fecha) values('" + EscaparSQL(ArchivoSQLName) + "', CURRENT_TIMESTAMP)")
-                    EmailBDUpdate(ArchivoSQLName)
+                    cmdEscribir.WriteLine("exit %ERRORLEVEL%")
                     cmdEscribir.Close()
                     cmdComando.WaitForExit()
+                    If cmdComando.ExitCode = 0 Then
+                        UpdateRegistrosS("insert ignore into tbl_updatefiles (filename,fecha) values('" + EscaparSQL(ArchivoSQLName) + "', CURRENT_TIMESTAMP)")
+                        EmailBDUpdate(ArchivoSQLName)
+                    End If
                     cmdComando.Close()
                 End If
                 My.Computer.FileSystem.DeleteFile(ArchivoSQL)
@@ -101,6 +104,8 @@ Public Class Download
             UpdateRegistrosE("insert into tbl_sincornizacount values(current_date,1) ON DUPLICATE KEY UPDATE  cuenta=cuenta+1")
             LblMensaje.Text &= vbCr & "Procesos finalizados"
         Catch ex As Exception
+            CmdCerrar.Enabled = True
+            LblMensaje.Text = String.Format("Error en el proceso: {0}", ex.Message)
         End Try
     End Sub
     Private Function EmailBDUpdate(ByVal Ruta As String) As Boolean
@@ -141,7 +146,7 @@ Public Class Download
                 While Not reader.Peek = -1
                     Dim NAMEFTP = reader.ReadLine.ToString
                     Dim strings() As String = Split(NAMEFTP, ".")
-                    If strings(1).ToString = "xml" Then
+                    If strings.Length > 1 AndAlso strings(strings.Length - 1).ToString = "xml" Then
                         Application.DoEvents()
                         If My.Computer.FileSystem.FileExists(Declaraciones.DownloadFTP & "\" & NAMEFTP) = True Then My.Computer.FileSystem.DeleteFile(Declaraciones.DownloadFTP & "\" & NAMEFTP)
                         If NAMEFTP.ToString = BuscarDato("SELECT ifnull((select archivo from tbl_fileunique where archivo='" + EscaparSQL(NAMEFTP.ToString) + "'),'')", 0) Then
@@ -167,7 +172,7 @@ Public Class Download
             End Using
             response.Close()
         Catch ex As Exception
-
+            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, String.Format("Error en la descarga: {0}", ex.Message), MessageBoxEffects.MessageType.ErrorType)
         End Try
     End Sub
     Private Sub DescargarSQL()
@@ -183,7 +188,7 @@ Public Class Download
 
                     Dim NAMEFTP = reader.ReadLine.ToString
                     Dim strings() As String = Split(NAMEFTP, ".")
-                    If strings(1).ToString = "sql" Then
+                    If strings.Length > 1 AndAlso strings(strings.Length - 1).ToString = "sql" Then
                         LblMensaje.Text = "Descargando SQL " & NAMEFTP
                         Application.DoEvents()
                         If My.Computer.FileSystem.FileExists(Declaraciones.DownloadSQL & "\" & NAMEFTP) = True Then My.Computer.FileSystem.DeleteFile(Declaraciones.DownloadSQL & "\" & NAMEFTP)

@@ -5,7 +5,7 @@ Public Class EditarVoucherCobranza
     Private Sub CmdSave_Click(sender As Object, e As EventArgs) Handles CmdSave.Click
         For Each dt As DataGridViewRow In dtDetalle.Rows
             If dt.Cells(1).Value IsNot Nothing Then
-                UpdateRegistrosS("update tbl_cuentasxcobrard set tippag=" & dt.Cells(6).Value & ",fecha='" & Format(CDate(dt.Cells(5).Value), "yyyy-MM-dd") & "',referencia='" & Replace(Replace(CStr(dt.Cells(8).Value & ""), "\", "\\"), "'", "''") & "', monto=" & CDbl(dt.Cells(9).Value) & " where voucher=" & dt.Cells(0).Value & " and sec=" & dt.Cells(1).Value & "")
+                UpdateRegistrosS("update tbl_cuentasxcobrard set tippag=" & dt.Cells(6).Value & ",fecha='" & Format(CDate(dt.Cells(5).Value), "yyyy-MM-dd") & "',referencia='" & Replace(Replace(CStr(dt.Cells(8).Value & ""), "\", "\\"), "'", "''") & "', monto=" & CDbl(dt.Cells(9).Value).ToString(System.Globalization.CultureInfo.InvariantCulture) & " where voucher=" & dt.Cells(0).Value & " and sec=" & dt.Cells(1).Value & "")
             End If
         Next
         Carga(CInt(Me.Tag))
@@ -70,11 +70,13 @@ Public Class EditarVoucherCobranza
         dtDetalle.CommitEdit(DataGridViewDataErrorContexts.Commit)
     End Sub
 
-    Private Sub dtDetalle_UserDeletedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles dtDetalle.UserDeletedRow
+    Private Sub dtDetalle_UserDeletedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles dtDetalle.UserDeletingRow
         Dim result As DialogResult
         result = MessageBox.Show("¿Desea anular el registro de todas formas?", "Confirmar anulación", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If result = DialogResult.Yes Then
             UpdateRegistrosC("DELETE FROM tbl_cuentasxcobrard WHERE  voucher=" & e.Row.Cells(0).Value & " AND sec=" & e.Row.Cells(1).Value & " ;")
+        Else
+            e.Cancel = True
         End If
     End Sub
 End Class

@@ -79,7 +79,7 @@ Public Class EmailPDF
                 ' Inserts the client filter before "Order by", so the query must already have a
                 ' WHERE clause. For example, "...WHERE x=1 Order by f" becomes "...WHERE x=1 and
                 ' id_Cliente='7' Order by  f".
-                Dim sqlExtras As String = sqlTag.Replace("Order by", String.Format("and id_Cliente='{0}' Order by ", idCliente))
+                Dim sqlExtras As String = System.Text.RegularExpressions.Regex.Replace(sqlTag, "Order by", Function(m) String.Format("and id_Cliente='{0}' Order by ", idCliente), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 Dim ds = BDTools.CargaDS(sqlExtras)
                 If ds IsNot Nothing AndAlso ds.Tables(0).Rows.Count > 0 Then
                     adjuntos.Add(String.Format("• {0} documento(s) firmado(s) anexo(s) (XML/PDF)", ds.Tables(0).Rows.Count))
@@ -98,7 +98,7 @@ Public Class EmailPDF
     End Sub
 
     Private Function ValidarMail(ByVal sMail As String) As Boolean
-        Return System.Text.RegularExpressions.Regex.IsMatch(sMail, "^([\w-]+\.)*?[\w-]+@[\w-]+\.([\w-]+\.)*?[\w]+$")
+        Return System.Text.RegularExpressions.Regex.IsMatch(sMail, "^([\w!#$%&'*+/=?^`{|}~-]+\.)*?[\w!#$%&'*+/=?^`{|}~-]+@[\w-]+\.([\w-]+\.)*?[\w]+$")
     End Function
 
     Private Sub dtEmail_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles dtEmail.CellEndEdit
@@ -171,14 +171,15 @@ Public Class EmailPDF
 
         Try
             ' Si el padre trajo documentos firmados adicionales (XML/PDF), generarlos en /temp/ y adjuntarlos.
-            Dim pathExtras As String = My.Application.Info.DirectoryPath & "\temp\"
+            Dim pathExtras As String = My.Application.Info.DirectoryPath & "\temp\" & Guid.NewGuid().ToString("N") & "\"
+            Directory.CreateDirectory(pathExtras)
             ' If generating the extra documents fails, the error is logged and the mail is still
             ' sent without them.
             Try
                 Dim sqlTag As String = If(ToolStrip.Tag, "").ToString()
-                If sqlTag.Length > 0 AndAlso Label1.Tag IsNot Nothing Then
+                If sqlTag.Length > 0 AndAlso sqlTag.IndexOf("Order by", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso Label1.Tag IsNot Nothing Then
                     Dim idCliente As String = Label1.Tag.ToString().Replace("\", "\\").Replace("'", "''")
-                    Dim sqlExtras As String = sqlTag.Replace("Order by", String.Format("and id_Cliente='{0}' Order by ", idCliente))
+                    Dim sqlExtras As String = System.Text.RegularExpressions.Regex.Replace(sqlTag, "Order by", Function(m) String.Format("and id_Cliente='{0}' Order by ", idCliente), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     Dim ds = BDTools.CargaDS(sqlExtras)
                     If ds IsNot Nothing AndAlso ds.Tables(0).Rows.Count > 0 Then
                         For Each row As DataRow In ds.Tables(0).Rows
@@ -197,6 +198,10 @@ Public Class EmailPDF
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Correo enviado correctamente.", MessageBoxEffects.MessageType.Success)
                 Me.Close()
             End If
+            Try
+                Directory.Delete(pathExtras, True)
+            Catch
+            End Try
         Finally
             btnEnviarBtn.Enabled = True
             btnCancelar.Enabled = True

@@ -7,6 +7,8 @@ Public Class Empresa
     Private _logoBytes() As Byte = Nothing
     ' Opción de captura de efectivo a caja chica al cerrar caja.
     Private _chkCapturaCC As CheckBox
+    ' Indica que el guardado dejó un aviso de sincronización del logo en la barra de estado.
+    Private _avisoLogo As Boolean = False
 
     Private Sub Empresa_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -164,12 +166,13 @@ Public Class Empresa
             End Using
             ' Whether to insert or update depends only on whether a row with this id already
             ' exists.
+            _avisoLogo = False
             If existe Then
                 Actualizar()
             Else
                 Insertar()
             End If
-            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Información guardada correctamente.", MessageBoxEffects.MessageType.Success)
+            If Not _avisoLogo Then MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Información guardada correctamente.", MessageBoxEffects.MessageType.Success)
         Catch ex As Exception
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, ex.Message, MessageBoxEffects.MessageType.ErrorType)
         Finally
@@ -261,6 +264,7 @@ Public Class Empresa
             End Try
         Catch ex As Exception
             EventLogHelper.LogError("Empresa.SincronizarLogoSociedades", ex, $"ruc={ruc}")
+            _avisoLogo = True
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Logo guardado localmente, pero no se pudo sincronizar a sociedades.tbl_logos: " & ex.Message, MessageBoxEffects.MessageType.Warning)
         End Try
     End Sub

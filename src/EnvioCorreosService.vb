@@ -96,17 +96,10 @@ Public Class EnvioCorreosService
 
             Dim directoriosAProcesar As New List(Of String)
 
-            ' If the root itself holds files, it is processed like any subfolder. Its own name
-            ' must parse, or the root is moved to the error store.
-            If TieneArchivosValidos(rutaDocumentos) Then
-                directoriosAProcesar.Add(rutaDocumentos)
-                Console.WriteLine("El directorio principal contiene archivos válidos y será procesado")
-            End If
-
             Dim opcionBusqueda As SearchOption = If(buscarRecursivo, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)
 
-            ' With recursion every nested level is listed. The root was already added above, so it
-            ' is not listed twice.
+            ' With recursion every nested level is listed. The root is not part of this list and
+            ' is added separately below, so it is not listed twice.
             Dim subdirectorios() = Directory.GetDirectories(rutaDocumentos, "*", opcionBusqueda)
 
             For Each subdir In subdirectorios
@@ -114,6 +107,13 @@ Public Class EnvioCorreosService
                     directoriosAProcesar.Add(subdir)
                 End If
             Next
+
+            ' If the root itself holds files, it is processed like any subfolder, after all of
+            ' its subfolders. Its own name must parse, or the root is moved to the error store.
+            If TieneArchivosValidos(rutaDocumentos) Then
+                directoriosAProcesar.Add(rutaDocumentos)
+                Console.WriteLine("El directorio principal contiene archivos válidos y será procesado")
+            End If
 
             Console.WriteLine($"Total directorios a procesar: {directoriosAProcesar.Count}")
 
@@ -413,9 +413,9 @@ Public Class EnvioCorreosService
                             archivosMovidos += 1
                             Console.WriteLine($"Archivo movido ({i} intento): {nombreArchivo}")
                             Exit For
-                        Catch ioEx As IOException When i < 5
+                        Catch ioEx As IOException
                             Console.WriteLine($"Intento {i} fallado para {nombreArchivo}: {ioEx.Message}")
-                            System.Threading.Thread.Sleep(200 * i)
+                            If i < 5 Then System.Threading.Thread.Sleep(200 * i)
                         End Try
                     Next
 
@@ -889,6 +889,8 @@ Public Class EnvioCorreosService
             sb.AppendLine($"❌ Error: {ex.Message}")
             sb.AppendLine($"Tipo: {ex.GetType().Name}")
         End Try
+
+        Console.WriteLine(sb.ToString())
 
     End Sub
 

@@ -587,6 +587,7 @@ Module Eprint
                     End Using
                     Dim bn As System.Drawing.Bitmap = ConvertToBlackWhite(escalado, 128)
                     Dim datos() As Byte = ConvertBitmapToPrinterFormat(bn)
+                    bn.Dispose()
                     Dim bytesPorLinea As Integer = CInt(Math.Ceiling(ancho / 8.0))
                     Dim xL As Byte = CByte(bytesPorLinea And 255)
                     Dim xH As Byte = CByte((bytesPorLinea >> 8) And 255)
@@ -653,6 +654,10 @@ Module Eprint
         Try
             EImpCajESCNuevo(id, Impresora)
         Catch ex As Exception
+            Try
+                prn.ClosePrint()
+            Catch
+            End Try
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Prirorio Negocios")
         End Try
     End Sub

@@ -182,8 +182,8 @@ Public Class EscPosCajaChica
             For Each rwDoc As Object In dsDoc.Tables(0).Rows
                 Dim montoDoc As Decimal = If(IsDBNull(rwDoc("monto")), 0D, Convert.ToDecimal(rwDoc("monto")))
                 totalDocs += montoDoc
-                ' Marca “√” para documentos que ya pasaron SUNAT + documento + proveedor
-                Dim izq As String = If(Not IsDBNull(rwDoc("validado")) AndAlso Convert.ToInt32(rwDoc("validado")) = 1, "√ ", "") & rwDoc("documento").ToString().Trim()
+                ' Marca “*” para documentos que ya pasaron SUNAT + documento + proveedor
+                Dim izq As String = If(Not IsDBNull(rwDoc("validado")) AndAlso Convert.ToInt32(rwDoc("validado")) = 1, "* ", "") & rwDoc("documento").ToString().Trim()
                 Dim proveedorDoc As String = rwDoc("proveedor").ToString().Trim()
                 Dim descripDoc As String = rwDoc("descripcion").ToString().Trim()
                 Dim izq2 As String = izq

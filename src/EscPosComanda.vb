@@ -215,7 +215,7 @@ Public Class EscPosComanda
 
     Private Sub Init()
         buffer.AddRange(New Byte() {27, 64})
-        buffer.AddRange(New Byte() {27, 116, 16})
+        buffer.AddRange(New Byte() {27, 116, 19}) ' ESC t 19: PC858, the code page of the text
     End Sub
     Private Sub Center()
         buffer.AddRange(New Byte() {27, 97, 1})

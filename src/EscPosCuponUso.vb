@@ -103,9 +103,9 @@ Public Class EscPosCuponUso
     '=== Rutinas ESC/POS ===
 
     Private Sub Init()
-        ' ESC@ (init) + ESC t 16 (tabla de caracteres)
+        ' ESC@ (init) + ESC t 19 (tabla de caracteres)
         buffer.AddRange(New Byte() {ESC, &H40})
-        buffer.AddRange(New Byte() {ESC, &H74, &H10})
+        buffer.AddRange(New Byte() {ESC, &H74, &H13})
     End Sub
 
     Private Sub Center()

@@ -171,10 +171,11 @@ Public Class EscPosDocumentoVenta
 
         Ctl(cNlqOff)
 
+        ' The view's Fecha is the date alone; FechaHora also carries the time that is printed.
         Dim fecha As Date
-        DateTime.TryParse(Col(cab, "Fecha"), fecha)
+        If Not DateTime.TryParse(Col(cab, "FechaHora"), fecha) Then fecha = Now
 
-        PT("FECHA: " & Now.ToString("dd/MM/yyyy HH:mm"))
+        PT("FECHA: " & fecha.ToString("dd/MM/yyyy HH:mm"))
         PT("MONEDA: " & moneda.ToUpper())
         PBig(False, "CLIENTE: " & Col(cab, "ruc") & "-" & Col(cab, "Cliente"))
         If Not String.IsNullOrWhiteSpace(mesa) Then

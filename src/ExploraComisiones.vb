@@ -81,7 +81,7 @@ Public Class ExploraComisiones
         Dim ultimoMes As String = ""
         Dim alternar As Boolean = False
         For Each item As ListViewItem In LstDetalle.Items
-            Dim mesKey As String = item.SubItems(5).Text
+            Dim mesKey As String = item.SubItems(0).Text & "-" & item.SubItems(1).Text
             If mesKey <> ultimoMes Then
                 alternar = Not alternar
                 ultimoMes = mesKey

@@ -344,7 +344,7 @@ Module Factura21
                             '' añadimos los items 
                             PrepaidPayment = New PaymentType With {
                                 .ID = New IdentifierType With {.schemeID = tdAnt, .Value = SerieAnt},
-                                .PaidAmount = New AmountType() With {.Value = Format(dr("monto"), "###,##00.00")},
+                                .PaidAmount = New AmountType() With {.currencyID = IsoMOneda, .Value = Format(dr("monto"), "###,##00.00")},
                                 .InstructionID = New IdentifierType With {
                                     .schemeID = "6", .Value = FacturaTransferenciaGratuitaCompleta.RucEmpresa}
                             }
@@ -375,7 +375,7 @@ Module Factura21
                         },
                         .TaxScheme = New TaxSchemeType With {
                             .ID = New IdentifierType With {
-                                .schemeID = "UN/ECE 5305",
+                                .schemeID = "UN/ECE 5153",
                                 .schemeAgencyID = "6",
                                 .Value = "1000"
                             },
@@ -388,18 +388,18 @@ Module Factura21
                     If Gratuita > 0 Then
                         Dim MontoOpeGrat As Double = Gratuita / (1 + (FactorIGV / 100))
                         tTrLeg = New TaxSubtotalType()
-                        tTrLeg.TaxableAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(Gratuita, "###,##00.00")}
+                        tTrLeg.TaxableAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(MontoOpeGrat, "###,##00.00")}
                         tTrLeg.TaxAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(MontoOpeGrat * (FactorIGV / 100), "###,##00.00")}
                         tTrLeg.TaxCategory = New TaxCategoryType With {
                         .ID = New IdentifierType With {
                             .schemeID = "UN/ECE 5305",
                             .schemeName = "Tax Category Identifier",
                             .schemeAgencyName = "United Nations Economic Commission for Europe",
-                            .Value = "S"
+                            .Value = "Z"
                         },
                         .TaxScheme = New TaxSchemeType With {
                             .ID = New IdentifierType With {
-                                .schemeID = "UN/ECE 5305",
+                                .schemeID = "UN/ECE 5153",
                                 .schemeAgencyID = "6",
                                 .Value = "9996"
                             },
@@ -414,7 +414,7 @@ Module Factura21
                         .TaxTotal = {New TaxTotalType With {.TaxSubtotal = {TrTrib, TotalGrat}, .TaxAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(CDbl(DS.Tables(0).Rows(0).Item("impuestos")), "###,##00.00")}}}
                     End If
                     .LegalMonetaryTotal = New MonetaryTotalType With {
-                        .TaxExclusiveAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(CDbl(DS.Tables(0).Rows(0).Item("impuestos")), "###,##00.00")},
+                        .TaxExclusiveAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(CDbl(DS.Tables(0).Rows(0).Item("subtotal")), "###,##00.00")},
                         .TaxInclusiveAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(CDbl(DS.Tables(0).Rows(0).Item("venta")), "###,##00.00")},
                         .LineExtensionAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(CDbl(DS.Tables(0).Rows(0).Item("SubTotal")), "###,##00.00")},
                         .AllowanceTotalAmount = New AmountType With {.currencyID = IsoMOneda, .Value = Format(0.00, "###,##00.00")},
@@ -439,7 +439,7 @@ Module Factura21
                             codeLine = "GRA"
                             taxNameID = "FRE"
                             taxNamecat = "Z"
-                            unPrice = 0.0
+                            unPrice = Format(row("precio"), "###,##00.00")
                         Else
                             codeLineID = "10"
                             codeLine = "IGV"
@@ -464,7 +464,7 @@ Module Factura21
 
                         idTax = idTax + 1
                         Dim codeMed As String = BuscarDato("select ifnull((select sunat from tbl_umedida where abreviatura='" & row("umedida").ToString & "'),' ')", 0)
-                        Dim importeUnitario As Double = row("precio") / (1 + (FactorIGV / 100))
+                        Dim importeUnitario As Double = If(codeLineID = "31", 0.0, CDbl(row("precio")) / (1 + (FactorIGV / 100)))
                         Dim currLine As InvoiceLineType = New InvoiceLineType With
             {
                 .ID = CStr(idTax),

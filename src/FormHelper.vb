@@ -13,8 +13,8 @@ Public Class FormHelper
                 ' Resets to the current time, not to a fixed default date.
                 CType(c, DateTimePicker).Value = DateTime.Now
             ElseIf TypeOf c Is NumericUpDown Then
-                ' Setting 0 throws if the control's Minimum is above zero.
-                CType(c, NumericUpDown).Value = 0
+                ' Resets to 0, kept within the control's Minimum and Maximum.
+                CType(c, NumericUpDown).Value = Math.Max(CType(c, NumericUpDown).Minimum, Math.Min(CType(c, NumericUpDown).Maximum, 0D))
             ElseIf c.HasChildren Then
                 ClearControls(c)
             End If

@@ -87,7 +87,11 @@ Public Module FormIconHelper
         Next
 
         ' Devolver el icono más grande
-        Return iconos.OrderByDescending(Function(i) i.Width).First()
+        Dim mayor As Icon = iconos.OrderByDescending(Function(i) i.Width).First()
+        For Each ico As Icon In iconos
+            If ico IsNot mayor Then ico.Dispose()
+        Next
+        Return mayor
     End Function
 
     ''' <summary>

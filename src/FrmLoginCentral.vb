@@ -150,7 +150,10 @@ Public Class FrmLoginCentral
         Controls.AddRange(New Control() {picLogo, lblU, txtUser, lblP, txtPass, btnIngresar, lnkPin, lnkSalir})
 
         ' Fallback visible si no hay logo
-        If picLogo.Image Is Nothing Then Me.Controls.Add(lblFallback)
+        If picLogo.Image Is Nothing Then
+            Me.Controls.Add(lblFallback)
+            lblFallback.BringToFront()
+        End If
 
         AcceptButton = btnIngresar
         AddHandler btnIngresar.Click, Sub()

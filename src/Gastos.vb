@@ -90,7 +90,7 @@ Public Class Gastos
         SoloNumeros(TxtMonto, sender, e)
     End Sub
     Private Sub btnGuardar_Click(sender As Object, e As EventArgs) Handles btnGuardar.Click
-        If Lblid.Text.Length = 0 Then
+        If Lblid.Text.Trim.Length = 0 OrElse Val(Lblid.Text) <= 0 Then
             MessageBox.Show(Me, "No hay una caja abierta", "Nano Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -106,12 +106,12 @@ Public Class Gastos
             MessageBox.Show(Me, "Ingrese una referencia para el documento", "Nano Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        If TxtSerie.Text.Trim.Length = 0 Then
+        If DtTipo.SelectedValue <> "00" AndAlso TxtSerie.Text.Trim.Length = 0 Then
 
             MessageBox.Show(Me, "Ingrese una serie", "Nano Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        If TxtCorre.Text.Trim.Length = 0 Then
+        If DtTipo.SelectedValue <> "00" AndAlso TxtCorre.Text.Trim.Length = 0 Then
 
             MessageBox.Show(Me, "Ingrese un correlativo", "Nano Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub

@@ -123,6 +123,8 @@ Public Class GestionAccesos
             ' On failure the grid is still bound to the empty table, so the previous user's
             ' accesses disappear.
             EventLogHelper.LogError("GestionAccesos.CargarAccesos", ex, idGlobal.ToString())
+            MessageBox.Show("No se pudo leer los accesos: " & ex.Message, "NANO Invoice",
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         dgvAccesos.DataSource = dt
         If dgvAccesos.Columns.Contains("id_empresa") Then dgvAccesos.Columns("id_empresa").Visible = False
@@ -143,7 +145,11 @@ Public Class GestionAccesos
 
     Private Sub dgvUsuarios_SelectionChanged(sender As Object, e As EventArgs) Handles dgvUsuarios.SelectionChanged
         ' CurrentRow can be Nothing while the grid is being rebound.
-        If dgvUsuarios.CurrentRow Is Nothing Then Return
+        If dgvUsuarios.CurrentRow Is Nothing Then
+            _idGlobalSel = 0
+            dgvAccesos.DataSource = Nothing
+            Return
+        End If
         _idGlobalSel = Convert.ToInt32(dgvUsuarios.CurrentRow.Cells("id").Value)
         CargarAccesos(_idGlobalSel)
     End Sub
@@ -157,7 +163,8 @@ Public Class GestionAccesos
         lblSel.Text = $"{fila.Cells("empresa").Value}  ·  {fila.Cells("id_usuario_local").Value}"
         cboCanal.SelectedItem = Convert.ToString(fila.Cells("canal").Value)
         Dim rol As String = Convert.ToString(fila.Cells("rol").Value)
-        ' Only roles with estado=1 are loaded, so a stored role outside that set matches no item.
+        ' Only roles with estado=1 are loaded, so a stored role outside that set is added here.
+        If Not String.IsNullOrEmpty(rol) AndAlso Not cboRol.Items.Contains(rol) Then cboRol.Items.Add(rol)
         cboRol.SelectedItem = If(String.IsNullOrEmpty(rol), "(sin rol)", rol)
         ' Makes sure some role is selected before Guardar. Index 0 is "(sin rol)", which
         ' RolSeleccionado turns into NULL.

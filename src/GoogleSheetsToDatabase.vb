@@ -3,6 +3,7 @@ Imports Google.Apis.Sheets.v4
 Imports Google.Apis.Sheets.v4.Data
 Imports Google.Apis.Services
 Imports System.IO
+Imports System.Globalization
 Imports System.Threading
 Imports Google.Apis.Util.Store
 
@@ -71,7 +72,8 @@ Module GoogleSheetsToDatabase
     End Sub
 
     Public Sub InsertarCabecera(data As IList(Of IList(Of Object)), tableName As String)
-        For Each row In data
+        For Each fila In data
+            Dim row = Rellenar(fila, 30)
             ' Verifica nulos en cada columna
 
             Dim IDventas As String = If(String.IsNullOrEmpty(row(0).ToString()), "NULL", row(0).ToString())
@@ -99,7 +101,7 @@ Module GoogleSheetsToDatabase
             End If
 
             Dim Efectivo_Recibido As String = If(Not IsDBNull(row(12)) AndAlso Not String.IsNullOrEmpty(row(12).ToString()), row(12).ToString(), "0")
-            Dim Devueltas As String = If(Not IsDBNull(row(13)) AndAlso Not String.IsNullOrEmpty(row(13).ToString()), CDbl(row(13)).ToString(), "0")
+            Dim Devueltas As String = If(Not IsDBNull(row(13)) AndAlso Not String.IsNullOrEmpty(row(13).ToString()), CDbl(row(13)).ToString(CultureInfo.InvariantCulture), "0")
             Dim Conductor As String = ""
             Dim Icon As String = If(String.IsNullOrEmpty(row(15).ToString()), "", row(15).ToString())
             Dim Direccion As String = If(Not IsDBNull(row(16)) AndAlso Not String.IsNullOrEmpty(row(16).ToString()), row(16).ToString(), "0")
@@ -139,7 +141,8 @@ Module GoogleSheetsToDatabase
     End Sub
 
     Public Sub InsertarDetalle(data As IList(Of IList(Of Object)), tableName As String)
-        For Each row In data
+        For Each fila In data
+            Dim row = Rellenar(fila, 15)
 
             Dim IPosicion As String = If(String.IsNullOrEmpty(row(0).ToString()), "NULL", $"'{row(0).ToString()}'")
             Dim IDventas As String = If(String.IsNullOrEmpty(row(1).ToString()), "NULL", $"'{row(1).ToString()}'")
@@ -148,11 +151,11 @@ Module GoogleSheetsToDatabase
             Dim UsuarioDni As String = If(String.IsNullOrEmpty(row(4).ToString()), "NULL", $"'{row(4).ToString()}'")
             Dim Nombre As String = If(String.IsNullOrEmpty(row(5).ToString()), "NULL", $"'{row(5).ToString()}'")
             Dim Cantidad As Decimal = 0
-            Decimal.TryParse(row(6).ToString().Replace(",", "."), Cantidad)
+            Decimal.TryParse(row(6).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, Cantidad)
             Dim Precio As Decimal = 0
-            Decimal.TryParse(row(7).ToString().Replace(",", "."), Precio)
+            Decimal.TryParse(row(7).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, Precio)
             Dim PrecioTotal As Decimal = 0
-            Decimal.TryParse(row(8).ToString().Replace(",", "."), PrecioTotal)
+            Decimal.TryParse(row(8).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, PrecioTotal)
             Dim Estado As String = If(String.IsNullOrEmpty(row(9).ToString()), "NULL", $"'{row(9).ToString()}'")
             Dim Comentarios As String = If(String.IsNullOrEmpty(row(10).ToString()), "NULL", $"'{row(10).ToString()}'")
             Dim Imagen As String = If(String.IsNullOrEmpty(row(11).ToString()), "NULL", $"'{row(11).ToString()}'")
@@ -167,7 +170,7 @@ Module GoogleSheetsToDatabase
                                 Cantidad, Precio, PrecioTotal, Estado, Comentarios, Imagen, Fecha, Cliente, TipoDocumento
                             ) VALUES (
                                 {IPosicion}, {IDventas}, {Categoria}, {Usuario}, {UsuarioDni}, {Nombre}, 
-                                {Cantidad}, {Precio}, {PrecioTotal}, {Estado}, {Comentarios}, {Imagen}, 
+                                {Cantidad.ToString(CultureInfo.InvariantCulture)}, {Precio.ToString(CultureInfo.InvariantCulture)}, {PrecioTotal.ToString(CultureInfo.InvariantCulture)}, {Estado}, {Comentarios}, {Imagen}, 
                                 '{Fecha}', {Cliente}, {TipoDocumento}
                             )"
             UpdateRegistrosS(Queryy)
@@ -177,8 +180,9 @@ Module GoogleSheetsToDatabase
     Public Sub ActualizarEstado(service As SheetsService, sheetName As String, data As IList(Of IList(Of Object)))
         Dim requests As New List(Of Request)
         For Each Row In data
+            If Row Is Nothing Then Continue For
             ' Obtener el índice de la fila en la Hoja 1
-            Dim rowIndex As Integer = data.IndexOf(Row) + 2 ' Ajuste a indexación de Sheets (comienza desde 1)
+            Dim rowIndex As Integer = data.IndexOf(Row) + 1 ' Ajuste a indexación de Sheets (comienza desde 1)
 
             ' Actualizar la celda en la Hoja 1, columna E
             requests.Add(New Request With {
@@ -221,7 +225,7 @@ Module GoogleSheetsToDatabase
         For Each Row In data
             Dim idVenta As String = Row(0).ToString() ' Columna A
             If idVenta = idVentaBuscar Then
-                ActualizarEstado(service, sheetName, data)
+                ActualizarEstado(service, sheetName, data.Select(Function(r) If(r Is Row, r, Nothing)).ToList())
                 Return
             End If
         Next
@@ -239,5 +243,13 @@ Module GoogleSheetsToDatabase
         Dim spreadsheet = service.Spreadsheets.Get(spreadsheetId).Execute()
         Dim sheet = spreadsheet.Sheets.FirstOrDefault(Function(s) s.Properties.Title = sheetName)
         Return If(sheet IsNot Nothing, sheet.Properties.SheetId, New Integer?(-1)).Value
+    End Function
+
+    Private Function Rellenar(fila As IList(Of Object), columnas As Integer) As IList(Of Object)
+        Dim copia As New List(Of Object)(fila)
+        While copia.Count < columnas
+            copia.Add("")
+        End While
+        Return copia
     End Function
 End Module

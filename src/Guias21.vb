@@ -334,7 +334,7 @@ Module Guias21
                 ' the text contains a dash, its ubigeo is also taken, without the six-character
                 ' cut. Without a dash, only the address line changes and the ubigeo from
                 ' tbl_clientes stays.
-                pdDatCli = BDTools.CargaDS("select * from tbl_cliedireciones where id_cliente='" & TextoSql(pdFe.Tables(0).Rows(0).Item("id_cliente").ToString) & "' and id_direccion=" & pdFe.Tables(0).Rows(0).Item("dir_Entrega") & "")
+                pdDatCli = BDTools.CargaDS("select * from tbl_cliedireciones where id_cliente='" & TextoSql(pdFe.Tables(0).Rows(0).Item("id_cliente").ToString) & "' and id_direccion=" & If(IsDBNull(pdFe.Tables(0).Rows(0).Item("dir_Entrega")), "NULL", pdFe.Tables(0).Rows(0).Item("dir_Entrega").ToString) & "")
 
                 If pdDatCli.Tables(0).Rows.Count = 1 Then
 

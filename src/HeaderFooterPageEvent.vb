@@ -393,9 +393,9 @@ Public Class HeaderFooterPageEvent
 
             ' The first row's comentarios must hold ':' followed by "<terminal>-<order>". For
             ' example, "X:12-345" gives terminal 12 and order 345. A text without ':', or without
-            ' '-' after it, makes this indexing raise.
-            Dim ptox As String() = tramo3(1).ToString().Split("-"c)
-            Dim pedidotxt As String = ptox(1)
+            ' '-' after it, leaves the order blank.
+            Dim ptox As String() = If(tramo3.Length > 1, tramo3(1), "").Split("-"c)
+            Dim pedidotxt As String = If(ptox.Length > 1, ptox(1), "")
             Dim vpedido As Integer
             Dim vterminal As Integer
             Dim respuesta As Boolean
@@ -561,7 +561,7 @@ Public Class HeaderFooterPageEvent
                 nomcli = ds2.Tables(0).Rows(0)(1).ToString() & vbCrLf & ds2.Tables(0).Rows(0)("Comercial").ToString()
                 rucCli = ds2.Tables(0).Rows(0)(0).ToString()
                 tipoDoc = ds2.Tables(0).Rows(0)("id_tipdoc")
-                telCli = ds2.Tables(0).Rows(0)("telefonos")
+                telCli = ds2.Tables(0).Rows(0)("telefonos").ToString()
                 vendedor = BuscarDato("select nombres from tbl_vendedores where id='" & ds2.Tables(0).Rows(0)("id_vendedor") & "'", 0)
                 ' Spaces are removed from id_ubigeo and only its first 6 characters are looked up.
                 Dim reper As String = BuscarDato("select concat(' ',distrito,' ',provincia,' ',region,' ',pais) codpos from vw_ubigeo where id='" + Left(ds2.Tables(0).Rows(0)(3).ToString.Replace(" ", ""), 6) + "'", 0)
@@ -826,7 +826,7 @@ Public Class HeaderFooterPageEvent
                         Dim celBonificacion As New PdfPCell(textoBonificacionTransferenciaGratuita)
                         celBonificacion.HorizontalAlignment = Element.ALIGN_CENTER
                         celBonificacion.PaddingLeft = MARGEN_ABAJO
-                        celBonificacion.Colspan = 7
+                        celBonificacion.Colspan = 8
                         celBonificacion.BorderColor = TabelHeaderBackGroundColor
                         celBonificacion.Border = 15
                         itableCab.AddCell(celBonificacion)
@@ -900,12 +900,6 @@ Public Class HeaderFooterPageEvent
 
             Next
 
-            Dim celCabecera As New PdfPCell(itableCab)
-            celCabecera.Border = 0
-            celCabecera.Colspan = 4
-            celCabecera.HorizontalAlignment = Element.ALIGN_CENTER
-            _cuerpo.AddCell(celCabecera)
-
             ''************Buscando si hay anticipos aplicados
             Dim dsAnticipos As New DataSet()
             ' The applied advance's correlative is matched on the part of b.corr before the first
@@ -921,7 +915,7 @@ Public Class HeaderFooterPageEvent
                     celCant.HorizontalAlignment = Element.ALIGN_CENTER
                     celCant.BorderColor = TabelHeaderBackGroundColor
                     celCant.Border = 15
-                    celCant.Colspan = 6
+                    celCant.Colspan = 7
                     itableCab.AddCell(celCant)
                     Dim vala As String = 0
                     ' For receipts (03) the stored amount is grossed up by IGV before negating:
@@ -944,6 +938,12 @@ Public Class HeaderFooterPageEvent
             End If
             dsAnticipos.Dispose()
             '*****Fin busqueda de anticipos
+
+            Dim celCabecera As New PdfPCell(itableCab)
+            celCabecera.Border = 0
+            celCabecera.Colspan = 4
+            celCabecera.HorizontalAlignment = Element.ALIGN_CENTER
+            _cuerpo.AddCell(celCabecera)
 
             Dim itableFin As New PdfPTable(8)
             itableFin.SetWidths({25, 50, 10, 15, 15, 15, 15, 20})
@@ -1052,11 +1052,11 @@ Public Class HeaderFooterPageEvent
 
 
         '---CREA EL CODIGO QR PARA LOS DOCUMENTOS ELECTRONICOS
-        Dim cadenaqr As String = RucdeEmpresa + "|" + BuscarDato($"sELECT concat(tipdoc,'|',concat(case when tipdoc='01' then 'F' else 'B' end, lpad(id_terminal,3,'0')),'|',id_venta,'|', round(Impuestos,2),'|',round(venta,2),'|',cast(fechahora as date),'|',id_tipdoc,'|',a.id_cliente,'|') resumen FROM (TBL_VENTAH a inner join tbl_clientes b on a.id_cliente=b.ruc) WHERE ID_TERMINAL={Serie} AND ID_VENTA={Documento} AND TIPDOC='{TipoDocumento}'", 0)
+        Dim cadenaqr As String = RucdeEmpresa + "|" + BuscarDato($"sELECT concat(tipdoc,'|',concat(case when tipdoc='01' then 'F' when tipdoc in ('07','08') then left(a.comentarios,1) else 'B' end, lpad(id_terminal,3,'0')),'|',id_venta,'|', round(Impuestos,2),'|',round(venta,2),'|',cast(fechahora as date),'|',id_tipdoc,'|',a.id_cliente,'|') resumen FROM (TBL_VENTAH a inner join tbl_clientes b on a.id_cliente=b.ruc) WHERE ID_TERMINAL={Serie} AND ID_VENTA={Documento} AND TIPDOC='{TipoDocumento}'", 0)
 
         ' The QR text is RucdeEmpresa followed by the pipe-separated sale summary. In that summary
-        ' the series letter is F only for tipdoc 01 and B for every other type, regardless of the
-        ' serieTipoDoc used in the printed number.
+        ' the series letter is F for tipdoc 01, the first character of comentarios for 07 and 08,
+        ' and B for every other type, as in the serieTipoDoc used in the printed number.
         Dim textoQr As String = cadenaqr
 
         Dim imageqr = New BarcodeQRCode(textoQr, 150, 150, Nothing)

@@ -692,12 +692,11 @@ Public Class HeaderGuiasPageEvent
             tabledetal.AddCell(cimp1)
 
 
-            ' Page count from the detail rows: (rows - 1) / 60, then rounded up. Examples: 100
-            ' rows gives 99/60 = 1.65, so 2 pages. 60 rows gives 0.98, so 1 page. 61 rows gives
-            ' exactly 1.0, so 1 page. 121 rows gives 2.0, so 2 pages. With 1 row or no rows the
-            ' value is 0, no branch matches, and TotalPge keeps whatever value Declaraciones
-            ' already held. These are shared fields, rewritten on every page end.
-            Declaraciones.ValorDecimal = (dst.Tables(0).Rows.Count() - 1) / 60
+            ' Page count from the detail rows: rows / 60, then rounded up. Examples: 100
+            ' rows gives 100/60 = 1.67, so 2 pages. 60 rows gives exactly 1.0, so 1 page. 61 rows
+            ' gives 1.02, so 2 pages. 121 rows gives 2.02, so 3 pages. 1 row gives 0.02, so 1
+            ' page. These are shared fields, rewritten on every page end.
+            Declaraciones.ValorDecimal = dst.Tables(0).Rows.Count() / 60
             Declaraciones.ParteEntera = Int(Declaraciones.ValorDecimal)
 
             Declaraciones.ParteDecimal = Declaraciones.ValorDecimal - Declaraciones.ParteEntera

@@ -170,9 +170,9 @@ Public Class HeaderKardexPageEvent
             cellDesAlmacen.HorizontalAlignment = Element.ALIGN_LEFT
             tablaEncabezado.AddCell(cellDesAlmacen)
 
-            ' The label is looked up by Conexion.id_almacen, not by v_Id_almacen, so it follows
-            ' that shared value rather than this instance's property.
-            Dim DescAlmacen As String = Conexion.BuscarDato("SELECT concat(id,' ', Descripcion) Almacen FROM tbl_almacenes WHERE id=" & CStr(Conexion.id_almacen) & "", 0)
+            ' The label is looked up by v_Id_almacen, the same warehouse used for the movement
+            ' query.
+            Dim DescAlmacen As String = Conexion.BuscarDato("SELECT concat(id,' ', Descripcion) Almacen FROM tbl_almacenes WHERE id=" & CStr(v_Id_almacen) & "", 0)
             Dim cellAlmacendescripcion As PdfPCell = New PdfPCell(New Phrase(DescAlmacen, Declaraciones.FontBody))
             cellAlmacendescripcion.SetLeading(0.0F, 1.0F)
             cellAlmacendescripcion.Border = 0
@@ -353,11 +353,11 @@ Public Class HeaderKardexPageEvent
 
             headerTabla.AddCell(IntermediaDetaTableKardex)
 
-            ' Page count assumes 60 movement rows per page, computed from rows minus one and
-            ' rounded up. With 150 rows, 149 / 60 = 2.48, so ParteEntera is 2 and TotalPge becomes
-            ' 3. With 121 rows, 120 / 60 = 2.0, so TotalPge is 2. With a single row ValorDecimal
-            ' is 0, none of the three branches runs, and TotalPge keeps the value it already held.
-            ValorDecimal = ((dsdetalleKardex.Tables(0).Rows.Count) - 1) / 60
+            ' Page count assumes 60 movement rows per page, computed from rows / 60 and rounded
+            ' up. With 150 rows, 150 / 60 = 2.5, so ParteEntera is 2 and TotalPge becomes 3. With
+            ' 120 rows, 120 / 60 = 2.0, so TotalPge is 2. With 121 rows it is 3, and with a single
+            ' row it is 1.
+            ValorDecimal = (dsdetalleKardex.Tables(0).Rows.Count) / 60
             ParteEntera = Int(ValorDecimal) ' sacamos la parte entera, si existe
             ParteDecimal = ValorDecimal - ParteEntera ' ahora la parte decimal
 

@@ -154,8 +154,8 @@ Public Class HeaderPedidoPageEvent
         Dim graunabonificacion As Boolean = False
         Dim nropedido As DataSet = New DataSet
         nropedido = BDTools.CargaDS(strSerie)
-        ' When the order has no detail rows, the number cell, the client and order blocks, the
-        ' items and the totals are all skipped.
+        ' When the order has no detail rows, only the RUC cell fills the third header column;
+        ' the number cell, the client and order blocks, the items and the totals are skipped.
         If nropedido.Tables(0).Rows.Count > 0 Then
             Dim tipoDoc = "PEDIDO"
             Dim nuevodoc = ""
@@ -462,7 +462,7 @@ Public Class HeaderPedidoPageEvent
             ' CÁLCULO DE PAGINAS RECORRIENDO VENTAS DE 60 EN 60
             ' ===================================================================
             ' SE RECORRE CANTIDAD EN VENTAS DEL DETALLE  
-            ValorDecimal = (nropedido.Tables(0).Rows.Count - 1) / 60
+            ValorDecimal = nropedido.Tables(0).Rows.Count / 60
             ParteEntera = Int(ValorDecimal)
             ParteDecimal = ValorDecimal - ParteEntera
 
@@ -640,6 +640,8 @@ Public Class HeaderPedidoPageEvent
             cell65.BorderColor = BorderColor
             cell65.Colspan = 7
             tblHeaders.AddCell(cell65)
+        Else
+            tblHeaders.AddCell(tblnumeros)
         End If
         nropedido.Dispose()
 

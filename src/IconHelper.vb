@@ -87,12 +87,13 @@ Public Module IconHelper
                 Dim x2 As Single = s - M - W * 0.05F
                 Dim y2 As Single = M + H * 0.05F
                 g.DrawLine(p, x1, y1, x2, y2)
-                Dim puntaGP As New System.Drawing.Drawing2D.GraphicsPath()
+                Using puntaGP As New System.Drawing.Drawing2D.GraphicsPath()
                 puntaGP.AddPolygon(New System.Drawing.PointF() {
                     New System.Drawing.PointF(x2, y2),
                     New System.Drawing.PointF(x2 - W * 0.18F, y2 + H * 0.05F),
                     New System.Drawing.PointF(x2 - W * 0.05F, y2 + H * 0.18F)})
                 g.FillPath(b, puntaGP)
+                End Using
                 ' The end dot has a fixed 4 px diameter and does not scale with size.
                 g.FillEllipse(b, x1 - 2, y1 - 2, 4, 4)
 
@@ -177,12 +178,13 @@ Public Module IconHelper
                 g.DrawArc(p, M, M, W, H, 30, 270)
                 Dim ax As Single = CX + W * 0.4F
                 Dim ay As Single = CY - H * 0.15F
-                Dim puntaR As New System.Drawing.Drawing2D.GraphicsPath()
+                Using puntaR As New System.Drawing.Drawing2D.GraphicsPath()
                 puntaR.AddPolygon(New System.Drawing.PointF() {
                     New System.Drawing.PointF(ax, ay),
                     New System.Drawing.PointF(ax - W * 0.2F, ay - H * 0.05F),
                     New System.Drawing.PointF(ax - W * 0.1F, ay + H * 0.18F)})
                 g.FillPath(b, puntaR)
+                End Using
 
             Case IconType.ExitDoor
                 Dim el As Single = M
@@ -230,14 +232,15 @@ Public Module IconHelper
                 g.DrawLine(p, ax2 + W * 0.12F, M + H * 0.55F, ax2, M + H * 0.7F)
 
             Case IconType.Attach
-                Dim pAt As New System.Drawing.Drawing2D.GraphicsPath()
+                Using pAt As New System.Drawing.Drawing2D.GraphicsPath()
                 pAt.AddArc(M + W * 0.05F, M + H * 0.05F, W * 0.5F, H * 0.5F, 200, 220)
                 g.DrawPath(p, pAt)
+                End Using
                 g.DrawLine(p, M + W * 0.55F, M + H * 0.15F, s - M - W * 0.05F, s - M - H * 0.55F)
                 g.DrawArc(p, M + W * 0.4F, M + H * 0.35F, W * 0.45F, H * 0.45F, -30, 220)
 
             Case IconType.Send
-                Dim pS As New System.Drawing.Drawing2D.GraphicsPath()
+                Using pS As New System.Drawing.Drawing2D.GraphicsPath()
                 pS.AddPolygon(New System.Drawing.PointF() {
                     New System.Drawing.PointF(M, CY),
                     New System.Drawing.PointF(s - M, M),
@@ -245,9 +248,10 @@ Public Module IconHelper
                     New System.Drawing.PointF(s - M - W * 0.2F, s - M),
                     New System.Drawing.PointF(CX - W * 0.1F, CY + H * 0.05F)})
                 g.DrawPath(p, pS)
+                End Using
 
             Case IconType.Filter
-                Dim pF As New System.Drawing.Drawing2D.GraphicsPath()
+                Using pF As New System.Drawing.Drawing2D.GraphicsPath()
                 pF.AddPolygon(New System.Drawing.PointF() {
                     New System.Drawing.PointF(M, M),
                     New System.Drawing.PointF(s - M, M),
@@ -256,9 +260,10 @@ Public Module IconHelper
                     New System.Drawing.PointF(CX - W * 0.1F, s - M),
                     New System.Drawing.PointF(CX - W * 0.1F, CY)})
                 g.DrawPath(p, pF)
+                End Using
 
             Case IconType.FilterClear
-                Dim pFC As New System.Drawing.Drawing2D.GraphicsPath()
+                Using pFC As New System.Drawing.Drawing2D.GraphicsPath()
                 ' This is the same funnel as Filter, but the stem stops 0.15H higher to leave room
                 ' for the cross at the lower right.
                 pFC.AddPolygon(New System.Drawing.PointF() {
@@ -269,6 +274,7 @@ Public Module IconHelper
                     New System.Drawing.PointF(CX - W * 0.1F, s - M - H * 0.15F),
                     New System.Drawing.PointF(CX - W * 0.1F, CY)})
                 g.DrawPath(p, pFC)
+                End Using
                 Dim xc As Single = s - M - W * 0.1F
                 Dim yc As Single = s - M - H * 0.1F
                 ' The cross reaches 0.02W past the right margin but stays inside the bitmap.
@@ -283,7 +289,7 @@ Public Module IconHelper
                 g.FillEllipse(b, CX - W * 0.12F, CY - H * 0.12F, W * 0.24F, H * 0.24F)
 
             Case IconType.Box
-                Dim pB As New System.Drawing.Drawing2D.GraphicsPath()
+                Using pB As New System.Drawing.Drawing2D.GraphicsPath()
                 pB.AddPolygon(New System.Drawing.PointF() {
                     New System.Drawing.PointF(CX, M),
                     New System.Drawing.PointF(s - M, M + H * 0.25F),
@@ -291,6 +297,7 @@ Public Module IconHelper
                     New System.Drawing.PointF(M, s - M),
                     New System.Drawing.PointF(M, M + H * 0.25F)})
                 g.DrawPath(p, pB)
+                End Using
                 ' The three inner lines meet at (CX, M + 0.5H) and outline the top face.
                 g.DrawLine(p, M, M + H * 0.25F, CX, M + H * 0.5F)
                 g.DrawLine(p, s - M, M + H * 0.25F, CX, M + H * 0.5F)

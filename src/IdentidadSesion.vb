@@ -52,13 +52,13 @@ Public Module IdentidadSesion
     ''' </summary>
     Public Sub Aplicar(cn As MySqlConnection)
         If cn Is Nothing OrElse cn.State <> ConnectionState.Open Then Return
-        ' Without an active user the variable is not set on this connection.
-        If _usuarioActual.Length = 0 Then Return
+        ' Without an active user the variable is reset to NULL on this connection.
+        Dim valor As Object = If(_usuarioActual.Length = 0, CObj(DBNull.Value), _usuarioActual)
         Try
             ' A user variable lives only in this connection's session, so it must be applied again
             ' after every Open.
             Using cmd As New MySqlCommand("SET @app_user = @u", cn)
-                cmd.Parameters.AddWithValue("@u", _usuarioActual)
+                cmd.Parameters.AddWithValue("@u", valor)
                 cmd.ExecuteNonQuery()
             End Using
         Catch

@@ -95,6 +95,7 @@ Public Class Importaciones
                     FechaGrid.Value = grgrid.CurrentCell.Value
                 End If
                 FechaGrid.Visible = True
+                RemoveHandler FechaGrid.Leave, AddressOf FechaGrid_Leave
                 AddHandler FechaGrid.Leave, AddressOf FechaGrid_Leave
         End Select
     End Sub
@@ -108,6 +109,9 @@ Public Class Importaciones
         Dim sec As Integer = 0
         If grgrid.Rows(e.RowIndex).Cells(0).Value Is Nothing Then
             sec = Conexion.BuscarDato("select IFNULL((SELECT max(sec) FROM tbl_impoitemsg WHERE id=" & LblNro.Text & "),0) +1 Sec", 0)
+            For Each r As DataGridViewRow In grgrid.Rows
+                If r.Cells(0).Value IsNot Nothing AndAlso CInt(r.Cells(0).Value) >= sec Then sec = CInt(r.Cells(0).Value) + 1
+            Next
             grgrid.Rows(e.RowIndex).Cells(0).Value = sec
         Else
             sec = CInt(grgrid.Rows(e.RowIndex).Cells(0).Value)
@@ -128,6 +132,7 @@ Public Class Importaciones
         End If
     End Sub
     Private Sub Guardar()
+        If TxtTc.Text.Trim = "" Then Exit Sub
         BDTools.UpdateRegistrosS("INSERT INTO tbl_impoitemsh (id,id_proveedor,id_pais, BL,Referencia1,Referencia2, Tc) VALUES (" & LblNro.Text & ",'" & LblProvee.Tag & "', " & IIf(DtPais.SelectedValue Is Nothing, 604, DtPais.SelectedValue) & ", '" & SqlTexto(Txtbl.Text) & "', '" & SqlTexto(TxtRef1.Text) & "', '" & SqlTexto(TxtRef2.Text) & "', " & CDbl(TxtTc.Text) & ") ON DUPLICATE KEY UPDATE id_pais=  " & IIf(DtPais.SelectedValue Is Nothing, 604, DtPais.SelectedValue) & ", tc='" & CDbl(TxtTc.Text) & "', bl='" & SqlTexto(Txtbl.Text.ToUpper) & "', Referencia1='" & SqlTexto(TxtRef1.Text.ToUpper) & "',Referencia2='" & SqlTexto(TxtRef2.Text.ToUpper) & "'")
     End Sub
     Private Sub Importaciones_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -168,6 +173,7 @@ Public Class Importaciones
             OPer = MsgBox("Desea eliminar el registro seleccionado?", MsgBoxStyle.YesNo, "Mensaje")
             If OPer = vbYes Then
                 BDTools.UpdateRegistrosC("DELETE FROM tbl_impoitemsg WHERE  id=" & LblNro.Text & " AND sec=" & CInt(grgrid.Rows(grgrid.CurrentCell.RowIndex).Cells(0).Value) & " ;")
+                If Not grgrid.CurrentRow.IsNewRow Then grgrid.Rows.Remove(grgrid.CurrentRow)
             End If
         End If
     End Sub

@@ -115,18 +115,22 @@ Public Module ImpresoraHelper
         Return lista
     End Function
 
+    ' True when the last call to GuardarImpresoraDocumento hit a database error.
+    Private _guardadoFallido As Boolean
+
     ''' <summary>Upsert puntual de un TD. Si no existe la fila, la crea copiando formato de la serie.</summary>
     Friend Sub GuardarImpresoraDocumento(ByVal td As String, ByVal serie As Integer, ByVal terminal As String, ByVal impresora As String)
         ' Nothing is saved without a TD, a series above zero and a terminal. Preview calls with
         ' serie=0 therefore never write.
+        _guardadoFallido = False
         If String.IsNullOrWhiteSpace(td) OrElse serie <= 0 OrElse String.IsNullOrWhiteSpace(terminal) Then Exit Sub
         Dim tdE As String = EscSql(td), teE As String = EscSql(terminal), imE As String = EscSql(impresora)
         Try
             Dim n As Integer = CInt(Val(Convert.ToString(Conexion.BuscarDato(
                 "SELECT COUNT(*) FROM tbl_imprinters WHERE TD='" & tdE & "' AND Serie=" & serie & " AND Terminal='" & teE & "'", 0))))
             If n > 0 Then
-                BDTools.UpdateRegistrosS("UPDATE tbl_imprinters SET Impresora='" & imE & "' WHERE TD='" & tdE &
-                                         "' AND Serie=" & serie & " AND Terminal='" & teE & "'")
+                If Not BDTools.UpdateRegistrosS("UPDATE tbl_imprinters SET Impresora='" & imE & "' WHERE TD='" & tdE &
+                                         "' AND Serie=" & serie & " AND Terminal='" & teE & "'") Then _guardadoFallido = True
             Else
                 ' Crear la fila copiando el formato (papel/driver/preview) de la serie
                 Dim tipo As Integer = 2, papel As Integer = 3, drv As Integer = 0, prev As Integer = 0
@@ -145,9 +149,10 @@ Public Module ImpresoraHelper
                 End Try
                 ' If this insert hits a duplicate key, only Impresora is overwritten and the
                 ' copied format values are not applied.
-                BDTools.UpdateRegistrosS("INSERT INTO tbl_imprinters (TD, Serie, Terminal, Impresora, Tipo, Papel, Driver, Preview) VALUES ('" & tdE & "', " & serie & ", '" & teE & "', '" & imE & "', " & tipo & ", " & papel & ", " & drv & ", " & prev & ") ON DUPLICATE KEY UPDATE Impresora='" & imE & "'")
+                If Not BDTools.UpdateRegistrosS("INSERT INTO tbl_imprinters (TD, Serie, Terminal, Impresora, Tipo, Papel, Driver, Preview) VALUES ('" & tdE & "', " & serie & ", '" & teE & "', '" & imE & "', " & tipo & ", " & papel & ", " & drv & ", " & prev & ") ON DUPLICATE KEY UPDATE Impresora='" & imE & "'") Then _guardadoFallido = True
             End If
         Catch ex As Exception
+            _guardadoFallido = True
             ' Logging is wrapped so a failing logger cannot raise out of the save.
             Try : EventLogHelper.LogError("ImpresoraHelper.GuardarImpresoraDocumento", ex, "td=" & td & " serie=" & serie) : Catch : End Try
         End Try
@@ -219,8 +224,9 @@ Public Module ImpresoraHelper
         Dim elegida As String = SelectorImpresoras.Elegir("", titulo, td, serie, terminal, permitirGuardar)
         If String.IsNullOrWhiteSpace(elegida) Then Return False
         ' This saves even if the current TD was unchecked in the checklist or the checklist was
-        ' not shown. The TD therefore always ends up with the chosen printer.
+        ' not shown. The TD therefore ends up with the chosen printer unless the save fails.
         GuardarImpresoraDocumento(td, serie, terminal, elegida)
+        If _guardadoFallido Then Return False
         Return True
     End Function
 

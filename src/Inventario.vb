@@ -8,6 +8,7 @@ Imports WeifenLuo.WinFormsUI.Docking
 Public Class Inventario
     Inherits DockContent
     Dim oDTP As New DateTimePicker
+    Dim voucherReservado As String = ""
 
     Private Sub DtTipo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles DtTipo.SelectedIndexChanged
         ' A missing, non-numeric or non-positive type disables both destination and import.
@@ -127,7 +128,7 @@ Public Class Inventario
     Private Sub NuevoItem()
         ' Numbering only happens on a form opened with Tag "Nuevo". Documents loaded through
         ' CargaDocumento keep their voucher.
-        If Me.Tag = "Nuevo" Then
+        If Me.Tag = "Nuevo" AndAlso DtAlm.SelectedValue & "/" & VoucherActual() <> voucherReservado Then
             Dim Ds3 As New DataSet
             Ds3 = BDTools.CargaDS("select Entradas,Salidas from tbl_almacenes where id=" & DtAlm.SelectedValue & "")
             If Ds3.Tables(0).Rows.Count > 0 Then
@@ -144,6 +145,7 @@ Public Class Inventario
                     TxtDato2.Text = CDbl(Ds3.Tables(0).Rows(0).Item(0).ToString) + 1
                     BDTools.UpdateRegistrosS("update tbl_almacenes set Entradas=" & CDbl(TxtDato2.Text) & " where id=" & DtAlm.SelectedValue & "")
                 End If
+                voucherReservado = DtAlm.SelectedValue & "/" & VoucherActual()
             End If
             Ds3.Dispose()
         End If
@@ -339,6 +341,7 @@ Public Class Inventario
         Else
             BDTools.UpdateRegistrosS("update  tbl_almacenes  set Entradas=" & CInt(TxtDato2.Text) & " where id=" & DtAlm.SelectedValue & "")
         End If
+        voucherReservado = DtAlm.SelectedValue & "/" & CInt(TxtDato2.Text)
         '=================ACTUALIZAR EL VOUCHER INTERNO DE LA CLASE=========================
     End Sub
 
@@ -381,6 +384,7 @@ Public Class Inventario
 
     Private Sub LstDetalle_KeyDown(sender As Object, e As KeyEventArgs) Handles LstDetalle.KeyDown
         If e.KeyCode = Keys.Delete Then
+            If Not CmdNuevo.Enabled Then Exit Sub
             If LstDetalle.SelectedItems.Count = 0 Then Exit Sub
             If DtClase.Text = "Ingreso" Then
                 Dim DsR As New DataSet

@@ -296,13 +296,14 @@ Module Invocador
     ''' reply is only found when outputDirectory lies inside that folder.
     ''' </summary>
     Public Function ExtractFileToDirectory(ByVal zipFileName As String, ByVal outputDirectory As String) As String
-        Dim z As ZipFile = ZipFile.Read(zipFileName)
+        Using z As ZipFile = ZipFile.Read(zipFileName)
 
-        ' specify the intermediate directories?
-        System.IO.Directory.CreateDirectory(outputDirectory)
+            ' specify the intermediate directories?
+            System.IO.Directory.CreateDirectory(outputDirectory)
 
-        ' This extraction specifies true to overwrite existing files.
-        z.ExtractAll(outputDirectory, True)
+            ' This extraction specifies true to overwrite existing files.
+            z.ExtractAll(outputDirectory, True)
+        End Using
         Dim devu, resp As String
         devu = ""
         resp = ""
@@ -322,14 +323,15 @@ Module Invocador
     ''' </summary>
     Public Function ExtractFileToDirectorySummary(ByVal zipFileName As String, ByVal outputDirectory As String) As String
         Try
-            Dim z As ZipFile = ZipFile.Read(zipFileName)
-            If Not System.IO.Directory.Exists(outputDirectory) Then
-                ' Crear el directorio
-                System.IO.Directory.CreateDirectory(outputDirectory)
-            End If
+            Using z As ZipFile = ZipFile.Read(zipFileName)
+                If Not System.IO.Directory.Exists(outputDirectory) Then
+                    ' Crear el directorio
+                    System.IO.Directory.CreateDirectory(outputDirectory)
+                End If
 
-            ' This extraction specifies true to overwrite existing files.
-            z.ExtractAll(outputDirectory, True)
+                ' This extraction specifies true to overwrite existing files.
+                z.ExtractAll(outputDirectory, True)
+            End Using
 
             ' Procesar los archivos XML encontrados
             Dim devu As String = ""

@@ -29,8 +29,25 @@ Public Class ComprobanteXmlParser
             Throw New FileNotFoundException($"Archivo XML no encontrado: {rutaXml}")
         End If
 
-        Dim xmlContent = File.ReadAllText(rutaXml)
+        Dim xmlContent = LeerXml(rutaXml)
         Return ParsearXmlDesdeTexto(xmlContent)
+    End Function
+
+    ''' <summary>
+    ''' El texto de un archivo XML, leído con la codificación que declara (UTF-8 si no declara ninguna).
+    ''' </summary>
+    Public Shared Function LeerXml(rutaXml As String) As String
+        Dim codificacion As System.Text.Encoding = Nothing
+        Try
+            Using lector As New System.Xml.XmlTextReader(rutaXml)
+                lector.DtdProcessing = System.Xml.DtdProcessing.Prohibit
+                lector.Read()
+                codificacion = lector.Encoding
+            End Using
+        Catch ex As System.Xml.XmlException
+            ' Un archivo que no empieza como XML se lee como UTF-8, igual que antes.
+        End Try
+        Return File.ReadAllText(rutaXml, If(codificacion, System.Text.Encoding.UTF8))
     End Function
 
     ''' <summary>
@@ -134,7 +151,7 @@ Public Class ComprobanteXmlParser
         End If
 
         ' Totales
-        Dim totales = root.Descendants(cac + "LegalMonetaryTotal").FirstOrDefault()
+        Dim totales = If(root.Descendants(cac + "LegalMonetaryTotal").FirstOrDefault(), root.Descendants(cac + "RequestedMonetaryTotal").FirstOrDefault())
         If totales IsNot Nothing Then
             ' Only PayableAmount is stored. A missing or unparseable value becomes 0.
             modelo.Total = ObtenerDecimal(totales, cbc + "PayableAmount")
@@ -212,14 +229,11 @@ Public Class ComprobanteXmlParser
     ''' Parsea impuestos (IGV, ISC, ICBPER)
     ''' </summary>
     Private Shared Sub ParsearImpuestos(root As XElement, modelo As DocumentoCompraModel)
-        ' Descendants also reaches the TaxTotal inside each InvoiceLine. Only the first
-        ' TaxSubtotal of each TaxTotal is read. For every scheme, the value that remains is the
-        ' last one found in document order.
-        Dim taxTotals = root.Descendants(cac + "TaxTotal")
+        ' Only the document-level TaxTotal is read, with every TaxSubtotal it holds. For every
+        ' scheme, the value that remains is the last one found in document order.
+        Dim taxSubtotals = root.Elements(cac + "TaxTotal").Elements(cac + "TaxSubtotal")
 
-        For Each taxTotal In taxTotals
-            Dim taxSubtotal = taxTotal.Descendants(cac + "TaxSubtotal").FirstOrDefault()
-            If taxSubtotal Is Nothing Then Continue For
+        For Each taxSubtotal In taxSubtotals
 
             Dim taxCategory = taxSubtotal.Descendants(cac + "TaxCategory").FirstOrDefault()
             Dim taxScheme = taxCategory?.Descendants(cac + "TaxScheme").FirstOrDefault()
@@ -245,9 +259,8 @@ Public Class ComprobanteXmlParser
     ''' Parsea el detalle de items (líneas de factura)
     ''' </summary>
     Private Shared Sub ParsearDetalleItems(root As XElement, modelo As DocumentoCompraModel)
-        ' Only InvoiceLine elements are read. A note's CreditNoteLine or DebitNoteLine elements
-        ' add no rows.
-        Dim lineas = root.Descendants(cac + "InvoiceLine")
+        ' InvoiceLine, CreditNoteLine and DebitNoteLine elements are read.
+        Dim lineas = root.Descendants().Where(Function(e) e.Name = cac + "InvoiceLine" OrElse e.Name = cac + "CreditNoteLine" OrElse e.Name = cac + "DebitNoteLine")
         Dim numLinea As Integer = 0
 
         For Each linea In lineas
@@ -258,16 +271,16 @@ Public Class ComprobanteXmlParser
             }
 
             ' Cantidad
-            Dim cantidad = linea.Descendants(cbc + "InvoicedQuantity").FirstOrDefault()
+            Dim cantidad = If(linea.Descendants(cbc + "InvoicedQuantity").FirstOrDefault(), If(linea.Descendants(cbc + "CreditedQuantity").FirstOrDefault(), linea.Descendants(cbc + "DebitedQuantity").FirstOrDefault()))
             ' Decimal.Parse throws on malformed text, where ObtenerDecimal would return 0. Both
-            ' follow the current culture's decimal separator.
-            item.Cantidad = If(cantidad IsNot Nothing, Decimal.Parse(cantidad.Value), 0D)
-            ' When InvoicedQuantity is absent, cantidad is Nothing and UnidadMedida stays Nothing.
+            ' use the invariant culture's decimal separator.
+            item.Cantidad = If(cantidad IsNot Nothing, Decimal.Parse(cantidad.Value, System.Globalization.CultureInfo.InvariantCulture), 0D)
+            ' When no quantity element is present, cantidad is Nothing and UnidadMedida stays Nothing.
             item.UnidadMedida = ObtenerAtributo(cantidad, "unitCode")
 
             ' Precio unitario (sin impuestos)
             Dim precio = linea.Descendants(cac + "Price").FirstOrDefault()?.Descendants(cbc + "PriceAmount").FirstOrDefault()
-            item.PrecioUnitario = If(precio IsNot Nothing, Decimal.Parse(precio.Value), 0D)
+            item.PrecioUnitario = If(precio IsNot Nothing, Decimal.Parse(precio.Value, System.Globalization.CultureInfo.InvariantCulture), 0D)
 
             ' Subtotal (sin impuestos)
             item.Subtotal = ObtenerDecimal(linea, cbc + "LineExtensionAmount")
@@ -371,8 +384,8 @@ Public Class ComprobanteXmlParser
         Dim valor = ObtenerValor(parent, path)
         Dim resultado As Decimal
         ' TryParse fails on Nothing as well, so a missing element and bad text both yield 0. It
-        ' uses the current culture.
-        If Decimal.TryParse(valor, resultado) Then
+        ' uses the invariant culture.
+        If Decimal.TryParse(valor, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, resultado) Then
             Return resultado
         End If
         Return 0D

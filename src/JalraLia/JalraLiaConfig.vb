@@ -101,7 +101,7 @@ Public Class JalraLiaConfig
             Dim config As New JalraLiaConfig With {
                 .Id = Convert.ToInt32(r("id")),
                 .Descripcion = r("Descripcion").ToString(),
-                .UrlBase = r("urlbase").ToString().TrimEnd("/"c) & "/",
+                .UrlBase = If(String.IsNullOrWhiteSpace(r("urlbase").ToString()), "", r("urlbase").ToString().TrimEnd("/"c) & "/"),
                 .ClientId = r("clientId").ToString(),
                 .ClientSecret = r("clientSecret").ToString(),
                 .UserSunat = r("usersunat").ToString(),

@@ -95,6 +95,7 @@ Public Class SirePropuestaImportador
             End If
 
             ' ── Insertar en BD ─────────────────────────────────────────────────
+            Dim filasInsertadas As Integer = 0
             Await Task.Run(
                 Sub()
                     ' The database calls are synchronous, so they run on a worker thread to keep
@@ -102,27 +103,27 @@ Public Class SirePropuestaImportador
                     ' block.
                     Using cn = DatabaseHelper.GetConnection()
                         cn.Open()
+                        ' ── 1. Crear tabla si no existe ───────────────────────────
+                        ' DDL commits implicitly in MySQL, so it runs before the transaction opens.
+                        Using cmd = cn.CreateCommand()
+                            ' CREATE runs before ALTER, and both run before the INSERT,
+                            ' because the INSERT names every column. A table created from
+                            ' an older definition gets its missing columns from the ALTER.
+                            ' On a new table, IF NOT EXISTS turns the ALTER into a no-op.
+                            cmd.CommandText = ObtenerSqlCrearTabla()
+                            cmd.ExecuteNonQuery()
+                        End Using
+
+                        ' ── 1b. Agregar columnas nuevas a tablas ya existentes ────
+                        Using cmd = cn.CreateCommand()
+                            cmd.CommandText = ObtenerSqlAlterTabla()
+                            cmd.ExecuteNonQuery()
+                        End Using
+
                         ' Every step below shares this transaction, and each command must set
                         ' Transaction to tx to take part in it.
                         Using tx = cn.BeginTransaction()
                             Try
-                                ' ── 1. Crear tabla si no existe ───────────────────────────
-                                Using cmd = cn.CreateCommand()
-                                    cmd.Transaction = tx
-                                    ' CREATE runs before ALTER, and both run before the INSERT,
-                                    ' because the INSERT names every column. A table created from
-                                    ' an older definition gets its missing columns from the ALTER.
-                                    ' On a new table, IF NOT EXISTS turns the ALTER into a no-op.
-                                    cmd.CommandText = ObtenerSqlCrearTabla()
-                                    cmd.ExecuteNonQuery()
-                                End Using
-
-                                ' ── 1b. Agregar columnas nuevas a tablas ya existentes ────
-                                Using cmd = cn.CreateCommand()
-                                    cmd.Transaction = tx
-                                    cmd.CommandText = ObtenerSqlAlterTabla()
-                                    cmd.ExecuteNonQuery()
-                                End Using
 
                                 ' ── 2. Borrar datos del mismo PERIODO ────────────────────
                                 Using cmd = cn.CreateCommand()
@@ -211,7 +212,7 @@ Public Class SirePropuestaImportador
                                             cmd.Parameters.AddWithValue($"@clu{j}", V(campos, 40 + j))
                                         Next
 
-                                        cmd.ExecuteNonQuery()
+                                        filasInsertadas += cmd.ExecuteNonQuery()
                                     End Using
                                 Next
 
@@ -229,12 +230,12 @@ Public Class SirePropuestaImportador
                     End Using
                 End Sub)
 
-            progreso?.Report($"Importación completada: {lineas.Count} filas registradas.")
+            progreso?.Report($"Importación completada: {filasInsertadas} filas registradas.")
 
-            ' FilasImportadas is the line count after header removal.
+            ' FilasImportadas is the number of rows actually inserted.
             Return New SireImportResult With {
                 .Exitoso = True,
-                .FilasImportadas = lineas.Count,
+                .FilasImportadas = filasInsertadas,
                 .Periodo = periodo
             }
 

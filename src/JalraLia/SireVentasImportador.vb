@@ -189,24 +189,24 @@ Namespace JalraLia
 
                 ' The database calls below are synchronous, and running them on the thread pool
                 ' keeps the calling form responsive.
+                Dim filas As Integer = 0
                 Await Task.Run(
                 Sub()
                     Using cn = DatabaseHelper.GetConnection()
                         cn.Open()
 
+                        ' 1. Crear tabla si no existe
+                        Using cmd0 = cn.CreateCommand()
+                            ' MySQL commits implicitly on CREATE TABLE, so this step runs before
+                            ' the transaction starts and its commit cannot make the delete
+                            ' permanent early.
+                            cmd0.CommandText = ObtenerSqlCrearTabla()
+                            cmd0.ExecuteNonQuery()
+                        End Using
+
                         ' ══ Transacción ══
                         Using tx = cn.BeginTransaction()
                             Try
-                                ' 1. Crear tabla si no existe
-                                Using cmd0 = cn.CreateCommand()
-                                    cmd0.Transaction = tx
-                                    ' MySQL commits implicitly on CREATE TABLE, so a later
-                                    ' rollback does not undo this step. It must stay before the
-                                    ' delete so that this commit cannot make the delete permanent
-                                    ' early.
-                                    cmd0.CommandText = ObtenerSqlCrearTabla()
-                                    cmd0.ExecuteNonQuery()
-                                End Using
 
                                 ' 2. Borrar filas previas del mismo periodo
                                 Using cmdDel = cn.CreateCommand()
@@ -282,6 +282,7 @@ Namespace JalraLia
                                         Next
 
                                         cmd.ExecuteNonQuery()
+                                        filas += 1
                                     End Using
                                 Next
 
@@ -296,11 +297,11 @@ Namespace JalraLia
                     End Using
                 End Sub)
 
-                If progreso IsNot Nothing Then progreso.Report($"Importación de ventas completada: {lineas.Count} filas.")
+                If progreso IsNot Nothing Then progreso.Report($"Importación de ventas completada: {filas} filas.")
 
                 Dim res As New SireImportResult
                 res.Exitoso = True
-                res.FilasImportadas = lineas.Count
+                res.FilasImportadas = filas
                 res.Periodo = periodo
                 Return res
 

@@ -44,7 +44,7 @@ Public Class SunatConsultaCpeClient
                 Dim archivos As String() = Directory.GetFiles(dir, nombreArchivo, SearchOption.AllDirectories)
                 If archivos.Length > 0 Then
                     modelo.XmlFilePath = archivos(0)
-                    modelo.XmlContent = File.ReadAllText(archivos(0))
+                    modelo.XmlContent = ComprobanteXmlParser.LeerXml(archivos(0))
                     modelo.XmlHash = DocumentoCompraModel.CalcularHash(modelo.XmlContent)
                     progreso?.Invoke($"OK XML encontrado localmente: {archivos(0)}")
                     Return
@@ -140,6 +140,7 @@ Public Class SunatConsultaCpeClient
             Else
                 ' La API falló: buscar XML localmente (ESTRATEGIA 2: disco local)
                 progreso?.Invoke($"API ({tipoDoc}-{serie}-{numero}): {resultadoApi.MensajeError}. Buscando localmente...")
+                modelo.Origen = "LOCAL"
                 BuscarXmlLocal(rucEmisor, tipoDoc, serie, numero, modelo, progreso)
             End If
 

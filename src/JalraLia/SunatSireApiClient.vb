@@ -87,13 +87,14 @@ Namespace JalraLia
                 Using conn As MySqlConnection = DatabaseHelper.GetConnection()
                     conn.Open()
                     ' periodo is the primary key, so each period keeps one row. A newer ticket
-                    ' replaces the older one, fecha_generacion keeps its first value, and
-                    ' intentos_exitosos counts successful saves.
+                    ' replaces the older one, fecha_generacion is reset only when the ticket
+                    ' changes, and intentos_exitosos counts successful saves.
                     Dim sql As String = "INSERT INTO tbl_sire_tickets_cache 
                               (periodo, num_ticket, nombre_archivo, nombre_contenido, cod_tipo_archivo, 
                                fecha_generacion, estado, intentos_exitosos) 
                               VALUES (@periodo, @ticket, @archivo, @contenido, @codTipo, NOW(), 1, 1)
                               ON DUPLICATE KEY UPDATE 
+                              fecha_generacion = IF(num_ticket = @ticket, fecha_generacion, NOW()),
                               num_ticket = @ticket, nombre_archivo = @archivo, nombre_contenido = @contenido,
                               cod_tipo_archivo = @codTipo, fecha_descarga = NOW(), estado = 1,
                               intentos_exitosos = intentos_exitosos + 1"
@@ -610,7 +611,7 @@ Namespace JalraLia
                         If progreso IsNot Nothing Then progreso("[CACHE] ⚡ Descarga instantánea exitosa!")
                         ' Saving again on a cache hit bumps intentos_exitosos and stamps
                         ' fecha_descarga. fecha_generacion stays unchanged, so the 30-day window
-                        ' still counts from the first insert.
+                        ' still counts from when this ticket was first saved.
                         GuardarTicketEnCache(periodoTributario, cache.Item2, cache.Item3, cache.Item4, cache.Item5)
                         Return resultadoCache
                     End If
@@ -745,9 +746,9 @@ Namespace JalraLia
                 If progreso IsNot Nothing Then progreso($"[5.32b] Reintentando con nomArchivoContenido: {estado.NombreArchivoContenido}...")
                 Dim descargaContenido As SireDescargaResult = Await DescargarArchivoAsync(estado.NombreArchivoContenido, estado.CodTipoArchivoReporte, periodoTributario, ticket.NumTicket, carpetaDestino, progreso, COD_LIBRO_COMPRAS, "PropuestaCompras")
                 If descargaContenido.Exitoso Then
-                    ' nombre_archivo is stored here too, even though the content name is what
-                    ' downloaded. A later cache hit therefore tries NombreArchivo first.
-                    GuardarTicketEnCache(periodoTributario, ticket.NumTicket, estado.NombreArchivo, estado.NombreArchivoContenido, estado.CodTipoArchivoReporte)
+                    ' The content name is stored as nombre_archivo, since that is what
+                    ' downloaded. A later cache hit therefore tries the content name.
+                    GuardarTicketEnCache(periodoTributario, ticket.NumTicket, estado.NombreArchivoContenido, estado.NombreArchivoContenido, estado.CodTipoArchivoReporte)
                 End If
                 Return descargaContenido
             End If

@@ -12,7 +12,7 @@ Public Class KeypadNum
     End Sub
 
     Private Sub Cmdpun_Click(sender As Object, e As EventArgs) Handles Cmdpun.Click
-        TxtDato.Text = TxtDato.Text & sender.text
+        If Not TxtDato.Text.Contains(CStr(sender.text)) Then TxtDato.Text = TxtDato.Text & sender.text
     End Sub
 
     Private Sub Cmd1_Click(sender As Object, e As EventArgs) Handles Cmd1.Click

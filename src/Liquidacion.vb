@@ -76,15 +76,19 @@ Public Class Liquidacion
             If row.Checked = True Then
                 Dim parr() As String = row.SubItems(1).Text.Split("-")
 
-                s = s & parr(1) & ","
-                ' The copies below filter on this single terminal, which ends up as the terminal
-                ' of the last ticked row.
+                s = s & "(" & parr(0) & "," & parr(1) & "),"
+                ' The new order is numbered and stored on this single terminal, which ends up as
+                ' the terminal of the last ticked row.
                 terminal = parr(0)
             End If
         Next
-        ' The "0" closes the list after the trailing comma, so the IN clause stays well-formed.
-        ' With nothing ticked the list is only "0".
-        s = s & "0".ToString
+        ' With nothing ticked the list is empty and there is nothing to save.
+        If s = "" Then
+            CmdSave.Enabled = True
+            Exit Sub
+        End If
+        ' The "(0,0)" closes the list after the trailing comma, so the IN clause stays well-formed.
+        s = s & "(0,0)".ToString
 
 
         'Revisamos correlativo 
@@ -92,9 +96,9 @@ Public Class Liquidacion
         BDTools.UpdateRegistrosS("Update tbl_terminales set CORRELATIVO=" & ultfactura & " where id=" & terminal & " And TIPDOC='PD';")
 
         ' limit 1 takes the header fields from just one of the merged orders.
-        BDTools.UpdateRegistrosS("insert into tbl_pedidoh (id_terminal, id_venta, id_cliente, Cliente, id_usuario, id_almacen, Estado, TipDoc, Id_listaprecios, id_vendedor, diferido, fechadespacho, id_moneda, Id_condPago) Select id_terminal," & ultfactura & " id_venta,id_cliente,Cliente,USER() id_usuario,id_almacen,Estado,TipDoc, Id_listaprecios, id_vendedor, diferido,fechadespacho,id_moneda, Id_condPago From tbl_pedidoh Where id_terminal = " & terminal & " And cast(id_venta As Char(50)) In(" & s & ") limit 1;")
+        BDTools.UpdateRegistrosS("insert into tbl_pedidoh (id_terminal, id_venta, id_cliente, Cliente, id_usuario, id_almacen, Estado, TipDoc, Id_listaprecios, id_vendedor, diferido, fechadespacho, id_moneda, Id_condPago) Select " & terminal & " id_terminal," & ultfactura & " id_venta,id_cliente,Cliente,USER() id_usuario,id_almacen,Estado,TipDoc, Id_listaprecios, id_vendedor, diferido,fechadespacho,id_moneda, Id_condPago From tbl_pedidoh Where (id_terminal, id_venta) In(" & s & ") limit 1;")
         BDTools.UpdateRegistrosS("SET @s=0;")
-        BDTools.UpdateRegistrosS("insert into tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Surtida, Pendiente, Precio, PrecioO, SubTotal, Impuestos, Porc_descuento, Descuentos, Total, Venta, Estado, Compromiso, Comentarios) Select id_terminal," & ultfactura & " id_venta,CAST(@s:=@s+1 As INT)  Secuencia,id_articulo,id_padre,Secu_Padre,id_oferta,Flag,Inventario,id_tax,Cantidad,Surtida,Pendiente,Precio,PrecioO,SubTotal,Impuestos,Porc_descuento,Descuentos,Total,Venta,Estado,Compromiso,Comentarios From tbl_pedidod Where id_terminal = " & terminal & " And cast(id_venta As Char(50)) In(" & s & ");")
+        BDTools.UpdateRegistrosS("insert into tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, Secu_Padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Surtida, Pendiente, Precio, PrecioO, SubTotal, Impuestos, Porc_descuento, Descuentos, Total, Venta, Estado, Compromiso, Comentarios) Select " & terminal & " id_terminal," & ultfactura & " id_venta,CAST(@s:=@s+1 As INT)  Secuencia,id_articulo,id_padre,Secu_Padre,id_oferta,Flag,Inventario,id_tax,Cantidad,Surtida,Pendiente,Precio,PrecioO,SubTotal,Impuestos,Porc_descuento,Descuentos,Total,Venta,Estado,Compromiso,Comentarios From tbl_pedidod Where (id_terminal, id_venta) In(" & s & ");")
 
 
         Lblnro.Text = ultfactura

@@ -340,7 +340,8 @@ Module LoginCentral
                 End Using
             End Using
         Catch
-            Return False
+            ' A failed check is not read as "no change required": the error reaches the login gate.
+            Throw
         End Try
     End Function
 
@@ -368,12 +369,13 @@ Module LoginCentral
     Private Function ValidarMySQLNativo(server As String, usuario As String, clave As String, bd As String) As Boolean
         Try
             Dim cadena As String = String.Format(
-                "Server={0};Database={1};Port={2};UserID={3};Password={4};" &
+                "Server={0};Database={1};Port={2};" &
                 "SslMode=None;Connection Timeout=5;Pooling=True;default command timeout=8;" &
                 "Charset=utf8mb4;Allow User Variables=True;",
-                server, bd, CInt(Val(Puerto)), usuario, clave
+                server, bd, CInt(Val(Puerto))
             )
-            Using c3 As New MySqlConnection(cadena)
+            Dim csb As New MySqlConnectionStringBuilder(cadena) With {.UserID = usuario, .Password = clave}
+            Using c3 As New MySqlConnection(csb.ConnectionString)
                 c3.Open()
                 Return c3.State = ConnectionState.Open
             End Using
@@ -387,7 +389,7 @@ Module LoginCentral
     ''' la fila elegida, o Nothing si se cancela.
     ''' </summary>
     Public Function ElegirEmpresaModal(dt As DataTable) As DataRow
-        Dim frmEmpresas As New Form() With {
+        Using fntLista As New Font("Segoe UI", 11.0!), fntBoton As New Font("Segoe UI Semibold", 10.0!), frmEmpresas As New Form() With {
             .Text = "Seleccione la empresa",
             .FormBorderStyle = FormBorderStyle.FixedDialog,
             .StartPosition = FormStartPosition.CenterScreen,
@@ -396,7 +398,7 @@ Module LoginCentral
         }
         Dim lb As New ListBox() With {
             .Dock = DockStyle.Top, .Height = 260,
-            .Font = New Font("Segoe UI", 11.0!)
+            .Font = fntLista
         }
         For Each r As DataRow In dt.Rows
             lb.Items.Add(r("Nombre").ToString())
@@ -404,7 +406,7 @@ Module LoginCentral
         If lb.Items.Count > 0 Then lb.SelectedIndex = 0
         Dim btn As New Button() With {
             .Text = "Ingresar", .Dock = DockStyle.Bottom, .Height = 46,
-            .DialogResult = DialogResult.OK, .Font = New Font("Segoe UI Semibold", 10.0!)
+            .DialogResult = DialogResult.OK, .Font = fntBoton
         }
         AddHandler lb.DoubleClick, Sub() frmEmpresas.DialogResult = DialogResult.OK
         frmEmpresas.Controls.Add(lb)
@@ -413,6 +415,7 @@ Module LoginCentral
         If frmEmpresas.ShowDialog() = DialogResult.OK AndAlso lb.SelectedIndex >= 0 Then
             Return dt.Rows(lb.SelectedIndex)
         End If
+        End Using
         Return Nothing
     End Function
 

@@ -57,7 +57,7 @@ Public Class LoginsUser
 
         Dim Usu As New DataSet
         Usu = (CargaUser("SELECT id, Nombres, Imagen FROM tbl_usuarios WHERE estado=1"))
-        If Usu.Tables(0).Rows.Count > 0 Then
+        If Usu IsNot Nothing AndAlso Usu.Tables(0).Rows.Count > 0 Then
             Me.Text = "Seleccione su usuario"
             Try
                 Main.MostrarAreaTrabajo()
@@ -84,7 +84,7 @@ Public Class LoginsUser
                 FLPUsers.Controls.Add(u)
             Next
         End If
-        Usu.Dispose()
+        If Usu IsNot Nothing Then Usu.Dispose()
 
         ' Opción de ingresar con PIN para las áreas de preparación / estaciones (restaurante)
         AgregarEstacionesDeCocina()
@@ -378,7 +378,9 @@ Public Class LoginsUser
 
             If bytesImagen IsNot Nothing AndAlso bytesImagen.Length > 0 Then
                 Using ms As New MemoryStream(bytesImagen)
-                    Return Image.FromStream(ms)
+                    Using img As Image = Image.FromStream(ms)
+                        Return New Bitmap(img)
+                    End Using
                 End Using
             Else
                 Return My.Resources.Approval_48px
@@ -528,7 +530,7 @@ Public Class LoginsUser
             ' The loop is left only by Return after a successful entry, or by an exception. Retry
             ' returns only when the PIN entry succeeds; otherwise the dialog is shown again.
             Do
-                Dim dlg As New FrmLoginCentral()
+                Using dlg As New FrmLoginCentral()
                 Dim res As DialogResult = dlg.ShowDialog(Me)
 
                 If res = DialogResult.Retry Then
@@ -576,6 +578,7 @@ Public Class LoginsUser
                     End If
                 End If
                 ' Cualquier otro resultado vuelve a mostrar el diálogo
+                End Using
             Loop
         Catch ex As Exception
             MessageBox.Show(Me, "Error en el inicio de sesión: " & ex.Message, "Control de acceso",
@@ -592,6 +595,12 @@ Public Class LoginsUser
             Main.MostrarAreaTrabajo()
         Catch
         End Try
+        For i As Integer = FLPUsers.Controls.Count - 1 To 0 Step -1
+            Dim c As Control = FLPUsers.Controls(i)
+            Dim imgPrev As Image = If(TypeOf c Is ButtonBase, DirectCast(c, ButtonBase).Image, Nothing)
+            c.Dispose()
+            If imgPrev IsNot Nothing Then imgPrev.Dispose()
+        Next
         FLPUsers.Controls.Clear()
 
         ' Prepara la carpeta de logos y prepara los botones (sin imagen primero).
@@ -889,7 +898,7 @@ Public Class LoginsUser
         Empresa = CargaUser("select * from sociedades.tbl_empresas where id=@id", New MySqlParameter("@id", IdEmpresa))
         ' Exactly one row is required. With zero rows every global keeps the previous company's
         ' value, and the logo is not refreshed.
-        If Empresa.Tables(0).Rows.Count = 1 Then
+        If Empresa IsNot Nothing AndAlso Empresa.Tables(0).Rows.Count = 1 Then
             NomEmpresa = Empresa.Tables(0).Rows(0).Item("Nombre").ToString
             HostEmail = Empresa.Tables(0).Rows(0).Item("Hostmail").ToString
             PingState = Empresa.Tables(0).Rows(0).Item("PingState").ToString
@@ -910,7 +919,7 @@ Public Class LoginsUser
             ' Guardar el logo de la empresa seleccionada
             GuardarLogoEmpresa(IdEmpresa)
         End If
-        Empresa.Dispose()
+        If Empresa IsNot Nothing Then Empresa.Dispose()
     End Sub
 
     Private Sub GuardarLogoEmpresa(ByVal IdEmpresa As String)
@@ -1048,6 +1057,7 @@ Public Class LoginsUser
                 ' The port comes from the global Puerto, not from a parameter.
                 DBUser = $"Server={Servidor};Database={BD};User Id={Usuario};Password={Password};Port={Puerto}"
 
+                If cnUser IsNot Nothing Then cnUser.Dispose()
                 cnUser = New MySqlConnection(DBUser)
                 Cursor.Current = Cursors.WaitCursor
 

@@ -184,6 +184,10 @@ Public Class Loguin
             Catch ex As Exception
                 EventLogHelper.LogError("Cambio de contraseña obligatorio: no se pudo verificar", ex,
                     $"usuario={_usuarioLogueado}")
+                Try : LoginCentral.CerrarCargando() : Catch : End Try
+                MessageBox.Show("No se pudo verificar el cambio de contraseña obligatorio: " & ex.Message,
+                                "Cambio de contraseña obligatorio", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return False
             End Try
 
             SesionAutenticada = True
@@ -236,7 +240,11 @@ Public Class Loguin
         Try : LoginCentral.CerrarCargando() : Catch : End Try
         MessageBox.Show(Me, "Hay una nueva version de Nano Invoice disponible. Por favor actualice.", "Nano Invoice",
                         MessageBoxButtons.OK, MessageBoxIcon.Information)
-        EmailSoftware(versionServidor)
+        Try
+            EmailSoftware(versionServidor)
+        Catch ex As Exception
+            EventLogHelper.LogError("Loguin.EmailSoftware", ex, $"version={versionServidor}")
+        End Try
         Dim apt As New Process
         apt.StartInfo.FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "PrirorioPOSUpdate.exe")
         apt.StartInfo.UseShellExecute = False

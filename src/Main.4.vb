@@ -70,7 +70,9 @@ Partial Public Class Main
                     ' The bytes are read in full first, so the file on disk is closed before the
                     ' image is built from memory.
                     Using fs As New System.IO.MemoryStream(System.IO.File.ReadAllBytes(pathArchivo))
-                        kvp.Key.Image = System.Drawing.Image.FromStream(fs)
+                        Using img As System.Drawing.Image = System.Drawing.Image.FromStream(fs)
+                            kvp.Key.Image = New System.Drawing.Bitmap(img)
+                        End Using
                     End Using
                 End If
             Next

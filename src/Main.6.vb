@@ -39,7 +39,9 @@ Partial Public Class Main
                     If System.IO.File.Exists(rutaIcono) Then
                         ' Reading the bytes first leaves the icon file unlocked on disk.
                         Using ms As New System.IO.MemoryStream(System.IO.File.ReadAllBytes(rutaIcono))
-                            mnuCertificados.Image = Image.FromStream(ms)
+                            Using img As Image = Image.FromStream(ms)
+                                mnuCertificados.Image = New Bitmap(img)
+                            End Using
                         End Using
                     Else
                         ' Icono dibujado que coincide con el ribbon Certificado
@@ -509,7 +511,11 @@ Partial Public Class Main
             ' pequeños no se coma el canvas de trabajo.
             Dim maxPorcentaje As Integer = CInt(DockPanel.Width * 0.4)
             If maxPorcentaje > 0 AndAlso minW > maxPorcentaje Then minW = maxPorcentaje
-            If DockPanel.DockRightPortion < minW Then DockPanel.DockRightPortion = minW
+            If DockPanel.DockRightPortion < 1 Then
+                If DockPanel.DockRightPortion * DockPanel.Width < minW Then DockPanel.DockRightPortion = minW / DockPanel.Width
+            ElseIf DockPanel.DockRightPortion < minW Then
+                DockPanel.DockRightPortion = minW
+            End If
         Catch
         End Try
     End Sub
@@ -556,10 +562,12 @@ Partial Public Class Main
         Try
             ' Image.FromFile keeps the file locked until the image is disposed. Copying into a new
             ' Bitmap and disposing the original releases the lock.
+            Dim tieneAlfa As Boolean = False
             Using img = Image.FromFile(ruta)
+                tieneAlfa = Image.IsAlphaPixelFormat(img.PixelFormat)
                 bmpSrc = New Bitmap(img)
             End Using
-            If Not Image.IsAlphaPixelFormat(bmpSrc.PixelFormat) Then
+            If Not tieneAlfa Then
                 ' Images without alpha take the colour of the top-left pixel as the transparent
                 ' colour.
                 bmpSrc.MakeTransparent(bmpSrc.GetPixel(0, 0))

@@ -227,11 +227,15 @@ Partial Public Class Main
             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
             ' 35 keeps the circle inside the 36-pixel bitmap.
             g.FillEllipse(Brushes.SteelBlue, 0, 0, 35, 35)
-            Dim fuente As New Font("Segoe UI", 14.0F, FontStyle.Bold)
-            Dim formato As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-            g.DrawString(inicial, fuente, Brushes.White, New RectangleF(0.0F, 0.0F, 36.0F, 36.0F), formato)
+            Using fuente As New Font("Segoe UI", 14.0F, FontStyle.Bold)
+                Using formato As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
+                    g.DrawString(inicial, fuente, Brushes.White, New RectangleF(0.0F, 0.0F, 36.0F, 36.0F), formato)
+                End Using
+            End Using
         End Using
+        Dim anterior As Image = PicAvatar.Image
         PicAvatar.Image = bmp
+        If anterior IsNot Nothing Then anterior.Dispose()
     End Sub
 
     Private Sub tsmiCambiarPass_Click(sender As Object, e As EventArgs) Handles tsmiCambiarPass.Click
@@ -372,11 +376,11 @@ Partial Public Class Main
             Catch ex As Exception
             End Try
         Catch ex As Exception
-            ' If anything fails during gating, the whole menu is made available instead of being
+            ' If anything fails during gating, the whole menu is hidden instead of being
             ' left half hidden.
             EventLogHelper.LogError("AplicarSeguridadMenus", ex, Nothing)
             Try
-                FijarVisibilidadMenu(MainMenu.Items, True)
+                FijarVisibilidadMenu(MainMenu.Items, False)
             Catch ex2 As Exception
             End Try
         End Try

@@ -17,7 +17,9 @@ Public Module MediosPago
             ' Resources are tried in order: id, then name, then the generic icon. Escalar
             ' therefore always receives an image unless a resource fails.
             If baseImg Is Nothing Then baseImg = My.Resources.pago_generico
-            Return Escalar(baseImg, lado)
+            Dim escalada As Image = Escalar(baseImg, lado)
+            If escalada IsNot baseImg Then baseImg.Dispose()
+            Return escalada
         Catch ex As Exception
             EventLogHelper.LogError("MediosPago.Icono", ex, String.Format("id={0} nombre={1}", id, nombre))
             Return Nothing

@@ -78,6 +78,11 @@ Module MenuEdicion
     ''' assigning them to the WithEvents fields moves the Handles wiring onto the new buttons.
     ''' </summary>
     Public Sub CargaEdiciones()
+        For Each c As Control In DocumentoEmis.FLPOrdenes.Controls.Cast(Of Control).ToList()
+            Dim f As Font = c.Font
+            c.Dispose()
+            If f IsNot DocumentoEmis.FLPOrdenes.Font Then f.Dispose()
+        Next
         DocumentoEmis.FLPOrdenes.Controls.Clear()
         CmdBonificar()
         CmdComentarios()
@@ -242,7 +247,7 @@ Module MenuEdicion
             If por = 0 Then
                 ' Only normal lines (flag 'P') in estado 0 or 4 are touched, so gifted lines and
                 ' lines in other states keep their values. Both branches set Estado=51.
-                BDTools.UpdateRegistrosS("update tbl_pedidod set porc_descuento=0, Descuentos=0, id_oferta=0, precio=0, Estado=51 " &
+                BDTools.UpdateRegistrosS("update tbl_pedidod set porc_descuento=0, Descuentos=0, id_oferta=0, Estado=51 " &
                     String.Format("where id_terminal={0} and id_venta={1} and flag='P' and estado in (0,4)", Lblterminal, LblCorrelativo))
             Else
                 ' The percentage is written with the invariant culture so SQL always gets a dot as

@@ -41,7 +41,7 @@ Public Class MenuSecurityHelper
             Return hay
         Catch ex As Exception
             EventLogHelper.LogError("MenuSecurityHelper.TieneAccesosConfigurados", ex, usuario)
-            Return False
+            Return True
         End Try
     End Function
 
@@ -57,6 +57,7 @@ Public Class MenuSecurityHelper
         End If
 
         Dim OK As Boolean = BDTools.cnMySQL IsNot Nothing AndAlso BDTools.cnMySQL.State = ConnectionState.Open
+        Dim consultaFallida As Boolean = False
 
         ' -- fuente 1: tbl_usuarios_roles
         If OK AndAlso Not String.IsNullOrWhiteSpace(usuario) Then
@@ -74,12 +75,13 @@ Public Class MenuSecurityHelper
                 Next
             Catch ex As Exception
                 EventLogHelper.LogError("Error al obtener roles del usuario", ex, usuario)
+                consultaFallida = True
             End Try
         End If
 
         ' --inyectar roles derivados del sistema de accesos
         If OK AndAlso Not String.IsNullOrWhiteSpace(usuario) Then
-            For Each rolDerivado As String In RolesDesdeAccesos(usuario)
+            For Each rolDerivado As String In RolesDesdeAccesos(usuario, consultaFallida)
                 roles.Add(rolDerivado)
             Next
         End If
@@ -93,7 +95,7 @@ Public Class MenuSecurityHelper
         End If
 
         ' cache solo roles reales de DB (no vacio/local nothing)
-        If OK AndAlso Not String.IsNullOrWhiteSpace(usuario) Then
+        If OK AndAlso Not consultaFallida AndAlso Not String.IsNullOrWhiteSpace(usuario) Then
             _cacheRoles(usuario) = New List(Of String)(roles)
         End If
 
@@ -101,7 +103,7 @@ Public Class MenuSecurityHelper
     End Function
 
     ''' Deriva los roles efectivos del sistema nuevo de PERFILES Y ACCESOS
-    Private Shared Function RolesDesdeAccesos(usuario As String) As List(Of String)
+    Private Shared Function RolesDesdeAccesos(usuario As String, ByRef consultaFallida As Boolean) As List(Of String)
         Dim derivados As New List(Of String)
 
         Try
@@ -128,6 +130,7 @@ Public Class MenuSecurityHelper
             End If
         Catch ex As Exception
             EventLogHelper.LogError("MenuSecurityHelper.RolesDesdeAccesos(perfil)", ex, usuario)
+            consultaFallida = True
         End Try
 
         ' B) consultar permisos granulares de módulos
@@ -167,6 +170,7 @@ Public Class MenuSecurityHelper
             End If
         Catch ex As Exception
             EventLogHelper.LogError("MenuSecurityHelper.RolesDesdeAccesos(modulos)", ex, usuario)
+            consultaFallida = True
         End Try
 
         Return derivados
@@ -192,6 +196,10 @@ Public Class MenuSecurityHelper
     End Function
 
     Public Shared Function UsuarioActualTieneRol(ParamArray requeridos() As String) As Boolean
+        If String.IsNullOrWhiteSpace(UsuarioActual) OrElse BDTools.cnMySQL Is Nothing OrElse
+           BDTools.cnMySQL.State <> ConnectionState.Open Then
+            Return TieneRol(ObtenerRolesUsuario(), requeridos)
+        End If
         If Not TieneAccesosConfigurados() Then Return True
         Return TieneRol(ObtenerRolesUsuario(), requeridos)
     End Function

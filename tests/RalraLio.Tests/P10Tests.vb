@@ -631,4 +631,40 @@ Public Class P10Tests
         End Using
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND Fecha=@f", Parametro("@f", viernes.AddDays(2)))))
     End Sub
+
+    ' J37: los dos artículos de un ingreso nuevo quedan en el mismo vale.
+    <Fact>
+    Public Sub IngresoAlmacen_DosArticulosQuedanEnUnVale()
+        Dim arts = {Articulo("AZUCAR DEL VALE"), Articulo("SAL DEL VALE")}
+        Dim inv = PorDefecto(Of Inventario)()
+        Dim vale As Integer
+        Try
+            inv.Tag = "Nuevo"
+            inv.Show()
+            Application.DoEvents()
+            Miembro(Of ComboBox)(inv, "DtAlm").SelectedValue = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 1
+            Miembro(Of ComboBox)(inv, "DtClase").SelectedIndex = 0
+            Miembro(Of ComboBox)(inv, "DtTipo").SelectedValue = 1
+            vale = CInt(Miembro(Of TextBox)(inv, "TxtDato2").Text)
+            For Each art In arts
+                ConDialogos(Sub() Llamar(inv, "NuevoItem"),
+                            Function(f)
+                                If TypeOf f IsNot RegInventarioItem Then Return Si(f)
+                                f.BeginInvoke(Sub()
+                                                  Miembro(Of TextBox)(f, "TxtCodigo").Text = art
+                                                  Miembro(Of TextBox)(f, "TxtCantidad").Text = "2"
+                                                  Miembro(Of TextBox)(f, "TxtCosto").Text = "1.50"
+                                                  Miembro(Of Button)(f, "CmdAceptar").PerformClick()
+                                                  f.Close()
+                                              End Sub)
+                                Return True
+                            End Function)
+            Next
+        Finally
+            inv.Close()
+        End Try
+        Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventad WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v AND id_articulo IN (@a, @b)",
+                                             Parametro("@v", vale), Parametro("@a", arts(0)), Parametro("@b", arts(1)))))
+    End Sub
 End Class

@@ -667,4 +667,18 @@ Public Class P10Tests
         Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_inventad WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v AND id_articulo IN (@a, @b)",
                                              Parametro("@v", vale), Parametro("@a", arts(0)), Parametro("@b", arts(1)))))
     End Sub
+
+    ' J69: guardar una categoría cuya imagen guardada no se puede mostrar (WebP) no borra la imagen.
+    <Fact>
+    Public Sub Categoria_GuardarConservaUnaImagenQueNoSeMuestra()
+        Dim d = "CAT WEBP " & Codigo("W")
+        Dim imagen = Text.Encoding.ASCII.GetBytes("RIFF" & ChrW(20) & ChrW(0) & ChrW(0) & ChrW(0) & "WEBPVP8L" & ChrW(8) & ChrW(0) & ChrW(0) & ChrW(0) & "/" & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(16) & ChrW(7) & ChrW(16) & ChrW(17))
+        Sql("INSERT INTO tbl_categorias (id, Descripcion, Imagen, Estado) SELECT IFNULL(MAX(id),0)+1, @d, @i, 1 FROM tbl_categorias WHERE id < 99", Parametro("@d", d), Parametro("@i", imagen))
+        Dim id = CInt(Sql("SELECT id FROM tbl_categorias WHERE Descripcion=@d", Parametro("@d", d)))
+        Using f As New Categoria(), r As New Respondedor()
+            f.Cargar(id)
+            Llamar(f, "Guardar", f, EventArgs.Empty)
+        End Using
+        Assert.Equal(imagen, CType(Sql("SELECT Imagen FROM tbl_categorias WHERE id=@i", Parametro("@i", id)), Byte()))
+    End Sub
 End Class

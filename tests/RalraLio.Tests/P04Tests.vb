@@ -376,6 +376,21 @@ Public Class P04Tests
         Assert.Equal(placas.Select(Function(p) "FURGON P04 " & p), Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
     End Sub
 
+    ''' <summary>Corregir solo el alto de un camión guardado recalcula el volumen que se guarda.</summary>
+    <Fact>
+    Public Sub Camion_CambiarElAltoRecalculaElVolumen()
+        Dim n = NumeroNuevo()
+        Dim placa = "V" & (n \ 1000 Mod 100).ToString("00") & "-" & (n Mod 1000).ToString("000")
+        Dim id = CInt(Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Alto, Largo, Ancho, Volumen, Peso, id_chofer) VALUES (@p, 'FURGON P04', 250, 600, 200, 30, 2500, 1); SELECT LAST_INSERT_ID();", Parametro("@p", placa)))
+        Using f As New Camion(), r As New Respondedor()
+            f.CargarCamionPorId(id)
+            Miembro(Of TextBox)(f, "txtAlto").Text = "125"
+            Clic(f, "BtnGuardar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("guardados"))
+        End Using
+        Assert.Equal(15D, Convert.ToDecimal(Sql("SELECT Volumen FROM tbl_movilidades WHERE id=@i", Parametro("@i", id))))
+    End Sub
+
     <Fact>
     Public Sub Chofer_DosNuevosSeguidosSeGuardanYSeListan()
         Dim dnis = {0, 1}.Select(Function(i) (40000000 + NumeroNuevo() Mod 9999999).ToString()).ToArray()

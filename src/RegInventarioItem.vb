@@ -91,11 +91,11 @@ Public Class RegInventarioItem
             Dim Sec As Integer = Val(BuscarRegistro("select ifnull(max(secuencia),0)+1  from tbl_inventad where id_almacen=" & Inventario.DtAlm.SelectedValue & " and clasemov='" & TextoSql(Inventario.DtClase.Text) & "' and Voucher='" & TextoSql(Inventario.TxtDato2.Text) & "'", ltotal))
             If VerificarRegistro("select id_articulo from tbl_inventad where id_almacen=" & Inventario.DtAlm.SelectedValue & " and clasemov='" & TextoSql(Inventario.DtClase.Text) & "' and Voucher='" & TextoSql(Inventario.TxtDato2.Text) & "' and id_articulo='" & TextoSql(TxtCodigo.Text) & "'") = False Then
                 UpdateRegistrosS("INSERT INTO tbl_inventad (id_almacen, clasemov,id_tipmov,voucher, Secuencia,id_articulo,Cantidad,Costocompra,Total,id_moneda, estado) " &
-                                 " VALUES (" & Inventario.DtAlm.SelectedValue & ",'" & TextoSql(Inventario.DtClase.Text) & "'," & Inventario.DtTipo.SelectedValue & ",'" & TextoSql(Inventario.TxtDato2.Text) & "', " & Sec & " ,'" & TextoSql(id_articulo) & "', " & CDbl(TxtCantidad.Text) & ", " & Val(TxtCosto.Text) & ",Cantidad*Costo,1,3)")
+                                 " VALUES (" & Inventario.DtAlm.SelectedValue & ",'" & TextoSql(Inventario.DtClase.Text) & "'," & Inventario.DtTipo.SelectedValue & ",'" & TextoSql(Inventario.TxtDato2.Text) & "', " & Sec & " ,'" & TextoSql(id_articulo) & "', " & Str(CDbl(TxtCantidad.Text)) & ", " & Val(TxtCosto.Text) & ",Cantidad*Costo,1,3)")
             Else
                 ' MySQL applies SET assignments left to right, so Total is computed from the new
                 ' cantidad and costocompra. An existing line is replaced, not added to.
-                UpdateRegistrosS("update tbl_inventad set cantidad=" & CDbl(TxtCantidad.Text) & ",Costocompra=" & Val(TxtCosto.Text) & ", Total=Cantidad*costocompra where id_almacen=" & Inventario.DtAlm.SelectedValue & " and clasemov='" & TextoSql(Inventario.DtClase.Text) & "' and Voucher='" & TextoSql(Inventario.TxtDato2.Text) & "' and id_articulo='" & TextoSql(id_articulo) & "'")
+                UpdateRegistrosS("update tbl_inventad set cantidad=" & Str(CDbl(TxtCantidad.Text)) & ",Costocompra=" & Val(TxtCosto.Text) & ", Total=Cantidad*costocompra where id_almacen=" & Inventario.DtAlm.SelectedValue & " and clasemov='" & TextoSql(Inventario.DtClase.Text) & "' and Voucher='" & TextoSql(Inventario.TxtDato2.Text) & "' and id_articulo='" & TextoSql(id_articulo) & "'")
             End If
             TxtCodigo.Text = ""
             TxtCantidad.Text = ""

@@ -131,10 +131,10 @@ Public Class GuiaItem
             If Not VerificarRegistro("select id_articulo from tbl_guiasd where id_terminal=" & serie & " and id_venta=" & guia & " and id_articulo='" & SqlTexto(TxtCodigo.Text) & "'") Then
 
                 UpdateRegistrosS("INSERT INTO tbl_guiasd (id_terminal, id_venta, Secuencia, id_articulo, id_tax, Cantidad, Precio,Total,Compromiso)  VALUES (" & _
-                                 serie & ", " & guia & ", " & ultimacorrela & "+1 , '" & SqlTexto(id_articulo) & "'," & Id_Tax & ", " & CDbl(TxtCantidad.Text) & ", 0,(cantidad*precio)," & CDbl(TxtCantidad.Text) & ")")
+                                 serie & ", " & guia & ", " & ultimacorrela & "+1 , '" & SqlTexto(id_articulo) & "'," & Id_Tax & ", " & Str(CDbl(TxtCantidad.Text)) & ", 0,(cantidad*precio)," & Str(CDbl(TxtCantidad.Text)) & ")")
 
             Else
-                UpdateRegistrosS("update tbl_guiasd set cantidad=" & CDbl(TxtCantidad.Text) & ",Compromiso=Cantidad,precio=0, Total=cantidad*precio,Compromiso=" & CDbl(TxtCantidad.Text) & " where id_terminal=" & serie & _
+                UpdateRegistrosS("update tbl_guiasd set cantidad=" & Str(CDbl(TxtCantidad.Text)) & ",Compromiso=Cantidad,precio=0, Total=cantidad*precio,Compromiso=" & Str(CDbl(TxtCantidad.Text)) & " where id_terminal=" & serie & _
                                 " and id_venta=" & guia & " and id_articulo='" & SqlTexto(TxtCodigo.Text) & "'")
 
             End If

@@ -130,14 +130,14 @@ Public Class VentaItem
                 ' column order matters. For example, Flag 'P', 2 × 10 gives Total 20, and 5% of
                 ' that gives descuentos 1. Any other Flag gives Total 0.
                 BDTools.UpdateRegistrosS("INSERT INTO tbl_ventad (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, lpre, Flag, Inventario, id_tax, Cantidad, Precio,Total,Porc_descuento,descuentos,TipDoc) " &
-                                         " VALUES ('" & SqlTexto(Venta.TxtDato1.Text) & "', '" & SqlTexto(Venta.TxtDato2.Text) & "', " & Secuencia & "+1 , '" & SqlTexto(id_articulo) & "', '" & SqlTexto(id_articulo) & "', " & id_Oferta & ", " & Venta.dtlistaprec.SelectedValue & ", '" & Bonifica & "'," & FacInventario & ", " & Id_Tax & ", " & CDbl(TxtCantidad.Text) & ", " & CDbl(Lblprecio.Text) & ",IF(Flag='P',(cantidad*precio),0)," & PorcDescuento & ",(total*(porc_descuento/100)), '" & Venta.CboTipDoc.SelectedValue & "')")
+                                         " VALUES ('" & SqlTexto(Venta.TxtDato1.Text) & "', '" & SqlTexto(Venta.TxtDato2.Text) & "', " & Secuencia & "+1 , '" & SqlTexto(id_articulo) & "', '" & SqlTexto(id_articulo) & "', " & id_Oferta & ", " & Venta.dtlistaprec.SelectedValue & ", '" & Bonifica & "'," & FacInventario & ", " & Id_Tax & ", " & Str(CDbl(TxtCantidad.Text)) & ", " & Str(CDbl(Lblprecio.Text)) & ",IF(Flag='P',(cantidad*precio),0)," & PorcDescuento & ",(total*(porc_descuento/100)), '" & Venta.CboTipDoc.SelectedValue & "')")
 
             Else
 
                 ' MySQL applies these assignments left to right, so Total uses the new cantidad
                 ' and Precio, and Descuentos uses the new Total. Porc_descuento keeps its stored
                 ' value.
-                BDTools.UpdateRegistrosS("update tbl_ventad set cantidad=" & CDbl(TxtCantidad.Text) & ",Precio=" & CDbl(Lblprecio.Text) & ", Total=if(Flag='P',(cantidad*precio),0),Descuentos=(total*(porc_descuento/100)) where id_terminal='" & SqlTexto(Venta.TxtDato1.Text) & "' and id_venta='" & SqlTexto(Venta.TxtDato2.Text) & "' and id_articulo='" & SqlTexto(TxtCodigo.Text) & "' AND tipdoc='" & Venta.CboTipDoc.SelectedValue & "'")
+                BDTools.UpdateRegistrosS("update tbl_ventad set cantidad=" & Str(CDbl(TxtCantidad.Text)) & ",Precio=" & Str(CDbl(Lblprecio.Text)) & ", Total=if(Flag='P',(cantidad*precio),0),Descuentos=(total*(porc_descuento/100)) where id_terminal='" & SqlTexto(Venta.TxtDato1.Text) & "' and id_venta='" & SqlTexto(Venta.TxtDato2.Text) & "' and id_articulo='" & SqlTexto(TxtCodigo.Text) & "' AND tipdoc='" & Venta.CboTipDoc.SelectedValue & "'")
             End If
 
             ' Clearing the code runs TxtCodigo_TextChanged with no match, which empties

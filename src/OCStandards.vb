@@ -107,7 +107,9 @@ Public Module OCStandards
             If File.Exists(ruta) Then
                 ' Reading all bytes first means the file on disk is not held open by the image.
                 Using ms As New MemoryStream(File.ReadAllBytes(ruta))
-                    img = Image.FromStream(ms)
+                    Using src As Image = Image.FromStream(ms)
+                        img = New Bitmap(src)
+                    End Using
                 End Using
             End If
         Catch

@@ -327,7 +327,9 @@ Partial Public Class frmEditarOrdenCompra
             If File.Exists(ruta) Then
                 ' Copia aislada → no bloquea el archivo en disco.
                 Using ms As New MemoryStream(File.ReadAllBytes(ruta))
-                    ico = Image.FromStream(ms)
+                    Using src As Image = Image.FromStream(ms)
+                        ico = New Bitmap(src)
+                    End Using
                 End Using
             End If
         Catch

@@ -519,6 +519,22 @@ Public Class P11Tests
     End Sub
 
     <Fact>
+    Public Sub ActualizarEsquema_ScriptConUnaColumnaQueYaEstaAplicaElRestoDeSusSentencias()
+        Dim carpeta = "2099-" & NumeroNuevo(), tabla = "tbl_p11_resto_" & NumeroNuevo()
+        Using repo As New Repositorio(18116)
+            repo.Script(carpeta, "Estructura/columna_y_tabla.sql", "-- Columna y tabla" & vbLf &
+                        "ALTER TABLE tbl_empresa ADD COLUMN Contacto VARCHAR(150) NULL;" & vbLf & "CREATE TABLE " & tabla & " (id INT);")
+            Try
+                Dim res = ActualizadorEsquema.AplicarPendientes(ActualizadorEsquema.BuscarPendientes())
+                Assert.Equal(ActualizadorEsquema.EstadoAplicacion.YaEstaba, res.Single().Estado)
+                Assert.Equal(1L, Sql("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema=DATABASE() AND table_name=@t", Parametro("@t", tabla)))
+            Finally
+                Sql("DROP TABLE IF EXISTS " & tabla)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NivelarServidor_AplicaLosCorrectoresEnCadaEsquema()
         Sql("CREATE DATABASE IF NOT EXISTS ralralio CHARACTER SET utf8mb4 COLLATE utf8mb4_general_ci")  ' la matriz
         Dim carpeta = "2099-" & NumeroNuevo()

@@ -270,6 +270,16 @@ Public Class P06Tests
         Assert.Equal(2, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_sire_propuesta_ventas WHERE periodo = @p", New MySqlParameter("@p", per))))
     End Sub
 
+    <Fact>
+    Public Sub ComprobanteDeCompra_SuIgvEsElDelDocumentoYNoElDeSuUltimaLinea()
+        Dim d = SunatApi.SunatApiServer.DocumentosCompra(Date.Today.AddMonths(-3).ToString("yyyyMM"), TestDb.RucEmpresa).First()
+        Dim xml = JalraLiaApiClient.ObtenerInstancia().DescargarXmlCpeAsync(d.RucEmisor, d.Tipo, d.Serie, d.Numero.ToString()).Result
+        Assert.True(xml.Exitoso, xml.MensajeError)
+        Dim doc = ComprobanteXmlParser.ParsearXmlDesdeTexto(xml.XmlContenido)
+        Assert.Equal(d.Igv, doc.Igv)
+        Assert.Equal(d.Base, doc.BaseImponibleGravada)
+    End Sub
+
     ' ── reglas y errores ───────────────────────────────────────────────
 
     <Fact>

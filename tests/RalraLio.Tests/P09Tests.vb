@@ -526,6 +526,15 @@ Public Class P09Tests
         Assert.Equal(400, Http("GET", "/api/categoria/imagen").Codigo)
     End Sub
 
+    <Fact>
+    Public Sub J108_CuentaAbiertaConMediaPorcionMuestraSuCantidad()
+        Dim sopa As String = Articulo("T9H", "SOPA MEDIA P09", 12D)
+        Dim mesa As Integer
+        Dim venta As Integer = PedidoEnMesa(mesa, sopa, 0.5D)
+        Dim o = Http("GET", "/api/orders/open").Json("orders").Single(Function(x) CInt(x("venta")) = venta)
+        Assert.Equal(0.5D, CDec(o("items").Single()("cantidad")))
+    End Sub
+
     ''' <summary>J109: la tablet abre la cuenta de una mesa, la ronda se comanda sola a la cocina,
     ''' se anota, se anula un ítem con PIN de supervisor, se divide y se entrega la comanda.</summary>
     <Fact>

@@ -283,6 +283,21 @@ Public Class P06Tests
     ' ── reglas y errores ───────────────────────────────────────────────
 
     <Fact>
+    Public Sub PropuestaRvie_ReimportacionConUnaFilaQueFallaConservaLoImportado()
+        Dim per As String = Date.Today.AddMonths(-4).ToString("yyyyMM")
+        Dim descarga = SunatSireApiClient.ObtenerInstancia().DescargarPropuestaVentasCompletaAsync(per, Path.GetTempPath()).Result
+        Assert.True(SireVentasImportador.ImportarAsync(descarga.RutaArchivo, per).Result.Exitoso)
+        Dim campos As String() = Enumerable.Repeat("", 35).ToArray()
+        campos(0) = TestDb.RucEmpresa : campos(1) = "EMPRESA" : campos(2) = per : campos(7) = "F001" : campos(8) = "1"
+        Dim buena As String = String.Join("|", campos)
+        campos(8) = "2" : campos(26) = "SOLES"                                ' la moneda no cabe: la fila falla
+        Dim txt As String = Path.Combine(Path.GetTempPath(), $"rvie_{per}_p06.txt")
+        File.WriteAllLines(txt, {buena, String.Join("|", campos)})
+        Assert.False(SireVentasImportador.ImportarAsync(txt, per).Result.Exitoso)
+        Assert.Equal(2, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_sire_propuesta_ventas WHERE periodo = @p", New MySqlParameter("@p", per))))
+    End Sub
+
+    <Fact>
     Public Sub OrdenNoAprobada_NoAdmiteRecepcion()
         Dim codA As String = Nothing, codB As String = Nothing
         Dim idOC As Integer = OrdenAprobada(codA, codB)

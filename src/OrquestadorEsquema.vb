@@ -783,7 +783,7 @@ Public Module OrquestadorEsquema
             cn.Open()
             Try : IdentidadSesion.Aplicar(cn) : Catch : End Try
             Dim sc As New MySql.Data.MySqlClient.MySqlScript(cn, sql)
-            sc.Execute()
+            ActualizadorEsquema.EjecutarSaltandoYaEstaba(sc)
         End Using
     End Sub
 

@@ -274,6 +274,24 @@ Public Class P10Tests
         Assert.Equal(13D, Stock(1, art))
     End Sub
 
+    ' J36: el kárdex (PDF de Stock) de un almacén que no es el de la sesión lleva en su cabecera ese almacén.
+    <Fact>
+    Public Sub Kardex_DeOtroAlmacenNombraEseAlmacen()
+        Dim art = Articulo("AZUCAR KARDEX")
+        Linea(2, "Ingreso", 1, Voucher(2, "Ingreso"), 1, art, 4D, 3D)
+        Conexion.id_almacen = 1
+        UsarLogoDePrueba()
+        Dim pdf As String
+        Using r As New Respondedor()
+            pdf = PDFInvocador.PdfKardex(2, art, Path.GetTempPath().TrimEnd("/"c))
+            Assert.Empty(r.Mensajes)
+        End Using
+        Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", "-layout """ & pdf.Replace("\", "/") & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Diagnostics.Process.Start(psi)
+            Assert.Contains("2 ALMACEN TIENDA", p.StandardOutput.ReadToEnd())
+        End Using
+    End Sub
+
     ' J38: una toma de inventario se registra, se inicia y muestra lo contado contra el stock.
     <Fact>
     Public Sub ConteoFisico_SeRegistraSeIniciaYCompara()

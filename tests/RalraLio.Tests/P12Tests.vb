@@ -113,6 +113,26 @@ Public Class P12Tests
         Assert.Contains("CIENTO VEINTITRES CON 45/100", escpos)
     End Sub
 
+    ''' <summary>Una venta que no salió de un pedido (sus comentarios no traen "PEDIDO:serie-número") y con un
+    ''' anticipo aplicado se imprime en A4 con la línea del anticipo descontado.</summary>
+    <Fact>
+    Public Sub ComprobanteSinPedidoConAnticipo_SeImprimeEnA4ConElAnticipo()
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc)
+        Sql("UPDATE tbl_ventah SET comentarios = 'VENTA DIRECTA' WHERE tipdoc = '01' AND id_terminal = 1 AND id_venta = @v", Parametro("@v", nro))
+        Sql("INSERT INTO tbl_anticipos (corr, td, Documento, Monto) VALUES (@c, '01', 'F001-0000099', 50)", Parametro("@c", "P12A" & nro))
+        Sql("INSERT INTO tbl_antiaplicados (corr, TD, id_terminal, id_venta, Monto) VALUES (@c, '01', 1, @v, 50)", Parametro("@c", "P12A" & nro & "-1"), Parametro("@v", nro))
+        Dim docs = Carpeta("sinpedido")
+        Using r As New Respondedor()
+            PDFInvocador.PdfFacturas("01", 1, nro, docs, False)
+            Assert.Empty(r.Mensajes)
+        End Using
+        Dim a4 = TextoPdf(Directory.GetFiles(docs, "*.pdf").Single())
+        Assert.Contains("VENTA DIRECTA", a4)
+        Assert.Contains("ANTICIPO 01 F001-0000099", a4)
+        Assert.Contains("-50.00", a4)
+    End Sub
+
     ''' <summary>Espera hasta 20 s a que el trabajo de la cola salga de pendiente/imprimiendo.</summary>
     Private Shared Function EstadoFinal(idJob As Integer) As Integer
         For i = 1 To 100

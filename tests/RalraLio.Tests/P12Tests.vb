@@ -309,6 +309,33 @@ Public Class P12Tests
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(raiz, "Enviados"), nombre & ".pdf", SearchOption.AllDirectories))
     End Sub
 
+    ''' <summary>"Enviar por correo" del visor de PDF lleva solo el PDF que se ve, no el estado de cuenta de otro
+    ''' cliente que quedó en la carpeta temp del programa.</summary>
+    <Fact>
+    Public Sub VisorPdf_ElCorreoLlevaSoloElPdfQueSeVe()
+        Dim ajeno = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "temp", "estado-cuenta-otro.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(ajeno))
+        File.WriteAllText(ajeno, "%PDF-1.4")
+        Dim pdf = Path.Combine(Carpeta("visor"), "reporte.pdf")
+        File.WriteAllText(pdf, "%PDF-1.4")
+        Try
+            Using smtp = Correo(), visor As New FormReportPDFViewer() With {.Tag = pdf}
+                Using r As New Respondedor(Function(f)
+                                               If TypeOf f IsNot EmailPDF Then Return False
+                                               Miembro(Of DataGridView)(f, "dtEmail").Rows.Add("cliente@p12.test")
+                                               Respondedor.Pulsar(f, "btnEnviarBtn")
+                                               f.BeginInvoke(New Action(AddressOf f.Close))
+                                               Return True
+                                           End Function)
+                    Llamar(visor, "btnEmail_Click", visor, EventArgs.Empty)
+                End Using
+                Assert.Equal({"reporte.pdf"}, smtp.Recibidos.Single().Adjuntos())
+            End Using
+        Finally
+            File.Delete(ajeno)
+        End Try
+    End Sub
+
     ''' <summary>Imprimir dos veces el mismo comprobante en una sesión (Registro de ventas → Imprimir, con impresora de
     ''' tickets): el ticket de 72 mm se escribe otra vez, sin el archivo de la primera aún abierto.</summary>
     <Fact>

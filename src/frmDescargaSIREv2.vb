@@ -401,7 +401,7 @@ Partial Public Class frmDescargaSIREv2
             Dim archivos As String() = IO.Directory.GetFiles(carpeta, $"{identificador}.xml", IO.SearchOption.AllDirectories)
             If archivos.Length > 0 Then
                 modelo.XmlFilePath = archivos(0)
-                modelo.XmlContent = IO.File.ReadAllText(archivos(0))
+                modelo.XmlContent = JalraLia.ComprobanteXmlParser.LeerXml(archivos(0))
                 modelo.XmlHash = JalraLia.DocumentoCompraModel.CalcularHash(modelo.XmlContent)
                 modelo.Origen = "LOCAL"
                 ' If parsing fails, the raw XML and its hash stay set while the amounts and dates

@@ -298,7 +298,7 @@ Module PDFInvocador
             If dsReporte.Tables(0).Rows.Count > 0 Then
                 Dim cont As Integer = 0
 
-                ValorDecimal = (dsReporte.Tables(0).Rows.Count - 1) / 60
+                ValorDecimal = dsReporte.Tables(0).Rows.Count / 60
                 ParteEntera = Int(ValorDecimal)
                 ParteDecimal = ValorDecimal - ParteEntera
 
@@ -430,7 +430,7 @@ Module PDFInvocador
             If dsReporte.Tables(0).Rows.Count > 0 Then
                 Dim cont As Integer = 0
 
-                ValorDecimal = (dsReporte.Tables(0).Rows.Count - 1) / 60
+                ValorDecimal = dsReporte.Tables(0).Rows.Count / 60
                 ParteEntera = Int(ValorDecimal)
                 ParteDecimal = ValorDecimal - ParteEntera
 
@@ -527,7 +527,7 @@ Module PDFInvocador
             If dsReporte.Tables(0).Rows.Count > 0 Then
                 Dim cont As Integer = 0
 
-                ValorDecimal = (dsReporte.Tables(0).Rows.Count - 1) / 60
+                ValorDecimal = dsReporte.Tables(0).Rows.Count / 60
                 ParteEntera = Int(ValorDecimal)
                 ParteDecimal = ValorDecimal - ParteEntera
 
@@ -684,7 +684,7 @@ Module PDFInvocador
             If dsReporte.Tables(0).Rows.Count > 0 Then
                 Dim cont As Integer = 0
 
-                ValorDecimal = (dsReporte.Tables(0).Rows.Count - 1) / 60
+                ValorDecimal = dsReporte.Tables(0).Rows.Count / 60
                 ParteEntera = Int(ValorDecimal)
                 ParteDecimal = ValorDecimal - ParteEntera
 

@@ -224,7 +224,7 @@ Public Class PDFComisiones
             _TbDetalleComisiones.HorizontalAlignment = Element.ALIGN_CENTER
             Cabecera.AddCell(_TbDetalleComisiones)
 
-            ValorDecimal = (ds2.Tables(0).Rows.Count - 1) / 60
+            ValorDecimal = ds2.Tables(0).Rows.Count / 60
             ParteEntera = Int(ValorDecimal)
             ParteDecimal = ValorDecimal - ParteEntera
 

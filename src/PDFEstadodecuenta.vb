@@ -322,19 +322,16 @@ Public Class PDFEstadodecuenta
             tableLogoEmpresa.AddCell(celdetproductos)
 
 
-            ' The page total comes from the pending-document count at 60 rows per page. For
-            ' example, 100 rows gives 99 / 60 = 1.65, so ParteEntera is 1, ParteDecimal is 0.65
-            ' and TotalPge is 2. 121 rows gives 2.0, so TotalPge is 2. 30 rows gives 0.48, so
-            ' TotalPge is 1.
-            ValorDecimal = (dsDetalle.Tables(0).Rows.Count - 1) / 60
+            ' The page total comes from the pending-document count at 60 rows per page, rounded
+            ' up. For example, 100 rows gives 100 / 60 = 1.67, so TotalPge is 2. 120 rows gives
+            ' 2.0, so TotalPge is 2. 61 rows gives 2, and 1 row gives 1.
+            ValorDecimal = dsDetalle.Tables(0).Rows.Count / 60
             ParteEntera = Int(ValorDecimal)
             ParteDecimal = ValorDecimal - ParteEntera
 
-            ' When no branch matches, TotalPge keeps the value it already had. Examples are 1 row
-            ' (0 / 60 = 0) and 91 rows (1.5, whose fraction is not above 0.5).
             If ParteEntera = 0 And ParteDecimal > 0 Then
                 TotalPge = 1
-            ElseIf ParteEntera > 0 And ParteDecimal > 0.5 Then
+            ElseIf ParteEntera > 0 And ParteDecimal > 0 Then
                 TotalPge = ParteEntera + 1
             ElseIf ParteEntera > 0 And ParteDecimal = 0 Then
                 TotalPge = ParteEntera

@@ -202,16 +202,15 @@ Public Class PdfCobrarVendedor
             celltbl.HorizontalAlignment = Element.ALIGN_CENTER
             headerTable.AddCell(celltbl)
 
-            ' Assumes 60 rows per page. With 31 rows, (31 − 1) / 60 = 0.5, giving ParteEntera 0,
-            ' ParteDecimal 0.5 and TotalPge 1. TotalPge is assigned only in the three cases below;
-            ' any other combination leaves its earlier value.
-            Declaraciones.ValorDecimal = ((dsCliente.Tables(0).Rows.Count) - 1) / 60
+            ' Assumes 60 rows per page, rounded up. With 31 rows, 31 / 60 = 0.52, giving
+            ' ParteEntera 0 and TotalPge 1; 61 rows give 2.
+            Declaraciones.ValorDecimal = (dsCliente.Tables(0).Rows.Count) / 60
             Declaraciones.ParteEntera = Int(Declaraciones.ValorDecimal)
             Declaraciones.ParteDecimal = Declaraciones.ValorDecimal - Declaraciones.ParteEntera
             If (Declaraciones.ParteEntera = 0) And (Declaraciones.ParteDecimal > 0) Then
                 Declaraciones.TotalPge = 1
             End If
-            If (Declaraciones.ParteEntera > 0) And (Declaraciones.ParteDecimal > 0.5) Then
+            If (Declaraciones.ParteEntera > 0) And (Declaraciones.ParteDecimal > 0) Then
                 Declaraciones.TotalPge = Declaraciones.ParteEntera + 1
             End If
             If (Declaraciones.ParteEntera > 0) And (Declaraciones.ParteDecimal = 0) Then

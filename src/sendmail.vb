@@ -122,7 +122,7 @@ Public Class sendmail
     End Function
 
     Private Function ValidarEmail(ByVal s As String) As Boolean
-        Return Regex.IsMatch(s, "^([\w-]+\.)*?[\w-]+@[\w-]+\.([\w-]+\.)*?[\w]+$")
+        Return Regex.IsMatch(s, "^([\w!#$%&'*+/=?^`{|}~-]+\.)*?[\w!#$%&'*+/=?^`{|}~-]+@[\w-]+\.([\w-]+\.)*?[\w]+$")
     End Function
 
     Private Sub ValidarFormulario()

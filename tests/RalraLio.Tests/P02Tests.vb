@@ -306,4 +306,28 @@ Public Class P02Tests
                     End Sub, Function(f) Aceptar(f, mensajes))
         Assert.Equal(2, mensajes.Where(Function(m) m.Contains("No tiene Items el pedido")).Count())
     End Sub
+
+    ' J11: an item made of two components is refused when one of them is out of stock, whichever one it is.
+    <Fact>
+    Public Sub PuntoDeVenta_ComponenteSinStockNoDejaAgregarElArticulo()
+        Dim clave = (Date.Now.Ticks Mod 100000000).ToString()
+        Dim padre = "CB" & clave, sinStock = "ZZ" & clave
+        For Each a In {padre, sinStock}
+            Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_categorias, id_tax, Inventariable, estado) VALUES (@p, 'COMBO P02', 'NIU', 1, 1, 0, 1)", New MySqlParameter("@p", a))
+        Next
+        Sql("INSERT INTO tbl_listadepreciosdn (id, Id_Articulo, Precio) VALUES (1, @p, 9)", New MySqlParameter("@p", padre))
+        Sql("INSERT INTO tbl_artcomponente (id_padre, id_articulo, Cantidad) VALUES (@p, 'POS001', 1), (@p, @z, 1)", New MySqlParameter("@p", padre), New MySqlParameter("@z", sinStock))
+        Dim pos = PorDefecto(Of DocumentoEmis)()
+        If Not pos.Visible Then pos.Show(Panel(), WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        Dim pedido = PedidoNuevo("45678912")
+        Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : Conexion.TipDoc = "03" : Conexion.ListaPrecios = 1 : Conexion.id_almacen = 1
+        Miembro(Of Label)(pos, "LblCor").Text = pedido.ToString()
+        Miembro(Of CheckBox)(pos, "ChkDiferido").Checked = False
+        Miembro(Of TextBox)(pos, "TxtAlm").Text = "1" : Miembro(Of Label)(pos, "LblAlm").Text = "PRINCIPAL"
+        pos.TextBox1.Text = padre
+        Dim mensajes As New List(Of String)
+        ConDialogos(Sub() pos.AgregarItemEnter(1), Function(f) Aceptar(f, mensajes))
+        Assert.Contains(mensajes, Function(m) m.Contains("No hay stock " & sinStock))
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_pedidod WHERE id_terminal=1 AND id_venta=@n AND id_padre=@p", New MySqlParameter("@n", pedido), New MySqlParameter("@p", padre))))
+    End Sub
 End Class

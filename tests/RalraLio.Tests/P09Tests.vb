@@ -609,4 +609,16 @@ Public Class P09Tests
         Sql("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, Flag, Cantidad, Precio, Estado) VALUES (1, @v, 9, @a, 'V', 1, 4, 1)", Parametro("@v", venta), Parametro("@a", te))
         Assert.Equal(409, Http("POST", "/api/print/ticket", $"{{""tipo"":""PRECUENTA"",""id_terminal"":1,""id_venta"":{venta}}}").Codigo)
     End Sub
+
+    ''' <summary>J111: la precuenta de un pedido de ayer lleva la fecha y hora del pedido, no las de la impresión.</summary>
+    <Fact>
+    Public Sub PrecuentaDeUnPedidoAnteriorLlevaSuFecha()
+        Dim impresora As String = "CAJA-P09-" & Clave()
+        Dim mesa As Integer
+        Dim venta As Integer = PedidoEnMesa(mesa, Articulo("T9F", "CAFE P09", 5D), 1D)
+        Dim hora As Date = Date.Today.AddDays(-1).AddHours(9).AddMinutes(15)
+        Sql("UPDATE tbl_pedidoh SET FechaHora=@f WHERE id_terminal=1 AND id_venta=@v", Parametro("@f", hora), Parametro("@v", venta))
+        Assert.True(New EscPosDocumentoVenta(impresora, DatabaseHelper.ConnectionString).Imprimir(1, venta, True, "MESA T9", 1))
+        Assert.Contains("FECHA: " & hora.ToString("dd/MM/yyyy HH:mm"), IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(858)))
+    End Sub
 End Class

@@ -378,4 +378,27 @@ Public Class P03Tests
         Assert.Contains("ya está anulado", ex.Message)
         Assert.Equal("0", f.Dato($"SELECT COUNT(*) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=903 AND id_venta>{doc}"))
     End Sub
+
+    ' J13: an invoice and a receipt with a gifted line (flag B): the total without tax is the net
+    ' amount, the free-operations subtotal is the gift's net value, and the gifted line has a unit
+    ' price of 0 with its value as referential price.
+    <Fact>
+    Public Sub ComprobanteConLineaGratuita_TotalesYPrecioReferencial()
+        For Each v In {New With {.Td = "01", .Nro = 49, .Cli = "20690000002"}, New With {.Td = "03", .Nro = 50, .Cli = "46900001"}}
+            BDTools.UpdateRegistrosS($"INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES (901,{v.Nro},'{v.Td}',CURDATE(),'10:20:00',NOW(),'{v.Cli}','CLIENTE P03',7,1,1,100,100,18,118,118,'X:PD-5')")
+            BDTools.UpdateRegistrosS($"INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES (901,{v.Nro},'{v.Td}',1,'P03A1','P',2,59,100,18,118), (901,{v.Nro},'{v.Td}',2,'P03A1','B',1,11.8,0,0,0)")
+            f.EmitirYFirmar(v.Td, v.Nro)
+            Dim xml As New XmlDocument()
+            xml.Load(ConstantesDE.Formatos.xmlSignedFilename)
+            Dim ns As New XmlNamespaceManager(xml.NameTable)
+            ns.AddNamespace("cbc", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")
+            ns.AddNamespace("cac", "urn:oasis:names:specification:ubl:schema:xsd:CommonAggregateComponents-2")
+            Dim monto = Function(ruta As String) Decimal.Parse(xml.SelectSingleNode(ruta, ns).InnerText, Globalization.CultureInfo.InvariantCulture)
+            Assert.Equal(100D, monto("/*/cac:LegalMonetaryTotal/cbc:TaxExclusiveAmount"))
+            Assert.Equal(10D, monto("/*/cac:TaxTotal/cac:TaxSubtotal[cac:TaxCategory/cac:TaxScheme/cbc:ID='9996']/cbc:TaxableAmount"))
+            Assert.Equal(0D, monto("/*/cac:InvoiceLine[2]/cac:Price/cbc:PriceAmount"))
+            Assert.Equal(11.8D, monto("/*/cac:InvoiceLine[2]/cac:PricingReference/cac:AlternativeConditionPrice/cbc:PriceAmount"))
+        Next
+    End Sub
+
 End Class

@@ -401,4 +401,26 @@ Public Class P03Tests
         Next
     End Sub
 
+    ' J19: voiding an invoice of a company whose name holds "&": the notice stays XML and is signed.
+    <Fact>
+    Public Sub BajaDeFactura_NombreDeEmpresaConAmpersandSeFirma()
+        Dim nombre As String = f.Dato("SELECT Nombre FROM tbl_empresa")
+        BDTools.UpdateRegistrosS("INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,Impuestos,Total,Venta,Estado,Comentarios) VALUES " &
+                                 "(901,51,'01',CURDATE(),'10:30:00',NOW(),'20690000002','CLIENTE P03 SAC',7,1,1,50,9,59,59,99,'F:PD-7')")
+        Try
+            BDTools.UpdateRegistrosS("UPDATE tbl_empresa SET Nombre='EMPRESA DEMO & CIA S.A.C.'")
+            ' The notice's name repeats once the database is loaded again: an earlier run's files go first.
+            For Each viejo In Directory.GetFiles(ConstantesDE.Formatos.RutaSunatInbox, "*-RA-*") : File.Delete(viejo) : Next
+            Dim inicio As Date = Date.Now.AddSeconds(-1)
+            ConstantesDE.Formatos.xmlSignedFilename = ""
+            Declaraciones.FechaEMitida = Date.Today
+            Invocador.EnviarBajaFactura("01", 901, 51)
+            Dim firmado As String = ConstantesDE.Formatos.xmlSignedFilename.Replace("\"c, Path.DirectorySeparatorChar)
+            Dim zip As String = Path.ChangeExtension(firmado, ".zip")
+            Assert.True(File.Exists(zip) AndAlso File.GetLastWriteTime(zip) >= inicio, "sin zip firmado: " & firmado)
+            Assert.Contains("<cbc:RegistrationName>EMPRESA DEMO &amp; CIA S.A.C.</cbc:RegistrationName>", File.ReadAllText(firmado))
+        Finally
+            BDTools.UpdateRegistrosS("UPDATE tbl_empresa SET Nombre='" & nombre.Replace("'", "''") & "'")
+        End Try
+    End Sub
 End Class

@@ -63,7 +63,7 @@ Module ResumenDiario
         _linea += "<cbc:ID>" + RucEmpresa + "</cbc:ID>" + vbCrLf
         _linea += "</cac:PartyIdentification>" + vbCrLf
         _linea += "<cac:PartyName>" + vbCrLf
-        _linea += "<cbc:Name>" + NomEmpresa + "</cbc:Name>" + vbCrLf
+        _linea += "<cbc:Name>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:Name>" + vbCrLf
         _linea += "</cac:PartyName>" + vbCrLf
         _linea += "</cac:SignatoryParty>" + vbCrLf
         _linea += "<cac:DigitalSignatureAttachment>" + vbCrLf
@@ -77,7 +77,7 @@ Module ResumenDiario
         _linea += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" + vbCrLf
         _linea += " <cac:Party>" + vbCrLf
         _linea += " <cac:PartyLegalEntity>" + vbCrLf
-        _linea += " <cbc:RegistrationName>" + NomEmpresa + "</cbc:RegistrationName>" + vbCrLf
+        _linea += " <cbc:RegistrationName>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:RegistrationName>" + vbCrLf
         _linea += " </cac:PartyLegalEntity>" + vbCrLf
         _linea += "</cac:Party>" + vbCrLf
         _linea += " </cac:AccountingSupplierParty>" + vbCrLf
@@ -191,7 +191,7 @@ Module ResumenDiario
         _linea += "<cbc:ID>" + RucEmpresa + "</cbc:ID>" + vbCrLf
         _linea += "</cac:PartyIdentification>" + vbCrLf
         _linea += "<cac:PartyName>" + vbCrLf
-        _linea += "<cbc:Name>" + NomEmpresa + "</cbc:Name>" + vbCrLf
+        _linea += "<cbc:Name>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:Name>" + vbCrLf
         _linea += "</cac:PartyName>" + vbCrLf
         _linea += "</cac:SignatoryParty>" + vbCrLf
         _linea += "<cac:DigitalSignatureAttachment>" + vbCrLf
@@ -205,7 +205,7 @@ Module ResumenDiario
         _linea += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" + vbCrLf
         _linea += " <cac:Party>" + vbCrLf
         _linea += " <cac:PartyLegalEntity>" + vbCrLf
-        _linea += " <cbc:RegistrationName>" + NomEmpresa + "</cbc:RegistrationName>" + vbCrLf
+        _linea += " <cbc:RegistrationName>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:RegistrationName>" + vbCrLf
         _linea += " </cac:PartyLegalEntity>" + vbCrLf
         _linea += "</cac:Party>" + vbCrLf
         _linea += " </cac:AccountingSupplierParty>" + vbCrLf
@@ -292,7 +292,7 @@ Module ResumenDiario
         _linea += "<cbc:ID>" + RucEmpresa + "</cbc:ID>" + vbCrLf
         _linea += "</cac:PartyIdentification>" + vbCrLf
         _linea += "<cac:PartyName>" + vbCrLf
-        _linea += "<cbc:Name>" + NomEmpresa + "</cbc:Name>" + vbCrLf
+        _linea += "<cbc:Name>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:Name>" + vbCrLf
         _linea += "</cac:PartyName>" + vbCrLf
         _linea += "</cac:SignatoryParty>" + vbCrLf
         _linea += "<cac:DigitalSignatureAttachment>" + vbCrLf
@@ -306,7 +306,7 @@ Module ResumenDiario
         _linea += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" + vbCrLf
         _linea += " <cac:Party>" + vbCrLf
         _linea += " <cac:PartyLegalEntity>" + vbCrLf
-        _linea += " <cbc:RegistrationName>" + NomEmpresa + "</cbc:RegistrationName>" + vbCrLf
+        _linea += " <cbc:RegistrationName>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:RegistrationName>" + vbCrLf
         _linea += " </cac:PartyLegalEntity>" + vbCrLf
         _linea += "</cac:Party>" + vbCrLf
         _linea += " </cac:AccountingSupplierParty>" + vbCrLf
@@ -400,7 +400,7 @@ Module ResumenDiario
         _linea += "<cbc:ID>" + RucEmpresa + "</cbc:ID>" + vbCrLf
         _linea += "</cac:PartyIdentification>" + vbCrLf
         _linea += "<cac:PartyName>" + vbCrLf
-        _linea += "<cbc:Name>" + NomEmpresa + "</cbc:Name>" + vbCrLf
+        _linea += "<cbc:Name>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:Name>" + vbCrLf
         _linea += "</cac:PartyName>" + vbCrLf
         _linea += "</cac:SignatoryParty>" + vbCrLf
         _linea += "<cac:DigitalSignatureAttachment>" + vbCrLf
@@ -414,7 +414,7 @@ Module ResumenDiario
         _linea += "<cbc:AdditionalAccountID>6</cbc:AdditionalAccountID>" + vbCrLf
         _linea += " <cac:Party>" + vbCrLf
         _linea += " <cac:PartyLegalEntity>" + vbCrLf
-        _linea += " <cbc:RegistrationName>" + NomEmpresa + "</cbc:RegistrationName>" + vbCrLf
+        _linea += " <cbc:RegistrationName>" + System.Security.SecurityElement.Escape(NomEmpresa) + "</cbc:RegistrationName>" + vbCrLf
         _linea += " </cac:PartyLegalEntity>" + vbCrLf
         _linea += "</cac:Party>" + vbCrLf
         _linea += " </cac:AccountingSupplierParty>" + vbCrLf

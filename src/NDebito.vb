@@ -245,7 +245,7 @@ Module NDebito
                                                                                   .schemeName = "Tax Category Identifier",
                                                                                   .schemeAgencyName = "United Nations Economic Commission for Europe",
                                                                                   .Value = "S"},
-                                                                                     .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType() With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5305", .schemeAgencyID = "6", .Value = "1000"},
+                                                                                     .TaxScheme = New UblLarsen.Ubl2.Cac.TaxSchemeType() With {.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = "UN/ECE 5153", .schemeAgencyID = "6", .Value = "1000"},
                                                                                                                                                .Name = "IGV",
                                                                                                                                                .TaxTypeCode = "VAT"}}
                     ' The document tax total carries this single IGV subtotal built from the sale
@@ -265,7 +265,7 @@ Module NDebito
                 Avencer = CDbl(dv.Tables(0).Rows(0).Item("venta"))
 
                 .RequestedMonetaryTotal = New UblLarsen.Ubl2.Cac.MonetaryTotalType() With {
-                                              .TaxExclusiveAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = Format(CDbl(dv.Tables(0).Rows(0).Item("impuestos")), "###,##00.00")},
+                                              .TaxExclusiveAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = Format(CDbl(dv.Tables(0).Rows(0).Item("subtotal")), "###,##00.00")},
                                               .LineExtensionAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = Format(CDbl(dv.Tables(0).Rows(0).Item("subtotal")), "###,##00.00")},
                                               .AllowanceTotalAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = Format(0.0, "###,##00.00")},
                                               .PrepaidAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = Format(0.0, "###,##00.00")},

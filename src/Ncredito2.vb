@@ -339,7 +339,7 @@ Module Ncredito2
                 },
                 .TaxScheme = New Cac.TaxSchemeType With {
                    .ID = New Udt.IdentifierType With {
-                   .schemeID = "UN/ECE 5305",
+                   .schemeID = "UN/ECE 5153",
                    .schemeAgencyID = "6",
                    .Value = "1000"
                    },
@@ -354,14 +354,14 @@ Module Ncredito2
                 Dim taxsubtot3 As Cac.TaxSubtotalType = Nothing
                 If orgSubtot > 0 Then
                     ' This takes the tax already contained in a tax-inclusive amount. With
-                    ' FactorIGV 18 and orgSubtot 118, basimp is 100 and the tax is 18.00. The
-                    ' taxable amount stays at the full 118.
+                    ' FactorIGV 18 and orgSubtot 118, basimp is 100, the taxable amount, and the
+                    ' tax is 18.00.
                     Dim basimp As Double = (CDbl(orgSubtot) / (1 + (FactorIGV / 100)))
 
                     taxSubtot = New Cac.TaxSubtotalType
                     taxSubtot.TaxableAmount = New Udt.AmountType With {
                        .currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda,
-                       .Value = Format((CDbl(orgSubtot)), "###,##00.00")
+                       .Value = Format(basimp, "###,##00.00")
                    }
                     taxSubtot.TaxAmount = New Udt.AmountType With {
                        .currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda,
@@ -372,11 +372,11 @@ Module Ncredito2
                         .schemeID = "UN/ECE 5305",
                         .schemeName = "Codigo de tributos",
                         .schemeAgencyName = "PE:SUNAT",
-                        .Value = "S"
+                        .Value = "Z"
                        },
                        .TaxScheme = New Cac.TaxSchemeType With {
                            .ID = New Udt.IdentifierType With {
-                          .schemeID = "UN/ECE 5305",
+                          .schemeID = "UN/ECE 5153",
                           .schemeAgencyID = "6",
                           .Value = "9996"
                           },
@@ -421,7 +421,7 @@ Module Ncredito2
                 .LegalMonetaryTotal = New Cac.MonetaryTotalType() With {
                     .TaxExclusiveAmount = New Udt.AmountType() With {
                     .currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda,
-                    .Value = Format(CDbl(DS2.Tables(0).Rows(0)("impuestos")), "###,##00.00")
+                    .Value = Format(CDbl(DS2.Tables(0).Rows(0)("subtotal")), "###,##00.00")
                     },
                     .LineExtensionAmount = New Udt.AmountType() With {
                     .currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda,

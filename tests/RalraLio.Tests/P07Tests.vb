@@ -165,6 +165,20 @@ Public Class P07Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ListaDeCuentasBcp_GuardaTitularEstadoYSaldosDeSusColumnas()
+        Dim numero = "193-" & Now.ToString("HHmmssf") & "-0-" & (Threading.Interlocked.Increment(_sec) Mod 90 + 10)
+        Dim ruta = Path.Combine(Path.GetTempPath(), $"bcp_ctas_{numero}.csv")
+        File.WriteAllText(ruta, "TIPO DE CUENTA,MONEDA,CUENTA - TITULAR,ESTADO,SALDO LIQUIDO,SALDO NO DISPONIBLE,SALDO CONTABLE" & vbCrLf &
+                                $"Corriente,Soles,""{numero} - EMPRESA DEMO SAC"",ACTIVA,""5,000.00"",250.00,""5,250.00""" & vbCrLf)
+        Dim r = TesoreriaImporter.ImportarArchivo(ruta, "tester")
+        Assert.True(r.Exitoso, r.Mensaje)
+        Dim c = DatabaseHelper.ExecuteQuery("SELECT titular, estado, saldo_liquido, saldo_no_disp, saldo_contable FROM tbl_tes_cuenta WHERE numero=@n", New MySqlParameter("@n", numero)).Rows(0)
+        Assert.Equal("EMPRESA DEMO SAC", c("titular").ToString())
+        Assert.Equal("ACTIVA", c("estado").ToString())
+        Assert.Equal({5000D, 250D, 5250D}, {Convert.ToDecimal(c("saldo_liquido")), Convert.ToDecimal(c("saldo_no_disp")), Convert.ToDecimal(c("saldo_contable"))})
+    End Sub
+
     ' ── reglas y errores ───────────────────────────────────────────────
 
     <Fact>

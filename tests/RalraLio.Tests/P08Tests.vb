@@ -240,6 +240,34 @@ Public Class P08Tests
     End Sub
 
     <Fact>
+    Public Sub CobranzaDeDosDocumentos_AbonaSoloLoRecibidoYDejaElegirOtroCliente()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(100D, ruc)
+        Dim nro2 As Integer = NumeroNuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_cliente, Cliente, id_condpago, FechaVenc, Total, Venta, Estado) " &
+            "VALUES (81, @v, '01', CURDATE(), NOW(), @r, 'CLIENTE P08', 2, CURDATE() + INTERVAL 30 DAY, 60, 60, 3)", Parametro("@v", nro2), Parametro("@r", ruc))
+        Sql("CALL sp_Cuentasxcobrar(81, @v, '01')", Parametro("@v", nro2))
+
+        ' Un solo abono de 100 para las dos facturas marcadas (100 y 60).
+        Dim cxc As New Cuentasxcobrar()
+        Texto(cxc, "TxtClie", ruc)
+        Dim lista = CType(Miembro(cxc, "LstDetalle"), ListView)
+        Fila(lista, 2, nro.ToString()).Checked = True
+        Fila(lista, 2, nro2.ToString()).Checked = True
+        Using r As New Respondedor(Function(f)
+                                       If f.Name <> "CobrarCliente" Then Return False
+                                       Texto(f, "TxtAbono", "100") : Texto(f, "TxtReferencia", "OP-DOS")
+                                       Respondedor.Pulsar(f, "CmdSave")
+                                       Return True
+                                   End Function)
+            Clic(cxc, "CmdSave_Click")
+        End Using
+        Assert.Equal(100D, Dec("SELECT SUM(Monto) FROM vw_cuentasxcobrarabonos WHERE serie = 81 AND documento IN (@a, @b)", Parametro("@a", nro), Parametro("@b", nro2)))
+        Assert.Equal(60D, SaldoCxC(nro) + SaldoCxC(nro2))
+        Assert.True(CType(Miembro(cxc, "TxtClie"), TextBox).Enabled)
+    End Sub
+
+    <Fact>
     Public Sub VoucherDeCobranza_SeListaYSeCorrige()
         Dim ruc As String = Nothing
         Dim nro As Integer = FacturaCredito(150D, ruc)

@@ -417,13 +417,13 @@ Friend Class frmImportarSIRE
             _importados += 1
         Next
 
-        ' Fase 2: NC (tipo_doc=07/08) — insertar y compensar automáticamente
+        ' Fase 2: NC y ND (tipo_doc=07/08) — insertar; las NC (07) se compensan automáticamente
         For Each f In filasSeleccionadas.Where(Function(x) x.TipoDoc = "07" OrElse x.TipoDoc = "08")
             InsertarCompra(f, inv)
             _importados += 1
             ' Notes without a modified series and number are still inserted, but are neither
             ' offset nor listed as pending.
-            If Not String.IsNullOrEmpty(f.DocModSerie) AndAlso
+            If f.TipoDoc = "07" AndAlso Not String.IsNullOrEmpty(f.DocModSerie) AndAlso
                Not String.IsNullOrEmpty(f.DocModNumero) Then
                 CompensarNCconFactura(f, inv, compensados, pendientesNC)
             End If

@@ -330,4 +330,21 @@ Public Class P02Tests
         Assert.Contains(mensajes, Function(m) m.Contains("No hay stock " & sinStock))
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_pedidod WHERE id_terminal=1 AND id_venta=@n AND id_padre=@p", New MySqlParameter("@n", pedido), New MySqlParameter("@p", padre))))
     End Sub
+
+    <Fact>
+    Public Sub DescuentoGlobalEnCero_ConservaLosPrecios()
+        Dim pedido = PedidoNuevo("45678912")
+        Conexion.Lblterminal = 1 : Conexion.LblCorrelativo = pedido : BDTools.ModoTrabajo = 0
+        Dim pos = PorDefecto(Of DocumentoEmis)()
+        BDTools.cargadetallepedido("03 001-" & pedido.ToString("000000"))
+        Dim boton = Miembro(Of FlowLayoutPanel)(pos, "FLPOrdenes").Controls.OfType(Of Button)().Single(Function(b) b.Name = "CmdDsctoGlobal")
+        Using r As New Respondedor(Function(f)
+                                       If TypeOf f IsNot FrmDsctoGlobal Then Return False
+                                       Respondedor.Pulsar(f, "Aplicar descuento")
+                                       Return True
+                                   End Function)
+            Clic(boton)
+        End Using
+        Assert.Equal(7.5D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@n", New MySqlParameter("@n", pedido))))
+    End Sub
 End Class

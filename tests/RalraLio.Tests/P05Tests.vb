@@ -149,6 +149,32 @@ Public Class P05Tests
     End Sub
 
     <Fact>
+    Public Sub AprobadorSoloDelLoginCentral_RecibeSuNivel()
+        AsegurarUsuario("admin")
+        Dim central As String = $"t05c{Now:HHmmssfff}"
+        Using cn = TestDb.Sociedades(), cmd As New MySqlCommand(
+            "INSERT INTO tbl_usuarios_globales (email, nombre, estado) VALUES (@u, @u, 1); " &
+            "INSERT INTO tbl_accesos (id_usuario_global, id_empresa, id_usuario_local, estado) VALUES (LAST_INSERT_ID(), @e, @u, 1)", cn)
+            cmd.Parameters.AddWithValue("@u", central)
+            cmd.Parameters.AddWithValue("@e", TestDb.RucEmpresa)
+            cmd.ExecuteNonQuery()
+        End Using
+        Declaraciones.UsarLoginCentral = True : Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        Dim idRegla As Integer = Convert.ToInt32(Sql(
+            "INSERT INTO tbl_oc_config_aprobaciones (tipo_compra, monto_minimo, monto_maximo, nivel_aprobacion, rol_aprobador, usuario_aprobador, activo) " &
+            "VALUES ('LOCAL', 9000, 10000, 2, 'COMPRAS', @u, 1); SELECT LAST_INSERT_ID();", New MySqlParameter("@u", central)))
+        Try
+            Dim oc = OrdenGuardada(9500D)
+            Assert.True(AprobacionHelper.CrearSolicitudesAprobacion(oc.IdOC, oc.NumeroOC, "LOCAL", 9500D, "admin"))
+            Assert.Equal(central, Convert.ToString(Sql("SELECT usuario_aprobador FROM tbl_oc_aprobaciones WHERE id_aprobacion = @a",
+                                                       New MySqlParameter("@a", IdAprobacion(oc.IdOC, 2)))))
+        Finally
+            Declaraciones.UsarLoginCentral = False
+            Sql("DELETE FROM tbl_oc_config_aprobaciones WHERE id_configuracion = @id", New MySqlParameter("@id", idRegla))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SinReglaAplicable_NoSeEnviaYLaOrdenSigueEnBorrador()
         Dim oc = OrdenGuardada(100D)
         Sql("UPDATE tbl_oc_config_aprobaciones SET activo = activo + 10")

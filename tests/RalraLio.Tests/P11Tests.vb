@@ -304,6 +304,17 @@ Public Class P11Tests
     End Sub
 
     <Fact>
+    Public Sub Autorizacion_SiLaBdNoRespondeSePideElPin()
+        Dim sesion = BDTools.cnMySQL
+        BDTools.cnMySQL = New MySqlConnection("Server=127.0.0.1;Port=1;UserID=nanouser;Connection Timeout=2")
+        Try
+            Assert.True(AutorizacionService.Requiere("ANULARPEDIDO"))
+        Finally
+            BDTools.cnMySQL = sesion
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CambiarContrasena_UsuarioNuevoLaCambiaCreaSuPinYSigueEnSesion()
         Dim u = Nuevo("p11p"), pin = (300000 + NumeroNuevo() Mod 99999).ToString()
         CrearUsuario(u, "clave123", debeCambiar:=1)

@@ -53,7 +53,9 @@ Module MenuEdicion
                 ' The bytes are read into memory first, so the image is built from memory rather
                 ' than from the file on disk.
                 Using ms As New MemoryStream(File.ReadAllBytes(rutaIcono))
-                    b.Image = Image.FromStream(ms)
+                    Using src As Image = Image.FromStream(ms)
+                        b.Image = New Bitmap(src)
+                    End Using
                 End Using
                 cargado = True
             End If

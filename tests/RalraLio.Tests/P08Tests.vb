@@ -196,6 +196,31 @@ Public Class P08Tests
         Assert.Contains("S/ 225.00", pagina1)                          ' cobrado en caja: 100 + 80 + 45
     End Sub
 
+    ''' <summary>El reporte de una caja aún sin conteo (como lo genera «Enviar» en la lista de cajas), con una
+    ''' boleta de 80.00 cobrada en efectivo y otra de 45.00 anulada.</summary>
+    <Fact>
+    Public Sub ReporteDeCaja_SinConteo_NoDaElArqueoPorCuadradoNiSumaLaVentaAnulada()
+        Dim serie As Integer = 100000 + NumeroNuevo()
+        PrepararCajero(serie)
+        Declaraciones.RucdeEmpresa = TestDb.RucEmpresa
+        ' The box takes its series as id, clear of the low ids that other classes' sales name (id_caja 7).
+        Dim idCaja As Integer = serie
+        Sql("INSERT INTO tbl_cajah (id, serie, Usuario, Fecha, Horaa, Total) VALUES (@s, @s, 'p08', CURDATE(), CURTIME(), 0)", Parametro("@s", serie))
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, id_condpago, Total, Venta, Estado) " &
+            "VALUES (@s, 1, '03', CURDATE(), NOW(), @c, 1, 80, 80, 3), (@s, 2, '03', CURDATE(), NOW(), @c, 1, 45, 45, 99)", Parametro("@s", serie), Parametro("@c", idCaja))
+        Sql("CALL sp_cajad_insertar(@c, 0, '03', @s, '1', 80, 1, 'BOLETA', 'p08', @sec_out)", Parametro("@c", idCaja), Parametro("@s", serie.ToString()))
+
+        Dim pdf As String = New CierredeCaja().GenerarReporteCierreCaja(idCaja, Path.Combine(Path.GetTempPath(), "p08_sinconteo"))
+        Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim texto As String
+        Using p = Diagnostics.Process.Start(psi)
+            texto = Text.RegularExpressions.Regex.Replace(p.StandardOutput.ReadToEnd(), "\s+", " ")
+            p.WaitForExit()
+        End Using
+        Assert.DoesNotContain("Arqueo declarado coincide", texto)
+        Assert.Contains("de la venta del día (S/ 80.00)", texto)
+    End Sub
+
     <Fact>
     Public Sub CuentaPorCobrar_SeCobraEnParteYLuegoDelTodo()
         Dim ruc As String = Nothing

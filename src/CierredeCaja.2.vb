@@ -125,7 +125,7 @@ Partial Public Class CierredeCaja
                        "       SUM(CASE WHEN v.tipdoc='07' THEN -v.Total ELSE v.Total END) total " &
                        "  FROM tbl_ventah v" &
                        String.Format(" WHERE v.id_terminal = (SELECT serie FROM tbl_cajah WHERE id = {0})", idCaja) &
-                       "    AND v.tipdoc IN ('01','03','07','08')" &
+                       "    AND v.estado<>99 AND v.tipdoc IN ('01','03','07','08')" &
                        String.Format("   AND v.fechahora >= '{0:yyyy-MM-dd}' AND CAST(v.fechahora AS DATE) <= '{1:yyyy-MM-dd}'", fechaDesde, fechaCaja) &
                        "  GROUP BY periodo ORDER BY periodo")
 

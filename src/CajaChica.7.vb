@@ -326,6 +326,8 @@ Partial Public Class CajaChica
                 End Try
             End If
             EventLogHelper.LogError("CajaChica: error al guardar (se revirtió la transacción)", ex, Nothing)
+            ' A new box that was rolled back does not exist: its number is cleared again.
+            If esNuevo Then LblNumero.Text = ""
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "No se pudo guardar: " & ex.Message, MessageBoxEffects.MessageType.ErrorType)
             Exit Sub
         End Try

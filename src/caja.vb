@@ -263,9 +263,9 @@ Public Class caja
         Dim myEmail As String = Email
         Dim [cDate] As Date = BuscarDato("SELECT FECHA FROM tbl_cajah WHERE ID=" & id & "", 0)
         Dim Doc As New Document(PageSize.A4)
-        ' "HHss" is hour then seconds, with no minutes: at 14:07:09 the suffix is 1409. Each
+        ' "HHmmss" is hour, minutes and seconds: at 14:07:09 the suffix is 140709. Each
         ' report gets its own folder named after the file.
-        Dim txtFile As String = RucdeEmpresa & "-DI" & "-" & Format([cDate], "dd-MM-yyyy") & "-" & Format(Now, "HHss")
+        Dim txtFile As String = RucdeEmpresa & "-DI" & "-" & Format([cDate], "dd-MM-yyyy") & "-" & Format(Now, "HHmmss")
         Dim txtDirIn As String = RutaEnviadosSunat & txtFile & "\"
         Dim txtFi As String = txtDirIn & txtFile & ".pdf"
 
@@ -394,9 +394,9 @@ Public Class caja
         Cellsem.BackgroundColor = BaseColor.WHITE
         Cellsem.Colspan = 2
 
-        ' The weekly total matches both the year and WEEKOFYEAR of the register date. It adds only
+        ' The weekly total matches the ISO year and week of the register date. It adds only
         ' closed registers with id up to this one.
-        Dim TotSemana As Double = BuscarDato("select ifnull((SELECT sum(total) TotSemana from tbl_cajah where YEAR(fecha)= YEAR('" & Format([cDate], "yyyy-MM-dd") & "') and WEEKOFYEAR(Fecha)=WEEKOFYEAR('" & Format([cDate], "yyyy-MM-dd") & "') and id<=" & id & " and estado=1),0) b", 0)
+        Dim TotSemana As Double = BuscarDato("select ifnull((SELECT sum(total) TotSemana from tbl_cajah where YEARWEEK(Fecha,3)=YEARWEEK('" & Format([cDate], "yyyy-MM-dd") & "',3) and id<=" & id & " and estado=1),0) b", 0)
 
         Dim CellTotSem = New PdfPCell(New Phrase(Format(TotSemana, "###,##0.00"), Font8))
         CellTotSem.BorderWidth = pSpace
@@ -480,7 +480,7 @@ Public Class caja
                 "ifnull((select round((SubTotal/Cantidad),2) TickProm from" &
                 "(select ifnull((select count(id_caja) from tbl_ventah h where h.id_caja=" & id & " ),0) Cantidad,round(sum(d.subTotal),2) Subtotal " &
                 "from (tbl_ventad d inner join tbl_ventah h on d.id_terminal=h.id_terminal and d.id_venta=h.id_venta)where " &
-                "id_caja=" & id & " and d.venta>0 and id_articulo not in('000000A','6190000001') and d.id_terminal=" & Lblterminal & ") t),0) tickprom"
+                "id_caja=" & id & " and d.venta>0 and id_articulo not in('000000A','6190000001')) t),0) tickprom"
                 Dim ValNotifta As Double = BuscarDato(cTitle2, 0)
 
                 Dim cellValnotifta = New PdfPCell(New Phrase(Format(ValNotifta, "###,##0.00"), Font8))
@@ -795,7 +795,7 @@ Public Class caja
             UpdateRegistrosS("insert into tbl_tempbr select  'Gastos' Tipo , Ejercicio,concat(Ejercicio,' ', Mes) Periodo,Sum(Venta) venta, MesNum from (SELECT year(Fecha) Ejercicio, Ucase(Left(monthname(Fecha),3)) Mes, monto Venta, concat(year(Fecha),'-',lpad(Month(Fecha),2,'0')) MesNum FROM ((tbl_cajah c inner join tbl_cajad d on c.id=d.id) inner join tbl_metodos m on d.id_medio=m.id) where  comporta=-1 and c.id<=" & id &
                              " and cast(Fecha as date) >=" &
                              " DATE_ADD('" & Format([cDate], "yyyy-MM-dd") & "', INTERVAL -6 Month)" &
-                             " union SELECT year(Fecha) Ejercicio, Ucase(Left(monthname(Fecha),3)) Mes, monto Venta, concat(year(Fecha),'-',lpad(Month(Fecha),2,'0')) MesNum FROM (tbl_cajachicah h INNER JOIN tbl_cajachicad d ON h.id=d.id)" &
+                             " union all SELECT year(Fecha) Ejercicio, Ucase(Left(monthname(Fecha),3)) Mes, monto Venta, concat(year(Fecha),'-',lpad(Month(Fecha),2,'0')) MesNum FROM (tbl_cajachicah h INNER JOIN tbl_cajachicad d ON h.id=d.id)" &
                              " WHERE year(fecha)=year('" & Format([cDate], "yyyy-MM-dd") & "')" &
                              "  AND MONTH(fecha)=month('" & Format([cDate], "yyyy-MM-dd") & "')) t" &
                              " group by Ejercicio ,MesNum")

@@ -319,7 +319,6 @@ Module BDTools
             ' The list is cleared only after the query. If CargaDS returned Nothing, the next line
             ' throws and the Catch leaves the list empty.
             DocumentoEmis.LimpiarFLPOrdenes()
-            DocumentoEmis.FLPOrdenes.Controls.Clear()
             DocumentoEmis.FLPOrdenes.AutoScroll = True
 
             If _anSet.Tables(0).Rows.Count > 0 Then
@@ -1399,7 +1398,6 @@ AbrirWaWebManual:
         ' Ocultar las ordenes de pedido
         If ModoTrabajo = 0 Then
             DocumentoEmis.LimpiarFLPOrdenes()
-            DocumentoEmis.FLPOrdenes.Controls.Clear()
         End If
         'Cargar Pedido
         DocumentoEmis.LblVendedor.Tag = "Cargando"

@@ -12,7 +12,7 @@ Public Class ClienteAdd
         longit = CStr(Len(cadenaTexto))
         If CDbl(longit) > 0 Then
             Dim permitido As String = " 0123456789abcdefghijklmnñopqrstuvwxyzABCDEFGHIJKLMNÑOPQRSTUVWXYZ"
-            For i = 0 To CInt(longit) - 1
+            For i = 1 To CInt(longit)
                 letra = Mid(cadenaTexto, i, 1)
                 If InStr(permitido, letra, CompareMethod.Binary) <> 0 Then
                     ' Only a space, the digits and Latin letters including ñ and Ñ are kept.

@@ -28,8 +28,8 @@ Partial Public Class DocumentoEmis
 
     Public Sub Ticket(ByVal Tip As String)
 
-        ' Resyncs the terminal counter to the highest order number already saved for it, or 0 if
-        ' none. The next order is that value plus one, so this must run before the query below
+        ' Resyncs the counter of each of the user's PD terminals to the highest order number
+        ' already saved for it, or 0 if none. The next order is that value plus one, so this must run before the query below
         ' reads correlativo.
         BDTools.UpdateRegistrosS("UPDATE tbl_terminales set correlativo=(Select ifnull((select max(id_venta) from tbl_pedidoh where id_terminal=tbl_terminales.id),0))  where id IN (select id_terminal from tbl_usuterminal where id_usuario='" & TextoSql(_usuarioLogueado) & "' and tipdoc='PD') AND TIPDOC='PD';")
 

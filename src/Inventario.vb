@@ -126,8 +126,8 @@ Public Class Inventario
 
 
     Private Sub NuevoItem()
-        ' Numbering only happens on a form opened with Tag "Nuevo". Documents loaded through
-        ' CargaDocumento keep their voucher.
+        ' Numbering only happens on a form opened with Tag "Nuevo", once per warehouse and
+        ' voucher. Documents loaded through CargaDocumento keep their voucher.
         If Me.Tag = "Nuevo" AndAlso DtAlm.SelectedValue & "/" & VoucherActual() <> voucherReservado Then
             Dim Ds3 As New DataSet
             Ds3 = BDTools.CargaDS("select Entradas,Salidas from tbl_almacenes where id=" & DtAlm.SelectedValue & "")

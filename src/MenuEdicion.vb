@@ -80,12 +80,7 @@ Module MenuEdicion
     ''' assigning them to the WithEvents fields moves the Handles wiring onto the new buttons.
     ''' </summary>
     Public Sub CargaEdiciones()
-        For Each c As Control In DocumentoEmis.FLPOrdenes.Controls.Cast(Of Control).ToList()
-            Dim f As Font = c.Font
-            c.Dispose()
-            If f IsNot DocumentoEmis.FLPOrdenes.Font Then f.Dispose()
-        Next
-        DocumentoEmis.FLPOrdenes.Controls.Clear()
+        DocumentoEmis.LimpiarFLPOrdenes()
         CmdBonificar()
         CmdComentarios()
         CmdAutoriza()

@@ -24,6 +24,7 @@ Module ModListview
     ''' every item.
     ''' </summary>
     Public Sub ListViewLS(ByRef ListView As ListView, sql As String, Optional Check As Boolean = False, Optional Campo As String = "", Optional icono As Integer = 0, Optional EstadoCol As Integer = -1)
+        Dim enActualizacion As Boolean = False
         Try
             Dim DS As New DataSet()
             Cursor.Current = Cursors.WaitCursor
@@ -32,6 +33,7 @@ Module ModListview
             ' Finally block still restores the cursor and hides the progress bar.
             If DS Is Nothing OrElse DS.Tables.Count = 0 Then Exit Sub
             ListView.BeginUpdate()
+            enActualizacion = True
             With ListView
                 .Items.Clear()
                 .Columns.Clear()
@@ -45,9 +47,9 @@ Module ModListview
                 ' CREACIÓN DE COLUMNAS
                 For col As Integer = 0 To DS.Tables(0).Columns.Count - 1
                     Dim ColumnCaption As String = DS.Tables(0).Columns(col).Caption
-                    ' A column with a blank caption gets no header.
+                    ' A column with a blank caption gets an empty header.
                     If String.IsNullOrWhiteSpace(ColumnCaption) Then
-                        Continue For
+                        ColumnCaption = ""
                     End If
                     Dim HeaderText As String = Replace(ColumnCaption, "_", " ")
                     If Campo = DS.Tables(0).Columns(col).Caption And Check = True Then
@@ -82,9 +84,8 @@ Module ModListview
             Dim col_value As Integer = 0
             Dim count As Integer = DS.Tables(0).Rows.Count
 
-            ' If the Campo column is present, the item's own text is empty and every column
-            ' from 0 becomes a subitem. Otherwise column 0 becomes the item text and subitems
-            ' start at column 1.
+            ' If the Campo column is column 0, the item's own text is empty. Otherwise column
+            ' 0 becomes the item text. Subitems always start at column 1.
             For Li As Integer = 0 To count - 1
                 Dim R As DataRow = DS.Tables(0).Rows(Li)
                 Dim Estado As Integer = 1
@@ -92,7 +93,7 @@ Module ModListview
                 For col As Integer = 0 To DS.Tables(0).Columns.Count - 1
                     If Campo = DS.Tables(0).Columns(col).Caption And Check = True Then
                         col_value = 1
-                        PrimerCampo = ""
+                        PrimerCampo = If(col = 0, "", R(0).ToString)
                         Exit For
                     Else
                         PrimerCampo = R(0).ToString
@@ -100,7 +101,7 @@ Module ModListview
                 Next
 
                 ' Estado is the first column index copied into subitems.
-                If col_value = 1 Then Estado = 0 Else Estado = 1
+                Estado = 1
 
                 Dim LS As New ListViewItem(PrimerCampo, icono)
                 For col As Integer = Estado To DS.Tables(0).Columns.Count - 1
@@ -176,11 +177,13 @@ Module ModListview
 
             ' Finalizar
             ListView.EndUpdate()
+            enActualizacion = False
             DS.Dispose()
 
         Catch ex As Exception
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Error al cargar la lista: {ex.Message}", MessageBoxEffects.MessageType.ErrorType)
         Finally
+            If enActualizacion Then ListView.EndUpdate()
             Cursor.Current = Cursors.Default
             ' This runs on every exit, including the early Exit Sub and the error path.
             Main.m_oProgressBar.Visible = False
@@ -299,10 +302,10 @@ Module ModListview
                         Dim colorTextoCelda As Color = Nothing
                         Dim coloreadoCelda As Boolean = False
 
-                        ' This is a substring match, and the success list is checked first.
-                        ' For example, "no completado" turns green because it contains
-                        ' "completado".
-                        If PalabrasExito.Any(Function(p) valorCelda.Contains(p)) Then
+                        ' Success words must match as whole words, the other lists match
+                        ' substrings, and the success list is checked first. For example,
+                        ' "no completado" turns green because it contains "completado".
+                        If PalabrasExito.Any(Function(p) System.Text.RegularExpressions.Regex.IsMatch(valorCelda, $"\b{System.Text.RegularExpressions.Regex.Escape(p)}\b")) Then
                             colorFondoCelda = COLOR_EXITO
                             colorTextoCelda = Color.DarkGreen
                             coloreadoCelda = True
@@ -362,9 +365,10 @@ Module ModListview
     ''' <param name="ForceSort">Hay opciones que requieren que primero se ordene por cierta columna por defecto antes de llamar a este método, en ese caso, con ForceSort=true se asegura que primero se ordenará</param>
     ''' <remarks></remarks>
     Friend Sub SortMyListView(ByVal ListViewToSort As ListView, ByVal ColumnNumber As Integer, Optional ByVal Resort As Boolean = False, Optional ByVal ForceSort As Boolean = False, Optional OrdenAsc As Boolean = False)
-        ' These Static values are shared by every ListView that calls this method. Clicking
-        ' the same column index on a different list still toggles the order.
+        ' These Static values are shared by every ListView that calls this method. The order
+        ' only toggles when the same column of the same list is clicked again.
         Static LastColumnClicked As Integer = -1
+        Static LastListView As ListView = Nothing
         Static LastOrder As SortOrder = SortOrder.Ascending
         Dim DetectedOrder As SortOrder
 
@@ -375,7 +379,7 @@ Module ModListview
             If Resort Then
                 DetectedOrder = LastOrder
             Else
-                If LastColumnClicked = ColumnNumber Then 'ReverseSort the ListView.
+                If LastColumnClicked = ColumnNumber AndAlso LastListView Is ListViewToSort Then 'ReverseSort the ListView.
                     If LastOrder = SortOrder.Ascending Then
                         DetectedOrder = SortOrder.Descending
                     Else
@@ -412,6 +416,7 @@ Module ModListview
 
         'Update LastColumnClicked and LastOrder.
         LastColumnClicked = ColumnNumber
+        LastListView = ListViewToSort
         LastOrder = DetectedOrder
 
         'ListViewItemSorter property is set to an instance of our custom sorter class.

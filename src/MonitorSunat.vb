@@ -1394,10 +1394,11 @@ Public Class MonitorSunat
                 infoFechas.AppendLine($"Fecha Envío: {If(row("fecha_envio_sunat") Is DBNull.Value, "Pendiente", Convert.ToDateTime(row("fecha_envio_sunat")).ToString("dd/MM/yyyy HH:mm:ss"))}")
                 infoFechas.AppendLine($"Fecha Respuesta: {If(row("fecha_respuesta") Is DBNull.Value, "Pendiente", Convert.ToDateTime(row("fecha_respuesta")).ToString("dd/MM/yyyy HH:mm:ss"))}")
 
-                Dim detalleForm As New DetalleMonitorSunat()
-                detalleForm.Text = $"Detalle del Documento - {documento}"
-                detalleForm.CargarDetalle(infoBasica.ToString(), infoCliente.ToString(), infoSunat.ToString(), infoCorreo.ToString(), infoBaja.ToString(), infoFechas.ToString())
-                detalleForm.ShowDialog(Me)
+                Using detalleForm As New DetalleMonitorSunat()
+                    detalleForm.Text = $"Detalle del Documento - {documento}"
+                    detalleForm.CargarDetalle(infoBasica.ToString(), infoCliente.ToString(), infoSunat.ToString(), infoCorreo.ToString(), infoBaja.ToString(), infoFechas.ToString())
+                    detalleForm.ShowDialog(Me)
+                End Using
             End If
 
             ds.Dispose()
@@ -1578,17 +1579,14 @@ Public Class MonitorSunat
     ''' </summary>
     Private Function ConsultarEstadoSunatEnBackground(ByVal id As Long) As Boolean
         Try
-            Dim rows() As DataRow = monitorTable.Select($"id = {id}")
-            If rows.Length = 0 Then Return False
-
-            Dim prefijo As String = rows(0)("prefijo").ToString()
-            If prefijo <> "F" Then Return False
-
-            Dim sqlGet As String = $"SELECT m.tipo_documento, m.serie, m.numero FROM tbl_monitor_sunat_pe m WHERE m.id = {id}"
+            Dim sqlGet As String = $"SELECT m.tipo_documento, m.serie, m.numero, m.prefijo FROM tbl_monitor_sunat_pe m WHERE m.id = {id}"
             Dim dsGet As DataSet = BDTools.CargaDS(sqlGet)
             If dsGet.Tables(0).Rows.Count = 0 Then Return False
 
             Dim row As DataRow = dsGet.Tables(0).Rows(0)
+
+            Dim prefijo As String = row("prefijo").ToString()
+            If prefijo <> "F" Then Return False
             Dim tipoDoc As String = row("tipo_documento").ToString()
             Dim serie As String = row("serie").ToString()
             Dim numero As Integer = Convert.ToInt32(row("numero"))

@@ -13,6 +13,8 @@ Public Class MovimientodeInventario
         ' The grid is reloaded, so any earlier selection is gone. The selection buttons stay off
         ' until a row is clicked, and Excel comes back only when rows were loaded.
         ActivaTools(False)
+        ' Clearing the list raises no SelectedIndexChanged, so the validate menu is switched off here.
+        mnuValidarIngreso.Enabled = False
         Dim Trasac As String = ""
         '___________________________________________ MOSTRAR POR CABECERA
         If dtModo.SelectedIndex = 0 Then
@@ -39,12 +41,13 @@ Public Class MovimientodeInventario
                 End If
             End If
             'FILTRO DE VOUCHER
-            If TxtVoucher.Text.Trim.Length > 0 Then
+            Dim vouchers As String = String.Join(",", System.Text.RegularExpressions.Regex.Replace(TxtVoucher.Text, "[^0-9,]", "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
+            If vouchers.Length > 0 Then
                 ' Only digits and commas are kept, so the box takes a list. For example "12, 15a"
                 ' becomes "Voucher in(12,15)".
                 STR = STR &
         IIf(Len(STR.Trim()) > 0, " AND", "") &
-       "  Voucher in(" & System.Text.RegularExpressions.Regex.Replace(TxtVoucher.Text, "[^0-9,]", "") & ")"
+       "  Voucher in(" & vouchers & ")"
             End If
             'FILTRO DE CLIENTE
             If TxtCliente.Text.Trim.Length > 0 Then
@@ -81,10 +84,11 @@ Public Class MovimientodeInventario
                 End If
             End If
             'FILTRO DE VOUCHER
-            If TxtVoucher.Text.Trim.Length > 0 Then
+            Dim vouchers As String = String.Join(",", System.Text.RegularExpressions.Regex.Replace(TxtVoucher.Text, "[^0-9,]", "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
+            If vouchers.Length > 0 Then
                 STR = STR &
         IIf(Len(STR.Trim()) > 0, " AND", "") &
-       "  Voucher in(" & System.Text.RegularExpressions.Regex.Replace(TxtVoucher.Text, "[^0-9,]", "") & ")"
+       "  Voucher in(" & vouchers & ")"
             End If
             'FILTRO DE CLIENTE
             If TxtCliente.Text.Trim.Length > 0 Then
@@ -177,6 +181,11 @@ Public Class MovimientodeInventario
         Try
             If LstDetalle.SelectedItems.Count = 0 Then
                 MessageBox.Show("Seleccione el movimiento que desea anular.", "Anular movimiento", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Return
+            End If
+            ' Detalle (vw_inventad) keeps these positions too; only "Detalle resumido" does not.
+            If dtModo.SelectedIndex = 2 Then
+                MessageBox.Show("Debe estar en modo resumen o detalle de la navegación para anular un movimiento.", "Anular movimiento", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
             End If
 
@@ -288,6 +297,10 @@ Public Class MovimientodeInventario
     End Sub
     Private Sub PDF()
         Try
+            If dtModo.SelectedIndex = 2 Then
+                MsgBox("Debe estar en modo resumen o detalle de la navegación para ver el PDF del movimiento", vbInformation, "Mensaje")
+                Exit Sub
+            End If
             ' PdfVale takes warehouse, voucher, class, which is not the order CargaDocumento uses
             ' (warehouse, class, voucher).
             Dim PDFPath As String = PDFInvocador.PdfVale(CInt(Me.LstDetalle.SelectedItems(0).Text), CInt(Me.LstDetalle.SelectedItems(0).SubItems(5).Text), Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
@@ -351,11 +364,14 @@ Public Class MovimientodeInventario
     End Sub
 
     ''' <summary>
-    ''' This also fires when the selection clears. SelectedItems(0) then throws
-    ''' ArgumentOutOfRangeException, which is swallowed and leaves the menu as it was.
+    ''' This also fires when the selection clears; the validate menu is then switched off.
     ''' </summary>
     Private Sub LstDetalle_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LstDetalle.SelectedIndexChanged
         Try
+            If LstDetalle.SelectedItems.Count = 0 Then
+                mnuValidarIngreso.Enabled = False
+                Exit Sub
+            End If
             ' A type with transferencia = 1 is a transfer. IFNULL turns a class/id pair with no
             ' tbl_tipmov row into 0, so the menu stays off.
             Dim esTransf As Integer = CInt(BuscarDato("select IFNULL((SELECT transferencia FROM tbl_tipmov WHERE  clase='" & LstDetalle.SelectedItems(0).SubItems(2).Text & "' AND id=" & LstDetalle.SelectedItems(0).SubItems(3).Text & "),0) t", 0))
@@ -386,6 +402,7 @@ Public Class MovimientodeInventario
         ' voucher number shown to the user.
         Dim NewVoucher As String = BuscarDato("Call Sp_validarTransf(" & LstDetalle.SelectedItems(0).Text & "," & LstDetalle.SelectedItems(0).SubItems(5).Text & ")", 0)
         MsgBox("Se validó la transferencia. Vale de ingreso:" & NewVoucher)
+        mnuValidarIngreso.Enabled = False
     End Sub
 
 End Class

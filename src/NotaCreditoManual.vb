@@ -24,7 +24,7 @@ Public Class NotaCreditoManual
             MsgBox("Ingrese un monto válido", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "NANO Invoice")
             Exit Sub
         Else
-            If TxtMonto.Text <= 0 Then
+            If Not IsNumeric(TxtMonto.Text) OrElse CDbl(TxtMonto.Text) <= 0 Then
                 MsgBox("Ingrese un monto válido", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "NANO Invoice")
                 Exit Sub
             End If

@@ -123,7 +123,7 @@ Public Class NotaCreditoParcial
                     String.Format("Línea {0}: {1} — el artículo no tiene precio en la factura", secuencia, codigo))
                 problemas.Add(motivo)
                 For Each celda As DataGridViewCell In row.Cells
-                    celda.ToolTipText = "Línea sin precio — no será aceptada por SUNAT."
+                    celda.ToolTipText = If(aDevolver < 0, "Línea con cantidad negativa — no será aceptada por SUNAT.", "Línea sin precio — no será aceptada por SUNAT.")
                 Next
             Else
                 ' Coloca el tooltip en vacío para líneas sin error.
@@ -158,6 +158,7 @@ Public Class NotaCreditoParcial
                 row.Cells(4).Value = 0
                 row.Cells(5).Value = 0
                 MsgBox("Este item ya no tiene saldo por devolver: ya se emitieron notas por toda la cantidad.", MsgBoxStyle.Critical, "NANO Invoice")
+                RevisarLineas()
                 Exit Sub
             End If
             ' An over-limit entry is cleared to 0 rather than lowered to the pending amount, so
@@ -166,11 +167,12 @@ Public Class NotaCreditoParcial
                 row.Cells(4).Value = 0
                 row.Cells(5).Value = pendiente
                 MsgBox("No puede devolver mas de " & pendiente.ToString & ": es la cantidad vendida menos lo ya procesado en notas anteriores.", MsgBoxStyle.Critical, "NANO Invoice")
+                RevisarLineas()
                 Exit Sub
             End If
             row.Cells(5).Value = pendiente - devolver
         End If
-        ' Runs after an edit in any column, but not when an invalid return was reset above.
+        ' Runs after an edit in any column.
         RevisarLineas()
     End Sub
 

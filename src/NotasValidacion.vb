@@ -98,8 +98,12 @@ Public Module NotasValidacion
                 "   AND (Cantidad <= 0 OR Precio <= 0) " &
                 " ORDER BY Secuencia"
             Dim ds As DataSet = BDTools.CargaDS(sql)
-            ' With no dataset, the result stays valid and the empty-detail count is skipped.
-            If ds Is Nothing OrElse ds.Tables.Count = 0 Then Return r
+            ' With no dataset, the detail cannot be verified and the note is blocked.
+            If ds Is Nothing OrElse ds.Tables.Count = 0 Then
+                r.EsValido = False
+                r.Motivo = "No se pudo verificar el detalle de la nota: no se cargó el detalle."
+                Return r
+            End If
 
             For Each row As DataRow In ds.Tables(0).Rows
                 Dim l As New LineaObservada With {
@@ -123,8 +127,11 @@ Public Module NotasValidacion
                 "   AND TipDoc      = '" & TextoSql(tipoDocumento) & "'" &
                 "   AND Flag IN ('P','B','R','V')", 0)
             Dim lineas As Integer = 0
-            ' A count that cannot be parsed does not block the note. Only a parsed zero does.
-            If Integer.TryParse(cuenta, lineas) AndAlso lineas = 0 Then
+            ' A count that cannot be read (BuscarDato gives "" when the query fails) blocks the note.
+            If Not Integer.TryParse(cuenta, lineas) Then
+                r.EsValido = False
+                r.Motivo = "No se pudo verificar el detalle de la nota: no se leyó el número de líneas."
+            ElseIf lineas = 0 Then
                 r.EsValido = False
                 r.Motivo = "No tiene ninguna línea de detalle. Debe tener al menos una línea con cantidad y precio."
             End If
@@ -142,7 +149,7 @@ Public Module NotasValidacion
     ''' Indica el remanente del comprobante base que todavía puede devolverse en crédito.
     ''' El factor registra lo consumido por las notas de crédito; el remanente es
     ''' 1 - sum(factor). Devuelve 1 si el documento no tiene historial de créditos
-    ''' o si el valor leído no es un número.
+    ''' y 0 si no se pudo leer lo consumido.
     ''' </summary>
     Public Function CreditoDisponible(tipoBase As String, serie As Integer, documento As Integer) As Decimal
         ' Example: recorded factors of 0.4 and 0.35 leave 1 - 0.75 = 0.25. Over-consumption is
@@ -154,14 +161,15 @@ Public Module NotasValidacion
                 "   AND serieo = " & serie & _
                 "   AND correlativoo = " & documento, 0)
             Dim yaConsumido As Decimal = 0D
+            ' BuscarDato gives "" when the query fails: nothing is reported as available.
             If Not Decimal.TryParse(consumido.Replace(",", ""), NumberStyles.Any, CultureInfo.InvariantCulture, yaConsumido) Then
-                Return 1D
+                Return 0D
             End If
             Return Math.Max(0D, 1D - yaConsumido)
         Catch ex As Exception
             EventLogHelper.LogError("NotasValidacion.CreditoDisponible", ex, $"{tipoBase} {serie}-{documento}")
-            ' A read error reports the full base document as still available.
-            Return 1D
+            ' A read error reports nothing as available.
+            Return 0D
         End Try
     End Function
 

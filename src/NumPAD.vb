@@ -19,9 +19,9 @@ Public Class NumPAD
 
     Public Sub Entrar()
         If PasswordUser.Name = "PasswordUser" Then
-            ' CDbl throws on empty or non-numeric text and drops leading zeros, so "0123" becomes
-            ' the password "123".
-            Dim AuxNewPass As String = CDbl(LastControl.Text)
+            ' The typed text is kept exactly as entered, escaped for the SQL string literal.
+            If LastControl.Text = "" Then Exit Sub
+            Dim AuxNewPass As String = Replace(Replace(LastControl.Text, "\", "\\"), "'", "''")
             If MessageBox.Show(Main, "¿Desea modificar su contraseña de todas formas?", "Confirmar cambio", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 Dim ds As New DataSet
                 ' Takes the account name from current_user() and matches it on every host, so each

@@ -311,7 +311,7 @@ Public Module OCEstadosHelper
                 "         WHERE id_oc = " & idOC.ToString() & ") AS solicitado," & _
                 "       IFNULL(SUM(dr.cantidad_recibida),0)  AS recibido," & _
                 "       IFNULL(SUM(dr.cantidad_rechazada),0) AS rechazado," & _
-                "       COUNT(DISTINCT CASE WHEN r.estado_recepcion = 'VERIFICADA' THEN r.id_recepcion END) AS verificadas," & _
+                "       COUNT(DISTINCT CASE WHEN r.estado_recepcion IN ('VERIFICADA','CONTABILIZADA') THEN r.id_recepcion END) AS verificadas," & _
                 "       COUNT(DISTINCT r.id_recepcion)        AS vigentes" & _
                 "  FROM tbl_oc_recepciones r" & _
                 "  LEFT JOIN tbl_oc_detalles_recepcion dr ON dr.id_recepcion = r.id_recepcion" & _
@@ -321,9 +321,9 @@ Public Module OCEstadosHelper
             ' live receptions, with vigentes, recibido and rechazado at 0.
             If ds Is Nothing OrElse ds.Tables(0).Rows.Count = 0 Then Return ""
             Dim row As DataRow = ds.Tables(0).Rows(0)
-            Dim solicitado As Decimal = CDec(Val(row("solicitado").ToString()))
-            Dim recibido As Decimal = CDec(Val(row("recibido").ToString()))
-            Dim rechazado As Decimal = CDec(Val(row("rechazado").ToString()))
+            Dim solicitado As Decimal = Convert.ToDecimal(row("solicitado"), System.Globalization.CultureInfo.InvariantCulture)
+            Dim recibido As Decimal = Convert.ToDecimal(row("recibido"), System.Globalization.CultureInfo.InvariantCulture)
+            Dim rechazado As Decimal = Convert.ToDecimal(row("rechazado"), System.Globalization.CultureInfo.InvariantCulture)
             Dim verificadas As Integer = CInt(Val(row("verificadas").ToString()))
             Dim vigentes As Integer = CInt(Val(row("vigentes").ToString()))
             Dim avance As Decimal = recibido + rechazado   ' revisado (aceptado+rechazado)
@@ -338,8 +338,8 @@ Public Module OCEstadosHelper
             ' Estado candidato según la cantidad revisada en total.
             Dim nuevo As String
             ' Rejected quantities count as progress: 10 ordered, 7 received and 3 rejected gives
-            ' avance 10, a full receipt. verificadas counts only VERIFICADA, so any live reception
-            ' in another state, CONTABILIZADA included, keeps the candidate at RECIBIDA_TOTAL.
+            ' avance 10, a full receipt. verificadas counts VERIFICADA and CONTABILIZADA, so any live
+            ' reception in another state keeps the candidate at RECIBIDA_TOTAL.
             If vigentes > 0 AndAlso solicitado > 0 AndAlso avance >= solicitado Then
                 nuevo = If(verificadas = vigentes, "CERRADA", "RECIBIDA_TOTAL")
             ElseIf avance > 0 Then

@@ -342,8 +342,8 @@ Public Class OrderPDF
                     item.Codigo = row("id_Articulo").ToString()
                     item.Descripcion = row("DESCRIPCION").ToString()
                     item.Observaciones = row("observaciones").ToString()
-                    ' A DBNull in any numeric column throws here. Items read before that row are
-                    ' kept, and later rows and all comments are skipped.
+                    ' A DBNull in any numeric column throws here, and no PDF is written for the
+                    ' order.
                     item.Cantidad = CDec(row("Cantidad"))
                     item.PrecioUnitario = CDec(row("precioO"))
                     item.PorcentajeDescuento = CDec(row("porc_descuento"))
@@ -363,9 +363,10 @@ Public Class OrderPDF
                 Next
             End Using
         Catch ex As Exception
-            ' Errors are only logged. A partly filled PedidoInfo is returned and OrdenPDF still
-            ' tries to render it.
+            ' Errors are logged and passed on, so OrdenPDF returns False instead of rendering a
+            ' partly filled PedidoInfo.
             RegistrarError("ObtenerInformacionPedido", ex.Message)
+            Throw
         End Try
         Return pedidoInfo
     End Function

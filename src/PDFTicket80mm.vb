@@ -251,8 +251,12 @@ Module PDFTicket80mm
             On Error Resume Next
             nombre = ds1.Tables(0).Rows(0).Item(0).ToString
             Dim ubigeoa = ds1.Tables(0).Rows(0).Item(2).ToString.Split("|")
-            direcc = ds1.Tables(0).Rows(0).Item(1).ToString & " " & ubigeoa(0).ToString & " " & ubigeoa(1).ToString & " " & ubigeoa(2).ToString & " - " & ubigeoa(3).ToString
+            direcc = ds1.Tables(0).Rows(0).Item(1).ToString
+            If ubigeoa.Length >= 4 Then
+                direcc &= " " & ubigeoa(0).ToString & " " & ubigeoa(1).ToString & " " & ubigeoa(2).ToString & " - " & ubigeoa(3).ToString
+            End If
             ubigeo = ds1.Tables(0).Rows(0).Item(3).ToString
+            On Error GoTo 0
 
         End If
 

@@ -64,7 +64,7 @@ Public Class Packing
             dtumedm.Text = ds.Tables(0).Rows(0)("UMMinima").ToString()
             TxtDistribucion.Text = ds.Tables(0).Rows(0)("Distribucion").ToString()
         End If
-        ds.Dispose()
+        If ds IsNot Nothing Then ds.Dispose()
     End Sub
     Private Function ValidarDatos() As Boolean
         ' Validar el Código (no puede estar vacío)

@@ -78,6 +78,7 @@ Public Class PackingPrinter
     End Sub
 
     Private Sub btnPdf_Click(sender As Object, e As EventArgs) Handles btnPdf.Click
+        If Me.LstDetalle.SelectedItems.Count = 0 Then Return
         ' Column 1 goes into the PDF file name; column 0 is the packing id.
         PackingQty.LblText.Tag = Me.LstDetalle.SelectedItems(0).SubItems(1).Text
         PackingQty.Tag = Me.LstDetalle.SelectedItems(0).Text
@@ -85,7 +86,7 @@ Public Class PackingPrinter
     End Sub
 
     Private Sub LstDetalle_Click(sender As Object, e As EventArgs) Handles LstDetalle.Click
-        If Me.LstDetalle.SelectedItems(0).Selected = True Then
+        If Me.LstDetalle.SelectedItems.Count > 0 Then
 
             btnPrint.Enabled = True
             btnPdf.Enabled = True

@@ -3,7 +3,7 @@ Public Class PackingQty
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         ' Validar que el campo de cantidad no esté vacío o no sea numérico
-        If String.IsNullOrEmpty(TxtCantidad.Text) OrElse Not IsNumeric(TxtCantidad.Text) Then
+        If String.IsNullOrEmpty(TxtCantidad.Text) OrElse Not IsNumeric(TxtCantidad.Text) OrElse Not EsCantidadEntera(TxtCantidad.Text) Then
             MessageBox.Show("Debe ingresar una cantidad válida en formato numérico.", "Error de Validación", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
@@ -37,7 +37,7 @@ Public Class PackingQty
     End Sub
 
     Private Function SeleccionarDirectorio() As String
-        Dim folderDialog As New FolderBrowserDialog()
+        Using folderDialog As New FolderBrowserDialog()
         folderDialog.Description = "Selecciona un directorio para guardar el PDF"
         folderDialog.RootFolder = Environment.SpecialFolder.MyComputer
         folderDialog.ShowNewFolderButton = True
@@ -51,6 +51,12 @@ Public Class PackingQty
         Else
             Return String.Empty
         End If
+        End Using
+    End Function
+
+    Private Function EsCantidadEntera(texto As String) As Boolean
+        Dim valor As Double = CDbl(texto)
+        Return valor = Math.Floor(valor) AndAlso valor >= Integer.MinValue AndAlso valor <= Integer.MaxValue
     End Function
 
     ''' <summary>

@@ -83,9 +83,9 @@ Public Class PanelActividad
         _contenedor.Controls.Add(_titulo)
         _contenedor.Controls.Add(filete)
         destino.Controls.Add(_contenedor)
-        ' Debe quedar por encima del contenido (que llena con Fill
-        ' excluyendo los paneles Bottom); si no, el grid lo tapa.
-        _contenedor.BringToFront()
+        ' Debe acoplarse antes que el contenido (que llena con Fill
+        ' el espacio restante); si no, tapa las últimas filas del grid.
+        _contenedor.SendToBack()
     End Sub
 
     ''' <summary>

@@ -53,6 +53,7 @@ Public Class Passwordanular
     End Sub
 
     Private Sub TxtPassnew_TextChanged(sender As Object, e As EventArgs) Handles TxtPassnew.TextChanged
+        TxtRepePas_TextChanged(sender, e)
 
     End Sub
 End Class

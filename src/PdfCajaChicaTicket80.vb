@@ -356,6 +356,7 @@ Module PdfCajaChicaTicket80
                 "SELECT fecha, monto, CASE WHEN id_cajah IS NULL THEN tipo " &
                 "ELSE CONCAT(tipo, ' (caja ', caja_serie, ')') END AS tipo, descripcion " &
                 "FROM tbl_cajachica_asignaciones WHERE id_caja=" & idCaja & " ORDER BY fecha, id")
+            If dsA Is Nothing Then Throw New Exception("No se pudieron leer las asignaciones de la caja chica #" & idCaja)
             If dsA IsNot Nothing AndAlso dsA.Tables.Count > 0 Then
                 For Each r As DataRow In dsA.Tables(0).Rows
                     res.Add(New AsigRow With {
@@ -367,6 +368,7 @@ Module PdfCajaChicaTicket80
                 Next
             End If
         Catch
+            Throw
         End Try
 
         Return res
@@ -385,8 +387,8 @@ Module PdfCajaChicaTicket80
 
     Private Function CargarDetalle(ByVal idCaja As Integer) As List(Of DetRow)
         Dim res As New List(Of DetRow)
-        ' Any error here returns the rows read so far, and the detail prints as "Sin documentos de
-        ' detalle." when none were read.
+        ' Any error here is passed to the caller, and the detail prints as "Sin documentos de
+        ' detalle." only when the fund has no rows.
         Try
 
             ' validado is 1 only when estado_sunat is '1' or '3'. A NULL estado_sunat makes it
@@ -404,6 +406,7 @@ Module PdfCajaChicaTicket80
         "  LEFT JOIN tbl_tipcomp t ON t.id = d.tipdoc AND t.facturacion IN (0,1) " &
         " WHERE d.id=" & idCaja & " ORDER BY (d.tipdoc <> '00'), d.seq"
             Dim ds As DataSet = BDTools.CargaDS(sql)
+            If ds Is Nothing Then Throw New Exception("No se pudo leer el detalle de la caja chica #" & idCaja)
 
             If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
                 For Each r As DataRow In ds.Tables(0).Rows
@@ -420,6 +423,7 @@ Module PdfCajaChicaTicket80
                 Next
             End If
         Catch
+            Throw
         End Try
         Return res
     End Function

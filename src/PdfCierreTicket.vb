@@ -215,6 +215,7 @@ Public Class PdfCierreTicket
 
         Catch ex As Exception
             RegistrarError($"Error arqueo efectivo ticket ID: {idCaja}", ex)
+            Throw
         End Try
     End Sub
 
@@ -264,8 +265,8 @@ Public Class PdfCierreTicket
                 Next
                 documentoPDF.Add(tabla)
 
-                ' total general compacto de toda la caja
-                Dim totalVentasGeneral As String = Format(CDbl(BuscarDato($"select ifnull((select SUM(VENTA) Total from tbl_ventah where id_caja={idCaja}),0)", 0)), "##,##0.00")
+                ' total general compacto de la caja, solo documentos activos
+                Dim totalVentasGeneral As String = Format(totalVentas, "##,##0.00")
                 Dim totalVentasEjecutivo As New Paragraph($"TOTAL VENTA: {totalVentasGeneral}", FontFactory.GetFont("Helvetica-Bold", 7))
                 totalVentasEjecutivo.Alignment = Element.ALIGN_RIGHT
                 documentoPDF.Add(totalVentasEjecutivo)

@@ -201,7 +201,7 @@ Public Class Pedido
         TxtComEntrega_TextChanged(Nothing, Nothing)
     End Sub
     Private Sub Pedido_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Insert Then
+        If e.KeyCode = Keys.Insert And CmdNuevo.Enabled = True Then
             NuevoItem()
         End If
         If e.KeyCode = Keys.F2 Then
@@ -657,6 +657,13 @@ Public Class Pedido
                         TB.Enabled = False
                     End If
                 Next
+            Else
+                For Each TS As TabPage In TabControl.TabPages
+                    If TS.TabIndex = 0 Then TS.Enabled = True
+                Next
+                For Each TB As ToolStripItem In ToolStrip.Items
+                    TB.Enabled = True
+                Next
             End If
 
             EstablecerTextoSilencioso(TxtRucCliente, Dato("id_Cliente").ToString, Nothing)
@@ -825,9 +832,10 @@ Public Class Pedido
     End Sub
 
     Private Function GenerarNumeroPedido() As Boolean
+        Dim serie As Integer
+        If Not Integer.TryParse(TxtSerie.Text, serie) Then Return False
         If Not String.IsNullOrWhiteSpace(TxtNumero.Text) Then Return True
 
-        Dim serie = CInt(TxtSerie.Text)
         BDTools.UpdateRegistrosS($"UPDATE tbl_terminales SET correlativo = (SELECT IFNULL(MAX(id_venta), 0) FROM tbl_pedidoh WHERE id_terminal = {serie}) WHERE id = {serie} AND TIPDOC = 'PD';")
 
         Dim ds = BDTools.CargaDS($"SELECT id, Correlativo, id_almacen FROM tbl_terminales WHERE tipdoc = 'PD' AND id = {serie}")

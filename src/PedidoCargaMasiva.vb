@@ -112,10 +112,11 @@ Public Class PedidoCargaMasiva
             ' 58.
             UpdateRegistrosS("UPDATE tbl_terminales set correlativo=(Select ifnull((select max(id_venta) from tbl_pedidoh where id_terminal=" & serie & "),0))  where id=" & serie & " AND TIPDOC='PD';")
             Dim DatosSet As DataSet = CargaDS("select id,Correlativo,id_almacen,t.direccion, listprecios from tbl_terminales t where t.tipdoc='PD' and t.id=" & serie & "")
-            ' With no matching PD terminal row, num_Pedido and id_almacen stay 0, because Nothing
-            ' assigned to an Integer is 0.
+            ' With no matching PD terminal row, no order is saved.
             If DatosSet.Tables(0).Rows.Count = 1 Then num_Pedido = (DatosSet.Tables(0).Rows(0).Item(1).ToString + 1) : id_almacen = DatosSet.Tables(0).Rows(0).Item(2).ToString
+            Dim terminalValido As Boolean = DatosSet.Tables(0).Rows.Count = 1
             DatosSet.Dispose()
+            If Not terminalValido Then MsgBox("La serie no tiene terminal de pedidos", MsgBoxStyle.Critical, "NANO Invoice") : Exit Sub
 
             'GUARDANDO DATA PEDIDO.
 
@@ -135,25 +136,27 @@ Public Class PedidoCargaMasiva
                     Dim DatosSet2 As New DataSet
                     DatosSet2 = CargaDS("select id,0,0,id_tax, inventariable, 0,descripcion,Umedida from vw_articulos where id='" & SqlTexto(id_Articulo) & "' ")
                     ' Id_Tax, FacInventario, Precio and PorcDescuento are form fields and are not
-                    ' reset per row. When the article or its price is not found, the previous
-                    ' line's values are kept.
+                    ' reset per row. When the article or its price is not found, the row adds no
+                    ' detail line.
                     If DatosSet2.Tables(0).Rows.Count = 1 Then Id_Tax = DatosSet2.Tables(0).Rows(0).Item(3).ToString : FacInventario = DatosSet2.Tables(0).Rows(0).Item(4).ToString
+                    Dim articuloValido As Boolean = DatosSet2.Tables(0).Rows.Count = 1
                     DatosSet2.Dispose()
                     '(---) BUSCANDO EL PRECIO Y DESCUENTO SEGUN LA LISTA DE PRECIOS  
                     Dim DatoLista As New DataSet
                     DatoLista = CargaDS("select precio,dscto, 1 MedidaVenta,Last_Price(id_articulo,'" & SqlTexto(id_cliente) & "') Ultimo from tbl_listadepreciosdn where id_articulo='" & SqlTexto(id_Articulo) & "' and id=" & ListaP & "")
                     If DatoLista.Tables(0).Rows.Count = 1 Then Precio = DatoLista.Tables(0).Rows(0).Item(0).ToString : PorcDescuento = DatoLista.Tables(0).Rows(0).Item(1).ToString
+                    articuloValido = articuloValido AndAlso DatoLista.Tables(0).Rows.Count = 1
                     DatoLista.Dispose()
                     '(---) iNSERTAMOS EL DETALLE SI EL ARTICULO EXISTE 
-                    If hoja.Valor(fila, 3) IsNot Nothing Then
+                    If articuloValido AndAlso hoja.Valor(fila, 3) IsNot Nothing AndAlso Double.TryParse(Convert.ToString(hoja.Valor(fila, 3), System.Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, CantPedido) Then
                         ' Quantity is converted with the invariant culture, so text cells need "."
-                        ' as the decimal separator. A row with an article but no column-3 value
-                        ' adds no detail line.
-                        CantPedido = Convert.ToDouble(hoja.Valor(fila, 3), System.Globalization.CultureInfo.InvariantCulture) : Bonifica = "P"
+                        ' as the decimal separator. A row with an article but no column-3 value,
+                        ' or with a value that does not parse, adds no detail line.
+                        Bonifica = "P"
                         '----> VALIDACION DE SECUENCIA 
                         Dim idsecuencia As String = SqlMaxSecuencia("tbl_pedidod", "id_terminal=" & serie & " and id_venta=" & num_Pedido)
                         UpdateRegistrosS("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Precio,Total,Porc_descuento,descuentos,Compromiso) " & _
-                                         " VALUES (" & serie & ", " & num_Pedido & ", " & idsecuencia & "+1  , '" & SqlTexto(id_Articulo) & "', '" & SqlTexto(id_Articulo) & "', 0, '" & Bonifica & "'," & FacInventario & ", " & Id_Tax & ", " & CantPedido & ", " & Precio & ",IF(Flag='P',(cantidad*precio),0)," & PorcDescuento & ",(total*(porc_descuento/100))," & IIf(FacInventario = 1, CantPedido, 0) & ")")
+                                         " VALUES (" & serie & ", " & num_Pedido & ", " & idsecuencia & "+1  , '" & SqlTexto(id_Articulo) & "', '" & SqlTexto(id_Articulo) & "', 0, '" & Bonifica & "'," & FacInventario & ", " & Id_Tax & ", " & CantPedido.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & Precio.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",IF(Flag='P',(cantidad*precio),0)," & PorcDescuento.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",(total*(porc_descuento/100))," & If(FacInventario = 1, CantPedido, 0).ToString(System.Globalization.CultureInfo.InvariantCulture) & ")")
                         '---> VALIDA CONTENEDOR
                         Dim IdCompoVal As String = "select id_padre from tbl_artcomponente  where id_padre='" & SqlTexto(id_Articulo) & "' group by id_padre"
                         ' When the article is a parent in tbl_artcomponente, each component is
@@ -161,10 +164,11 @@ Public Class PedidoCargaMasiva
                         ' ordered quantity (2 × 3 = 6), with the parent's price but zero total and
                         ' discount.
                         If VerificarRegistro(IdCompoVal) = True Then
+                            ' idsecuencia is SQL run here, so its maximum already counts the parent line.
                             UpdateRegistrosS("SET @numero=" & idsecuencia & ";")
                             ' (---) verif si existe detalle 
                             UpdateRegistrosS("INSERT INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Precio,Total,Porc_descuento,descuentos) " &
-                        "select " & serie & ", " & num_Pedido & ", @numero:=@numero+1 Secuencia, c.id_articulo, c.id_padre, 0 id_oferta, 'S' Flag, Inventariable, id_tax, (Cantidad*" & CantPedido & ")," & Precio & " Precio,0 Total, 0 Porc_descuento, 0 descuentos  " &
+                        "select " & serie & ", " & num_Pedido & ", @numero:=@numero+1 Secuencia, c.id_articulo, c.id_padre, 0 id_oferta, 'S' Flag, Inventariable, id_tax, (Cantidad*" & CantPedido.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")," & Precio.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Precio,0 Total, 0 Porc_descuento, 0 descuentos  " &
                         "from (tbl_artcomponente c inner join tbl_articulos a on c.id_articulo=a.id)  where id_padre='" & SqlTexto(id_Articulo) & "'")
                         End If
                     End If

@@ -134,6 +134,11 @@ Public Class PedidoItem
                 id_Oferta = 0
 
 
+                LblPrecio.Text = ""
+                LblPrecio.BackColor = Color.Red
+                Precio = 0
+                PorcDescuento = 0
+                MedidaVenta = 0
                 Dim ds2 As DataSet = BDTools.CargaDS("SELECT precio, dscto, 1 MedidaVenta, Last_Price(id_articulo,'" & SqlTexto(Pedido.TxtRucCliente.Text) & "') Ultimo FROM tbl_listadepreciosdn WHERE id_articulo='" & SqlTexto(TxtCodigo.Text.Trim) & "' AND id=" & Pedido.dtlistaprec.SelectedValue & "")
 
 
@@ -238,7 +243,7 @@ Public Class PedidoItem
 
                     Dim precioUnitario As Double = LblPrecio.Text
 
-                    Dim qryInsert As String = String.Format("
+                    Dim qryInsert As String = String.Format(Globalization.CultureInfo.InvariantCulture, "
                         REPLACE INTO tbl_pedidod (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Precio, Total, Porc_descuento, descuentos, Compromiso)
                         VALUES ({0}, {1}, {2}, '{3}', '{4}', {5}, '{6}', {7}, {8}, {9}, {10}, IF(Flag='P', (Cantidad*Precio), 0), {11}, (Total*({12}/100)), {13})",
                         Pedido.TxtSerie.Text,
@@ -296,7 +301,7 @@ Public Class PedidoItem
                     If VerificaArticulo = True Then
                         ' Inicializa @numero con la última secuencia del pedido
                         BDTools.UpdateRegistrosS("SET @numero = IFNULL((SELECT MAX(secuencia) FROM tbl_pedidod WHERE id_terminal=" & Pedido.TxtSerie.Text & " AND id_venta=" & Pedido.TxtNumero.Text & "), 0)")
-                        Dim qrycomp As String = String.Format("
+                        Dim qrycomp As String = String.Format(Globalization.CultureInfo.InvariantCulture, "
                         REPLACE INTO tbl_pedidod
                         (id_terminal, id_venta, Secuencia, id_articulo, id_padre, id_oferta, Flag, Inventario, id_tax, Cantidad, Precio, Total, Porc_descuento, descuentos)
                         SELECT
@@ -312,7 +317,7 @@ Public Class PedidoItem
                     End If
 
                 Else
-                    Dim sPrecio As String = String.Format("
+                    Dim sPrecio As String = String.Format(Globalization.CultureInfo.InvariantCulture, "
                 SELECT CASE WHEN {0} <> COALESCE(CASE WHEN PrecioD > 0 THEN PrecioD ELSE d.Precio END, 0)
                 THEN 50 ELSE 1 END AS Precio
                 FROM tbl_pedidod a
@@ -322,7 +327,7 @@ Public Class PedidoItem
                     secLinEstado = Convert.ToInt32(Conexion.BuscarDato(sPrecio, 0))
 
 
-                    Dim qryUpdate As String = String.Format("
+                    Dim qryUpdate As String = String.Format(Globalization.CultureInfo.InvariantCulture, "
                 UPDATE tbl_pedidod
                 SET cantidad = {0}, Precio = {1}, Descuentos = 0, porc_descuento = 0, estado = {2}
                 WHERE id_terminal = {3} AND id_venta = {4} AND id_articulo = '{5}' AND secuencia = {6}

@@ -185,6 +185,7 @@ Public Module PermisosHelper
                     Next
                 End If
             Catch
+                Throw
             End Try
 
             _cacheOk = True

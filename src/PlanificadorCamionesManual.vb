@@ -69,7 +69,8 @@ Public Class PlanificadorCamionesManual
                         If reader.Read() Then
                             Dim placa As String = If(IsDBNull(reader("Placa")), "", reader("Placa").ToString())
                             Dim chofer As String = If(IsDBNull(reader("Chofer")), "", reader("Chofer").ToString())
-                            Dim IdChofer As Integer = CInt(If(IsDBNull(reader("IdChofer")), "", reader("IdChofer").ToString()))
+                            ' A truck without a driver keeps DBNull, and the update then stores no driver.
+                            Dim IdChofer As Object = If(IsDBNull(reader("IdChofer")), CObj(DBNull.Value), CObj(CInt(reader("IdChofer"))))
 
                             LblPlaca.Text = placa
                             LblChofer.Text = chofer
@@ -88,6 +89,7 @@ Public Class PlanificadorCamionesManual
         Catch ex As Exception
             LblPlaca.Text = "Error"
             LblChofer.Text = "Error"
+            LblChofer.Tag = ""
         End Try
     End Sub
 
@@ -95,14 +97,21 @@ Public Class PlanificadorCamionesManual
         ' Values come from the combo, the text box and the Tags set in LoadZonas and
         ' CargarDatosCamion. The form closes after the update attempt, even when it reported an
         ' error or zero rows.
-        ActualizarCamionChoferPorZona(CInt(cboZona.SelectedValue), CInt(TxtCamion.Text), CInt(LblChofer.Tag), CDate(TxtCamion.Tag))
+        Dim idCamion As Integer
+        Dim idChofer As Integer
+        If Not Integer.TryParse(TxtCamion.Text, idCamion) OrElse LblChofer.Tag Is Nothing OrElse
+           Not (TypeOf LblChofer.Tag Is DBNull OrElse Integer.TryParse(LblChofer.Tag.ToString(), idChofer)) Then
+            MessageBox.Show("Seleccione un camión válido.")
+            Exit Sub
+        End If
+        ActualizarCamionChoferPorZona(CInt(cboZona.SelectedValue), idCamion, If(TypeOf LblChofer.Tag Is DBNull, CType(Nothing, Integer?), idChofer), CDate(TxtCamion.Tag))
         Me.Close()
     End Sub
     ''' <summary>
     ''' Overwrites the truck and driver on all rows of the zone and day, including rows already
     ''' assigned. DATE() drops any time part of FechaEntrega.
     ''' </summary>
-    Private Sub ActualizarCamionChoferPorZona(idZona As Integer, idCamion As Integer, idChofer As Integer, Entrega As Date)
+    Private Sub ActualizarCamionChoferPorZona(idZona As Integer, idCamion As Integer, idChofer As Integer?, Entrega As Date)
         Try
             Using conn As New MySqlConnection(BDTools.cnString)
                 conn.Open()
@@ -116,7 +125,7 @@ Public Class PlanificadorCamionesManual
 
                 Using cmd As New MySqlCommand(query, conn)
                     cmd.Parameters.AddWithValue("@idCamion", idCamion)
-                    cmd.Parameters.AddWithValue("@idChofer", idChofer)
+                    cmd.Parameters.AddWithValue("@idChofer", If(idChofer.HasValue, CObj(idChofer.Value), DBNull.Value))
                     cmd.Parameters.AddWithValue("@idZona", idZona)
                     cmd.Parameters.AddWithValue("@FechaEntrega", Entrega.Date)
 

@@ -19,6 +19,7 @@ Public Class Planificadorderutas
 
     Private Sub btnBuscar_Click(sender As Object, e As EventArgs) Handles btnBuscar.Click
         ActivaTools(False)
+        Try
         ' It starts as a single space, so the Trim length check treats it as empty and the first
         ' filter gets no leading AND.
         Dim filtroAdicional As String = " "
@@ -46,11 +47,13 @@ Public Class Planificadorderutas
 
         ' Llamar a la función para rellenar el ListView
         ModListview.ListViewLS(LstDetalle, Cadena, False, "", 0, -1)
+        Finally
         ActivaTools(True)
 
         ' This must run after ActivaTools(True). That call enables Excel unconditionally, and this
         ' one disables it again when the search returned no rows.
         ActivaToolsP(False)
+        End Try
 
     End Sub
     Private Sub ActivaTools(ByVal Opcion As Boolean)

@@ -42,6 +42,10 @@ Public Class Precios
                 ChkEstado.Checked = False
                 ChkCopy.Enabled = False
                 ChkCopy.Checked = False
+            Else
+                ChkMaster.Enabled = True
+                ChkEstado.Enabled = True
+                ChkCopy.Enabled = True
             End If
             TxtDescr.Text = dt.Tables(0).Rows(0)(1).ToString
             dtMoneda.Text = dt.Tables(0).Rows(0)(2)

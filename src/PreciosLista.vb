@@ -21,7 +21,7 @@ Public Class PreciosLista
         If Len(Trim(TxtArticulo.Text)) > 0 Then
             Filtrar = Filtrar & IIf(Len(Filtrar.Trim) > 0, "AND", "") & " Descripcion like '%" & TextoSQL(TxtArticulo.Text.ToUpper) & "%' "
         End If
-        sSQL = "select * from vw_listapreciosd where " + Filtrar + ""
+        sSQL = "select * from vw_listapreciosd" & IIf(Len(Filtrar.Trim) > 0, " where " & Filtrar, "")
         ' The GUID in the file name keeps repeated exports in the temp folder from overwriting
         ' each other.
         ExportarXML.ExportarDataSet(sSQL, RutaSunatTempo & "\ListaPrecios-" & GenerateGUID() & ".xlsx", True)
@@ -40,7 +40,7 @@ Public Class PreciosLista
         If Len(Trim(TxtArticulo.Text)) > 0 Then
             Filtrar = Filtrar & IIf(Len(Filtrar.Trim) > 0, "AND", "") & " Descripcion like '%" & TextoSQL(TxtArticulo.Text.ToUpper) & "%' "
         End If
-        sSQL = "select * from vw_listapreciosd where " + Filtrar + ""
+        sSQL = "select * from vw_listapreciosd" & IIf(Len(Filtrar.Trim) > 0, " where " & Filtrar, "")
         Dim dsa As New DataSet
         dsa = CargaDS(sSQL)
         DgList.Rows.Clear()
@@ -132,11 +132,13 @@ Public Class PreciosLista
                     Else
                         DgList.Rows.RemoveAt(e.RowIndex)
                         MsgBox("Este código no existe en la maestra", vbInformation + vbOKOnly, "COMERCIAL ANDES")
+                        Exit Sub
                     End If
                     dsa.Dispose()
                 Else
                     DgList.Rows.RemoveAt(e.RowIndex)
                     MsgBox("Este código ya esta ingresado en la lista", vbInformation + vbOKOnly, "COMERCIAL ANDES")
+                    Exit Sub
                 End If
             End If
             ' Tax multiplier from the IGV percentage, e.g. FactorIGV 18 gives 1.18, so a price of
@@ -170,13 +172,14 @@ Public Class PreciosLista
                 End If
                 ' This format has no group separator and keeps five decimals, so each amount goes
                 ' into the SQL as a single number.
-                sSQL = "update tbl_listadepreciosdn set igv=" & CDbl(DgList.Rows(e.RowIndex).Cells(5).Value) & ",valv=" & Format(CDbl(DgList.Rows(e.RowIndex).Cells(4).Value), "###00.00000") & ",precio=" & Format(CDbl(DgList.Rows(e.RowIndex).Cells(6).Value), "###00.00000") & ",dscto=" & CDbl(DgList.Rows(e.RowIndex).Cells(7).Value) & ",valvd=" & Format(CDbl(DgList.Rows(e.RowIndex).Cells(8).Value), "###00.00000") & ",preciod=" & Format(CDbl(DgList.Rows(e.RowIndex).Cells(9).Value), "###00.00000") & " where id=" & DgList.Rows(e.RowIndex).Cells(0).Value & " and id_articulo='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'"
+                sSQL = "update tbl_listadepreciosdn set igv=" & CDbl(DgList.Rows(e.RowIndex).Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ",valv=" & CDbl(DgList.Rows(e.RowIndex).Cells(4).Value).ToString("###00.00000", Globalization.CultureInfo.InvariantCulture) & ",precio=" & CDbl(DgList.Rows(e.RowIndex).Cells(6).Value).ToString("###00.00000", Globalization.CultureInfo.InvariantCulture) & ",dscto=" & CDbl(DgList.Rows(e.RowIndex).Cells(7).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ",valvd=" & CDbl(DgList.Rows(e.RowIndex).Cells(8).Value).ToString("###00.00000", Globalization.CultureInfo.InvariantCulture) & ",preciod=" & CDbl(DgList.Rows(e.RowIndex).Cells(9).Value).ToString("###00.00000", Globalization.CultureInfo.InvariantCulture) & " where id=" & DgList.Rows(e.RowIndex).Cells(0).Value & " and id_articulo='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'"
                 BDTools.UpdateRegistrosS(sSQL)
             End If
-            ActivaTools(True)
-            ActivaToolsP(True)
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            ActivaTools(True)
+            ActivaToolsP(True)
         End Try
     End Sub
 

@@ -283,7 +283,7 @@ Public Class Promocion
             LblFactor.Visible = False
             TxtPrecio.Visible = False
             Me.Size = New Size(810, 615)
-            CargaDetOpt()
+            CargaDetOpt("BRAND")
             gpodias.Visible = True
             DgList.Columns(1).Visible = True
             DgList.Columns(2).Visible = False
@@ -622,7 +622,7 @@ Public Class Promocion
         ' "Id" is the label's initial text and marks a promotion not yet stored. The header is
         ' inserted first because its id is needed as id_padre for the detail rows.
         If LblId.Text = "Id" Then
-            sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text) & "', " & CDbl(TxtCant.Text) & ", " & CDbl(TxtPrecio.Text) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
+            sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text) & "', " & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
                 & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0).ToString & "')"
             BDTools.UpdateRegistrosC(sql)
             ' LAST_INSERT_ID is per MySQL connection, so it only returns the new header id if it
@@ -645,38 +645,38 @@ Public Class Promocion
                     ' Only the text before the first "-" is kept as the article id, so column 2
                     ' must stay in the form "id - description" that cargar builds.
                     Dim dato() As String = Row.Cells(2).Value.ToString.Split("-")
-                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(dato(0).ToString) & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(dato(0).ToString.Trim) & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 ElseIf tipoSel = 4 Then
                     ' For type 4, each grid row becomes one detail row per checked weekday, with
                     ' the day appended after "|". For example, value 12 with Lunes and Viernes
                     ' checked gives "12|lun" and "12|vie". With no day checked, no detail row is
                     ' written for that grid row.
                     If ChkLunes.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|lun" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|lun" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If ChkMartes.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|mar" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|mar" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If ChkMiercoles.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|mie" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|mie" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If Chkjueves.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|jue" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|jue" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If ChkViernes.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|vie" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|vie" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If ChkSabado.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|sab" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|sab" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
                     If ChkDomingo.Checked = True Then
-                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|dom" & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                        BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "|dom" & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                     End If
 
                 Else
                     ' Columns 4 and 5 are hidden for several types, and their empty cells convert
                     ' with CDbl(Nothing) to 0, so those amounts are saved as 0.
-                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "', " & CDbl(Row.Cells(4).Value) & ", " & CDbl(Row.Cells(5).Value) & ")")
+                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Row.Cells(1).Value) & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 End If
 
 
@@ -692,7 +692,7 @@ Public Class Promocion
                 If Item.Text <> Nothing Then
                     ' The subitem indexes follow the column order of the list query: 1 is the
                     ' code, 3 the quantity, 4 the price.
-                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasitem (id_pad, cod, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Item.SubItems(1).Text) & "', " & CDbl(Item.SubItems(3).Text) & ", " & CDbl(Item.SubItems(4).Text) & ")")
+                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasitem (id_pad, cod, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(Item.SubItems(1).Text) & "', " & CDbl(Item.SubItems(3).Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Item.SubItems(4).Text).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 End If
             Next
         End If
@@ -701,11 +701,11 @@ Public Class Promocion
         ' already exists from the insert above, so this update is what stores the comment in upper
         ' case.
         If Conexion.VerificarRegistro("select id from tbl_ofertas where id=" & LblId.Text & "") = False Then
-            sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text.ToUpper()) & "', " & CDbl(TxtCant.Text) & ", " & CDbl(TxtPrecio.Text) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
+            sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text.ToUpper()) & "', " & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
                     & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0).ToString & "')"
             BDTools.UpdateRegistrosC(sql)
         Else
-            BDTools.UpdateRegistrosC("update tbl_ofertas set codigo='" & SqlTexto(TxtCodigo.Text.Trim) & "',descripcion='" & SqlTexto(TxtComentarios.Text.ToUpper()) & "',factor=" & CDbl(TxtCant.Text) & ",unidades=" & CDbl(TxtPrecio.Text) & ", desde='" & Format(TxtDesde.Value, "yyyy-MM-dd") & "', hasta='" & Format(TxtHasta.Value, "yyyy-MM-dd") & "',hora='" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', SERIE='" & SerieSN(0).ToString & "' where id=" & LblId.Text & "")
+            BDTools.UpdateRegistrosC("update tbl_ofertas set tipo=" & CInt(CboTipo.SelectedValue) & ", codigo='" & SqlTexto(TxtCodigo.Text.Trim) & "',descripcion='" & SqlTexto(TxtComentarios.Text.ToUpper()) & "',factor=" & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ",unidades=" & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", desde='" & Format(TxtDesde.Value, "yyyy-MM-dd") & "', hasta='" & Format(TxtHasta.Value, "yyyy-MM-dd") & "',hora='" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', SERIE='" & SerieSN(0).ToString & "' where id=" & LblId.Text & "")
         End If
 
 

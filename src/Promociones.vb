@@ -152,6 +152,7 @@ Public Class Promociones
         ' the form is up; otherwise saving would store today's dates.
         oP.Tm.Enabled = True
         oP.ShowDialog()
+        oP.Dispose()
         ' The list reloads after the dialog closes, even when it was cancelled, so edits show at
         ' once.
         Buscar()
@@ -168,6 +169,7 @@ Public Class Promociones
     Private Sub CmdNuevo_Click(sender As Object, e As EventArgs) Handles CmdNuevo.Click
         Dim oP As New Promocion
         oP.ShowDialog()
+        oP.Dispose()
         Buscar()
     End Sub
 End Class

@@ -121,12 +121,12 @@ Public Class ProveedorRepository
     ''' </summary>
     Public Function ImportarProveedoresDesdeCompras() As Integer
         Dim tabla = DatabaseHelper.ExecuteQuery(
-            "SELECT c.ruc_proveedor AS ruc, MAX(c.razon_social) AS razon " &
+            "SELECT TRIM(c.ruc_proveedor) AS ruc, MAX(c.razon_social) AS razon " &
             "  FROM tbl_compras_cabecera c " &
             " WHERE TRIM(IFNULL(c.ruc_proveedor,'')) <> '' " &
             "   AND NOT EXISTS (SELECT 1 FROM tbl_oc_proveedores p " &
             "                    WHERE TRIM(p.rfc) = TRIM(c.ruc_proveedor)) " &
-            " GROUP BY c.ruc_proveedor")
+            " GROUP BY TRIM(c.ruc_proveedor)")
         If tabla Is Nothing OrElse tabla.Rows.Count = 0 Then Return 0
         Dim n As Integer = 0
         For Each fila As DataRow In tabla.Rows
@@ -202,8 +202,8 @@ Public Class ProveedorRepository
                 "SELECT CONCAT('PROV-', LPAD(COALESCE(MAX(CAST(SUBSTRING(codigo_proveedor, 6) AS UNSIGNED)), 0) + 1, 4, '0')) FROM tbl_oc_proveedores")
             Return If(r IsNot Nothing, r.ToString(), "PROV-0001")
         Catch
-            ' Any query failure falls back to the first code instead of stopping the insert.
-            Return "PROV-0001"
+            ' A query failure stops the insert, since the next free code is not known.
+            Throw
         End Try
     End Function
 End Class

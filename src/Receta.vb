@@ -134,7 +134,7 @@ Public Class Receta
         ' reject it as SelectedItem and stay unselected.
         If Not CmbUnidad.Items.Contains(UM) Then CmbUnidad.Items.Add(UM)
         CmbUnidad.SelectedItem = UM
-        If Not IsDBNull(R("porciones")) Then TxtPorciones.Text = CDec(R("porciones")).ToString("F0")
+        If Not IsDBNull(R("porciones")) Then TxtPorciones.Text = CDec(R("porciones")).ToString("0.###", Globalization.CultureInfo.InvariantCulture)
         TxtUnidadPorcion.Text = If(IsDBNull(R("unidad_porcion")), "", R("unidad_porcion").ToString())
         ' Estado 1 maps to "Activa" at index 0. Any other value shows as "Inactiva".
         CboEstado.SelectedIndex = If(CInt(R("estado")) = 1, 0, 1)  ' 0=Activa, 1=Inactiva
@@ -154,7 +154,7 @@ Public Class Receta
             Fila.Cells("Insumo").Value = $"{FR("id_insumo")} — {FR("Descripcion")}"
             ' These values are formatted with the current culture. That may produce a comma
             ' decimal separator, which DecOrZero accepts.
-            Fila.Cells("Cantidad").Value = CDec(FR("cantidad")).ToString("F3")
+            Fila.Cells("Cantidad").Value = CDec(FR("cantidad")).ToString("F5")
             Fila.Cells("UM").Value = FR("um").ToString()
             Fila.Cells("Merma").Value = CDec(FR("merma_pct")).ToString("F2")
             Fila.Cells("CostoStd").Value = CDec(FR("costo_std_snapshot")).ToString("F5")
@@ -427,6 +427,17 @@ Public Class Receta
         _dirty = True
     End Sub
 
+    ' RowsRemoved, not UserDeletedRow: under Mono the Delete key removes the row without raising
+    ' UserDeletedRow.
+    Private Sub MGrid_RowsRemoved(sender As Object, e As DataGridViewRowsRemovedEventArgs) Handles MGrid.RowsRemoved
+        RecalcularTotales()
+        _dirty = True
+    End Sub
+
+    Private Sub Encabezado_Changed(sender As Object, e As EventArgs) Handles TxtDescripcion.TextChanged, CmbUnidad.SelectedIndexChanged, CboEstado.SelectedIndexChanged
+        _dirty = True
+    End Sub
+
 #End Region
 
 #Region " Guardar "
@@ -437,6 +448,10 @@ Public Class Receta
             Dim idArticuloProd As String = TxtProductoBusq.Text.Split({" — "}, StringSplitOptions.None)(0).Trim()
             If String.IsNullOrWhiteSpace(idArticuloProd) Then
                 MessageBox.Show("Selecciona el artículo terminado que produce la receta.", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+            If Not _modoEdicion AndAlso ResolverArticulo(idArticuloProd).id = "" Then
+                MessageBox.Show("El artículo terminado no existe.", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 

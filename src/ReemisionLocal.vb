@@ -114,10 +114,10 @@ Public Module ReemisionLocal
             If horas < HORAS_ENVIO_ESTANCADO Then
                 Return String.Format("Este documento se emitió hace {0} h. Solo se podrá reemitir cuando pasen {1} días desde su emisión sin respuesta de SUNAT.", horas, 4)
             End If
+            If tipo = "03" Then
+                Return "Las boletas en proceso de envío no se pueden liberar desde aquí: revisa su resumen diario con tu contador o espera a que quede en ERROR o RECHAZADO."
+            End If
             If Not VerificadoSinCdrVigente(tipo, serie, numero) Then
-                If tipo = "03" Then
-                    Return "Las boletas en proceso de envío no se pueden liberar desde aquí: revisa su resumen diario con tu contador o espera a que quede en ERROR o RECHAZADO."
-                End If
                 Return "Falta verificar en SUNAT: en el Monitor SUNAT selecciona el documento y pulsa «Consultar estado en SUNAT» (o «Actualizar estados seleccionados»). Si SUNAT responde que no lo tiene, vuelve a pulsar «Anular y reemitir»."
             End If
             Return ""
@@ -244,16 +244,18 @@ Public Module ReemisionLocal
         ' Un comprobante fue aceptado por SUNAT si alguna fila así lo marca,
         ' o si el estado actual (o de envío) ya es ACEPTADO/OBSERVADO.
         Dim aceptadoHist As Boolean = False
-        ' If this query fails, aceptadoHist stays False and only the newest-row states decide
-        ' acceptance.
+        ' If this query fails, the reissue is blocked because acceptance cannot be ruled out.
         Try
             Dim s = Conexion.BuscarDato(
                 "SELECT COUNT(*) FROM tbl_monitor_sunat_pe WHERE tipo_documento='" & EscaparSql(tipo) &
                 "' AND serie=" & serie & " AND numero=" & numero &
                 " AND (UPPER(IFNULL(estado_comprobante,'')) IN ('ACEPTADO','OBSERVADO')" &
                 " OR UPPER(IFNULL(estado_envio_sunat,'')) IN ('ACEPTADO','OBSERVADO'))", 0) & ""
+            ' COUNT(*) always gives a row, so "" means BuscarDato swallowed a failed query.
+            If s.Length = 0 Then Throw New InvalidOperationException("historial no leído")
             aceptadoHist = Val(s) > 0
         Catch
+            Return "No se pudo leer el historial de este comprobante para confirmar si SUNAT lo aceptó. Vuelva a intentar más tarde."
         End Try
 
         ' Acceptance is checked first, so an accepted document gets the credit-note message

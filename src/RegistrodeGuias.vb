@@ -630,6 +630,7 @@ Public Class RegistrodeGuias
     End Sub
 
     Private Sub btnPrinter_Click(sender As Object, e As EventArgs) Handles btnPrinter.Click
+        If LstDetalle.SelectedItems.Count = 0 Then Exit Sub
         Dim vserie As String = LstDetalle.SelectedItems(0).Text
         Dim vcorrelativo As String = LstDetalle.SelectedItems.Item(0).SubItems(1).Text
         If GuiaAceptadaEnSunat(vserie, vcorrelativo) Then
@@ -825,10 +826,12 @@ Public Class RegistrodeGuias
 
             ' Enviar guías pendientes a SUNAT (archivos ZIP de guías que tienen "-09-" en el nombre)
             Dim documentosPath As String = Declaraciones.RutaAplicacionDocumentos
-            ' Every zip under the documents folder or its subfolders whose name contains "-09-" is
-            ' treated as pending. A file is deleted only after SendGuia returns True, so failed
-            ' and skipped files are sent again on the next run.
-            Dim filesGuia As String() = IO.Directory.GetFiles(documentosPath, "*-09-*.zip", IO.SearchOption.AllDirectories)
+            ' Every zip under the documents folder or its subfolders (except the CDR subfolder)
+            ' whose name contains "-09-" is treated as pending. A file is deleted only after
+            ' SendGuia returns True, so failed and skipped files are sent again on the next run.
+            Dim cdrDirPend As String = IO.Path.GetFullPath(IO.Path.Combine(documentosPath, "CDR"))
+            Dim filesGuia As String() = IO.Directory.GetFiles(documentosPath, "*-09-*.zip", IO.SearchOption.AllDirectories).
+                Where(Function(f) Not String.Equals(IO.Path.GetFullPath(IO.Path.GetDirectoryName(f)), cdrDirPend, StringComparison.OrdinalIgnoreCase)).ToArray()
             Dim totalGuias As Integer = filesGuia.Length
             Dim contEnviadas As Integer = 0
             Dim contFallidas As Integer = 0

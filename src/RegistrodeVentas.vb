@@ -14,6 +14,7 @@ Public Class RegistrodeVentas
             Return dTVta.Tables(0).Rows(0).Item(0).ToString
         Else
             dTVta.Dispose()
+            Return ""
         End If
     End Function
     ''' <summary>
@@ -64,7 +65,15 @@ Public Class RegistrodeVentas
         ValidaEstado(Serie, vali, idStock)
     End Sub
     Private Sub ValidaEstado(xtdoc As String, xest As Integer, xStock As String)
-        If xest = 99 Or xest = 5 Then DesactivaMenuEmergente()
+        If xest = 99 Or xest = 5 Then
+            ' A voided document can still be viewed and printed, but not voided, noted or mailed.
+            DesactivaMenuEmergente()
+            mnuVerPDF.Enabled = True
+            mnuVerXmlCpe.Enabled = True
+            btnPdfExportar.Enabled = True
+            btnPrint.Enabled = True
+            Exit Sub
+        End If
         mnuanular.Title = "Anular comprobante"
         ' Credit and debit notes are offered only for tipdoc 01 and 03.
         If Me.LstDetalle.SelectedItems(0).Text = "01" Or Me.LstDetalle.SelectedItems(0).Text = "03" Then
@@ -244,13 +253,13 @@ Public Class RegistrodeVentas
         fVentas.Show(MyBase.DockPanel, DockState.Document)
     End Sub
     ''' <summary>
-    ''' Refreshes columns 3 and 15 of the selected row from tbl_pedidoh. The key comes from Text
-    ''' (id_terminal) and SubItems(1) (id_venta). The row is left as is unless exactly one record
+    ''' Refreshes columns 3 and 15 of the selected row from tbl_pedidoh. The key comes from SubItems(1)
+    ''' (id_terminal) and SubItems(2) (id_venta). The row is left as is unless exactly one record
     ''' matches.
     ''' </summary>
     Sub ActualizaPedido(Lst As ListView)
         Dim dTVta As New DataSet
-        dTVta = BDTools.CargaDS("select Compromisos, Estado from tbl_pedidoh WHERE id_terminal=" + Lst.SelectedItems(0).Text + " AND id_venta=" + Lst.SelectedItems(0).SubItems(1).Text + "")
+        dTVta = BDTools.CargaDS("select Compromisos, Estado from tbl_pedidoh WHERE id_terminal=" + Lst.SelectedItems(0).SubItems(1).Text + " AND id_venta=" + Lst.SelectedItems(0).SubItems(2).Text + "")
         If dTVta.Tables(0).Rows.Count = 1 Then
             Lst.SelectedItems(0).SubItems(3).Text = dTVta.Tables(0).Rows(0).Item(0).ToString
             Lst.SelectedItems(0).SubItems(15).Text = dTVta.Tables(0).Rows(0).Item(1).ToString
@@ -294,26 +303,31 @@ Public Class RegistrodeVentas
                         Td = prfx & Me.LstDetalle.SelectedItems(0).Text
                         ' FechaEMitida receives the date of the document this note references,
                         ' found through tbl_flujodocumentos.
-                        FechaEMitida = CDate(Conexion.BuscarDato(String.Format(
+                        Dim fechaRef As String = Conexion.BuscarDato(String.Format(
                         "SELECT CAST(fechaHora AS DATE) FechaReferenica FROM tbl_flujodocumentos f JOIN tbl_ventah v ON f.TDAnterior=v.TipDoc AND f.SerieAnterior=v.id_terminal AND f.NumeroAnterior=v.id_venta " & vbLf &
-                        "                    WHERE f.seriedoc={0} AND f.numerodoc={1} AND f.tipdoc='{2}' limit 1", Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, Esc(Me.LstDetalle.SelectedItems(0).Text)), 0))
+                        "                    WHERE f.seriedoc={0} AND f.numerodoc={1} AND f.tipdoc='{2}' limit 1", Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, Esc(Me.LstDetalle.SelectedItems(0).Text)), 0)
+                        If IsDate(fechaRef) Then
+                            FechaEMitida = CDate(fechaRef)
+                        Else
+                            Td = ""
+                        End If
                     End If
                     Select Case Td
                         Case "01"
                             ' Returning here happens after sp_anulardoc has already voided the
                             ' document locally. The result message and the row refresh below are
                             ' not reached.
-                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then Exit Sub
+                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then ActivaTools(True) : ActivaToolsP(False) : Exit Sub
                             Invocador.EnviarBajaFactura(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
                         Case "03"
                             Invocador.SendResumenesModBoleta(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
                         Case "F07"
-                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then Exit Sub
+                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then ActivaTools(True) : ActivaToolsP(False) : Exit Sub
                             Invocador.EnviarBajaFactura(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
                         Case "B07"
                             Invocador.SendResumenesModBoleta(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
                         Case "F08"
-                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then Exit Sub
+                            If Not ValidacionComprobanteBase.PuedeComunicarBaja(Me, Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, True) Then ActivaTools(True) : ActivaToolsP(False) : Exit Sub
                             Invocador.EnviarBajaFactura(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)
                         Case "B08"
                             Invocador.SendResumenesModBoleta(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text)

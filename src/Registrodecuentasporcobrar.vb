@@ -39,7 +39,7 @@ Public Class Registrodecuentasporcobrar
         mnuRapido.Enabled = True
         ' The unblock option is offered only when column 14 of the selected row reads exactly "9";
         ' the other row actions are always enabled once a row is selected.
-        If LstDetalle.SelectedItems(0).SubItems(14).Text = "9" Then
+        If LstDetalle.SelectedItems(0).SubItems.Count > 14 AndAlso LstDetalle.SelectedItems(0).SubItems(14).Text = "9" Then
             mnuDesbloquea.Enabled = True
         Else
             mnuDesbloquea.Enabled = False
@@ -376,9 +376,9 @@ Public Class Registrodecuentasporcobrar
     Private Sub mnucuenta_MenuItemActivated(sender As Object, e As Qios.DevSuite.Components.QMenuEventArgs) Handles mnucuenta.MenuItemActivated
         Dim Cliente As String = LstDetalle.SelectedItems(0).SubItems(5).Text
 
-        ' In mode 2 the customer is read from the first column; otherwise it is read from position
-        ' 5. PDF() follows the same rule.
-        If dtModo.SelectedIndex = 2 Then
+        ' In the per-customer summary mode the customer is read from the first column; otherwise it
+        ' is read from position 5. PDF() follows the same rule.
+        If dtModo.SelectedIndex = 3 Then
             Cliente = LstDetalle.SelectedItems(0).Text
         End If
         Dim frm As New Cuentasxcobrar
@@ -411,7 +411,7 @@ Public Class Registrodecuentasporcobrar
             End If
             Dim archivo As String = ""
 
-            If dtModo.SelectedIndex = 2 Then
+            If dtModo.SelectedIndex = 3 Then
                 archivo = PDFInvocador.PdfEstadoCuenta(Format(TxtHasta.Value, "yyyy-MM-dd"), LstDetalle.SelectedItems(0).Text, path)
             Else
                 archivo = PDFInvocador.PdfEstadoCuenta(Format(TxtHasta.Value, "yyyy-MM-dd"), LstDetalle.SelectedItems(0).SubItems(5).Text, path)
@@ -419,7 +419,7 @@ Public Class Registrodecuentasporcobrar
 
             ' If no file was produced, nothing is shown and no message appears.
             If File.Exists(archivo) Then
-                Dim clienteMostrar = If(dtModo.SelectedIndex = 2, LstDetalle.SelectedItems(0).Text, LstDetalle.SelectedItems(0).SubItems(5).Text)
+                Dim clienteMostrar = If(dtModo.SelectedIndex = 3, LstDetalle.SelectedItems(0).Text, LstDetalle.SelectedItems(0).SubItems(5).Text)
                 FormReportPDFViewer.MostrarPDF(archivo, $"Estado de cuenta {clienteMostrar}", DockPanel)
             End If
         Catch ex As Exception
@@ -475,7 +475,7 @@ Public Class Registrodecuentasporcobrar
         Dim namefile As String = ""
 
         Try
-            Dim message As New Net.Mail.MailMessage
+            Using message As New Net.Mail.MailMessage
             message.SubjectEncoding = System.Text.Encoding.UTF8
             message.IsBodyHtml = True
             Dim msubject As String = "facturas@emisor.example"
@@ -526,14 +526,16 @@ Public Class Registrodecuentasporcobrar
             message.BodyEncoding = System.Text.Encoding.UTF8
             message.IsBodyHtml = True
 
-            Dim smtp As New SmtpClient
-            smtp.Host = HostEmail
-            ' The port is fixed at 587; only host, SSL and credentials come from settings.
-            smtp.Port = 587
-            smtp.EnableSsl = SslEmail
+            Using smtp As New SmtpClient
+                smtp.Host = HostEmail
+                ' The port is fixed at 587; only host, SSL and credentials come from settings.
+                smtp.Port = 587
+                smtp.EnableSsl = SslEmail
 
-            smtp.Credentials = New Net.NetworkCredential(UserEmail, PassEmail)
-            smtp.Send(message)
+                smtp.Credentials = New Net.NetworkCredential(UserEmail, PassEmail)
+                smtp.Send(message)
+            End Using
+            End Using
 
             Return True
         Catch ex As Exception

@@ -139,7 +139,8 @@ Public Class SelectorCompraCxP
         If _dt Is Nothing Then Return
         ' Doubling single quotes keeps a quote typed by the user from ending the string
         ' literal inside the RowFilter expression.
-        Dim f = _txtFiltro.Text.Replace("'", "''").Trim()
+        ' Brackets, asterisks and percent signs are wrapped in brackets so LIKE treats them as literals.
+        Dim f = String.Concat(_txtFiltro.Text.Replace("'", "''").Trim().Select(Function(c) If("[]*%".IndexOf(c) >= 0, "[" & c & "]", c.ToString())))
         If f.Length = 0 Then
             _dt.DefaultView.RowFilter = ""
         Else

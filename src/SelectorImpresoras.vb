@@ -117,7 +117,8 @@ Partial Friend Class SelectorImpresoras
                 _lst.Items.Add(it)
                 If String.Equals(p, pred, StringComparison.OrdinalIgnoreCase) Then it.Selected = True : it.EnsureVisible()
             Next
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("No se pudo obtener la lista de impresoras instaladas: " & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
         ' If the default printer is not installed, the first row is selected so Enter can confirm
         ' at once.

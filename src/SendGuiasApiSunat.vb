@@ -139,6 +139,10 @@ Public Class SendGuiasApiSunat
             End Using
 
         Catch ex As Exception
+            Try
+                EventLogHelper.LogError("SendGuia: excepción durante el envío", ex, System.IO.Path.GetFileNameWithoutExtension(Archivo))
+            Catch
+            End Try
             Return False
         End Try
 

@@ -107,10 +107,10 @@ Public Class SendSunat
                 Return True
             End If
             ' Unparsed faults are logged as FAL.
-            RegistrarErrorSunat(fileName, ex.Message, "FAL")
+            RegistrarErrorSunat(NameOfFileZip, ex.Message, "FAL")
             Return False
         Catch ex As Exception
-            RegistrarErrorSunat(fileName, ex.Message, "GEN")
+            RegistrarErrorSunat(NameOfFileZip, ex.Message, "GEN")
             Return False
         Finally
             If service.State = CommunicationState.Opened Then service.Close()

@@ -143,7 +143,8 @@ Public Module SincronizadorEsquema
             Try : EventLogHelper.LogInfo("SincronizadorEsquema", texto) : Catch : End Try
         End If
         Try
-            My.Forms.Main.RefrescarAlertasDesdeSync()
+            Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of Main)().FirstOrDefault()
+            If f IsNot Nothing AndAlso f.IsHandleCreated Then f.BeginInvoke(New System.Windows.Forms.MethodInvoker(Sub() f.RefrescarAlertasDesdeSync()))
         Catch : End Try
     End Sub
 

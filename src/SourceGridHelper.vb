@@ -19,7 +19,7 @@ Public Module SourceGridHelper
                 .BackColor = System.Drawing.SystemColors.ControlDark,
                 .ForeColor = System.Drawing.Color.Black,
                 .Font = New Drawing.Font("Segoe UI", 9, Drawing.FontStyle.Bold),
-                .TextAlignment = DevAge.Drawing.ContentAlignment.MiddleCenter
+                .TextAlignment = If(alineaciones IsNot Nothing AndAlso i < alineaciones.Length, alineaciones(i), DevAge.Drawing.ContentAlignment.MiddleCenter)
         }
 
             grid(0, i) = header

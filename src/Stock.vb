@@ -127,6 +127,7 @@ Public Class Stock
     End Sub
 
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
+        If LstDetalle.SelectedItems.Count = 0 Then Exit Sub
         BDTools.UpdateRegistrosC("Call sp_valorizaItem('" & LstDetalle.SelectedItems(0).SubItems(2).Text.Replace("\", "\\").Replace("'", "''") & "')")
     End Sub
 End Class

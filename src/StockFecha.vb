@@ -14,9 +14,9 @@ Public Class StockFecha
 
         ' 1) User hit refresh button
         Dim txtfecha As String = Format(TxtHasta.Value, "yyyy-MM-dd")
-        ' The direct fallback query always filters on this full timestamp, so in both modes the
-        ' picker's time of day bounds the movements it counts.
-        Dim Hora = Format(TxtHasta.Value, "yyyy-MM-dd HH:mm:ss")
+        ' The direct fallback query filters on this timestamp: the picker's time of day in
+        ' time mode, the end of the chosen date in date-only mode.
+        Dim Hora = If(ChkManda.Checked, Format(TxtHasta.Value, "yyyy-MM-dd HH:mm:ss"), txtfecha & " 23:59:59")
         Dim vSQl As String
 
         If ChkManda.Checked = False Then
@@ -167,12 +167,15 @@ Public Class StockFecha
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click
         ' Both buttons stay disabled while the file is written and opened.
         ActivaTools(False)
-        Dim xmloutExcel As New xmlClassExport
-        Dim strFilename As String = xmloutExcel.ExportListView(Me.LstDetalle)
-        ExcelXmlExporter.OpenWithSpreadsheetApp(strFilename)
-        ActivaTools(True)
-        ' Excel is re-enabled only when the list has rows.
-        ActivaToolsP(True)
+        Try
+            Dim xmloutExcel As New xmlClassExport
+            Dim strFilename As String = xmloutExcel.ExportListView(Me.LstDetalle)
+            ExcelXmlExporter.OpenWithSpreadsheetApp(strFilename)
+        Finally
+            ActivaTools(True)
+            ' Excel is re-enabled only when the list has rows.
+            ActivaToolsP(True)
+        End Try
     End Sub
 
     Private Sub ChkManda_CheckedChanged(sender As Object, e As EventArgs) Handles ChkManda.CheckedChanged

@@ -254,8 +254,10 @@ Public Class StyledButton
             ' The icon is at most 20px and leaves 6px above and below: 36px high gives 20, 28px
             ' high gives 16.
             Dim iconSize = Math.Min(20, rect.Height - 12)
-            Dim sf = New StringFormat With {.FormatFlags = StringFormatFlags.NoWrap}
-            Dim textSize = g.MeasureString(Text, Font, Integer.MaxValue, sf)
+            Dim textSize As SizeF
+            Using sf = New StringFormat With {.FormatFlags = StringFormatFlags.NoWrap}
+                textSize = g.MeasureString(Text, Font, Integer.MaxValue, sf)
+            End Using
             Dim gap = 8
             Dim totalW = iconSize + gap + textSize.Width
             ' The icon, gap and text are centred as one block. Width 120 with icon 20, gap 8 and
@@ -274,23 +276,30 @@ Public Class StyledButton
                             0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel, attr)
             End Using
 
-            Using brush As New SolidBrush(textColor)
+            Using brush As New SolidBrush(textColor), fmt As New StringFormat With {
+                                 .Alignment = StringAlignment.Near,
+                                 .LineAlignment = StringAlignment.Center}
                 Dim textRect As New RectangleF(
                     iconX + iconSize + gap, rect.Y, textSize.Width + 2, rect.Height)
-                g.DrawString(Text, Font, brush, textRect,
-                             New StringFormat With {
-                                 .Alignment = StringAlignment.Near,
-                                 .LineAlignment = StringAlignment.Center})
+                g.DrawString(Text, Font, brush, textRect, fmt)
             End Using
         Else
-            Using brush As New SolidBrush(textColor)
-                Dim rectf = RectangleF.FromLTRB(rect.X, rect.Y, rect.Right, rect.Bottom)
-                g.DrawString(Text, Font, brush, rectf,
-                             New StringFormat With {
+            If Image IsNot Nothing Then
+                ' An image without text is centred, using the same icon size rule as above.
+                Dim iconSize = Math.Min(20, rect.Height - 12)
+                Using attr = New Imaging.ImageAttributes()
+                    If Not Enabled Then attr.SetColorMatrix(New Imaging.ColorMatrix() With {.Matrix33 = 0.5F})
+                    g.DrawImage(Image, New Rectangle(rect.X + (rect.Width - iconSize) \ 2, rect.Y + (rect.Height - iconSize) \ 2, iconSize, iconSize),
+                                0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel, attr)
+                End Using
+            End If
+            Using brush As New SolidBrush(textColor), fmt As New StringFormat With {
                                  .Alignment = StringAlignment.Center,
                                  .LineAlignment = StringAlignment.Center,
                                  .FormatFlags = StringFormatFlags.NoWrap
-                             })
+                             }
+                Dim rectf = RectangleF.FromLTRB(rect.X, rect.Y, rect.Right, rect.Bottom)
+                g.DrawString(Text, Font, brush, rectf, fmt)
             End Using
         End If
     End Sub

@@ -70,7 +70,10 @@ Public Module SunatHelper
             ' the next call.
             If cot.Hay Then _cache(clave) = cot
         Catch ex As Exception
-            ' Si falla la consulta devolvemos una cotización vacía.
+            ' Si falla la consulta se registra y devolvemos una cotización vacía marcada
+            ' como limitada, para que el fallback no insista.
+            LogError("SunatHelper.ObtenerCotizacion", ex, clave)
+            cot.Limitado = True
         End Try
         Return cot
     End Function

@@ -273,6 +273,7 @@ Public Class Terminal
             ' ESC @ resets the printer so settings left by earlier jobs do not affect the strip.
             Eprint.PrintA(Chr(27) & "@") ' Inicializa la impresora
             Eprint.PrintA(Chr(28) & ".") ' Cancela modo Kanji
+            Eprint.PrintA(lineHeight)
 
             ' --- Página de códigos y fuente ---
             Eprint.PrintA(Chr(27) & Chr(116) & Chr(2))   ' Code page 850
@@ -369,8 +370,9 @@ Public Class Terminal
                         Not IsDBNull(Cargaimp.Tables(0).Rows(0)("Preview")) Then
                     nPreview = CInt(Val(Cargaimp.Tables(0).Rows(0)("Preview").ToString))
                 End If
-                ' Out-of-range values are ignored. The index is also restored only when DtPreview
-                ' already holds its items, which happens in Load.
+                ' Out-of-range values are ignored. DtPreview is filled first so the index is
+                ' restored even if Cargar runs before Load.
+                CargarFormatosVistaPrevia()
                 If nPreview >= 0 AndAlso nPreview < DtPreview.Items.Count Then
                     DtPreview.SelectedIndex = nPreview
                 End If

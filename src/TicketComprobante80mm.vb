@@ -340,6 +340,14 @@ Module TicketComprobante80mm
         ' QR SUNAT (ticketera térmica).
         If ConQR Then
             Dim cadenaQr = TicketComprobante80mm.CadenaQR(empRuc, Serie, Correlativo, TipDoc)
+            If (TipDoc = "07" OrElse TipDoc = "08") AndAlso cadenaQr.Length > 0 Then
+                ' Credit and debit notes take their series letter from the printed header.
+                Dim partesQr = cadenaQr.Split("|"c)
+                If partesQr.Length > 2 AndAlso partesQr(2).Length > 0 Then
+                    partesQr(2) = Pre & partesQr(2).Substring(1)
+                    cadenaQr = String.Join("|", partesQr)
+                End If
+            End If
             If cadenaQr.Length > 0 Then
                 Try
                     Eprint.PrintQrEscPos(cadenaQr, 4, 49)

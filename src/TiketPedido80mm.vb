@@ -10,6 +10,7 @@ Module TiketPedido80mm
         On Error GoTo L0
         Dim Cadena, Sucursal As String
         Dim i, sep, Numpag As Integer
+        Dim Iniciado As Boolean = False
 
         ' Mapping 'P' to 'A' sorts regular lines ahead of the 'B', 'R' and 'V' lines, so all free
         ' items come last under the one heading printed in the loop. SECU_PADRE then secuencia
@@ -25,6 +26,7 @@ Module TiketPedido80mm
         If ds.Tables(0).Rows.Count > 0 Then
             Eprint.PrinterName = Impresora
             Eprint.StartPrint()
+            Iniciado = True
             ' ESC @ resets the printer, and FS . cancels Kanji character mode.
             Eprint.PrintA(Chr(27) & "@")
             Eprint.PrintA(Chr(27) & "@")
@@ -218,12 +220,14 @@ Module TiketPedido80mm
 
             CampanaNordavik.ImprimirBloqueEscritorio()
 
+            Iniciado = False
             Eprint.EndPrint(True)
 
         End If
         ds.Dispose()
         Exit Sub
 L0:
+        If Iniciado Then Eprint.EndPrint(True)
         MsgBox(Err.Description, MsgBoxStyle.Critical, "Prirorio Negocios")
     End Sub
 

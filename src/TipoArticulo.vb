@@ -120,7 +120,7 @@ Public Class TipoArticulo
     End Sub
 
     Public Sub Cargar(ByVal ID As String)
-        Dim ds As DataSet = BDTools.CargaDS("select id, Descripcion from tbl_tipart where id='" & ID.Replace("'", "''") & "'")
+        Dim ds As DataSet = BDTools.CargaDS("select id, Descripcion from tbl_tipart where id='" & ID.Replace("\", "\\").Replace("'", "''") & "'")
         If ds.Tables(0).Rows.Count = 1 Then
             txtCod.Text = ds.Tables(0).Rows(0).Item(0).ToString()
             txtDesc.Text = ds.Tables(0).Rows(0).Item(1).ToString()

@@ -75,9 +75,9 @@ Public Class TomaInventarios
 
 
         If TxtCom.Text <> "" Then
-            ' Doubling quotes keeps an apostrophe in the comment inside the SQL literal. The
+            ' Doubling backslashes and quotes keeps them in the comment inside the SQL literal. The
             ' trailing % makes this a prefix match.
-            COM &= "Descripcion LIKE '" & TxtCom.Text.Trim.Replace("'", "''") & "%'"
+            COM &= "Descripcion LIKE '" & TxtCom.Text.Trim.Replace("\", "\\").Replace("'", "''") & "%'"
         End If
 
         If COM <> "" Then

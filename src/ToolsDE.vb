@@ -50,7 +50,7 @@ Module ToolsDE
         xmlDoc.Load(xmlFile)
 
         ' Obtener el nodo DespatchAdvice
-        Dim despatchAdvice As XmlNode = xmlDoc.GetElementsByTagName("DespatchAdvice", "urn:oasis:names:specification:ubl:schema:xsd:CommonExtensionComponents-2")(0)
+        Dim despatchAdvice As XmlNode = xmlDoc.GetElementsByTagName("DespatchAdvice", "urn:oasis:names:specification:ubl:schema:xsd:DespatchAdvice-2")(0)
 
         ' Verificar si el nodo existe
         If despatchAdvice Is Nothing Then

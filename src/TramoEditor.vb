@@ -133,7 +133,10 @@ Public Class TramoEditor
                         End Using
                     End Using
                 End Using
-            Catch
+            Catch ex As Exception
+                MessageBox.Show("No se pudieron cargar los responsables: " & ex.Message,
+                                "Tramo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                If _editar IsNot Nothing Then btnAceptar.Enabled = False
             End Try
         End If
     End Sub
@@ -181,7 +184,10 @@ Public Class TramoEditor
                         End Using
                     End Using
                 End Using
-            Catch
+            Catch ex As Exception
+                MessageBox.Show("No se pudieron cargar los vehículos: " & ex.Message,
+                                "Tramo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                If _editar IsNot Nothing Then btnAceptar.Enabled = False
             End Try
         End If
     End Sub
@@ -204,7 +210,10 @@ Public Class TramoEditor
                     End Using
                 End Using
             End Using
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("No se pudieron cargar los choferes: " & ex.Message,
+                            "Tramo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If _editar IsNot Nothing Then btnAceptar.Enabled = False
         End Try
     End Sub
 

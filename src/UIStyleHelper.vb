@@ -301,9 +301,10 @@ Public Module UIStyleHelper
         If Not String.IsNullOrEmpty(tooltip) Then
             Try
                 ' Each call creates a new ToolTip component, so styling the same button again adds
-                ' another one.
+                ' another one. Each one is disposed together with its button.
                 Dim tt As New ToolTip()
                 tt.SetToolTip(btn, tooltip)
+                AddHandler btn.Disposed, Sub(s, ev) tt.Dispose()
             Catch : End Try
         End If
     End Sub
@@ -408,6 +409,9 @@ Public Module UIStyleHelper
         ElseIf nombre.Contains("verificar") Then
             tipoIcono = IconHelper.IconType.ClipboardCheck : colorIcono = InfoColor
             If String.IsNullOrEmpty(tooltip) Then tooltip = "Verificar"
+        ElseIf nombre.Contains("nuevarecepcion") OrElse nombre.Contains("registrarrecepcion") Then
+            tipoIcono = IconHelper.IconType.Truck : colorIcono = SuccessColor
+            If String.IsNullOrEmpty(tooltip) Then tooltip = "Registrar recepción"
         ElseIf nombre.Contains("recepcionar") OrElse nombre.Contains("recepcion") OrElse nombre.Contains("recibir") Then
             tipoIcono = IconHelper.IconType.Truck : colorIcono = PrimaryColor
             If String.IsNullOrEmpty(tooltip) Then tooltip = "Recepcionar"
@@ -432,9 +436,6 @@ Public Module UIStyleHelper
         ElseIf nombre.Contains("agregarproducto") OrElse (nombre.Contains("producto") AndAlso (nombre.Contains("agregar") OrElse nombre.Contains("nuevo"))) Then
             tipoIcono = IconHelper.IconType.BoxPlus : colorIcono = PrimaryColor
             If String.IsNullOrEmpty(tooltip) Then tooltip = "Agregar producto"
-        ElseIf nombre.Contains("nuevarecepcion") OrElse nombre.Contains("registrarrecepcion") Then
-            tipoIcono = IconHelper.IconType.Truck : colorIcono = SuccessColor
-            If String.IsNullOrEmpty(tooltip) Then tooltip = "Registrar recepción"
         ElseIf nombre.Contains("nuevaoc") OrElse nombre.Contains("nuevooc") OrElse nombre.Contains("nuevoorden") Then
             tipoIcono = IconHelper.IconType.Plus : colorIcono = SuccessColor
             If String.IsNullOrEmpty(tooltip) Then tooltip = "Nueva orden"
@@ -656,9 +657,15 @@ Public Module UIStyleHelper
         Protected Overrides Sub OnRenderSeparator(e As ToolStripSeparatorRenderEventArgs)
             Dim rect As Rectangle = e.Item.ContentRectangle
             Using pen As New Pen(Color.FromArgb(70, 100, 145), 1)
-                ' Always a vertical line through the center, inset 4 px at top and bottom.
-                Dim x As Integer = rect.Left + rect.Width \ 2
-                e.Graphics.DrawLine(pen, x, rect.Top + 4, x, rect.Bottom - 4)
+                ' A line through the center, inset 4 px at both ends, following the separator's
+                ' orientation.
+                If e.Vertical Then
+                    Dim x As Integer = rect.Left + rect.Width \ 2
+                    e.Graphics.DrawLine(pen, x, rect.Top + 4, x, rect.Bottom - 4)
+                Else
+                    Dim y As Integer = rect.Top + rect.Height \ 2
+                    e.Graphics.DrawLine(pen, rect.Left + 4, y, rect.Right - 4, y)
+                End If
             End Using
         End Sub
     End Class

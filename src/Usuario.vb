@@ -38,6 +38,9 @@ Public Class Usuario
     ' solo entonces se revocan los accesos de las empresas desmarcadas.
     Private _empresasSincronizadas As Boolean = False
 
+    ' Se activa si no se pudieron guardar los permisos o las series.
+    Private _errorAlGuardar As Boolean = False
+
     ' --- Carga del formulario ---
     Private Sub Usuario_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
@@ -203,15 +206,19 @@ Public Class Usuario
         Try
             _cboPerfil.Items.Clear()
             _cboPerfil.Items.Add(New KeyValuePair(Of Integer, String)(0, "— Sin perfil —"))
-            Dim ds As DataSet = CargaDS(
-                "SELECT id_perfil, nombre FROM tbl_perfiles_acceso " &
-                "WHERE IFNULL(activo,1)=1 ORDER BY nombre")
-            If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
-                For Each dr As DataRow In ds.Tables(0).Rows
-                    _cboPerfil.Items.Add(New KeyValuePair(Of Integer, String)(
-                        Convert.ToInt32(dr("id_perfil")), dr("nombre").ToString()))
-                Next
-            End If
+            Using cn As New MySql.Data.MySqlClient.MySqlConnection(LoginCentral.CadenaSociedades())
+                cn.Open()
+                Using cmd As New MySql.Data.MySqlClient.MySqlCommand(
+                    $"SELECT id_perfil, nombre FROM `{BdDe(_cboEmpPermisos)}`.tbl_perfiles_acceso " &
+                    "WHERE IFNULL(activo,1)=1 ORDER BY nombre", cn)
+                    Using rd As MySql.Data.MySqlClient.MySqlDataReader = cmd.ExecuteReader()
+                        Do While rd.Read()
+                            _cboPerfil.Items.Add(New KeyValuePair(Of Integer, String)(
+                                Convert.ToInt32(rd("id_perfil")), rd("nombre").ToString()))
+                        Loop
+                    End Using
+                End Using
+            End Using
             _cboPerfil.DisplayMember = "Value"
             _cboPerfil.ValueMember = "Key"
             _cboPerfil.SelectedIndex = 0
@@ -434,6 +441,7 @@ Public Class Usuario
         Try
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(LoginCentral.CadenaSociedades())
                 cn.Open()
+                Dim tx As MySql.Data.MySqlClient.MySqlTransaction = cn.BeginTransaction()
                 For Each fila As DataGridViewRow In _gridPermisos.Rows
                     Dim codigo As String = If(fila.Cells("Codigo").Value, "").ToString()
                     If codigo.Length = 0 Then Continue For
@@ -454,7 +462,7 @@ Public Class Usuario
                     If pv = 0 AndAlso pi = 0 AndAlso pe = 0 AndAlso pd = 0 Then
                         ' Nada que diferir del perfil.
                         Using cmd As New MySql.Data.MySqlClient.MySqlCommand(
-                                $"DELETE FROM `{bd}`.tbl_permisos_modulo WHERE id_usuario=@u AND modulo=@m", cn)
+                                $"DELETE FROM `{bd}`.tbl_permisos_modulo WHERE id_usuario=@u AND modulo=@m", cn, tx)
                             cmd.Parameters.AddWithValue("@u", TxtId.Text.Trim)
                             cmd.Parameters.AddWithValue("@m", codigo)
                             cmd.ExecuteNonQuery()
@@ -465,7 +473,7 @@ Public Class Usuario
                                 "       (id_usuario, modulo, nivel, puede_ver, puede_insertar, puede_editar, puede_eliminar, usuario_asignacion) " &
                                 "VALUES (@u, @m, @n, @v, @i, @e, @d, @quien) " &
                                 "ON DUPLICATE KEY UPDATE nivel=@n, puede_ver=@v, puede_insertar=@i, " &
-                                "       puede_editar=@e, puede_eliminar=@d, fecha_modificacion=NOW(), usuario_asignacion=@quien", cn)
+                                "       puede_editar=@e, puede_eliminar=@d, fecha_modificacion=NOW(), usuario_asignacion=@quien", cn, tx)
                             cmd.Parameters.AddWithValue("@u", TxtId.Text.Trim)
                             cmd.Parameters.AddWithValue("@m", codigo)
                             cmd.Parameters.AddWithValue("@n", nivel)
@@ -478,9 +486,12 @@ Public Class Usuario
                         End Using
                     End If
                 Next
+                tx.Commit()
             End Using
         Catch ex As Exception
             EventLogHelper.LogError("Usuario.GuardarPermisosDeModulos", ex, $"bd={bd}")
+            _errorAlGuardar = True
+            MsgBox("No se pudieron guardar los permisos del sistema: " & ex.Message, MsgBoxStyle.Critical, "NANO Invoice")
         End Try
     End Sub
 
@@ -491,24 +502,28 @@ Public Class Usuario
         Try
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(LoginCentral.CadenaSociedades())
                 cn.Open()
+                Dim tx As MySql.Data.MySqlClient.MySqlTransaction = cn.BeginTransaction()
                 Using del As New MySql.Data.MySqlClient.MySqlCommand(
-                    $"DELETE FROM `{bd}`.tbl_usuterminal WHERE id_usuario = @u", cn)
+                    $"DELETE FROM `{bd}`.tbl_usuterminal WHERE id_usuario = @u", cn, tx)
                     del.Parameters.AddWithValue("@u", TxtId.Text.Trim)
                     del.ExecuteNonQuery()
                 End Using
                 For Each itm As ListViewItem In lstDetalle.Items
                     If Not itm.Checked Then Continue For
                     Using ins As New MySql.Data.MySqlClient.MySqlCommand(
-                        $"INSERT IGNORE INTO `{bd}`.tbl_usuterminal VALUES (@u, @t, @s)", cn)
+                        $"INSERT IGNORE INTO `{bd}`.tbl_usuterminal VALUES (@u, @t, @s)", cn, tx)
                         ins.Parameters.AddWithValue("@u", TxtId.Text.Trim)
                         ins.Parameters.AddWithValue("@t", itm.Text)
                         ins.Parameters.AddWithValue("@s", itm.SubItems(2).Text)
                         ins.ExecuteNonQuery()
                     End Using
                 Next
+                tx.Commit()
             End Using
         Catch ex As Exception
             EventLogHelper.LogError("Usuario.GuardarSeriesDeUsuario", ex, $"bd={bd}")
+            _errorAlGuardar = True
+            MsgBox("No se pudieron guardar las series: " & ex.Message, MsgBoxStyle.Critical, "NANO Invoice")
         End Try
     End Sub
 
@@ -620,12 +635,13 @@ Public Class Usuario
             End If
 
             ' Permisos del sistema (perfil + excepciones) y series.
+            _errorAlGuardar = False
             GuardarPermisosDeModulos()
-            If seriesMarcadas > 0 Then
+            If seriesMarcadas > 0 OrElse lstDetalle.Items.Count > 0 Then
                 GuardarSeriesDeUsuario()
             End If
 
-            MsgBox("Se guardó la información", MsgBoxStyle.Information, "NANO Invoice")
+            If Not _errorAlGuardar Then MsgBox("Se guardó la información", MsgBoxStyle.Information, "NANO Invoice")
         End If
     End Sub
 
@@ -762,6 +778,7 @@ Public Class Usuario
             End Using
         Catch ex As Exception
             EventLogHelper.LogError("Usuario.AsegurarUsuarioEnEmpresa", ex, $"bd={bd} usuario={usuarioLocal}")
+            Throw
         End Try
     End Sub
 
@@ -828,11 +845,15 @@ Public Class Usuario
                     UpdateRegistrosE("GRANT SELECT, EXECUTE, SHOW VIEW, ALTER, ALTER ROUTINE, CREATE, CREATE ROUTINE, CREATE TEMPORARY TABLES, CREATE VIEW, DELETE, DROP, EVENT, INDEX, INSERT, REFERENCES, TRIGGER, UPDATE, LOCK TABLES ON " & check.Text & ".* TO '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
                     UpdateRegistrosE("DELETE FROM tbl_controlaccess WHERE id_user IN('" & EscaparSql(TxtId.Text.Trim) & "');")
                     UpdateRegistrosE("INSERT IGNORE INTO tbl_controlaccess SELECT id,'" & EscaparSql(TxtId.Text.Trim) & "', Permiso FROM tbl_controlaccess WHERE id_user IN('Usuario')")
+                Else
+                    'Quitar accesos del usuario en esta base de datos
+                    UpdateRegistrosE("REVOKE ALL PRIVILEGES ON " & check.Text & ".* FROM '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
+                    UpdateRegistrosE("REVOKE GRANT OPTION ON " & check.Text & ".* FROM '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
                 End If
             End If
         Next
 
-        If TxtRepass.Text.Trim.Length > 0 Then
+        If TxtRepass.Text.Trim.Length > 0 AndAlso TxtRepass.Text = TxtPass.Text Then
             UpdateRegistrosE("SET PASSWORD FOR '" & EscaparSql(TxtId.Text.Trim) & "'@'%' = PASSWORD('" & EscaparSql(TxtRepass.Text.Trim) & "');")
         End If
         UpdateRegistrosE("FLUSH PRIVILEGES;")
@@ -857,7 +878,7 @@ Public Class Usuario
                     'Quitar accesos del usuario en esta base de datos
                     UpdateRegistrosE("REVOKE ALL PRIVILEGES ON " & check.Text & ".* FROM '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
                     UpdateRegistrosE("REVOKE GRANT OPTION ON " & check.Text & ".* FROM '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
-                    UpdateRegistrosE("DELETE FROM tbl_controlaccess WHERE id_user IN('" & EscaparSql(TxtId.Text.Trim) & "');")
+                    If Not HayAlgunaBaseMarcada() Then UpdateRegistrosE("DELETE FROM tbl_controlaccess WHERE id_user IN('" & EscaparSql(TxtId.Text.Trim) & "');")
 
                     'eliminamos el usuario mysql.user siempre y cuando NO tenga permisos en NINGUNA base de datos
                     qDrop = True
@@ -867,7 +888,7 @@ Public Class Usuario
 
         If qDrop AndAlso Not HayAlgunaBaseMarcada() Then
             UpdateRegistrosE("DROP USER '" & EscaparSql(TxtId.Text.Trim) & "'@'%';")
-        ElseIf TxtRepass.Text.Trim.Length > 0 Then
+        ElseIf TxtRepass.Text.Trim.Length > 0 AndAlso TxtRepass.Text = TxtPass.Text Then
             UpdateRegistrosE("SET PASSWORD FOR '" & EscaparSql(TxtId.Text.Trim) & "'@'%' = PASSWORD('" & EscaparSql(TxtRepass.Text.Trim) & "');")
         End If
 
@@ -896,7 +917,7 @@ Public Class Usuario
     Private Sub CmdClonar_Click(sender As Object, e As EventArgs) Handles CmdClonar.Click
         Dim origen As String = TxtId.Text.Trim.ToLower()
         If origen.Length = 0 OrElse Not VerificarRegistro(
-            "select id from tbl_usuarios where id='" & origen.Replace("'", "''") & "'") Then
+            "select id from tbl_usuarios where id='" & EscaparSql(origen) & "'") Then
             MsgBox("Primero abre (editar) el usuario que quieres clonar.",
                    MsgBoxStyle.Exclamation, "Clonar usuario")
             Return
@@ -971,7 +992,7 @@ Public Class Usuario
                 If id = origen Then
                     MsgBox("El nuevo usuario debe ser distinto del origen.", MsgBoxStyle.Exclamation) : f.DialogResult = DialogResult.None : Return
                 End If
-                If VerificarRegistro("select id from tbl_usuarios where id='" & id.Replace("'", "''") & "'") Then
+                If VerificarRegistro("select id from tbl_usuarios where id='" & EscaparSql(id) & "'") Then
                     MsgBox("Ya existe un usuario con ese nombre de usuario en esta empresa.",
                            MsgBoxStyle.Exclamation) : f.DialogResult = DialogResult.None : Return
                 End If
@@ -1147,6 +1168,9 @@ Public Class Usuario
     End Function
 
     Private Sub CargaTablas()
+        Do While gpbd.Controls.Count > 0
+            gpbd.Controls(0).Dispose()
+        Loop
         gpbd.Controls.Clear()
 
         If ModoCentral Then

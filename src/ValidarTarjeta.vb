@@ -112,7 +112,7 @@ Public Class ValidarTarjeta
         ' validamos si debemos eliminar o aceptar la tarjeta
 
         If CmdValidar.Text = "Aceptar" Then
-            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & idFatorOferta & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
+            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & idFatorOferta.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
         End If
         If CmdValidar.Text = "Eliminar" Then
             BDTools.UpdateRegistrosC("DELETE FROM tbl_cardpromo WHERE  serie=" & Conexion.Lblterminal & " AND pedido=" & Conexion.LblCorrelativo & " and bin='" & EscapeSql(TxtCard.Text) & "'")
@@ -161,6 +161,7 @@ Public Class ValidarTarjeta
                 End If
                 ds.Dispose()
                 ' Buscamos si la promo es por banco emisor
+                If Lblbanco.Text.Trim.Length > 0 Then
                 Sql = "select * from (tbl_ofertas left join tbl_ofertasd on id=id_padre) where id_articulo like '" & EscapeSql(Lblbanco.Text.Trim) & "%' and current_date between desde and hasta and current_time >= Hora and serie=" & Conexion.Lblterminal & " limit 1"
                 ' The bank result replaces the brand text. The offer ids change only when this
                 ' query returns a row; otherwise the brand offer stays.
@@ -176,6 +177,7 @@ Public Class ValidarTarjeta
                     Next
                 End If
                 ds.Dispose()
+                End If
 
             ElseIf Lblestado.Text = "FALSE" Then
                 Lblestado.BackColor = Color.Red
@@ -228,8 +230,8 @@ Public Class ValidarTarjeta
             System.Net.ServicePointManager.Expect100Continue = True
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.SystemDefault
             Dim myWebRequest As WebRequest = WebRequest.Create(url)
-            Dim myWebResponse As WebResponse = myWebRequest.GetResponse()
-            Dim ReceiveStream As Stream = myWebResponse.GetResponseStream()
+            Using myWebResponse As WebResponse = myWebRequest.GetResponse()
+            Using ReceiveStream As Stream = myWebResponse.GetResponseStream()
             Dim reader As New XmlDocument
             ' With no resolver, a DTD or external entity in the reply is not fetched.
             reader.XmlResolver = Nothing
@@ -243,6 +245,8 @@ Public Class ValidarTarjeta
             Level = reader.SelectNodes("/result/level").Item(0).InnerText.ToString.ToUpper
             Country = reader.SelectNodes("/result/country").Item(0).InnerText.ToString.ToUpper
             Valid = reader.SelectNodes("/result/valid").Item(0).InnerText.ToString.ToUpper
+            End Using
+            End Using
 
         Catch ex As Exception
             BDTools.UpdateRegistrosS("insert into tbl_eventos (Evento) values('Valida tarjeta: " & EscapeSql(ex.Message) & "')")
@@ -280,7 +284,7 @@ Public Class ValidarTarjeta
     End Sub
 
     Private Sub TxtCard_TextChanged(sender As Object, e As EventArgs) Handles TxtCard.TextChanged
-        If TxtCard.Text.Trim.Length = 0 Then Salta = True
+        If TxtCard.Text.Trim.Length = 0 Then Salta = False : CuentaChar = 0 : LblNom.Text = ""
         'Si es cupon necesita que haya algo digitado en los campos
         If optCupon.Checked Then
             If TxtCard.Text.Trim.Length > 0 Then

@@ -61,10 +61,10 @@ Public Class Venta
         If e.KeyCode = Keys.Insert And CmdNuevo.Enabled = True Then
             NuevoItem()
         End If
-        If e.KeyData = (Keys.G Or Keys.Control) Then
+        If e.KeyData = (Keys.G Or Keys.Control) And CmdGuardar.Enabled = True Then
             Guardar()
         End If
-        If e.KeyCode = Keys.Delete Then
+        If e.KeyCode = Keys.Delete And CmdEliminaritem.Enabled = True Then
             EliminarItem()
         End If
     End Sub

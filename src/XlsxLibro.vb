@@ -211,7 +211,9 @@ Public Class XlsxLibro
 
         Dim padre As Integer = r.Depth
         Dim profundidadRph As Integer = -1
-        While r.Read()
+        Dim saltarLectura As Boolean = False
+        While saltarLectura OrElse r.Read()
+            saltarLectura = False
             ' Depth marks the end of this element, so reading never runs into the next sibling.
             If r.NodeType = XmlNodeType.EndElement AndAlso r.Depth = padre Then Exit While
             If r.NodeType = XmlNodeType.Element AndAlso r.LocalName = "rPh" Then profundidadRph = r.Depth
@@ -224,6 +226,7 @@ Public Class XlsxLibro
                 ' ReadElementContentAsString moves past the end tag of t. The reader may already
                 ' be on the parent's end tag, and another Read would consume the element after it.
                 If r.NodeType = XmlNodeType.EndElement AndAlso r.Depth = padre Then Exit While
+                saltarLectura = True
             End If
         End While
         Return sb.ToString()

@@ -63,7 +63,7 @@ Public Class caja
         Dim blnCajaAbierta As Boolean = False
 
         Dim ds5 As New DataSet
-        ds5 = BDTools.CargaDS("select * from tbl_cajah where estado=0 AND serie=" & LblSerie.Text)
+        ds5 = BDTools.CargaDS("select * from tbl_cajah where estado=0 AND serie=" & If(LblSerie.Text.Trim.Length = 0, "NULL", LblSerie.Text))
 
         ' Two or more open registers for the series match neither branch. The form then keeps the
         ' designer state: "Cerrado", amount disabled, Lblid empty, so the button would try to
@@ -219,16 +219,16 @@ Public Class caja
             ServicePointManager.Expect100Continue = True
             ' ServicePointManager settings apply to the whole process, so every later web request
             ' in the application uses them too.
-            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
             'creamos el request
             Dim request As WebRequest = WebRequest.Create(url)
 
             'creamos la respuesta
-            Dim response As WebResponse = request.GetResponse()
+            Using response As WebResponse = request.GetResponse()
 
             'definimos una corriente a partir de la respuesta
-            Dim stream As Stream = response.GetResponseStream()
+            Using stream As Stream = response.GetResponseStream()
 
             'creamos el docuemnto XML
             Dim doc As New XmlDocument
@@ -244,6 +244,8 @@ Public Class caja
                             "', NIVEL='" & doc.SelectNodes("/result/level").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") &
                             "',PAIS='" & doc.SelectNodes("/result/country").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") & "', BANCO='" & doc.SelectNodes("/result/bank").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") &
                             "', estado='" & doc.SelectNodes("/result/valid").Item(0).InnerText.ToString.Replace("'", "''") & "' WHERE Bin='" & If(Id, "").Replace("'", "''") & "'")
+            End Using
+            End Using
         Catch ex As Exception
             ' Errors are logged to tbl_eventos with a "Card Caja:" prefix and are not rethrown.
             ' The caller cannot tell a failed update from a successful one.
@@ -570,14 +572,14 @@ Public Class caja
            " AND MONTH(fecha)=MONTH('" & Format([cDate], "yyyy-MM-dd") & "') and " & isIngreso
         cResumen += " UNION "
 
-        cResumen += "SELECT 'TOTAL GASTOS' Descripcion, ifnull(SUM(" & cMontoSigno2 & "),0) + " & pTotE & " Monto FROM" &
+        cResumen += "SELECT 'TOTAL GASTOS' Descripcion, ifnull(SUM(" & cMontoSigno2 & "),0) + " & pTotE.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Monto FROM" &
            " ((tbl_cajad a INNER JOIN tbl_cajah b ON a.id=b.id)" &
            " INNER JOIN tbl_metodos c ON id_medio=c.id) WHERE YEAR(fecha)=YEAR('" & Format([cDate], "yyyy-MM-dd") & "')" &
            " AND MONTH(fecha)=MONTH('" & Format([cDate], "yyyy-MM-dd") & "') and " & isEgreso2
         cResumen += " UNION "
         ' pTotE is added in TOTAL GASTOS and subtracted here. For example, a signed month sum of
         ' 1,500.00 with pTotE 300.00 gives SALDO 1,200.00.
-        cResumen += "SELECT 'SALDO' Descripcion, SUM(" & cMontoSigno2 & ") -  " & pTotE & " Monto FROM" &
+        cResumen += "SELECT 'SALDO' Descripcion, SUM(" & cMontoSigno2 & ") -  " & pTotE.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Monto FROM" &
            " ((tbl_cajad a INNER JOIN tbl_cajah b ON a.id=b.id)" &
            " INNER JOIN tbl_metodos c ON id_medio=c.id) WHERE YEAR(fecha)=YEAR('" & Format([cDate], "yyyy-MM-dd") & "')" &
            " AND MONTH(fecha)=MONTH('" & Format([cDate], "yyyy-MM-dd") & "')"
@@ -1181,7 +1183,7 @@ Public Class caja
         Else
             Dim Cellsin = New PdfPCell(New Phrase("**** NO HAY PEDIDOS PENDIENTES ****", Font8))
             Cellsin.BorderWidth = 0
-            Cellsin.Colspan = 5
+            Cellsin.Colspan = 6
             tbl10.AddCell(Cellsin)
         End If
         Ds17.Dispose()
@@ -1745,14 +1747,14 @@ Public Class caja
                 If TxtMonto.Text.Trim.Length = 0 Then
                     TxtMonto.Text = 0
                 End If
-                If LblSerie.Text > 0 Then
+                If Val(LblSerie.Text) > 0 Then
                     ' Usuario stores the chosen responsible and AbiertoPor the logged-in operator.
                     ' Both have quotes doubled for the SQL literal.
                     Dim cResponsable As String = ResponsableSeleccionado().Replace("'", "''")
                     Dim cAbiertoPor As String = If(BDTools._usuarioLogueado, "").Replace("'", "''")
 
                     UpdateRegistrosS("insert into tbl_cajah (serie,Usuario,fecha,horaa, total, AbiertoPor) " &
-                                     "values(" & LblSerie.Text & ",'" & cResponsable & "',current_date,current_time," & CDbl(TxtMonto.Text) & ",'" & cAbiertoPor & "')")
+                                     "values(" & LblSerie.Text & ",'" & cResponsable & "',current_date,current_time," & CDbl(TxtMonto.Text).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & cAbiertoPor & "')")
 
                     ' Reads back the new id as the newest open register for this series. This only
                     ' finds the row just inserted if no other open register for the same series
@@ -1791,7 +1793,7 @@ Public Class caja
                         End If
                     End If
 
-                ElseIf LblSerie.Text = 0 Then
+                ElseIf Val(LblSerie.Text) = 0 Then
                     ' A series of 0 means the user has no terminal set, and nothing is inserted.
                     MessageBox.Show("Debe configurar una serie al usuario.", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If

@@ -148,7 +148,7 @@ Public Class cajas
         Dim patchFile = lstV.ExportListView(LstDetalle)
         ExcelXmlExporter.OpenWithSpreadsheetApp(patchFile)
         ActivaTools(True)
-        ActivaToolsP(False)
+        ActivaToolsP(LstDetalle.SelectedItems.Count = 1)
     End Sub
     Private Sub btnPrint_Click(sender As Object, e As EventArgs) Handles btnPrint.Click
         Dim Ds As New DataSet

@@ -58,6 +58,7 @@ Public Class firmado
 
             '-Cargamos el documento XML
             Dim msXml As New MemoryStream(bArchivo)
+            Dim rsaKey As RSA = Nothing
             Try
                 ' Must be set before Load. Whitespace is part of the digested content, so dropping
                 ' it would make the digest differ from the saved file.
@@ -75,7 +76,7 @@ Public Class firmado
                 Dim firmaXml As New System.Security.Cryptography.Xml.SignedXml(xmlD)
                 ' Both sources must be the same .p12 so that the key matches the certificate
                 ' placed in KeyInfo.
-                Dim rsaKey As RSA = CargarLlaveRSA(cCertificado, cClave)
+                rsaKey = CargarLlaveRSA(cCertificado, cClave)
                 firmaXml.SigningKey = rsaKey
 
                 '-Elemento de firma del Xml
@@ -200,6 +201,10 @@ Public Class firmado
                 If msXml IsNot Nothing Then
                     msXml.Dispose()
                 End If
+                If rsaKey IsNot Nothing Then
+                    rsaKey.Clear()
+                End If
+                certificadoX509.Reset()
             End Try
         Catch ex As Exception
             Try

@@ -155,7 +155,7 @@ Partial Public Class frmAgregarDocumentoOC
         lblRazonSocial.Visible = esFactura OrElse esExtranjero
         txtRazonSocial.Visible = esFactura OrElse esExtranjero
 
-        btnConsultarSunat.Visible = False
+        btnConsultarSunat.Visible = esFactura
         lblEstadoSunat.Visible = esFactura
 
         If esExtranjero Then

@@ -91,9 +91,12 @@ Friend Class frmAgregarEmpresaAcceso
 				End Using
 			End Using
 		Catch ex As Exception
-			' On a failed read the user list stays empty or partial; with no user chosen, Agregar
+			' On a failed read the user list is emptied; with no user chosen, Agregar
 			' keeps the dialog open.
 			EventLogHelper.LogInfo("frmAgregarEmpresaAcceso: padron no leido", $"bd={bd} error={ex.Message}")
+			_cboUsuario.Items.Clear()
+			MessageBox.Show("No se pudo leer la lista de usuarios de la empresa elegida.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+			Return
 		End Try
 		' preselecciona el usuario coincidente con el sugerido
 		Dim sug As String = If(Me.Tag, "").ToString().ToLower()

@@ -105,9 +105,13 @@ Public Class frmAgregarGastoImportacion
             lblTitulo.Text = "Editar Gasto"
 
         Catch ex As Exception
-            ' Errors are only logged. The form stays open, may be partly filled, and keeps the
-            ' "new" title because the title is changed last.
+            ' Errors are logged and shown, and saving is disabled. The form stays open, may be
+            ' partly filled, and keeps the "new" title because the title is changed last.
             EventLogHelper.LogError("CargarDatosParaEdicion(Gasto)", ex, $"id={IdGastoEditar}")
+            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje,
+                $"Error al cargar el gasto: {ex.Message}",
+                MessageBoxEffects.MessageType.ErrorType)
+            btnGuardar.Enabled = False
         End Try
     End Sub
 
@@ -242,7 +246,7 @@ Public Class frmAgregarGastoImportacion
 
         ' A failed parse yields 0, so an empty amount gives a local amount of 0.00.
         Decimal.TryParse(txtMonto.Text, montoExterior)
-        Decimal.TryParse(txtTC.Text, tc)
+        If Not Decimal.TryParse(txtTC.Text, tc) Then tc = 1D
 
         ' For example, 100.00 USD at 3.7500 gives 375.00.
         Dim montoLocal = montoExterior * tc

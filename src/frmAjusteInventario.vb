@@ -60,7 +60,10 @@ Public Class frmAjusteInventario
             End If
             RecalcularFila(row)
             RecalcularTotal()
-        Catch : End Try
+        Catch ex As Exception
+            EventLogHelper.LogError("frmAjusteInventario.grid_CellEndEdit", ex)
+            MsgWarn("No se pudieron obtener los datos del artículo; revisa la unidad y el costo de la fila." & vbCrLf & ex.Message)
+        End Try
     End Sub
 
     ''' <summary>
@@ -137,14 +140,23 @@ Public Class frmAjusteInventario
         Dim tx As MySqlTransaction = Nothing
         Try
             tx = DatabaseHelper.BeginTransaction()
+            If _idAjuste > 0 Then
+                DatabaseHelper.ExecuteNonQuery(tx, "UPDATE tbl_ajustes_inventario SET id_almacen=@alm, clase=@clase, motivo=@motivo, justificacion=@just, estado=@estado, solicitante=@sol, valor_total=@total WHERE id=@id",
+                    New MySqlParameter() {
+                        New MySqlParameter("@alm", idAlm), New MySqlParameter("@clase", clase), New MySqlParameter("@motivo", motivo),
+                        New MySqlParameter("@just", txtJustificacion.Text.Trim()), New MySqlParameter("@estado", estadoDestino),
+                        New MySqlParameter("@sol", BDTools._usuarioLogueado), New MySqlParameter("@total", valorTotal), New MySqlParameter("@id", _idAjuste)})
+                DatabaseHelper.ExecuteNonQuery(tx, "DELETE FROM tbl_ajustes_inventario_detalle WHERE id_ajuste=@aj", New MySqlParameter() {New MySqlParameter("@aj", _idAjuste)})
+            Else
             DatabaseHelper.ExecuteNonQuery(tx, "INSERT INTO tbl_ajustes_inventario (id_almacen, clase, motivo, justificacion, estado, solicitante, valor_total) VALUES (@alm,@clase,@motivo,@just,@estado,@sol,@total)",
                 New MySqlParameter() {
                     New MySqlParameter("@alm", idAlm), New MySqlParameter("@clase", clase), New MySqlParameter("@motivo", motivo),
                     New MySqlParameter("@just", txtJustificacion.Text.Trim()), New MySqlParameter("@estado", estadoDestino),
                     New MySqlParameter("@sol", BDTools._usuarioLogueado), New MySqlParameter("@total", valorTotal)})
+            End If
             ' LAST_INSERT_ID is per connection. Reading it on the same transaction returns the
             ' header id inserted just above.
-            Dim idAj As Integer = Convert.ToInt32(DatabaseHelper.ExecuteScalar(tx, "SELECT LAST_INSERT_ID()"))
+            Dim idAj As Integer = If(_idAjuste > 0, _idAjuste, Convert.ToInt32(DatabaseHelper.ExecuteScalar(tx, "SELECT LAST_INSERT_ID()")))
             Dim sec As Integer = 0
             For Each l In lineas
                 ' Lines are numbered from 1 in the order they were kept, so skipped grid rows
@@ -159,8 +171,8 @@ Public Class frmAjusteInventario
             ' After commit tx is cleared, so a later error in the message step never triggers a
             ' rollback.
             DatabaseHelper.CommitTransaction(tx) : tx = Nothing
-            ' Every call to Guardar inserts a new header; it is never used to update the
-            ' adjustment whose id is stored here.
+            ' A later call to Guardar updates the adjustment whose id is stored here
+            ' instead of inserting a new header.
             _idAjuste = idAj
             Dim msg As String = If(estadoDestino = "PENDIENTE",
                 String.Format("Ajuste #{0} enviado a aprobación. Un aprobador de inventario debe autorizarlo para que impacte el stock.", idAj),

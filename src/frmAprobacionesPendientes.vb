@@ -109,8 +109,8 @@ Public Class frmAprobacionesPendientes
     Private Sub ConfigurarGrid()
         ' Inicializar SourceGrid
         dgvAprobaciones.Redim(1, 1)
-        ' This replaces the Row selection mode set in the designer.
-        dgvAprobaciones.SelectionMode = SourceGrid.GridSelectionMode.Column
+        ' This keeps the Row selection mode set in the designer.
+        dgvAprobaciones.SelectionMode = SourceGrid.GridSelectionMode.Row
         dgvAprobaciones.EnableSort = True
 
         ' Aplicar estilo mediante helper estandarizado
@@ -238,6 +238,7 @@ Public Class frmAprobacionesPendientes
             ' 116 once the padding is added.
             dgvAprobaciones.Columns(c).Width = Math.Min(maxW, 350)
         Next
+        font.Dispose()
     End Sub
 
     ''' <summary>

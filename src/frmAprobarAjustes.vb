@@ -180,6 +180,13 @@ Public Class frmAprobarAjustes
             BDTools.UpdateRegistrosS("UPDATE tbl_ajustes_inventario SET estado='RECHAZADO', aprobador='" &
                 BDTools._usuarioLogueado.Replace("'", "''") & "', fecha_aprobacion=NOW(), comentario_aprob='" &
                 motivo.Replace("\", "\\").Replace("'", "''") & "' WHERE id=" & idAj & " AND estado='PENDIENTE'")
+            If Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_ajustes_inventario WHERE id=" & idAj &
+                " AND estado='RECHAZADO' AND aprobador='" & BDTools._usuarioLogueado.Replace("'", "''") & "'", 0)) = 0 Then
+                MessageBox.Show($"El ajuste #{idAj} ya no está pendiente; no se rechazó.", "NANO Invoice",
+                                MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                CargarPendientes()
+                Return
+            End If
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Ajuste #{idAj} rechazado.", MessageBoxEffects.MessageType.Warning)
             CargarPendientes()
         Catch ex As Exception

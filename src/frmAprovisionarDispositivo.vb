@@ -149,7 +149,7 @@ Public Class frmAprovisionarDispositivo
 
     Private Function ServidorUrl() As String
         Try
-            Dim dt = HubEmpresas.Consultar(Cs(), "SELECT IFNULL(ip_lan,'') ip, puerto FROM tbl_servidor_impresion WHERE activo=1 LIMIT 1")
+            Dim dt = HubEmpresas.Consultar(Cs(), "SELECT IFNULL(ip_lan,'') ip, puerto FROM tbl_servidor_impresion WHERE activo=1 AND IFNULL(ip_lan,'')<>'' LIMIT 1")
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 Dim ip = Convert.ToString(dt.Rows(0)("ip")).Trim()
                 Dim puerto = Convert.ToInt32(dt.Rows(0)("puerto"))
@@ -200,40 +200,43 @@ Public Class frmAprovisionarDispositivo
                 "ORDER BY (ultimo_uso IS NULL), ultimo_uso DESC, creado DESC",
                 New MySql.Data.MySqlClient.MySqlParameter("@e", _rucEmpresa))
             _lst.BeginUpdate()
-            _lst.Items.Clear()
             Dim online As Integer = 0
-            For Each r As DataRow In dt.Rows
-                ' seg is -1 when the device never connected. A revoked row ignores seg, so it
-                ' never counts as online.
-                Dim activo As Boolean = Convert.ToInt32(r("activo")) = 1
-                Dim seg As Long = Convert.ToInt64(r("seg"))
-                Dim conexion As String, colorFila As Color
-                If Not activo Then
-                    conexion = "—" : colorFila = Color.Gray
-                ElseIf seg < 0 Then
-                    conexion = "Nunca conectó" : colorFila = Color.Gray
-                ElseIf seg <= 90 Then
-                    conexion = "🟢 En línea" : colorFila = Color.FromArgb(30, 130, 60) : online += 1
-                ElseIf seg <= 600 Then
-                    conexion = "🟡 Reciente" : colorFila = Color.FromArgb(150, 110, 20)
-                Else
-                    conexion = "⚪ Desconectado" : colorFila = Color.FromArgb(120, 120, 120)
-                End If
-                Dim actividad As String = Convert.ToString(r("actividad"))
-                If actividad.Length = 0 Then actividad = "—"
-                Dim it As New ListViewItem(Convert.ToString(r("nombre")))
-                it.SubItems.Add(conexion)
-                it.SubItems.Add(actividad)
-                it.SubItems.Add(Convert.ToString(r("modo")))
-                it.SubItems.Add(Convert.ToString(r("term")))
-                it.SubItems.Add(Convert.ToString(r("uso")))
-                it.SubItems.Add(Convert.ToString(r("ip")))
-                it.SubItems.Add(If(activo, "Activo", "Revocado"))
-                it.Tag = Convert.ToString(r("token"))
-                it.ForeColor = colorFila
-                _lst.Items.Add(it)
-            Next
-            _lst.EndUpdate()
+            Try
+                _lst.Items.Clear()
+                For Each r As DataRow In dt.Rows
+                    ' seg is -1 when the device never connected. A revoked row ignores seg, so it
+                    ' never counts as online.
+                    Dim activo As Boolean = Convert.ToInt32(r("activo")) = 1
+                    Dim seg As Long = Convert.ToInt64(r("seg"))
+                    Dim conexion As String, colorFila As Color
+                    If Not activo Then
+                        conexion = "—" : colorFila = Color.Gray
+                    ElseIf seg < 0 Then
+                        conexion = "Nunca conectó" : colorFila = Color.Gray
+                    ElseIf seg <= 90 Then
+                        conexion = "🟢 En línea" : colorFila = Color.FromArgb(30, 130, 60) : online += 1
+                    ElseIf seg <= 600 Then
+                        conexion = "🟡 Reciente" : colorFila = Color.FromArgb(150, 110, 20)
+                    Else
+                        conexion = "⚪ Desconectado" : colorFila = Color.FromArgb(120, 120, 120)
+                    End If
+                    Dim actividad As String = Convert.ToString(r("actividad"))
+                    If actividad.Length = 0 Then actividad = "—"
+                    Dim it As New ListViewItem(Convert.ToString(r("nombre")))
+                    it.SubItems.Add(conexion)
+                    it.SubItems.Add(actividad)
+                    it.SubItems.Add(Convert.ToString(r("modo")))
+                    it.SubItems.Add(Convert.ToString(r("term")))
+                    it.SubItems.Add(Convert.ToString(r("uso")))
+                    it.SubItems.Add(Convert.ToString(r("ip")))
+                    it.SubItems.Add(If(activo, "Activo", "Revocado"))
+                    it.Tag = Convert.ToString(r("token"))
+                    it.ForeColor = colorFila
+                    _lst.Items.Add(it)
+                Next
+            Finally
+                _lst.EndUpdate()
+            End Try
             ' Restaurar selección (o la primera si ya no está).
             Dim sel As ListViewItem = Nothing
             For Each it As ListViewItem In _lst.Items
@@ -263,8 +266,10 @@ Public Class frmAprovisionarDispositivo
 
     Private Sub PintarQr(token As String)
         Dim url = ServidorUrl()
+        Dim anterior = _pic.Image
         If url = "" Then
             _pic.Image = Nothing
+            If anterior IsNot Nothing Then anterior.Dispose()
             _txtPayload.Text = ""
             Exit Sub
         End If
@@ -281,6 +286,7 @@ Public Class frmAprovisionarDispositivo
             _pic.Image = Nothing
             EventLogHelper.LogError("frmAprovisionarDispositivo.PintarQr", ex)
         End Try
+        If anterior IsNot Nothing Then anterior.Dispose()
     End Sub
 
     ''' <summary>

@@ -34,6 +34,7 @@ Public Class frmAreaPreparacionEdicion
         Else
             ' Por defecto, el destino más cómodo: solo impresora
             _cboDestino.SelectedIndex = 0
+            ExplicarPin()
         End If
     End Sub
 
@@ -212,6 +213,7 @@ Public Class frmAreaPreparacionEdicion
                 MessageBox.Show(Me, "El área ya no existe.", "Áreas de preparación",
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 DialogResult = DialogResult.Cancel
+                AddHandler Load, Sub() DialogResult = DialogResult.Cancel
                 Return
             End If
             Dim r As DataRow = ds.Tables(0).Rows(0)
@@ -239,6 +241,7 @@ Public Class frmAreaPreparacionEdicion
             MessageBox.Show(Me, "No se pudo leer el área: " & ex.Message, "Áreas de preparación",
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             DialogResult = DialogResult.Cancel
+            AddHandler Load, Sub() DialogResult = DialogResult.Cancel
         End Try
     End Sub
 

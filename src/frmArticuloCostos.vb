@@ -39,7 +39,7 @@ Public Class frmArticuloCostos
             LblDescripcion.Text = r("Descripcion").ToString()
             LblUM.Text = "Unidad base: " & r("um").ToString()
             CostoStdActual = Convert.ToDecimal(r("costo_std"))
-            TxtCostoStd.Text = CostoStdActual.ToString("N5")
+            TxtCostoStd.Text = CostoStdActual.ToString("F5")
             Dim strf = r("fecha_act").ToString()
             ' An empty date string means the standard cost has never been updated.
             LblFechaAct.Text = If(strf.Length > 0,
@@ -220,7 +220,7 @@ Public Class frmArticuloCostos
         Try
             Dim u = _usuarioLogueado
             Dim artI = IdArticulo.Replace("'", "''")
-            Dim motI = motivo.Replace("'", "''")
+            Dim motI = motivo.Replace("\", "\\").Replace("'", "''")
             Dim uI = u.Replace("'", "''")
             ' The order matters. The log insert below records CostoStdActual as costo_anterior, so
             ' it must run before CargarDatos replaces that field with the new value. Every number
@@ -242,9 +242,11 @@ Public Class frmArticuloCostos
 
             TxtMotivo.Text = ""
             ' CostoStdActual still holds the old value here, and the recipe count is taken from
-            ' the list before it reloads.
+            ' the recipes that use this item as an ingredient.
+            Dim nRecetas = Val(Conexion.BuscarDato(
+                $"SELECT COUNT(DISTINCT id_receta) FROM tbl_recetas_detalle WHERE id_insumo='{artI}'", 0))
             MessageBox.Show($"Costo estándar actualizado de S/ {CostoStdActual:N5} a S/ {nuevo:N5}.{Environment.NewLine}" &
-                            $"Se recalcularon {LstRecetas.Items.Count} receta(s) afectada(s).",
+                            $"Se recalcularon {nRecetas} receta(s) afectada(s).",
                             "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' The reload refreshes CostoStdActual, so the next save compares against and logs the
             ' value just saved.

@@ -194,6 +194,7 @@ Public Class frmAuditoriaAnulaciones
                     Dim monto As Decimal = Convert.ToDecimal(r("monto"))
                     Dim conEfc As Boolean = (Convert.ToInt32(r("pago_efectivo")) = 1)
                     Dim li As New ListViewItem(Format(Convert.ToDateTime(r("fecha_anulacion")), "dd/MM/yyyy HH:mm"))
+                    li.UseItemStyleForSubItems = False
                     li.SubItems.Add(r("usuario").ToString())
                     li.SubItems.Add(r("pc").ToString())
                     li.SubItems.Add(r("tipo_doc").ToString())
@@ -211,6 +212,9 @@ Public Class frmAuditoriaAnulaciones
                     ' Cash rows are tinted red and also counted in a separate subtotal.
                     If conEfc Then
                         li.BackColor = Color.FromArgb(255, 245, 245)
+                        For Each ss As ListViewItem.ListViewSubItem In li.SubItems
+                            ss.BackColor = Color.FromArgb(255, 245, 245)
+                        Next
                         ssEfc.ForeColor = Color.FromArgb(180, 30, 30)
                         con_efc += 1
                         mont_efc += monto

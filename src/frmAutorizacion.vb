@@ -260,7 +260,9 @@ Public Class frmAutorizacion
     ''' <summary>Restaura el estilo normal del visor (deja atrás el estilo de error).</summary>
     Private Sub RestablecerVisor()
         _lblPuntos.ForeColor = Color.FromArgb(13, 110, 106)
+        Dim anterior As Drawing.Font = _lblPuntos.Font
         _lblPuntos.Font = New Drawing.Font("Segoe UI", 20.0F, FontStyle.Bold)
+        If Not anterior Is Nothing AndAlso Not anterior Is Me.Font Then anterior.Dispose()
     End Sub
 
     ''' <summary>Borra el último dígito del PIN.</summary>
@@ -322,6 +324,15 @@ Public Class frmAutorizacion
             End If
         End If
     End Sub
+
+    ''' <summary>Enter valida el PIN aunque un botón tenga el foco.</summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Return Then
+            Destellar("OK") : Validar()
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
     ''' <summary>Captura teclado físico: dígitos, Backspace, Enter y Escape (con destello).</summary>
     Private Sub frmAutorizacion_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown

@@ -52,9 +52,9 @@ Public Class frmBitacoraAutorizaciones
         _lblResumen = New Label() With {.Left = 16, .Top = 12, .Width = 620, .Height = 20, .ForeColor = Color.FromArgb(90, 100, 112)}
         pie.Controls.Add(_lblResumen)
         Dim btnCerrar As New Button() With {.Text = "Cerrar", .Width = 90, .Height = 28, .Top = 6, .Anchor = AnchorStyles.Top Or AnchorStyles.Right, .FlatStyle = FlatStyle.Flat, .DialogResult = DialogResult.OK, .BackColor = Color.FromArgb(240, 242, 245), .ForeColor = Color.FromArgb(90, 100, 112)}
-        ' Placed from the 940 px client width at build time: 940 - 106 = 834, which leaves a 16 px
-        ' right margin. The right anchor keeps that margin when the form is resized.
-        btnCerrar.Left = Me.ClientSize.Width - 106
+        ' Placed from the footer's own width at build time: width - 106 leaves a 16 px right
+        ' margin. The right anchor keeps that margin when docking or resizing widens the footer.
+        btnCerrar.Left = pie.Width - 106
         btnCerrar.FlatAppearance.BorderSize = 0
         pie.Controls.Add(btnCerrar)
         Me.CancelButton = btnCerrar

@@ -107,7 +107,7 @@ Public Class frmBloqueoSesion
         Controls.Add(_lblFecha)
 
         ' Tarjeta central
-        _card.Size = New Size(CARD_W, 600)
+        _card.Size = New Size(CARD_W, 612)
         _card.BackColor = C_TARJETA
         AddHandler _card.Paint, AddressOf Card_Paint
 
@@ -189,11 +189,11 @@ Public Class frmBloqueoSesion
             .BackColor = Color.Transparent,
             .TextAlign = ContentAlignment.MiddleCenter,
             .Size = New Size(CARD_W, 20),
-            .Location = New Point(0, 576)
+            .Location = New Point(0, 588)
         }
         AddHandler linkLogin.LinkClicked, AddressOf UsarLoginClasico
 
-        _card.Controls.AddRange(New Control() {pic, lblEmpresa, lblTag, lblHead, lblPid, _dots, _lblError, panTeclas, linkLogin})
+        _card.Controls.AddRange(New Control() {pic, lblEmpresa, lblTag, lblHead, lblPid, _dots, _lblError, linkLogin, panTeclas})
         Controls.Add(_card)
 
         ' Aviso: la impresión y las tablets siguen activas durante el bloqueo
@@ -513,7 +513,9 @@ Public Class frmBloqueoSesion
                 Using ms As New System.IO.MemoryStream(bytes)
                     ' The Bitmap copy is needed because an image read from a stream depends on
                     ' that stream, and the MemoryStream is disposed right after.
-                    pic.Image = New Bitmap(Image.FromStream(ms))
+                    Using img As Image = Image.FromStream(ms)
+                        pic.Image = New Bitmap(img)
+                    End Using
                 End Using
                 Return pic
             End If

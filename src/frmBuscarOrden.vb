@@ -60,7 +60,8 @@ Public Class frmBuscarOrden
         Me.Controls.Add(pnlCab)
 
         ' --- Pie: resumen + botones ---
-        Dim pnlPie As New Panel With {.Dock = DockStyle.Bottom, .Height = 46}
+        Dim pnlPie As New Panel With {.Dock = DockStyle.Bottom, .Height = 46,
+                                      .Width = Me.ClientSize.Width}
         _lblResumen = New Label With {.Left = 16, .Top = 15, .Width = 480, .AutoSize = False,
                                       .ForeColor = Color.FromArgb(90, 100, 112)}
         pnlPie.Controls.Add(_lblResumen)
@@ -228,7 +229,7 @@ Public Class frmBuscarOrden
                 item.SubItems.Add(r("items").ToString())
                 ' Val reads the stored value with a dot as the decimal separator, while Format
                 ' applies the current culture's separators.
-                item.SubItems.Add(Format(Val(r("Total").ToString()), "#,##0.00"))
+                item.SubItems.Add(Format(Val(Convert.ToString(r("Total"), Globalization.CultureInfo.InvariantCulture)), "#,##0.00"))
                 item.SubItems.Add(NombreEstado(estado))
 
                 ' Tag = llave completa "TD PPP-NNNNNN"

@@ -29,7 +29,10 @@ Partial Public Class frmCierreProduccion
         AddHandler btnCerrar.Click, AddressOf btnCerrar_Click
         AddHandler lista.SelectedIndexChanged, AddressOf lista_SelectionChanged
         AddHandler txtFiltro.TextChanged, Sub() Cargar()
-        AddHandler txtProducidoReal.TextChanged, Sub() RecalcularHeader()
+        AddHandler txtProducidoReal.TextChanged, Sub()
+                                                     RecalcularHeader()
+                                                     RecalcularTotales()
+                                                 End Sub
         AddHandler grid.CellEndEdit, AddressOf grid_CellEndEdit
         AddHandler grid.CurrentCellDirtyStateChanged, AddressOf grid_DirtyChanged
     End Sub

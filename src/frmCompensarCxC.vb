@@ -131,7 +131,7 @@ Public Class frmCompensarCxC
         ' Example: purchase 57 and sale 912 give "COMP-57/912"; the same text goes on both
         ' payments.
         Dim referencia As String = $"COMP-{_idCompra}/{idVenta}"
-        Dim observacion As String = txtObservacion.Text.Replace("'", "''")
+        Dim observacion As String = txtObservacion.Text.Replace("\", "\\").Replace("'", "''")
 
         Dim msg As String = $"¿Confirmar compensación de S/ {monto:N2}?" & Environment.NewLine &
                             $"Se descontará de la factura de compra (ID {_idCompra}) y del documento de cobro (ID {idVenta})."

@@ -22,6 +22,7 @@ Public Class frmConfigApisExternas
     Private btnRefrescar As Button, btnCerrar As Button
     Private lblEstado As Label
     Private _cargando As Boolean = False
+    Private _dobleClic As Boolean = False
 
     ' Descripción de ayuda por clave (para que quede claro para qué sirve).
     Private Shared ReadOnly Descripciones As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
@@ -83,6 +84,8 @@ Public Class frmConfigApisExternas
         lv.Columns.Add("Valor", 330)
         lv.Columns.Add("Descripción", 250)
         Me.Controls.Add(lv)
+        AddHandler lv.MouseDown, Sub(s As Object, ev As MouseEventArgs) _dobleClic = (ev.Clicks > 1)
+        AddHandler lv.MouseUp, Sub(s As Object, ev As MouseEventArgs) _dobleClic = False
         AddHandler lv.ItemCheck, AddressOf OnItemCheck
         AddHandler lv.DoubleClick, AddressOf OnEditar
 
@@ -188,6 +191,19 @@ Public Class frmConfigApisExternas
         ' ItemCheck fires before the check actually changes. Assigning NewValue = CurrentValue
         ' below cancels the change.
         If _cargando Then Return
+        ' A double-click opens the editor and must not toggle the check.
+        If _dobleClic Then
+            e.NewValue = e.CurrentValue
+            ' Mono applies the new check state even so: it is put back once this event is over.
+            Dim itDoble As ListViewItem = lv.Items(e.Index)
+            Dim estaba As Boolean = (e.CurrentValue = CheckState.Checked)
+            BeginInvoke(New MethodInvoker(Sub()
+                                              _cargando = True
+                                              itDoble.Checked = estaba
+                                              _cargando = False
+                                          End Sub))
+            Return
+        End If
         Dim it As ListViewItem = lv.Items(e.Index)
         Dim clave As String = Convert.ToString(it.Tag)
         Dim valor As String = it.SubItems(2).Text

@@ -64,6 +64,9 @@ Public Class frmConfigServidor
 
         AddHandler btnEscanear.Click, AddressOf Escanear_Click
         AddHandler btnGuardar.Click, AddressOf Guardar_Click
+        ' Editing the server or port invalidates the last scan until a new one succeeds.
+        AddHandler txtServidor.TextChanged, Sub(s, ev) btnGuardar.Enabled = False
+        AddHandler txtPuerto.TextChanged, Sub(s, ev) btnGuardar.Enabled = False
 
         Controls.AddRange(New Control() {lblTitulo, lblSub, lblSrv, txtServidor, btnEscanear,
                                          lblPto, txtPuerto, lblBD, cboBD,

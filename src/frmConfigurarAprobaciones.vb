@@ -49,7 +49,7 @@ Public Class frmConfigurarAprobaciones
                     ' data through its DefaultView.
                     dtConfiguraciones = New DataTable()
                     da.Fill(dtConfiguraciones)
-                    dgvConfiguraciones.DataSource = dtConfiguraciones
+                    AplicarFiltros()
                 End Using
             End Using
 

@@ -153,10 +153,10 @@ Public Class frmConfirmarBonificaciones
         grid.Columns(4).DefaultCellStyle.Font = New Font("Segoe UI Semibold", 9.0!)
         For Each r As DataRow In dt.Rows
             grid.Rows.Add(Convert.ToString(r("descripcion")),
-                          Convert.ToDecimal(r("Cantidad")).ToString("N2"),
+                          If(IsDBNull(r("Cantidad")), 0D, Convert.ToDecimal(r("Cantidad"))).ToString("N2"),
                           Convert.ToDecimal(r("lista")).ToString("N2"),
                           Convert.ToDecimal(r("cobra")).ToString("N2"),
-                          Convert.ToDecimal(r("regalado")).ToString("N2"))
+                          If(IsDBNull(r("regalado")), 0D, Convert.ToDecimal(r("regalado"))).ToString("N2"))
         Next
         Controls.Add(grid)
 

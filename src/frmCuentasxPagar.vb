@@ -98,11 +98,11 @@ Friend Class frmCuentasxPagar
                 " FROM tbl_compras_cabecera cc" &
                 " LEFT JOIN tbl_sunat_tabla10 t10 ON t10.codigo = cc.tipo_doc" &
                 " LEFT JOIN (" &
-                "   SELECT cc2.serie, cc2.numero, SUM(p.monto) AS total_pagado" &
+                "   SELECT cc2.ruc_proveedor, cc2.serie, cc2.numero, SUM(p.monto) AS total_pagado" &
                 "   FROM tbl_compras_pago p" &
                 "   INNER JOIN tbl_compras_cabecera cc2 ON cc2.id = p.id_compra" &
-                "   GROUP BY cc2.serie, cc2.numero" &
-                " ) pag ON pag.serie = cc.serie AND pag.numero = cc.numero" &
+                "   GROUP BY cc2.ruc_proveedor, cc2.serie, cc2.numero" &
+                " ) pag ON pag.ruc_proveedor <=> cc.ruc_proveedor AND pag.serie = cc.serie AND pag.numero = cc.numero" &
                 " LEFT JOIN (" &
                 "   SELECT DISTINCT id_cliente COLLATE utf8mb4_unicode_ci AS id_cliente FROM vw_cuentasxcobrar WHERE saldo > 0" &
                 " ) cxc ON cxc.id_cliente = cc.ruc_proveedor COLLATE utf8mb4_unicode_ci" &
@@ -252,7 +252,7 @@ Friend Class frmCuentasxPagar
         Try
             LstPagos.Items.Clear()
             ' The history lists only payments stored against this exact id. The Pagado column, by
-            ' contrast, sums payments over every header row that shares the serie and numero.
+            ' contrast, sums payments over every header row that shares the supplier, serie and numero.
             Dim sql As String = "SELECT id, fecha_pago, monto, tipo_pago, referencia, id_cajachica, usuario" &
                                 " FROM tbl_compras_pago" &
                                 " WHERE id_compra=" & idCompra &
@@ -280,7 +280,8 @@ Friend Class frmCuentasxPagar
                 End If
             End If
         Catch ex As Exception
-            ' silencioso
+            MessageBox.Show("Error al cargar historial de pagos: " & ex.Message, "Error",
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -317,7 +318,8 @@ Friend Class frmCuentasxPagar
                 " cc.estado = CASE" & _
                 "   WHEN COALESCE((SELECT SUM(p.monto) FROM tbl_compras_pago p WHERE p.id_compra = cc.id), 0) >= cc.total THEN 'PAGADO'" & _
                 "   WHEN COALESCE((SELECT SUM(p.monto) FROM tbl_compras_pago p WHERE p.id_compra = cc.id), 0) > 0 THEN 'PARCIAL'" & _
-                "   ELSE 'PENDIENTE' END")
+                "   ELSE 'PENDIENTE' END" & _
+                " WHERE cc.estado <> 'ANULADO'")
 
             Dim mensaje As String = "Sincronización completada correctamente."
 
@@ -384,7 +386,7 @@ Friend Class frmCuentasxPagar
 
                 ' Si aún está vacío, buscar por serie y número
                 If rucProv = "" Then
-                    Dim columnaID As String = LstCxP.SelectedItems(0).SubItems(2).Text
+                    Dim columnaID As String = LstCxP.SelectedItems(0).SubItems(3).Text
                     Dim partes As String() = columnaID.Split("-"c)
                     If partes.Length >= 2 Then
                         Dim serie As String = partes(0).Trim()

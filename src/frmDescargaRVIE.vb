@@ -14,6 +14,9 @@ Public Class frmDescargaRVIE
     ''' <summary>Fila "TOTALES" pegada bajo el resumen — se crea en runtime y se actualiza con ActualizarTotales() desde PintarResumen y desde el filtro por chip.</summary>
     Private _lblTotales As Label = Nothing
 
+    ''' <summary>Período de la conciliación que se muestra en la grilla (Nothing si no hay ninguna).</summary>
+    Private _periodoConciliado As String = Nothing
+
     'Columnas que se ocultan en la grilla (claves internas).
     Private Shared ReadOnly _ocultas() As String = {"Resultado", "DiasEmision"}
 
@@ -118,14 +121,16 @@ Public Class frmDescargaRVIE
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then
                 Log("La conciliación no devolvió datos. ¿Descargó la propuesta de ese período?")
                 dgvConciliacion.DataSource = Nothing
-                pnlResumen.Controls.Clear()
+                LimpiarResumen()
                 ' _lblTotales was removed with the chips, so it is set to Nothing to make
                 ' ActualizarTotales return without doing anything.
                 _lblTotales = Nothing
+                _periodoConciliado = Nothing
                 Return
             End If
 
             dgvConciliacion.DataSource = dt
+            _periodoConciliado = periodo
             FormatearGrilla()
             PintarResumen(dt)
             Log($"Conciliación de {periodo} lista: {dt.Rows.Count} comprobantes.")
@@ -202,7 +207,7 @@ Public Class frmDescargaRVIE
     ''' con los chips y se actualiza con ActualizarTotales().
     ''' </summary>
     Private Sub PintarResumen(dt As DataTable)
-        pnlResumen.Controls.Clear()
+        LimpiarResumen()
         Dim resumen = RalraLio.JalraLia.ConciliacionRvie.Resumen(dt)
         pnlResumen.Controls.Add(Chip($"Conformes: {resumen("OK")}", Color.FromArgb(46, 125, 50), "OK"))
         pnlResumen.Controls.Add(Chip($"Falta en SUNAT: {resumen("SOLO_SUNAT")}", Color.FromArgb(198, 40, 40), "SOLO_SUNAT"))
@@ -221,6 +226,19 @@ Public Class frmDescargaRVIE
         _filtroResultado = ""
         ResaltarChipActivo()
         ActualizarTotales()
+    End Sub
+
+    ''' <summary>Quita del panel de resumen los chips y la fila de totales y libera sus controles y fuentes.</summary>
+    Private Sub LimpiarResumen()
+        Dim viejos = pnlResumen.Controls.Cast(Of Control)().ToList()
+        Dim fuentes = viejos.Select(Function(c) c.Font).Where(Function(f) f IsNot pnlResumen.Font).Distinct().ToList()
+        pnlResumen.Controls.Clear()
+        For Each viejo In viejos
+            viejo.Dispose()
+        Next
+        For Each f In fuentes
+            f.Dispose()
+        Next
     End Sub
 
     ''' <summary>Recalcula la fila "TOTALES" (pegada bajo el resumen) sumando TotalSUNAT / TotalLocal / DifImporte sólo de las filas visibles con el filtro actual.</summary>
@@ -363,7 +381,7 @@ Public Class frmDescargaRVIE
     Private Sub btnGuardarNota_Click(sender As Object, e As EventArgs) Handles btnGuardarNota.Click
         Dim fila = FilaSeleccionada()
         If fila Is Nothing Then Return
-        Dim periodo = PeriodoValido()
+        Dim periodo = _periodoConciliado
         If periodo Is Nothing Then Return
 
         Dim tipo = Convert.ToString(fila.Cells("Tipo").Value)
@@ -525,9 +543,11 @@ Public Class frmDescargaRVIE
     Private Sub ResaltarChipActivo()
         For Each ctrl As Control In pnlResumen.Controls
             Dim lbl = TryCast(ctrl, Label)
-            If lbl Is Nothing Then Continue For
+            If lbl Is Nothing OrElse lbl Is _lblTotales Then Continue For
             Dim activo = (Convert.ToString(lbl.Tag) = _filtroResultado)
+            Dim anterior = lbl.Font
             lbl.Font = New Font("Segoe UI", 9.0F, If(activo, FontStyle.Bold Or FontStyle.Underline, FontStyle.Bold))
+            If anterior IsNot pnlResumen.Font Then anterior.Dispose()
         Next
     End Sub
 

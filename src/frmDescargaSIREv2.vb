@@ -73,8 +73,8 @@ Partial Public Class frmDescargaSIREv2
         sgPropuesta.FixedRows = 1
 
         sgPropuesta.BorderStyle = BorderStyle.FixedSingle
-        ' This replaces the Row selection mode set in the designer.
-        sgPropuesta.SelectionMode = SourceGrid.GridSelectionMode.Column
+        ' This keeps the Row selection mode set in the designer.
+        sgPropuesta.SelectionMode = SourceGrid.GridSelectionMode.Row
 
         Dim cellNormal As New SourceGrid.Cells.Views.Cell With {
             .BackColor = Color.White,
@@ -548,10 +548,10 @@ Partial Public Class frmDescargaSIREv2
             Return
         End If
 
-        Dim rowsSeleccionadas As Integer() = sgPropuesta.Selection.GetSelectionRegion().GetRowsIndex()
-        ' A selection of one row or fewer counts as no selection, and the user is then offered
-        ' every row of the period.
-        Dim sinSeleccion As Boolean = (rowsSeleccionadas.Length <= 1)
+        ' Row 0 is the header, so it does not count as a selected document.
+        Dim rowsSeleccionadas As Integer() = sgPropuesta.Selection.GetSelectionRegion().GetRowsIndex().Where(Function(r) r > 0).ToArray()
+        ' With no row selected, the user is offered every row of the period.
+        Dim sinSeleccion As Boolean = (rowsSeleccionadas.Length = 0)
 
         If sinSeleccion Then
             Dim respuesta As DialogResult = MessageBox.Show(
@@ -564,7 +564,7 @@ Partial Public Class frmDescargaSIREv2
             rowsSeleccionadas = Enumerable.Range(1, sgPropuesta.RowsCount - 1).ToArray()
         Else
 
-            ' Row 0 is the header. Column selection mode can include it, so it is dropped here.
+            ' Row 0 is the header. The selection can include it, so it is dropped here.
             rowsSeleccionadas = rowsSeleccionadas.Where(Function(r) r > 0).ToArray()
         End If
         Dim tiposPermitidos As HashSet(Of String) = ParsearTiposPermitidos(txtTiposPermitidos.Text)
@@ -839,7 +839,7 @@ Partial Public Class frmDescargaSIREv2
             AgregarLog("──────────────────────────────────────────")
             AgregarLog("  Prueba en Postman:")
             AgregarLog("  GET <url>")
-            AgregarLog($"  Header → Authorization: Bearer {token.Substring(0, Math.Min(40, token.Length))}...")
+            AgregarLog($"  Header → Authorization: Bearer {token?.Substring(0, Math.Min(40, token.Length))}...")
             AgregarLog("  Si las 4 dan 404 → el servicio 'consultacpe' NO está")
             AgregarLog("  habilitado para estas credenciales en el portal SOL.")
             AgregarLog("  Ir a: https://e-menu.sunat.gob.pe → Mis aplicaciones")

@@ -93,7 +93,7 @@ Public Class FrmDsctoGlobal
         }
 
         ' Setting DialogResult makes the button close the dialog and return OK with no click
-        ' handler.
+        ' handler, unless the FormClosing check below finds the percentage invalid.
         Dim btnAplicar As New Button With {
             .Text = "Aplicar descuento",
             .Location = New Point(18, 206),
@@ -134,6 +134,22 @@ Public Class FrmDsctoGlobal
                                  TxtPorcentaje.SelectAll()
                                  TxtPorcentaje.Focus()
                              End Sub
+
+        ' Closing with OK needs a percentage that parses and is no more than 100.
+        AddHandler Me.FormClosing, Sub(s, e)
+                                       Dim valor As Double
+                                       If Me.DialogResult = DialogResult.OK AndAlso
+                                          (Not Double.TryParse(TxtPorcentaje.Text.Replace(",", "."),
+                                                               Globalization.NumberStyles.Any,
+                                                               Globalization.CultureInfo.InvariantCulture,
+                                                               valor) OrElse valor > 100) Then
+                                           e.Cancel = True
+                                           MessageBox.Show("Introduzca un porcentaje entre 0 y 100.", Me.Text,
+                                                           MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                           TxtPorcentaje.SelectAll()
+                                           TxtPorcentaje.Focus()
+                                       End If
+                                   End Sub
     End Sub
 
 End Class

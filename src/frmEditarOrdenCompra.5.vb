@@ -157,6 +157,7 @@ Partial Public Class frmEditarOrdenCompra
             ' 116 with padding, and at 400 px it is capped at 350.
             grid.Columns(c).Width = Math.Min(maxW, 350)
         Next
+        font.Dispose()
         grid.Invalidate()
     End Sub
 
@@ -266,6 +267,7 @@ Partial Public Class frmEditarOrdenCompra
             Return
         End If
 
+        Try
         Using frm As New frmAgregarGastoImportacion()
             If frm.ShowDialog(Me) <> DialogResult.OK Then Return
             ' For expenses, the linked purchase id is also stored on the expense row itself,
@@ -283,6 +285,10 @@ Partial Public Class frmEditarOrdenCompra
         End Using
         ' This is reached only when the dialog returned OK. Cancelling returns before the reload.
         CargarDocumentosYGastos()
+        Catch ex As Exception
+            EventLogHelper.LogError("BtnAgregarGasto_Click", ex, $"oc={_ordenCompra?.IdOC}")
+            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"No se pudo guardar el gasto: {ex.Message}", MessageBoxEffects.MessageType.ErrorType)
+        End Try
     End Sub
 
     Private Sub BtnRefrescarImportaciones_Click()

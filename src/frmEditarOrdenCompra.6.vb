@@ -77,7 +77,9 @@ Partial Public Class frmEditarOrdenCompra
             cellView.BackColor = ColorEstadoGasto(estado)
 
             ' Evento de cambio inmediato
+            Dim revirtiendo As Boolean = False
             AddHandler combo.SelectedIndexChanged, Sub(sender, e)
+                                                       If revirtiendo Then Return
                                                        Try
                                                            Dim cb As System.Windows.Forms.ComboBox = CType(sender, System.Windows.Forms.ComboBox)
                                                            Dim nuevoEstado As String = cb.SelectedItem.ToString()
@@ -87,16 +89,25 @@ Partial Public Class frmEditarOrdenCompra
                                                            Dim idGasto As Integer = Convert.ToInt32(_dtGastos.Rows(rowIndex)("id_gasto"))
                                                            ' The store is updated before the table, cell and
                                                            ' color, so a failed save leaves them at the old
-                                                           ' status even though the combo shows the new one.
+                                                           ' status and the combo is set back to it.
                                                            _docGastoRepo.ActualizarEstadoGasto(idGasto, nuevoEstado)
                                                            _dtGastos.Rows(rowIndex)("estado_gasto") = nuevoEstado
                                                            baseCell.Value = nuevoEstado
                                                            cellView.BackColor = ColorEstadoGasto(nuevoEstado)
                                                            MessageBoxEffects.ShowMessageToolsTrip(My.Forms.Main.LblMensaje, String.Format("Estado de gasto actualizado a {0}.", nuevoEstado), MessageBoxEffects.MessageType.Hability)
                                                        Catch ex As Exception
-                                                           ' Failures are only logged; the user gets no
-                                                           ' message.
+                                                           ' Failures are logged, the combo returns to the
+                                                           ' previous status and the user is told.
                                                            EventLogHelper.LogError("EstadoGastoInline", ex, Nothing)
+                                                           revirtiendo = True
+                                                           Try
+                                                               Dim idxAnterior As Integer = combo.FindStringExact(Convert.ToString(baseCell.Value))
+                                                               If idxAnterior < 0 Then idxAnterior = 0
+                                                               combo.SelectedIndex = idxAnterior
+                                                           Finally
+                                                               revirtiendo = False
+                                                           End Try
+                                                           MessageBox.Show("No se pudo actualizar el estado del gasto.", "Estado de gasto", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                                        End Try
                                                    End Sub
 

@@ -25,7 +25,7 @@ Partial Public Class frmEditarRecepcion
         ' Chaining to the parameterless constructor builds the controls first, so the order data
         ' has controls to fill when it is loaded.
         Me.New()
-        _esNuevo = True
+        _esNuevo = esNuevaRecepcion
         _esRecepcionDesdeOC = True
         ' Both flags are set before this call, so they already hold their values for a receipt
         ' taken against an order while the order loads.

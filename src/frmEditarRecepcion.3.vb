@@ -179,7 +179,7 @@ Partial Public Class frmEditarRecepcion
 
             ' Only received quantities count toward completeness here, unlike the pending
             ' calculation, which also subtracts rejected units. A line with 10 ordered and 6 plus
-            ' 4 received makes the order TOTAL.
+            ' 4 received makes the new receipt COMPLEMENTARIA.
             Dim cantidadTotalRecibida As New Dictionary(Of Integer, Decimal)()
 
             For Each recepcion In recepcionesActivas
@@ -192,7 +192,7 @@ Partial Public Class frmEditarRecepcion
             Next
 
             ' Starts as True, so an order with no lines and at least one active receipt is
-            ' classified as TOTAL.
+            ' classified as COMPLEMENTARIA.
             Dim completamenteRecibido As Boolean = True
             For Each detalleOC In _ordenCompra.Detalles
                 Dim cantidadRecibida As Decimal = 0
@@ -206,7 +206,7 @@ Partial Public Class frmEditarRecepcion
                 End If
             Next
 
-            cboTipoRecepcion.SelectedItem = If(completamenteRecibido, "TOTAL", "PARCIAL")
+            cboTipoRecepcion.SelectedItem = If(completamenteRecibido, "COMPLEMENTARIA", "PARCIAL")
         Catch ex As Exception
             EventLogHelper.LogError("Error al determinar tipo de recepción", ex, _ordenCompra?.NumeroOC)
             Debug.WriteLine($"Error al determinar tipo de recepción: {ex.Message}")

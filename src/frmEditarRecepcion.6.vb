@@ -281,6 +281,7 @@ Partial Public Class frmEditarRecepcion
                 ' Both states are captured before any write so the catch can restore the in-memory
                 ' values after a rollback.
                 Dim estadoOcOriginal As String = _ordenCompra.Estado
+                Dim estadoHistorialOriginal As String = Nothing
 
                 ' Envolver toda la verificación (estado de recepción + OC) en UNA sola
                 ' transacción: si algo falla, la verificación completa se revierte y el
@@ -326,6 +327,7 @@ Partial Public Class frmEditarRecepcion
                         ' would leave the order at RECIBIDA_TOTAL.
                         For Each recep In _historialRecepciones
                             If recep.IdRecepcion = _recepcion.IdRecepcion Then
+                                estadoHistorialOriginal = recep.EstadoRecepcion
                                 recep.EstadoRecepcion = "VERIFICADA"
                                 Exit For
                             End If
@@ -374,6 +376,14 @@ Partial Public Class frmEditarRecepcion
                     End Try
                     _recepcion.EstadoRecepcion = estadoOriginal
                     _ordenCompra.Estado = estadoOcOriginal
+                    If tx IsNot Nothing AndAlso estadoHistorialOriginal IsNot Nothing Then
+                        For Each recep In _historialRecepciones
+                            If recep.IdRecepcion = _recepcion.IdRecepcion Then
+                                recep.EstadoRecepcion = estadoHistorialOriginal
+                                Exit For
+                            End If
+                        Next
+                    End If
 
                     EventLogHelper.LogError("Error al verificar recepción", ex, $"id_recepcion={_recepcion?.IdRecepcion}")
                     MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Error al verificar recepción (revertido): {ex.Message}",

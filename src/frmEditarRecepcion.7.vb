@@ -252,13 +252,13 @@ Partial Public Class frmEditarRecepcion
             ' Recorrer los detalles y actualizar las cantidades recibidas para todo lo pendiente
             For Each detalle As DetalleRecepcion In _recepcion.Detalles
                 ' This uses the CantidadPendiente stored on the detail earlier, not a fresh
-                ' calculation. Received is only ever raised to it, never lowered, and rejected is
+                ' calculation. Received is only ever raised by it, never lowered, and rejected is
                 ' left as it is.
                 Dim cantidadPendiente = ObtenerPropiedadDetalle(detalle, "CantidadPendiente")
 
                 ' Si hay pendiente, completarlo como recibido
-                If cantidadPendiente > 0 AndAlso detalle.CantidadRecibida < cantidadPendiente Then
-                    detalle.CantidadRecibida = cantidadPendiente
+                If cantidadPendiente > 0 Then
+                    detalle.CantidadRecibida = detalle.CantidadRecibida + cantidadPendiente
 
                     ' Actualizar propiedades adicionales para el seguimiento visual
                     ' Primero recuperamos las propiedades previas (estas no cambiarán)

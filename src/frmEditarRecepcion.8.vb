@@ -46,8 +46,8 @@ Partial Public Class frmEditarRecepcion
         Dim rucProv As String = ""
         Dim razonProv As String = ""
         Dim proveedorId As Integer = 0
-        ' Lookup errors are swallowed; the provider then stays 0 with empty RUC and name, and the
-        ' search and insert still run with id_proveedor 0.
+        ' If the lookup fails nothing is recorded, so no header is written with an unknown
+        ' provider; the error goes to the caller, which logs it.
         Try
             Dim dsProv = BDTools.CargaDS($"SELECT id_proveedor, IFNULL(rfc,''), IFNULL(nombre,'') FROM tbl_oc_proveedores WHERE id_proveedor={_ordenCompra.IdProveedor}")
             If dsProv.Tables(0).Rows.Count > 0 Then
@@ -56,11 +56,13 @@ Partial Public Class frmEditarRecepcion
                 razonProv = dsProv.Tables(0).Rows(0)(2).ToString()
             End If
         Catch
+            Throw
         End Try
 
         ' Buscar si ya existe un comprobante con el mismo proveedor + tipo + serie + numero
         Dim existId As Object = Nothing
-        ' If the search throws, existId stays Nothing and a new row is inserted.
+        ' If the search throws, nothing is recorded, so no duplicate row is inserted; the error
+        ' goes to the caller, which logs it.
         Try
             existId = DatabaseHelper.ExecuteScalar(
                 "SELECT id FROM tbl_compras_cabecera WHERE id_proveedor=@p AND tipo_doc=@t AND serie=@s AND numero=@n LIMIT 1",
@@ -69,6 +71,7 @@ Partial Public Class frmEditarRecepcion
                 New MySql.Data.MySqlClient.MySqlParameter("@s", serieDoc),
                 New MySql.Data.MySqlClient.MySqlParameter("@n", numeroDoc))
         Catch
+            Throw
         End Try
 
         ' An existing row is linked only when it has no order yet; a row already tied to another

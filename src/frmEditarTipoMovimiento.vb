@@ -167,8 +167,8 @@ Public Class frmEditarTipoMovimiento
 
     ' ---------------- Carga / Guardado ----------------
     Private Sub Cargar()
-        ' Errors here are only logged; the dialog still opens, showing whatever fields were
-        ' filled before the failure.
+        ' Errors here are logged and reported; the dialog still opens, showing whatever fields
+        ' were filled before the failure, but saving is disabled.
         Try
             ' _idOriginal always has a value here because Cargar is only called in edit mode.
             ' When no row is found the controls keep their defaults.
@@ -189,6 +189,8 @@ Public Class frmEditarTipoMovimiento
             _chkActivo.Checked = r.IsNull("Estado") OrElse Convert.ToInt32(r("Estado")) = 1
         Catch ex As Exception
             EventLogHelper.LogError("frmEditarTipoMovimiento.Cargar", ex, $"{_idOriginal}|{_claseOriginal}")
+            DirectCast(AcceptButton, Button).Enabled = False
+            MessageBox.Show($"No se pudo cargar el tipo de movimiento: {ex.Message}", "Cargar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 

@@ -184,7 +184,7 @@ Public Class frmEditarTrackingImportacion
 
     Private Function ValidarDatos() As Boolean
         ' Validar número de orden de compra
-        If String.IsNullOrWhiteSpace(cboNumeroOC.Text) Then
+        If String.IsNullOrWhiteSpace(cboNumeroOC.Text) OrElse cboNumeroOC.SelectedValue Is Nothing Then
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "El número de orden de compra es requerido", MessageBoxEffects.MessageType.Warning)
             cboNumeroOC.Focus()
             Return False

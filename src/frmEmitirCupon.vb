@@ -164,11 +164,14 @@ Public Class frmEmitirCupon
             End Using
             res = CuponService.EmitirCortesia(valor, dias, beneficiario, usuario)
         Else
-            ' If nothing valid is selected, for example when the list failed to load, the method
-            ' falls back to id 1.
+            ' If nothing valid is selected, for example when the list failed to load, the
+            ' voucher is not issued.
             Dim medio As Integer = 1
             If cboMedio.SelectedValue IsNot Nothing AndAlso IsNumeric(cboMedio.SelectedValue) Then
                 medio = Convert.ToInt32(cboMedio.SelectedValue)
+            Else
+                MessageBox.Show("Seleccione un medio de pago válido.", "Cupón", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Return
             End If
             res = CuponService.EmitirPrepagado(valor, dias, beneficiario, medio, Conexion.Lblterminal, usuario)
         End If

@@ -150,7 +150,8 @@ Public Class frmEstacionPin
             .Text = "Cancelar", .Left = X0, .Top = y, .Width = RW, .Height = 34,
             .FlatStyle = FlatStyle.Flat, .DialogResult = DialogResult.Cancel,
             .BackColor = Color.FromArgb(38, 44, 52),
-            .ForeColor = Color.FromArgb(150, 160, 175)
+            .ForeColor = Color.FromArgb(150, 160, 175),
+            .TabStop = False
         }
         b.FlatAppearance.BorderSize = 0
         Me.Controls.Add(b)

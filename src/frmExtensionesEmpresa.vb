@@ -99,6 +99,7 @@ Public Class frmExtensionesEmpresa
             Dim cont = If(drw("Contenido") Is DBNull.Value, "", drw("Contenido").ToString())
             _extensionesOriginales.Add(ext)
             AgregarFilaGrid(ext, cont)
+            grid.Rows(grid.RowsCount - 1).Tag = ext
         Next
 
         ActualizarConteo()
@@ -139,9 +140,10 @@ Public Class frmExtensionesEmpresa
 
         ' Rows added but never saved have no stored entry. A loaded key is deleted from storage
         ' right away, without waiting for Guardar.
-        If Not String.IsNullOrWhiteSpace(extAEliminar) AndAlso _extensionesOriginales.Contains(extAEliminar) Then
-            ExtensionesEmpresaRepository.Delete(_empresaId, extAEliminar)
-            _extensionesOriginales.Remove(extAEliminar)
+        Dim extOriginal = If(TryCast(grid.Rows(pos.Row).Tag, String), "")
+        If Not String.IsNullOrWhiteSpace(extOriginal) AndAlso _extensionesOriginales.Contains(extOriginal) Then
+            ExtensionesEmpresaRepository.Delete(_empresaId, extOriginal)
+            _extensionesOriginales.Remove(extOriginal)
         End If
 
         grid.Rows.Remove(pos.Row)
@@ -180,7 +182,17 @@ Public Class frmExtensionesEmpresa
         For fila As Integer = 1 To grid.RowsCount - 1
             Dim extG = grid(fila, 0).Value?.ToString().Trim()
             Dim contG = If(grid(fila, 1).Value?.ToString(), "")
-            If Not ExtensionesEmpresaRepository.Upsert(_empresaId, extG, contG) Then errores += 1
+            Dim extOrig = TryCast(grid.Rows(fila).Tag, String)
+            If Not ExtensionesEmpresaRepository.Upsert(_empresaId, extG, contG) Then
+                errores += 1
+            Else
+                If Not String.IsNullOrEmpty(extOrig) AndAlso Not vistas.Contains(extOrig) Then
+                    ExtensionesEmpresaRepository.Delete(_empresaId, extOrig)
+                    _extensionesOriginales.Remove(extOrig)
+                End If
+                _extensionesOriginales.Add(extG)
+                grid.Rows(fila).Tag = extG
+            End If
         Next
 
         If errores = 0 Then

@@ -13,6 +13,8 @@ Namespace SourceGrid
         Private _height As Integer = Grid.DefaultRowHeight
         Friend Cells As Cells.ICell()
         Friend Index As Integer
+        ''' <summary>Any value the caller keeps with the row.</summary>
+        Public Property Tag As Object
 
         Friend Sub New(grid As Grid, columns As Integer)
             _grid = grid

@@ -14,6 +14,8 @@ Public Class frmFlujoDocumento
     Private ReadOnly _serieDoc As Integer
     Private ReadOnly _numeroDoc As Integer
     Private ReadOnly _repo As New FlujoDocumentoRepository()
+    Private _seriePedido As Integer
+    Private _numeroPedido As Integer
 
     Private _tree As TreeView
     Private _txtDetalles As RichTextBox
@@ -125,6 +127,8 @@ Public Class frmFlujoDocumento
             ' The title and root node come from the first event returned, so the repository's
             ' ordering decides which order is the root.
             Dim oRaiz = oEventos.First()
+            _seriePedido = CInt(oRaiz.SeriePedido)
+            _numeroPedido = CInt(oRaiz.NumeroPedido)
             _lblTitulo.Text = $"Flujo de {oRaiz.TDPedido} #{oRaiz.NumeroPedido} — {oEventos.Count} eventos"
 
             ' The root has no Tag, so selection and double-click ignore it like the placeholder.
@@ -464,10 +468,10 @@ Public Class frmFlujoDocumento
     End Function
 
     Private Sub CompletarFlujo(sender As Object, e As EventArgs)
-        ' The window's series and number are used as the order's terminal and number in every
-        ' query below.
-        Dim serie As Integer = _serieDoc
-        Dim numero As Integer = _numeroDoc
+        ' The root order's series and number from the last load are used as the order's terminal
+        ' and number in every query below.
+        Dim serie As Integer = _seriePedido
+        Dim numero As Integer = _numeroPedido
         ' Number 0 means nothing to complete, so it returns silently.
         If numero = 0 Then Return
 

@@ -456,6 +456,7 @@ Public Class frmGestionOrdenesCompra
         For col As Integer = 0 To dgvOrdenesCompra.ColumnsCount - 1
             dgvOrdenesCompra.Columns(col).Width = anchoIdeal(col)
         Next
+        fontDato.Dispose()
     End Sub
 
     Private Sub btnNuevaOC_Click(sender As Object, e As EventArgs) Handles btnNuevaOC.Click
@@ -683,12 +684,17 @@ Public Class frmGestionOrdenesCompra
                     .Padding = New Padding(8, 8, 8, 0),
                     .Font = New System.Drawing.Font("Segoe UI", 9.0F, FontStyle.Bold)
                 }
+                Dim todosAprobados As Boolean = dt.Rows.Cast(Of DataRow)().All(
+                    Function(x) x("Estado").ToString().Equals("APROBADO", StringComparison.OrdinalIgnoreCase))
                 If pendientes.Count > 0 Then
                     lblCorazon.Text = "Falta aprobar (avisar a):  " & String.Join("   ·   ", pendientes)
                     lblCorazon.ForeColor = Color.FromArgb(198, 40, 40)
-                Else
+                ElseIf todosAprobados Then
                     lblCorazon.Text = "Esta orden ya fue aprobada por todos sus niveles."
                     lblCorazon.ForeColor = Color.FromArgb(46, 125, 50)
+                Else
+                    lblCorazon.Text = "No quedan niveles pendientes, pero no todos aprobaron esta orden."
+                    lblCorazon.ForeColor = Color.FromArgb(198, 40, 40)
                 End If
 
                 Dim chk As New DataGridView() With {
@@ -999,7 +1005,7 @@ Public Class frmGestionOrdenesCompra
                 sql &= " AND id_oc IN (SELECT id_oc FROM tbl_oc_ordenes_compra " &
                        "               WHERE fecha_emision BETWEEN @desde AND @hasta) "
                 params.Add(New MySql.Data.MySqlClient.MySqlParameter("@desde", dtpFiltroFechaDesde.Value.Date))
-                params.Add(New MySql.Data.MySqlClient.MySqlParameter("@hasta", dtpFiltroFechaHasta.Value.Date))
+                params.Add(New MySql.Data.MySqlClient.MySqlParameter("@hasta", dtpFiltroFechaHasta.Value.Date.AddDays(1).AddSeconds(-1)))
             End If
             sql &= " ORDER BY correlativo, codigo_producto"
 

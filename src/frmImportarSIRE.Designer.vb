@@ -59,7 +59,7 @@ Partial Class frmImportarSIRE
         Me.sgPreview.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.sgPreview.Location = New System.Drawing.Point(10, 68)
         Me.sgPreview.Name = "sgPreview"
-        Me.sgPreview.SelectionMode = SourceGrid.GridSelectionMode.Column
+        Me.sgPreview.SelectionMode = SourceGrid.GridSelectionMode.Row
         Me.sgPreview.Size = New System.Drawing.Size(836, 390)
         Me.sgPreview.TabIndex = 2
         Me.sgPreview.TabStop = True

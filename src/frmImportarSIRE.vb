@@ -354,19 +354,20 @@ Friend Class frmImportarSIRE
     Private Sub CompensarNCconFactura(f As FilaSire, inv As CultureInfo,
                                       ByRef compensados As Integer,
                                       pendientes As List(Of String))
-        ' Buscar la NC ya registrada por tipo, serie y número
+        ' Buscar la NC ya registrada por tipo, serie, número y RUC
         Dim idObj As Object = Nothing
-        ' The note is looked up by type, series and number only, without the RUC, and LIMIT 1
+        ' The note is looked up by type, series, number and RUC, and LIMIT 1
         ' takes the first match. This only finds a row because InsertarCompra for this note runs
         ' just before.
         Try
             idObj = DatabaseHelper.ExecuteScalar(
                 "SELECT id FROM tbl_compras_cabecera " &
                 "WHERE tipo_doc=@td AND serie=@se " &
-                "AND numero=@nu LIMIT 1",
+                "AND numero=@nu AND COALESCE(ruc_proveedor,'')=@ruc LIMIT 1",
                 MySqlParameterHelper.CreateParameter("@td", f.TipoDoc),
                 MySqlParameterHelper.CreateParameter("@se", f.Serie),
-                MySqlParameterHelper.CreateParameter("@nu", f.Numero))
+                MySqlParameterHelper.CreateParameter("@nu", f.Numero),
+                MySqlParameterHelper.CreateParameter("@ruc", If(f.Ruc, "")))
         Catch ex As Exception
             EventLogHelper.LogError("ImportarSIRE: error al buscar NC", ex)
             idObj = Nothing

@@ -81,7 +81,7 @@ Public Class frmLeyendaEstadosRecepcion
             flujo.Controls.Add(Tarjeta(e))
         Next
 
-        Dim pnlIce = New Panel() With {.Dock = DockStyle.Bottom, .Height = 50, .BackColor = Color.White}
+        Dim pnlIce = New Panel() With {.Width = ClientSize.Width, .Dock = DockStyle.Bottom, .Height = 50, .BackColor = Color.White}
         ' ClientSize must already be set. 620 − 106 = 514, and with its 92 px width the button
         ' ends 14 px from the edge, matching the padding.
         Dim btnIce = New Button() With {

@@ -257,8 +257,8 @@ Public Class frmMesaEdicion
 
     ' Quotes are doubled because the values go inline into quoted SQL literals. For example,
     ' O'HARA becomes O''HARA.
-    Dim NombreSql As String = nombre.Replace("'", "''")
-    Dim NumeroSql As String = numero.Replace("'", "''")
+    Dim NombreSql As String = nombre.Replace("\", "\\").Replace("'", "''")
+    Dim NumeroSql As String = numero.Replace("\", "\\").Replace("'", "''")
 
     Try
       ' Dos mesas en el mismo salón con el mismo número confunden al camarero:

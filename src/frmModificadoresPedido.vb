@@ -112,8 +112,8 @@ Public Class frmModificadoresPedido
                     MySqlParameterHelper.CreateParameter("@v", _venta),
                     MySqlParameterHelper.CreateParameter("@s", _secuencia)})
             ' Ids already saved for this terminal, sale and position, used to pre-tick options. If
-            ' this read fails, everything starts unticked, and saving then overwrites the stored
-            ' answers.
+            ' this read fails, no groups are loaded, so HayGrupos returns False and the stored
+            ' answers are left untouched.
             If prev IsNot Nothing Then
                 For Each fila As DataRow In prev.Rows
                     If Not IsDBNull(fila("id_opcion")) Then yaElegidos.Add(Convert.ToInt32(fila("id_opcion")))
@@ -121,6 +121,7 @@ Public Class frmModificadoresPedido
             End If
         Catch ex As Exception
             EventLogHelper.LogError("Modificadores: no se pudieron leer las respuestas guardadas", ex)
+            Return
         End Try
 
         Dim dtGrupos As DataTable

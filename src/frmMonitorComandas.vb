@@ -106,7 +106,12 @@ Public Class frmMonitorComandas
     ' ===========================================================================
 
     Private Sub CargarAreas()
+        ' The old buttons are disposed after the click that rebuilds the bar has finished.
+        Dim viejos = _barraAreas.Controls.Cast(Of Control)().ToArray()
         _barraAreas.Controls.Clear()
+        If viejos.Length > 0 Then BeginInvoke(New Action(Sub()
+                                                                For Each v In viejos : v.Dispose() : Next
+                                                            End Sub))
 
         Dim areas = ComandasService.AreasDelMonitor()
         If areas Is Nothing OrElse areas.Rows.Count = 0 Then
@@ -155,6 +160,7 @@ Public Class frmMonitorComandas
     ''' <summary>Cambio de área: se reconstruye todo el tablero desde cero.</summary>
     Private Sub LimpiarTablero()
         _tablero.Controls.Clear()
+        For Each t In _tarjetas.Values : t.Dispose() : Next
         _tarjetas.Clear()
         _huellas.Clear()
         _minutosLbl.Clear()

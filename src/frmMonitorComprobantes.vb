@@ -141,7 +141,8 @@ Public Class frmMonitorComprobantes
                     _cboPeriodo.Items.Add(row(0).ToString())
                 Next
             End If
-        Catch
+        Catch ex As Exception
+            EventLogHelper.LogError("frmMonitorComprobantes.CargarPeriodos", ex, Nothing)
         End Try
         ' Raises SelectedIndexChanged, which runs Cargar.
         _cboPeriodo.SelectedIndex = 0

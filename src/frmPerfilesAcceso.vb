@@ -147,6 +147,12 @@ Public Class frmPerfilesAcceso
             Dim result = MessageBox.Show("Hay cambios sin guardar. ¿Descartar?",
                 "NANO Invoice", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
             If result <> DialogResult.Yes Then
+                RemoveHandler LstPerfiles.SelectedIndexChanged, AddressOf LstPerfiles_SelectedIndexChanged
+                LstPerfiles.SelectedIndex = -1
+                For Each p As PerfilItem In LstPerfiles.Items
+                    If p.IdPerfil = _perfilActual Then LstPerfiles.SelectedItem = p
+                Next
+                AddHandler LstPerfiles.SelectedIndexChanged, AddressOf LstPerfiles_SelectedIndexChanged
                 Return
             End If
         End If
@@ -359,8 +365,8 @@ Public Class frmPerfilesAcceso
             BDTools.UpdateRegistrosS(
                 "INSERT INTO tbl_perfiles_acceso (nombre, descripcion, activo, usuario_creacion) " &
                 String.Format("VALUES ('{0}', '{1}', 1, '{2}')",
-                    nombre.Replace("'", "''"),
-                    descripcion.Replace("'", "''"),
+                    nombre.Replace("\", "\\").Replace("'", "''"),
+                    descripcion.Replace("\", "\\").Replace("'", "''"),
                     BDTools._usuarioLogueado.Replace("'", "''"))
             )
             ' After reloading, the first profile alphabetically is selected, not the new one.
@@ -382,6 +388,10 @@ Public Class frmPerfilesAcceso
             ' The profile is only marked inactive, and this statement leaves its module rows
             ' untouched.
             BDTools.UpdateRegistrosS("UPDATE tbl_perfiles_acceso SET activo=0 WHERE id_perfil=" & _perfilActual)
+            _perfilActual = 0
+            MGrid.Rows.Clear()
+            LblPerfilActual.Text = ""
+            _dirty = False
             CargarPerfiles()
         Catch ex As Exception
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje,

@@ -5,6 +5,7 @@ Public Class frmPermisosUsuario
     Private _usuarioActual As String = ""
     Private _dirty As Boolean = False  'True si hay cambios sin guardar
     Private _todosUsuarios As New List(Of String)
+    Private _revirtiendo As Boolean = False  'True mientras se restaura la selección de la lista
 
     '========================================================================
     ' CONFIGURACIÓN DE COLUMNAS DEL GRID
@@ -132,15 +133,21 @@ Public Class frmPermisosUsuario
 
         ' Items.Clear while repainting the list can leave no selection; that case is ignored.
         If LstUsuarios.SelectedItem Is Nothing Then Exit Sub
+        If _revirtiendo Then Exit Sub
 
         'Si hay cambios sin guardar, avisar
         If _dirty Then
             Dim r As DialogResult = MessageBox.Show(
                 "Hay cambios sin guardar para el usuario anterior. ¿Descartar?",
                 "NANO Invoice", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
-            ' On No, _usuarioActual and the grid keep the previous user's edits, and _dirty stays
-            ' True.
-            If r <> DialogResult.Yes Then Exit Sub
+            ' On No, _usuarioActual and the grid keep the previous user's edits, _dirty stays
+            ' True, and the list selection goes back to the previous user.
+            If r <> DialogResult.Yes Then
+                _revirtiendo = True
+                LstUsuarios.SelectedIndex = LstUsuarios.Items.IndexOf(_usuarioActual)
+                _revirtiendo = False
+                Exit Sub
+            End If
             _dirty = False
         End If
 

@@ -17,6 +17,7 @@ Public Class frmProcesarAprobacion
     Private numeroOC As String
     Private usuarioAprobador As String
     Private nivelActual As Integer
+    Private cargaFallida As Boolean
 
     Public Enum TipoAccion
         Aprobar
@@ -167,7 +168,7 @@ Public Class frmProcesarAprobacion
 
                             ' Lets the caller see that nothing was loaded.
                             Me.DialogResult = DialogResult.Cancel
-                            Me.Close()
+                            cargaFallida = True
                         End If
                     End Using
                 End Using
@@ -330,6 +331,12 @@ Public Class frmProcesarAprobacion
     ''' Validaciones adicionales al cargar el formulario
     ''' </summary>
     Private Sub FrmProcesarAprobacion_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        If cargaFallida Then
+            Me.DialogResult = DialogResult.Cancel
+            Me.Close()
+            Return
+        End If
+
         ' Verificar permisos del usuario
         If Not VerificarPermisos() Then
             traceSource.TraceEvent(TraceEventType.Warning, 8002, $"Usuario sin permisos para aprobación ID: {idAprobacion}")

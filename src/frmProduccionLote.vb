@@ -11,8 +11,8 @@ Imports MySql.Data.MySqlClient
 Partial Public Class frmProduccionLote
 
     ''' <summary>
-    ''' Keyed by the combo's display text, which RecetaActual looks up again. Two recipes with the
-    ''' same article code and description share one key, so the later row wins.
+    ''' Keyed by the combo's display text, which RecetaActual looks up again. A repeated text gets
+    ''' the recipe id appended, so each recipe keeps its own key.
     ''' </summary>
     Private _recetas As New Dictionary(Of String, (Id As Integer, Articulo As String, Rend As Decimal, UM As String))
     ''' <summary>
@@ -53,6 +53,7 @@ Partial Public Class frmProduccionLote
                                  "WHERE r.estado=1 ORDER BY a.Descripcion")
         For Each r As DataRow In dt.Tables(0).Rows
             Dim txt As String = $"{r("id_articulo_prod")} — {r("Descripcion")}"
+            If _recetas.ContainsKey(txt) Then txt &= $" (receta {r("id")})"
             cboReceta.Items.Add(txt)
             _recetas(txt) = (Convert.ToInt32(r("id")), r("id_articulo_prod").ToString(),
                              Convert.ToDecimal(r("rendimiento")), If(IsDBNull(r("unidad_medida")), "", r("unidad_medida").ToString()))

@@ -253,7 +253,7 @@ Public Class frmProveedoresExplorador
             ' is null or empty.
             Dim direccion As String = If(Not String.IsNullOrEmpty(ri.DireccionCompleta), ri.DireccionCompleta, ri.DireccionFiscal)
             _repo.ActualizarDesdeSunat(idProv, ri.RazonSocial, direccion)
-            MessageBox.Show(Me, $"✅ Actualizado:{vbCrLf}{ri.RazonSocial}{vbCrLf}{ri.DireccionFiscal}", "Sincronizar SUNAT", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(Me, $"✅ Actualizado:{vbCrLf}{ri.RazonSocial}{vbCrLf}{direccion}", "Sincronizar SUNAT", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Cargar()
         Catch ex As Exception
             EventLogHelper.LogError("frmProveedoresExplorador.SincronizarSunat", ex, ruc)
@@ -265,7 +265,14 @@ Public Class frmProveedoresExplorador
 
     ''' <summary>Sincroniza en lote todos los proveedores activos con RUC pero sin dirección usando SUNAT.</summary>
     Private Async Sub SincronizarSunatTodos()
-        Dim dt As DataTable = _repo.ListarSinDireccion()
+        Dim dt As DataTable
+        Try
+            dt = _repo.ListarSinDireccion()
+        Catch ex As Exception
+            EventLogHelper.LogError("frmProveedoresExplorador.SincronizarSunatTodos", ex, Nothing)
+            MessageBox.Show(Me, "No se pudo consultar los proveedores: " & ex.Message, "Sincronizar SUNAT (lote)", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
         If dt Is Nothing OrElse dt.Rows.Count = 0 Then
             MessageBox.Show(Me, "No hay proveedores con RUC sin dirección.", "Sincronizar SUNAT (lote)", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return

@@ -47,7 +47,7 @@ Partial Public Class frmQRAcceso
 
     Private Function ServidorUrl() As String
         Try
-            Dim dt = HubEmpresas.Consultar(Cs(), "SELECT IFNULL(ip_lan,'') ip, puerto FROM tbl_servidor_impresion WHERE activo=1 LIMIT 1")
+            Dim dt = HubEmpresas.Consultar(Cs(), "SELECT IFNULL(ip_lan,'') ip, puerto FROM tbl_servidor_impresion WHERE activo=1 AND IFNULL(ip_lan,'')<>'' LIMIT 1")
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 Dim ip As String = Convert.ToString(dt.Rows(0)("ip")).Trim()
                 Dim puerto As Integer = Convert.ToInt32(dt.Rows(0)("puerto"))
@@ -195,14 +195,14 @@ Partial Public Class frmQRAcceso
         Dim urlApp As String = "https://instalador.example/app"
         _lblInstalarUrl.Text = urlApp
         Try
-            _picInstalar.Image = GenerarQr(urlApp, 240)
+            PonerImagen(_picInstalar, GenerarQr(urlApp, 240))
         Catch
         End Try
 
         ' Acople: sin servidor activo no hay acople posible, solo se puede instalar.
         Dim srv As String = ServidorUrl()
         If srv = "" Then
-            _picAcoplar.Image = Nothing
+            PonerImagen(_picAcoplar, Nothing)
             _lblAcoplar.Text = "Activa el servidor de impresión / API para acoplar."
             ' This also appears every time the devices dialog closes while no server is active.
             MessageBox.Show(Me, "La app se instala desde instalador.example (QR de la izquierda)." & vbCrLf & vbCrLf &
@@ -213,7 +213,7 @@ Partial Public Class frmQRAcceso
 
         Dim tok As String = TokenParaAcoplar()
         If tok = "" Then
-            _picAcoplar.Image = Nothing
+            PonerImagen(_picAcoplar, Nothing)
             _lblAcoplar.Text = "No se pudo preparar el acoplamiento."
             Return
         End If
@@ -230,7 +230,7 @@ Partial Public Class frmQRAcceso
         End If
         ' If encoding fails, the previous image stays, but the label below still shows the server.
         Try
-            _picAcoplar.Image = GenerarQr(payload, 240)
+            PonerImagen(_picAcoplar, GenerarQr(payload, 240))
         Catch
         End Try
         _lblAcoplar.Text = "Servidor " & srv
@@ -314,6 +314,12 @@ Partial Public Class frmQRAcceso
         Next
         Return sb.ToString()
     End Function
+
+    Private Sub PonerImagen(pic As PictureBox, img As Image)
+        Dim anterior As Image = pic.Image
+        pic.Image = img
+        If anterior IsNot Nothing AndAlso anterior IsNot img Then anterior.Dispose()
+    End Sub
 
     Private Function GenerarQr(contenido As String, ladoPx As Integer) As Bitmap
         Dim writer As New iTextSharp.text.pdf.qrcode.QRCodeWriter()

@@ -32,6 +32,9 @@ Public Class frmRedimirCupon
                                              Validar()
                                          End If
                                      End Sub
+        AddHandler txtCupon.TextChanged, Sub(s, e)
+                                             btnAplicar.Enabled = False : _validado = Nothing
+                                         End Sub
         lblInfo = New Label With {.Location = New Point(20, 86), .Size = New Size(390, 60), .Font = New Font("Segoe UI", 10.0!, FontStyle.Bold)}
         btnAplicar = New Button With {.Text = "Aplicar cupón", .Location = New Point(180, 165), .Size = New Size(140, 42),
             .BackColor = Color.FromArgb(43, 139, 43), .ForeColor = Color.White, .FlatStyle = FlatStyle.Flat,

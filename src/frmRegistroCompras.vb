@@ -85,6 +85,8 @@ Friend Class frmRegistroCompras
 
             Dim totalPendiente As Decimal = 0
             Dim totalVencido As Decimal = 0
+            Dim pendientePorMoneda As New Dictionary(Of String, Decimal)
+            Dim vencidoPorMoneda As New Dictionary(Of String, Decimal)
 
             If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
                 For Each row As DataRow In ds.Tables(0).Rows
@@ -99,6 +101,7 @@ Friend Class frmRegistroCompras
                     item.SubItems.Add(Format(Convert.ToDecimal(row("total")), "##,##0.00"))
                     item.SubItems.Add(Format(Convert.ToDecimal(row("total_pagado")), "##,##0.00"))
                     Dim saldo = Convert.ToDecimal(row("saldo"))
+                    Dim moneda = row("moneda").ToString
                     item.SubItems.Add(Format(saldo, "##,##0.00"))
                     item.SubItems.Add(row("estado").ToString)
                     Dim alerta = row("alerta").ToString
@@ -110,6 +113,7 @@ Friend Class frmRegistroCompras
                         item.BackColor = Color.FromArgb(255, 220, 220)
                         item.ForeColor = Color.DarkRed
                         totalVencido += saldo
+                        AcumularPorMoneda(vencidoPorMoneda, moneda, saldo)
                     ElseIf alerta = "POR VENCER" Then
                         item.BackColor = Color.FromArgb(255, 243, 200)
                     ElseIf alerta = "PAGADO" Then
@@ -119,6 +123,7 @@ Friend Class frmRegistroCompras
                     ' Acumular pendiente (excluir PAGADO)
                     If row("estado").ToString <> "PAGADO" Then
                         totalPendiente += saldo
+                        AcumularPorMoneda(pendientePorMoneda, moneda, saldo)
                     End If
 
                     LstCompras.Items.Add(item)
@@ -126,8 +131,12 @@ Friend Class frmRegistroCompras
             End If
 
             ' Actualizar panel de totales
-            lblTotalPendienteVal.Text = "S/ " & Format(totalPendiente, "##,##0.00")
-            lblTotalVencidoVal.Text = "S/ " & Format(totalVencido, "##,##0.00")
+            lblTotalPendienteVal.Text = FormatearTotales(pendientePorMoneda)
+            lblTotalVencidoVal.Text = FormatearTotales(vencidoPorMoneda)
+            ' With more than one currency the pending text is longer; the overdue labels follow
+            ' it so they are not drawn over it.
+            lblTotalVencido.Left = lblTotalPendienteVal.Right + 16
+            lblTotalVencidoVal.Left = lblTotalVencido.Right + 4
             lblTotalVencidoVal.ForeColor = If(totalVencido > 0, Color.DarkRed, Color.DarkGreen)
 
         Catch ex As Exception
@@ -283,5 +292,22 @@ Friend Class frmRegistroCompras
         Dim v As Decimal
         If Decimal.TryParse(texto.Replace(",", ""), v) Then Return v
         Return texto
+    End Function
+
+    Private Sub AcumularPorMoneda(totales As Dictionary(Of String, Decimal), moneda As String, monto As Decimal)
+        If totales.ContainsKey(moneda) Then
+            totales(moneda) += monto
+        Else
+            totales(moneda) = monto
+        End If
+    End Sub
+
+    Private Function FormatearTotales(totales As Dictionary(Of String, Decimal)) As String
+        If totales.Count = 0 Then Return "S/ " & Format(0D, "##,##0.00")
+        Dim partes As New List(Of String)
+        For Each kv In totales
+            partes.Add(If(kv.Key = "PEN", "S/", kv.Key) & " " & Format(kv.Value, "##,##0.00"))
+        Next
+        Return String.Join("  |  ", partes)
     End Function
 End Class

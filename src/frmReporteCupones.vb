@@ -89,7 +89,9 @@ Public Class frmReporteCupones
                 " Emitido, Vencimiento, IFNULL(beneficiario,'') beneficiario " &
                 "FROM tbl_cuponh" & where & " ORDER BY Emitido DESC, id_cupon LIMIT 2000")
             ' Repainting is suspended while the list is refilled.
-            lista.BeginUpdate() : lista.Items.Clear()
+            lista.BeginUpdate()
+            Try
+            lista.Items.Clear()
             If t IsNot Nothing Then
                 For Each fila As DataRow In t.Rows
                     Dim item As New ListViewItem(Convert.ToString(fila("id_cupon")))
@@ -111,7 +113,9 @@ Public Class frmReporteCupones
                     lista.Items.Add(item)
                 Next
             End If
-            lista.EndUpdate()
+            Finally
+                lista.EndUpdate()
+            End Try
         Catch ex As Exception
             ' Errors are only logged, and the labels keep their previous values.
             EventLogHelper.LogError("frmReporteCupones.Cargar", ex, Nothing)

@@ -192,6 +192,8 @@ Public Class frmResetUsuarios
         Try
             Cursor = Cursors.WaitCursor
             _registros = New List(Of Registro)
+            Dim noLeidas As New List(Of String)
+            Dim idsNoLeidas As New HashSet(Of String)
 
             ' Empresas a recorrer
             Dim empresas As List(Of DataRow)
@@ -280,6 +282,8 @@ Public Class frmResetUsuarios
                     Catch ex As Exception
                         EventLogHelper.LogInfo("frmResetUsuarios: no se pudo leer el padron",
                                                $"empresa={nombreEmp} bd={bd} error={ex.Message}")
+                        noLeidas.Add(nombreEmp)
+                        idsNoLeidas.Add(idEmp)
                     End Try
                 Next
 
@@ -292,12 +296,18 @@ Public Class frmResetUsuarios
                     Dim dre = _empresas.Rows.Cast(Of DataRow)().FirstOrDefault(Function(rr) rr("id").ToString() = g.IdEmpresa)
                     g.NombreEmpresa = If(dre IsNot Nothing, dre("Nombre").ToString(),
                                          If(g.TieneAcceso, $"{g.IdEmpresa} (no registrada)", SIN_EMPRESA))
+                    If idsNoLeidas.Contains(g.IdEmpresa) Then g.NombreEmpresa &= " (padrón no leído)"
                     _registros.Add(g)
                 Next
             End Using
 
             _registros = _registros.OrderBy(Function(r) r.Nombre).ThenBy(Function(r) r.NombreEmpresa).ToList()
             Pintar()
+            If noLeidas.Count > 0 Then
+                MessageBox.Show(Me, "No se pudo leer el padrón de usuarios de: " & String.Join(", ", noLeidas) & vbCrLf &
+                                "El diagnóstico de los usuarios de esas empresas no es confiable.",
+                                "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         Catch ex As Exception
             EventLogHelper.LogError("frmResetUsuarios.Cargar", ex, Nothing)
             MessageBox.Show(Me, "No se pudieron leer los usuarios: " & ex.Message,
@@ -659,13 +669,14 @@ Public Class frmResetUsuarios
     End Sub
 
     ''' <summary>
-    ''' Fusiona identidades duplicadas: cuando una misma persona (mismo usuario_local)
+    ''' Fusiona identidades duplicadas: cuando una misma persona (mismo usuario_local y mismo nombre)
     ''' tiene más de un usuario global. Conserva el más antiguo y repunta los accesos
     ''' de las demás hacia él; después elimina las identidades sobrantes.
     ''' </summary>
     Private Sub _btnUnificar_Click(sender As Object, e As EventArgs) Handles _btnUnificar.Click
         Try
-            ' ul -> lista de ids globales que comparten ese usuario_local
+            ' ul|nombre -> lista de ids globales que comparten ese usuario_local y ese nombre
+            ' (el mismo usuario_local en otra empresa puede ser otra persona)
             Dim grupos As New Dictionary(Of String, List(Of Integer))
             Dim nombres As New Dictionary(Of String, String)   ' nombre para mostrar
 
@@ -679,11 +690,11 @@ Public Class frmResetUsuarios
                     " ORDER BY a.id_usuario_local, g.id", cn)
                     Using dr = cm.ExecuteReader()
                         While dr.Read()
-                            Dim ul = dr("ul").ToString().Trim().ToLower()
+                            Dim ul = dr("ul").ToString().Trim().ToLower() & "|" & dr("nombre").ToString().Trim().ToLower()
                             Dim gid = Convert.ToInt32(dr("gid"))
                             If Not grupos.ContainsKey(ul) Then
                                 grupos(ul) = New List(Of Integer)
-                                nombres(ul) = dr("nombre").ToString()
+                                nombres(ul) = $"{dr("ul").ToString().Trim()} ({dr("nombre")})"
                             End If
                             If Not grupos(ul).Contains(gid) Then grupos(ul).Add(gid)
                         End While
@@ -699,7 +710,7 @@ Public Class frmResetUsuarios
 
                 Dim vista As New System.Text.StringBuilder()
                 For Each g In dupes.Take(20)
-                    vista.AppendLine($"  · {g.Key} ({nombres(g.Key)}) — {g.Value.Count} identidades")
+                    vista.AppendLine($"  · {nombres(g.Key)} — {g.Value.Count} identidades")
                 Next
                 If dupes.Count > 20 Then vista.AppendLine($"  … y {dupes.Count - 20} más")
 

@@ -222,7 +222,7 @@ Public Class frmRolesAprobacionOC
     ''' completamente y distribuye el espacio sobrante proporcionalmente.
     ''' </summary>
     Private Sub AutoSizeGrid()
-        Dim fontGrid As New Drawing.Font("Segoe UI", 9.0F)
+        Using fontGrid As New Drawing.Font("Segoe UI", 9.0F)
         Dim padding As Integer = 20 ' 10 px padding izq + 10 px padding der
         ' Row 0 is the header. At most 200 data rows are measured, so longer text further down may
         ' be clipped.
@@ -274,6 +274,7 @@ Public Class frmRolesAprobacionOC
                 gridRoles.Columns(col).Width = colWidths(col)
             Next
         End If
+        End Using
     End Sub
 
     Private Sub frmRolesAprobacionOC_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown

@@ -86,7 +86,7 @@ Public Class frmSalidasValorizadas
                 row.Cells("Valor").Value = (If(IsDBNull(dr("valor")), 0D, Convert.ToDecimal(dr("valor")))).ToString("N2")
                 row.Cells("Referencia").Value = dr("referencia").ToString()
             Next
-            lblDetalle.Text = $"Detalle — {gridResumen.CurrentRow.Cells("Responsable").Value} · {tipo}"
+            lblDetalle.Text = $"Detalle — {gridResumen.CurrentRow.Cells("Responsable").Value} · {gridResumen.CurrentRow.Cells("Tipo").Value}"
         Catch ex As Exception
             EventLogHelper.LogError("frmSalidasValorizadas.detalle", ex, Nothing)
         End Try

@@ -406,9 +406,11 @@ Public Class frmSalonEdicion
 
             Dim r = ds.Tables(0).Rows(0)
             _txtNombre.Text = r("Descripcion").ToString().Trim()
-            ' NumericUpDown.Value throws outside Minimum–Maximum, so the value is clamped. A room
-            ' with NULL orden and id 150 shows 99, and saving then stores 99.
-            _numOrden.Value = Math.Min(99, Math.Max(0, CInt(Val(r("orden").ToString()))))
+            ' NumericUpDown.Value throws outside Minimum–Maximum, so the maximum is raised to fit a
+            ' larger stored order and a negative one is clamped to 0.
+            Dim orden As Integer = CInt(Val(r("orden").ToString()))
+            _numOrden.Maximum = Math.Max(_numOrden.Maximum, orden)
+            _numOrden.Value = Math.Max(0, orden)
             _chkActivo.Checked = Val(r("activo").ToString()) = 1
             ' This sets the text even when the printer is not in the installed list.
             _cboImpresora.Text = r("impresora").ToString()

@@ -80,6 +80,13 @@ Public Module ApiServer
         End SyncLock
     End Sub
 
+    ''' <summary>True while the API's listener is open (Iniciar logs and swallows a failed start).</summary>
+    Public Function Escuchando() As Boolean
+        SyncLock _lock
+            Return _listener IsNot Nothing AndAlso _listener.IsListening
+        End SyncLock
+    End Function
+
     ''' <summary>Puerto de la API, leído de tbl_servidor_impresion para este
     ''' equipo. Sin puerto el servidor de la API queda apagado.</summary>
     Private Function PuertoConfigurado() As Integer

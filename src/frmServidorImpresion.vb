@@ -292,17 +292,20 @@ Public Class frmServidorImpresion
             If chkActivo.Checked Then
                 ' Arranca el worker y el servidor de la API (sólo las máquinas marcadas).
                 Try
-                    ' Start failures are ignored here. The success message below is shown either
-                    ' way.
+                    ' Start failures go on to the error message below instead of the success
+                    ' message.
                     ColaImpresionWorker.Iniciar()
                 Catch
+                    Throw
                 End Try
                 Try
                     ' Stopping before starting means an API that is already running comes back on
                     ' the newly saved port.
                     ApiServer.Detener()
                     ApiServer.Iniciar()
+                    If Not ApiServer.Escuchando() Then Throw New InvalidOperationException($"La API no pudo escuchar en el puerto {puerto} (¿puerto en uso?).")
                 Catch
+                    Throw
                 End Try
                 Dim msg = $"Esta máquina quedó como servidor.{vbCrLf}El APK se conecta a  {IpLocal()}:{puerto}"
                 If ext.Length > 0 Then msg &= $"{vbCrLf}Desde otra red:  {ext}"
@@ -371,7 +374,7 @@ Public Class frmServidorImpresion
                                MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
 
             Dim ext = txtUrlExterna.Text.Trim()
-            If ext.Length > 0 AndAlso Not ext.StartsWith("http", StringComparison.OrdinalIgnoreCase) Then ext = "http://" & ext
+            If ext.Length > 0 AndAlso Not ext.StartsWith("http://", StringComparison.OrdinalIgnoreCase) AndAlso Not ext.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then ext = "http://" & ext
             ext = ext.TrimEnd("/"c)
 
             ' Quita a la vieja y marca esta máquina.
@@ -389,12 +392,15 @@ Public Class frmServidorImpresion
             Try
                 ColaImpresionWorker.Iniciar()
             Catch
+                Throw
             End Try
             ' The API is restarted so it listens on the port just stored.
             Try
                 ApiServer.Detener()
                 ApiServer.Iniciar()
+                If Not ApiServer.Escuchando() Then Throw New InvalidOperationException($"La API no pudo escuchar en el puerto {puerto} (¿puerto en uso?).")
             Catch
+                Throw
             End Try
 
             MessageBox.Show(Me, $"Listo. Esta máquina ({_equipo}) es ahora el servidor en {IpLocal()}:{puerto}." _

@@ -171,8 +171,9 @@ Public Class frmStockComprometido
             Dim ds As DataSet = BDTools.CargaDS(q)
 
             _lv.BeginUpdate()
-            _lv.Items.Clear()
             Dim nPedidos As Integer = 0
+            Try
+            _lv.Items.Clear()
 
             ' A null DataSet, or one with no tables, leaves the list empty and the totals at 0.
             If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
@@ -228,7 +229,9 @@ Public Class frmStockComprometido
                 Next
             End If
 
-            _lv.EndUpdate()
+            Finally
+                _lv.EndUpdate()
+            End Try
             ' Unique orders are keyed on the "serie-pedido" text. For example, rows 1-10, 1-10 and
             ' 2-5 give "3 fila(s)" and "Pedidos únicos: 2".
             _lblTotal.Text = $"{nPedidos} fila(s) de compromiso  —  Pedidos únicos: " &

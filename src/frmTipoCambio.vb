@@ -26,7 +26,7 @@ Public Class frmTipoCambio
 
     Private Sub ArmarInterfaz()
         _grid = New Grid() With {.Dock = DockStyle.Fill}
-        _grid.SelectionMode = GridSelectionMode.Column
+        _grid.SelectionMode = GridSelectionMode.Row
         SourceGridStyleHelper.AplicarEstiloListado(_grid)
         _grid.AutoStretchColumnsToFitWidth = False
 

@@ -124,6 +124,7 @@ Public Class frmTiposMovimiento
         Try
             Dim dt = _repo.Listar(_txtFiltro.Text, _chkSoloActivos.Checked)
             _lv.BeginUpdate()
+            Try
             _lv.Items.Clear()
             For Each r As DataRow In dt.Rows
                 ' A null Estado counts as 0, so that row is listed as INACTIVO.
@@ -147,7 +148,9 @@ Public Class frmTiposMovimiento
                 it.Tag = r("id").ToString() & "|" & clase
                 _lv.Items.Add(it)
             Next
-            _lv.EndUpdate()
+            Finally
+                _lv.EndUpdate()
+            End Try
             ' The total is the number of rows returned after the text and active filters.
             _lblTotal.Text = $"{dt.Rows.Count} tipo(s) de movimiento"
         Catch ex As Exception

@@ -63,7 +63,7 @@ Public Class reporteCobrarVendedor
                 Dim Path As String = PDFInvocador.PdfCobraVendedor(itemx.Text, strPath)
                 ' The PDF is deleted only when the send reports success. On failure it stays in
                 ' the temp folder.
-                If EmailElectronico(Path, itemx.Text) Then
+                If EmailElectronico(Path, itemx.Text) AndAlso System.IO.File.Exists(Path) Then
                     System.IO.File.Delete(Path)
                 End If
             End If
@@ -276,15 +276,16 @@ Public Class reporteCobrarVendedor
                 mail.Body = strBody
                 mail.BodyEncoding = Encoding.UTF8
                 mail.IsBodyHtml = True
-                Dim ems As New SmtpClient
+                Using ems As New SmtpClient
                 ems.Host = HostEmail
                 ' The port is always 587; host, SSL and credentials come from shared settings.
                 ems.Port = 587
                 ems.EnableSsl = SslEmail
                 ems.Credentials = New System.Net.NetworkCredential(UserEmail, PassEmail)
                 ems.Send(mail)
+                End Using
             Else
-                My.Computer.FileSystem.DeleteDirectory(RutaDoc, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If System.IO.File.Exists(RutaDoc) Then System.IO.File.Delete(RutaDoc)
             End If
 
             Return True

@@ -51,7 +51,7 @@ Public Class GuiaItem
     Private Sub TxtCodigo_TextChanged(sender As Object, e As EventArgs) Handles TxtCodigo.TextChanged
         Dim dtArticulo As New DataSet
         ' Column positions are fixed by the zero placeholders; the reads below use indexes 0 (id),
-        ' 3 (id_tax), 6 (descripcion) and 7 (Umedida), so reordering the select breaks them.
+        ' 3 (id_tax), 4 (inventariable), 6 (descripcion) and 7 (Umedida), so reordering the select breaks them.
         dtArticulo = CargaDS("select id,0,0,id_tax, inventariable, 0,descripcion,Umedida from tbl_articulos where id='" & SqlTexto(TxtCodigo.Text) & "' ")
         ' Only exactly one matching row counts as found; no row or duplicate rows clear the
         ' fields.
@@ -64,6 +64,7 @@ Public Class GuiaItem
                 LblStock.Text = "0.00"
             End If
             Id_Tax = CInt(dtArticulo.Tables(0).Rows(0).Item(3).ToString) 'id impuesto
+            FacInventario = If(IsDBNull(dtArticulo.Tables(0).Rows(0).Item(4)), 0, Convert.ToInt32(dtArticulo.Tables(0).Rows(0).Item(4)))
 
             LblArt.Text = dtArticulo.Tables(0).Rows(0).Item(6).ToString
             lblUmed.Text = dtArticulo.Tables(0).Rows(0).Item(7).ToString
@@ -85,6 +86,7 @@ Public Class GuiaItem
             Precio = 0
 
             Id_Tax = 0
+            FacInventario = 0
 
             LblArt.BackColor = Color.Red
             lblUmed.BackColor = Color.Red

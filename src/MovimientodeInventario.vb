@@ -53,7 +53,7 @@ Public Class MovimientodeInventario
             If TxtCliente.Text.Trim.Length > 0 Then
                 STR = STR &
         IIf(Len(STR.Trim()) > 0, " AND", "") &
-       "  SOCIO like '%" & TxtCliente.Text.Replace("'", "''") & "%'"
+       "  SOCIO like '%" & TxtCliente.Text.Replace("\", "\\").Replace("'", "''") & "%'"
             End If
             If STR.Trim.Length > 0 Then
                 STR = " and " & STR
@@ -94,13 +94,13 @@ Public Class MovimientodeInventario
             If TxtCliente.Text.Trim.Length > 0 Then
                 STR = STR &
         IIf(Len(STR.Trim()) > 0, " AND", "") &
-       "  SOCIO like '%" & TxtCliente.Text.Replace("'", "''") & "%'"
+       "  SOCIO like '%" & TxtCliente.Text.Replace("\", "\\").Replace("'", "''") & "%'"
             End If
             'FILTRO DE DESCRIPCION DE ARTICULO
             If TxtCom.Text.Trim.Length > 0 Then
                 STR = STR &
         IIf(Len(STR.Trim()) > 0, " AND", "") &
-       "  descripcion like '%" & TxtCom.Text.Replace("'", "''") & "%'"
+       "  descripcion like '%" & TxtCom.Text.Replace("\", "\\").Replace("'", "''") & "%'"
             End If
             If STR.Trim.Length > 0 Then
                 STR = " and " & STR

@@ -699,4 +699,29 @@ Public Class P10Tests
         End Using
         Assert.Equal(imagen, CType(Sql("SELECT Imagen FROM tbl_categorias WHERE id=@i", Parametro("@i", id)), Byte()))
     End Sub
+
+    ' ── issue 45: ajustes de inventario ─────────────────────────
+
+    ' J39: un borrador que luego se envía a aprobación sigue siendo un solo ajuste, con sus líneas al día.
+    <Fact>
+    Public Sub AjusteBorradorLuegoEnviado_EsUnSoloAjuste()
+        Dim art = Articulo("TE BORRADOR")
+        Dim just = "Borrador revisado " & Codigo("J")
+        Using frm As New frmAjusteInventario()
+            frm.Show()
+            Application.DoEvents()
+            Miembro(Of TextBox)(frm, "txtJustificacion").Text = just
+            Dim grid = Miembro(Of DataGridView)(frm, "grid")
+            Dim i = grid.Rows.Add()
+            grid.Rows(i).Cells("Articulo").Value = art
+            Llamar(frm, "grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("Articulo").Index, i))
+            grid.Rows(i).Cells("Cantidad").Value = "2"
+            Llamar(frm, "Guardar", "BORRADOR")
+            grid.Rows(i).Cells("Cantidad").Value = "3"
+            Llamar(frm, "Guardar", "PENDIENTE")
+        End Using
+        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ajustes_inventario WHERE justificacion=@j", Parametro("@j", just))))
+        Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE justificacion=@j", Parametro("@j", just)))
+        Assert.Equal(3D, Convert.ToDecimal(Sql("SELECT SUM(d.cantidad) FROM tbl_ajustes_inventario_detalle d JOIN tbl_ajustes_inventario a ON a.id=d.id_ajuste WHERE a.justificacion=@j", Parametro("@j", just))))
+    End Sub
 End Class

@@ -499,4 +499,35 @@ Public Class P04Tests
         Assert.Empty(New SunatScraper().ObtenerEstablecimientosAnexos(mal, "X"))
     End Sub
 
+    ' ── issue 45: guía manual ─────────────────────────────────────
+
+    ' Una línea de guía de un artículo con control de inventario no pasa del stock disponible.
+    <Fact>
+    Public Sub GuiaManual_LineaMayorQueElStockNoSeAgrega()
+        Dim ruc As String = Nothing, art As String = Nothing
+        Dim s As Integer = Preparar(ruc, art)
+        Dim doc = PorDefecto(Of Guiadoc)()
+        Try
+            doc.Tag = "Nuevo"
+            doc.Show()
+            Miembro(Of TextBox)(doc, "TxtSerie").Text = s.ToString()
+            AutoCompleteModule.EstablecerTextoSilencioso(Miembro(Of TextBox)(doc, "DtAlm"), "ALMACEN PRINCIPAL", "1")
+            Miembro(Of TextBox)(doc, "TxtRucCliente").Text = ruc
+            Assert.True(CBool(Llamar(doc, "GuardarCabecera")))
+            Dim item As New GuiaItem()
+            Using r As New Respondedor()
+                For Each cant In {"150", "30"}
+                    Miembro(Of TextBox)(item, "TxtCodigo").Text = art & "A"
+                    Miembro(Of TextBox)(item, "TxtCantidad").Text = cant
+                    Clic(item, "CmdAceptar_Click")
+                Next
+                Assert.Contains(r.Mensajes, Function(m) m.Contains("No hay disponibilidad suficiente"))
+            End Using
+            item.Dispose()
+        Finally
+            doc.Close()
+        End Try
+        Assert.Equal(30D, Convert.ToDecimal(Sql("SELECT SUM(Cantidad) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
+    End Sub
+
 End Class

@@ -621,4 +621,23 @@ Public Class P09Tests
         Assert.True(New EscPosDocumentoVenta(impresora, DatabaseHelper.ConnectionString).Imprimir(1, venta, True, "MESA T9", 1))
         Assert.Contains("FECHA: " & hora.ToString("dd/MM/yyyy HH:mm"), IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(858)))
     End Sub
+
+    ' ── issue 45: recetas ─────────────────────────────────────────
+
+    ''' <summary>J46: editar y guardar una receta con porciones fraccionarias y una cantidad de cinco
+    ''' decimales guarda los mismos valores, sin redondearlos.</summary>
+    <Fact>
+    Public Sub J46_RecetaEditadaConservaPorcionesYCantidadesConDecimales()
+        Dim prod As String = "", a As String = "", b As String = ""
+        Dim rec As Integer = RecetaConStock(prod, a, b)
+        Sql("UPDATE tbl_recetas SET porciones=2.5, unidad_porcion='tajada' WHERE id=@r; UPDATE tbl_recetas_detalle SET cantidad=0.12345 WHERE id_receta=@r AND sec=1", Parametro("@r", rec))
+        Dim t = Responder(DialogResult.OK)
+        Using f As New Receta() With {.Tag = "Editar", .IdRecetaEditar = rec}
+            Llamar(f, "Receta_Load", f, EventArgs.Empty)
+            Llamar(f, "btnGuardar_Click", Nothing, EventArgs.Empty)
+        End Using
+        t.Stop()
+        Assert.Equal(2.5D, Convert.ToDecimal(Sql("SELECT porciones FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))))
+        Assert.Equal(0.12345D, Convert.ToDecimal(Sql("SELECT cantidad FROM tbl_recetas_detalle WHERE id_receta=@r AND sec=1", Parametro("@r", rec))))
+    End Sub
 End Class

@@ -115,11 +115,14 @@ Public Class Stock
 
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click
         ActivaTools(False)
-        Dim xClassExport As New xmlClassExport
-        Dim nomfile As String = xClassExport.ExportListView(LstDetalle)
-        ExcelXmlExporter.OpenWithSpreadsheetApp(nomfile)
-        ActivaTools(True)
-        ActivaToolsP(True)
+        Try
+            Dim xClassExport As New xmlClassExport
+            Dim nomfile As String = xClassExport.ExportListView(LstDetalle)
+            ExcelXmlExporter.OpenWithSpreadsheetApp(nomfile)
+        Finally
+            ActivaTools(True)
+            ActivaToolsP(True)
+        End Try
     End Sub
 
     Private Sub btnkardex_Click(sender As Object, e As EventArgs) Handles btnkardex.Click

@@ -423,4 +423,16 @@ Public Class P03Tests
             BDTools.UpdateRegistrosS("UPDATE tbl_empresa SET Nombre='" & nombre.Replace("'", "''") & "'")
         End Try
     End Sub
+
+    ' ── issue 45 ───────────────────────────────────────────────────────
+
+    ' J20: a receipt stuck in sending for 5 days and just checked in SUNAT stays blocked, and the
+    ' message says why (receipts go through their daily summary).
+    <Fact>
+    Public Sub AnularYReemitir_BoletaEstancadaYVerificadaDiceElMotivo()
+        Dim doc As Integer = NumeroNuevo()
+        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{P03Fixture.RUC}','B','03',903,{doc},NOW() - INTERVAL 5 DAY,'FIRMADO','ENVIADO','PENDIENTE')")
+        ReemisionLocal.MarcarVerificadoSinCdr("03", 903, doc)
+        Assert.Contains("Las boletas en proceso de envío no se pueden liberar", ReemisionLocal.MotivoBloqueoReemision("03", 903, doc))
+    End Sub
 End Class

@@ -651,4 +651,23 @@ Public Class P08Tests
         Assert.Equal(50D, SaldoCxC(nro))
     End Sub
 
+    ' ── issue 45 ───────────────────────────────────────────────────────
+
+    ' J19: a line blocked by a negative return that is then typed over the pending quantity is reset
+    ' to 0, and with nothing blocked the note can be issued again.
+    <Fact>
+    Public Sub NotaDeCreditoPorDevolucion_LineaCorregidaDesbloqueaEmitir()
+        Dim ruc As String = Nothing, fac As Integer
+        Dim frm = NotaDeFactura(Of NotaCreditoParcial)(ruc, fac)
+        Dim grid = CType(Miembro(frm, "Lstorden"), DataGridView)
+        Dim emitir = CType(Miembro(frm, "CmdSave"), ToolStripButton)
+        grid.Rows(1).Cells(4).Value = "-1"
+        Llamar(frm, "Lstorden_CellEndEdit", grid, New DataGridViewCellEventArgs(4, 1))
+        Assert.False(emitir.Enabled)
+        grid.Rows(1).Cells(4).Value = "99"
+        Using r As New Respondedor()
+            Llamar(frm, "Lstorden_CellEndEdit", grid, New DataGridViewCellEventArgs(4, 1))
+        End Using
+        Assert.True(emitir.Enabled)
+    End Sub
 End Class

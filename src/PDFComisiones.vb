@@ -252,7 +252,7 @@ Public Class PDFComisiones
             Texto = "Final de Documento"
         End If
 
-        If writer.PageNumber < TotalPge AndAlso TotalPge > writer.PageNumber Then
+        If Texto <> "" Then
             Dim celda_letras As New PdfPCell(New Phrase(Texto, FontDocument))
             celda_letras.Border = Rectangle.TOP_BORDER
             celda_letras.HorizontalAlignment = Element.ALIGN_RIGHT

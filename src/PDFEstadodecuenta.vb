@@ -361,10 +361,10 @@ Public Class PDFEstadodecuenta
             Aviso = "Final de Documento"
         End If
 
-        ' The continuation notice with its top border is added only on pages numbered below
+        ' The notice with its top border is added only on pages numbered up to
         ' TotalPge. Later pages get only the spacer and the page number.
-        If writer.PageNumber < TotalPge Then
-            If TotalPge > writer.PageNumber Then
+        If writer.PageNumber <= TotalPge Then
+            If TotalPge >= writer.PageNumber Then
                 Dim celAviso As New PdfPCell(New Phrase(Aviso, FontDocument))
                 celAviso.Border = PdfPCell.TOP_BORDER
                 celAviso.HorizontalAlignment = PdfPCell.ALIGN_RIGHT

@@ -238,8 +238,8 @@ Public Class PdfCobrarVendedor
         ElseIf (writer.PageNumber = Declaraciones.TotalPge) Then
             mensaje = "Final de Documento"
         End If
-        ' The continuation note is added only on pages numbered below TotalPge.
-        If Declaraciones.TotalPge > writer.PageNumber Then
+        ' The note is added on every page that has a message, including the last page.
+        If mensaje <> "" Then
             Dim docCell As PdfPCell
             docCell = New PdfPCell(New Phrase(mensaje, Declaraciones.FontDocument))
             ' 1 is Rectangle.TOP_BORDER, so only a line above the note is drawn.

@@ -565,4 +565,17 @@ Public Class P12Tests
         Assert.Equal(esperado, MoneyToText.Enletras(monto))
     End Sub
 
+    ' ── ticket de 80 mm: datos del cliente ─────────────────────────────
+
+    ''' <summary>Un cliente sin ubigeo (el de Factura no lo tiene) sale en el ticket PDF de 80 mm con su dirección.</summary>
+    <Fact>
+    Public Sub Ticket80mm_ClienteSinUbigeo_ImprimeSuDireccion()
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc)
+        Declaraciones.Ruta = Carpeta("ticketdir")
+        PDFTicket80mm.PdfTickets80mm(1, nro, "01", "", 2, False)
+        Dim ticket = TextoPdf(Directory.GetFiles(Declaraciones.Ruta, "*.pdf").Single())
+        Assert.Contains("DIR: JR. P12 123", ticket)
+    End Sub
+
 End Class

@@ -362,6 +362,7 @@ Module ExcelCajaChicaA4
                             "LEFT JOIN tbl_tipcomp t ON t.id = d.tipdoc AND t.facturacion IN (0,1) " &
                             "WHERE d.id=" + idCaja.ToString + " ORDER BY d.seq"
         Dim ds As DataSet = BDTools.CargaDS(sql)
+        If ds Is Nothing Then Throw New Exception("No se pudo leer el detalle de la caja chica #" & idCaja)
         If ds IsNot Nothing AndAlso ds.Tables(0).Rows.Count > 0 Then
             For Each r In ds.Tables(0).Rows
                 lista.Add(New DetRow With {
@@ -407,8 +408,8 @@ Module ExcelCajaChicaA4
             End If
         Catch
         End Try
-        ' A failure here leaves only what the block above added. Its Catch keeps the export going
-        ' with a shorter or empty list.
+        ' A failure here is passed to the caller, so the export is not written without its
+        ' assignments.
         Try
             CajaChicaOrigen.AsegurarEsquemaAsignaciones()
             ' Entries linked to another caja (id_cajah not null) get "(caja nro <serie>)" appended
@@ -417,6 +418,7 @@ Module ExcelCajaChicaA4
             Dim dsa As DataSet = BDTools.CargaDS("SELECT fecha, monto, CASE WHEN id_cajah IS NULL THEN tipo " +
                 "ELSE CONCAT(tipo, ' (caja nro ', caja_serie, ')') END AS tipo, descripcion, usuario " +
                 "FROM tbl_cajachica_asignaciones WHERE id_caja=" + idCaja.ToString + " ORDER BY fecha, id")
+            If dsa Is Nothing Then Throw New Exception("No se pudieron leer las asignaciones de la caja chica #" & idCaja)
             If dsa IsNot Nothing AndAlso dsa.Tables.Count > 0 Then
                 For Each ra As DataRow In dsa.Tables(0).Rows
                     lista.Add(New AsigRow With {
@@ -428,6 +430,7 @@ Module ExcelCajaChicaA4
                 Next
             End If
         Catch
+            Throw
         End Try
         Return lista
     End Function

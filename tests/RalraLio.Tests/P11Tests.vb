@@ -767,4 +767,27 @@ Public Class P11Tests
         Assert.Equal(2D, Convert.ToDecimal(Sql("SELECT cantidad FROM tbl_auditoria_anulaciones_detalle WHERE id_aud=@a AND sec=1 AND id_articulo='ART-P11'", Parametro("@a", idAud))))
     End Sub
 
+    ' ── unificar identidades (issue #45) ────────────────────────────────
+
+    <Fact>
+    Public Sub UnificarDuplicados_NoFundeAOtraPersonaConElMismoUsuarioEnOtraEmpresa()
+        Dim u = Nuevo("p11u")
+        Dim gid = Function(emp As String, nombre As String) As Integer
+                      Central("INSERT INTO tbl_usuarios_globales (email, nombre, password_hash, estado, fecha_creacion) VALUES (@m, @n, SHA2('x',256), 1, NOW())",
+                              Parametro("@m", "local:" & emp & ":" & u), Parametro("@n", nombre))
+                      Dim id = Convert.ToInt32(Central("SELECT id FROM tbl_usuarios_globales WHERE email=@m", Parametro("@m", "local:" & emp & ":" & u)))
+                      Central("INSERT INTO tbl_accesos (id, id_usuario, id_usuario_global, id_empresa, id_usuario_local, canal, estado) VALUES ('', '', @g, @e, @u, 'AMBOS', 1)",
+                              Parametro("@g", id), Parametro("@e", emp), Parametro("@u", u))
+                      Return id
+                  End Function
+        Dim ana = gid("P11U1", "ANA " & u), luis = gid("P11U2", "LUIS " & u), anaOtra = gid("P11U3", "ANA " & u)
+        Using frm = Abierto(New frmResetUsuarios()), r As New Respondedor()
+            Clic(frm, "_btnUnificar_Click")
+        End Using
+        Dim dueño = Function(emp As String) Convert.ToInt32(Central("SELECT id_usuario_global FROM tbl_accesos WHERE id_empresa=@e AND id_usuario_local=@u", Parametro("@e", emp), Parametro("@u", u)))
+        Assert.Equal(luis, dueño("P11U2"))                    ' otra persona: conserva su identidad y su clave
+        Assert.Equal(ana, dueño("P11U3"))                     ' la misma persona: se reúne bajo la más antigua
+        Assert.Equal(0L, Convert.ToInt64(Central("SELECT COUNT(*) FROM tbl_usuarios_globales WHERE id=@g", Parametro("@g", anaOtra))))
+    End Sub
+
 End Class

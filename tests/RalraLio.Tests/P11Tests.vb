@@ -790,4 +790,22 @@ Public Class P11Tests
         Assert.Equal(0L, Convert.ToInt64(Central("SELECT COUNT(*) FROM tbl_usuarios_globales WHERE id=@g", Parametro("@g", anaOtra))))
     End Sub
 
+    <Fact>
+    Public Sub Usuarios_AdministradorSinSeriesMarcadasLasPierde()
+        Dim u = Nuevo("p11s")
+        CrearUsuario(u, "clave123")
+        Sql("INSERT INTO tbl_usuterminal VALUES (@u, 'PD', 1)", Parametro("@u", u))
+        Declaraciones.LoginCentralActivo = True
+        Using frm = Abierto(New Usuario()), r As New Respondedor()
+            Miembro(Of TextBox)(frm, "TxtId").Text = u
+            Miembro(Of CheckBox)(frm, "chkadmin").Checked = True
+            For Each it As ListViewItem In Miembro(Of ListView)(frm, "lstDetalle").Items
+                it.Checked = False
+            Next
+            Clic(frm, "CmdAceptar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("Se guardó la información"))
+        End Using
+        Assert.Equal(0L, Sql("SELECT COUNT(*) FROM tbl_usuterminal WHERE id_usuario=@u", Parametro("@u", u)))
+    End Sub
+
 End Class

@@ -172,9 +172,9 @@ Public Module OCStandards
                 If pnl IsNot Nothing AndAlso pnl.Dock = DockStyle.Fill Then
                     Dim bottomHoja As Integer = 0
                     For Each k As Control In pnl.Controls
-                        ' Uses the tallest single visible leaf plus its vertical margins; the
-                        ' leaves' positions inside the panel are not used.
-                        If k.Visible Then bottomHoja = Math.Max(bottomHoja, k.Height + k.Margin.Top + k.Margin.Bottom)
+                        ' Uses the lowest bottom of the visible leaves plus its bottom margin,
+                        ' so every row of filters inside the panel is counted.
+                        If k.Visible Then bottomHoja = Math.Max(bottomHoja, k.Bottom + k.Margin.Bottom)
                     Next
                     alto = Math.Max(alto, bottomHoja + pnl.Padding.Vertical)
                 Else

@@ -67,8 +67,8 @@ Partial Public Class frmAgregarDocumentoOC
     End Sub
 
     ''' <summary>
-    ''' The caller must set IdDocumentoEditar before calling this. Load errors are only logged, and
-    ''' the dialog keeps whatever fields were already filled.
+    ''' The caller must set IdDocumentoEditar before calling this. Load errors are logged and shown,
+    ''' and saving is disabled; the dialog keeps whatever fields were already filled.
     ''' </summary>
     Public Sub CargarDatosParaEdicion()
         If IdDocumentoEditar <= 0 Then Return
@@ -124,6 +124,8 @@ Partial Public Class frmAgregarDocumentoOC
 
         Catch ex As Exception
             EventLogHelper.LogError("CargarDatosParaEdicion", ex, $"id={IdDocumentoEditar}")
+            MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Error al cargar el documento: {ex.Message}", MessageBoxEffects.MessageType.ErrorType)
+            btnGuardar.Enabled = False
         End Try
     End Sub
 

@@ -483,12 +483,12 @@ Partial Public Class frmEditarRecepcion
                 ' Si todas las recepciones válidas están verificadas, cerrar la orden;
                 ' en caso contrario queda como recibida en su totalidad.
                 Dim todasVerificadas = True, hayRecepcionesValidas = False
-                ' CERRADA needs every non-rejected receipt to be VERIFICADA; the loop stops at the
-                ' first one that is not.
+                ' CERRADA needs every non-rejected receipt to be VERIFICADA or CONTABILIZADA; the
+                ' loop stops at the first one that is not.
                 For Each recepcion In _historialRecepciones
                     If recepcion.EstadoRecepcion <> "RECHAZADA" Then
                         hayRecepcionesValidas = True
-                        If recepcion.EstadoRecepcion <> "VERIFICADA" Then
+                        If recepcion.EstadoRecepcion <> "VERIFICADA" AndAlso recepcion.EstadoRecepcion <> "CONTABILIZADA" Then
                             todasVerificadas = False
                             Exit For
                         End If

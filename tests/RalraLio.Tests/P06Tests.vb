@@ -359,4 +359,40 @@ Public Class P06Tests
         Assert.Equal(d.RazonEmisor, contrib.RazonSocial)
     End Sub
 
+    ' ── recepciones: cierre de la orden y tipo TOTAL (issue #45) ──
+
+    <Fact>
+    Public Sub UltimaRecepcionVerificada_CierraLaOrdenAunqueLaAnteriorEsteContabilizada()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        For Each cant In {({10D, 0D}), ({0D, 4D})}
+            Using frm = RecepcionConCantidades(idOC, cant)
+                CType(Miembro(frm, "txtNumeroFactura"), TextBox).Text = "F002-" & (7000 + _sec + cant(1)).ToString()
+                Clic(frm, "btnGuardar_Click")
+                Using Responder(DialogResult.Yes)
+                    Clic(frm, "btnRegistrarRecepcion_Click")
+                    Clic(frm, "btnVerificarRecepcion_Click")
+                End Using
+                frm.Close()
+            End Using
+            ' Contabilidad toma el primer ingreso antes de que llegue el resto.
+            If cant(1) = 0D Then Sql("UPDATE tbl_oc_recepciones SET estado_recepcion = 'CONTABILIZADA' WHERE id_oc = @o", New MySqlParameter("@o", idOC))
+        Next
+        Assert.Equal("CERRADA", EstadoOC(idOC))
+    End Sub
+
+    <Fact>
+    Public Sub CambioATotal_CompletaLoPendienteSobreLoYaAnotado()
+        Dim codA As String = Nothing, codB As String = Nothing
+        Dim idOC As Integer = OrdenAprobada(codA, codB)
+        Using frm = RecepcionConCantidades(idOC, 4D, 0D)
+            Llamar(frm, "ActualizarDetallesDesdeDataGridView")
+            CType(Miembro(frm, "cboTipoRecepcion"), ComboBox).SelectedItem = "TOTAL"
+            Dim rec = CType(Miembro(frm, "_recepcion"), Recepcion)
+            Assert.Equal(10D, rec.Detalles(0).CantidadRecibida)
+            Assert.Equal(4D, rec.Detalles(1).CantidadRecibida)
+            frm.Close()
+        End Using
+    End Sub
+
 End Class

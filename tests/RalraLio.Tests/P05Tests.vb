@@ -207,4 +207,18 @@ Public Class P05Tests
         Assert.True(OCEstadosHelper.PermiteRecepcion("APROBADA"))
     End Sub
 
+    ' ── gestión de órdenes: panel de filtros (issue #45) ──────────
+
+    <Fact>
+    Public Sub GestionDeOrdenes_MuestraLaFilaDeFiltrosPorFecha()
+        Using g As New frmGestionOrdenesCompra()
+            g.Show()
+            For i As Integer = 1 To 10 : Windows.Forms.Application.DoEvents() : Next
+            Dim panel = Miembro(Of Windows.Forms.SplitContainer)(g, "SplitContainer").Panel1
+            Dim hasta = Miembro(Of Windows.Forms.DateTimePicker)(g, "dtpFiltroFechaHasta")
+            Assert.True(panel.RectangleToScreen(panel.ClientRectangle).Bottom >= hasta.RectangleToScreen(hasta.ClientRectangle).Bottom)
+            g.Close()
+        End Using
+    End Sub
+
 End Class

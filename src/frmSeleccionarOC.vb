@@ -231,6 +231,7 @@ Public Class frmSeleccionarOC
             ' px gives 118, and text measuring 400 px is capped at 350.
             sgOC.Columns(col).Width = Math.Min(maxWidth, 350)
         Next
+        headerFont.Dispose()
     End Sub
 
     Private Function ObtenerFilaSeleccionada() As DataRowView

@@ -221,4 +221,13 @@ Public Class P05Tests
         End Using
     End Sub
 
+    ' ── issue #45: el diálogo de una aprobación que no existe ──
+
+    <Fact>
+    Public Sub ProcesarAprobacion_QueNoExiste_SeCierraConCancelar()
+        Using frm As New frmProcesarAprobacion(-1, frmProcesarAprobacion.TipoAccion.Aprobar)
+            Assert.Equal(System.Windows.Forms.DialogResult.Cancel, frm.ShowDialog())
+        End Using
+    End Sub
+
 End Class

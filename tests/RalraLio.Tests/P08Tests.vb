@@ -670,4 +670,73 @@ Public Class P08Tests
         End Using
         Assert.True(emitir.Enabled)
     End Sub
+
+    ' ── issue #45: caja sin serie, cuentas por pagar de dos proveedores con el mismo número ──
+
+    <Fact>
+    Public Sub Caja_UsuarioSinSerie_AbreElFormularioYAvisaQueFaltaLaSerie()
+        Dim usu As String = "p08s" & NumeroNuevo()
+        Sql("INSERT INTO tbl_usuarios (id, Nombres, Estado) VALUES (@u, 'SIN SERIE P08', 1)", Parametro("@u", usu))
+        BDTools._usuarioLogueado = usu
+        Using r As New Respondedor()
+            Dim frm = NuevaCaja()
+            Assert.Equal("APERTURE CAJA", CType(Miembro(frm, "LblEstado"), Control).Text)
+            Clic(frm, "CmdAceptar_Click")
+            Assert.Contains(r.Mensajes, Function(m) m.Contains("Debe configurar una serie"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CuentaPorPagar_ElPagoDeUnProveedorNoSaldaElMismoNumeroDeOtro_YSincronizarNoReviveLaAnulada()
+        Dim nro As String = NumeroNuevo().ToString()
+        Dim Compra = Function(ruc As String, estado As String) Convert.ToInt32(Sql(
+            "INSERT INTO tbl_compras_cabecera (ruc_proveedor, razon_social, tipo_doc, serie, numero, fecha_emision, total, estado) " &
+            "VALUES (@r, @s, '01', 'F811', @n, CURDATE(), 100, @e); SELECT LAST_INSERT_ID();",
+            Parametro("@r", ruc), Parametro("@s", "PROVEEDOR P08 " & ruc), Parametro("@n", nro), Parametro("@e", estado)))
+        Dim pagada = Compra("20999999981", "PAGADO"), otra = Compra("20999999982", "PENDIENTE"), anulada = Compra("20999999983", "ANULADO")
+        Sql("INSERT INTO tbl_compras_pago (id_compra, fecha_pago, monto, tipo_pago) VALUES (@c, CURDATE(), 100, 'EFECTIVO')", Parametro("@c", pagada))
+
+        Dim cxp = Crear("frmCuentasxPagar")
+        Llamar(cxp, "ConfigurarColumnas")
+        Using r As New Respondedor()
+            Clic(cxp, "btnSincronizar_Click")
+        End Using
+        Texto(cxp, "txtBuscar", nro)
+        Dim lst = CType(Miembro(cxp, "LstCxP"), ListView)
+        Assert.Equal({"PAGADO", "PENDIENTE"}, lst.Items.Cast(Of ListViewItem)().Where(Function(i) i.SubItems(3).Text = "F811-" & nro).
+                     OrderBy(Function(i) CInt(i.Text)).Select(Function(i) i.SubItems(11).Text).ToArray())
+        Assert.Equal("100.00", Fila(lst, 0, otra.ToString()).SubItems(10).Text)
+        Assert.Equal("ANULADO", Sql("SELECT estado FROM tbl_compras_cabecera WHERE id = @c", Parametro("@c", anulada)))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentosPorCobrar_LaCuentaDelClienteSeAbreDesdeTodosYDesdeElResumenPorCliente()
+        Dim ruc As String = Nothing
+        Dim nro As Integer = FacturaCredito(90D, ruc)
+        Dim principal = PorDefecto(Of Main)()
+        principal.DockPanel.Theme = New WeifenLuo.WinFormsUI.Docking.VS2015BlueTheme()
+        Dim marco As New Form With {.Size = New Drawing.Size(1000, 700)}
+        marco.Controls.Add(principal.DockPanel)
+        marco.Show()
+        Dim reg As New Registrodecuentasporcobrar()
+        reg.Show(principal.DockPanel, WeifenLuo.WinFormsUI.Docking.DockState.Document)
+        CType(Miembro(reg, "TxtHasta"), DateTimePicker).Value = Date.Today.AddDays(60)
+        Texto(reg, "TxtCliente", "CLIENTE P08 " & nro)
+        Dim lst = CType(Miembro(reg, "LstDetalle"), ListView)
+        Try
+            For Each modo In {2, 3}     ' Todos [pendientes y cancelados], Resumen por cliente
+                CType(Miembro(reg, "dtModo"), ToolStripComboBox).SelectedIndex = modo
+                Llamar(reg, "Cobrar")
+                lst.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = ruc OrElse (i.SubItems.Count > 5 AndAlso i.SubItems(5).Text = ruc)).Selected = True
+                Llamar(reg, "MouseEvento")
+                Llamar(reg, "mnucuenta_MenuItemActivated", reg, Nothing)
+                Assert.Equal(ruc, principal.DockPanel.Contents.OfType(Of Cuentasxcobrar)().Single().TxtClie.Text)
+                principal.DockPanel.Contents.OfType(Of Cuentasxcobrar)().Single().Close()
+            Next
+        Finally
+            For Each c In principal.DockPanel.Contents.OfType(Of Cuentasxcobrar)().ToList() : c.Close() : Next
+            reg.Close()
+        End Try
+    End Sub
+
 End Class

@@ -808,4 +808,19 @@ Public Class P11Tests
         Assert.Equal(0L, Sql("SELECT COUNT(*) FROM tbl_usuterminal WHERE id_usuario=@u", Parametro("@u", u)))
     End Sub
 
+    ' ── issue #45: la vista previa guardada de la terminal ──
+
+    <Fact>
+    Public Sub Terminal_CargadaAntesDeAbrir_MuestraLaVistaPreviaGuardada()
+        Sql("REPLACE INTO tbl_imprinters (td, serie, terminal, Impresora, Tipo, Papel, Driver, Preview) VALUES ('03', 1, @t, 'IMPRESORA P11', 2, 2, 0, 2)", Parametro("@t", My.Computer.Name))
+        Try
+            Using t As New Terminal()
+                t.Cargar(1, "03")
+                Assert.Equal(2, Miembro(Of ComboBox)(t, "DtPreview").SelectedIndex)   ' "Siempre en A4"
+            End Using
+        Finally
+            Sql("DELETE FROM tbl_imprinters WHERE td='03' AND serie=1 AND terminal=@t", Parametro("@t", My.Computer.Name))
+        End Try
+    End Sub
+
 End Class

@@ -347,4 +347,32 @@ Public Class P02Tests
         End Using
         Assert.Equal(7.5D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@n", New MySqlParameter("@n", pedido))))
     End Sub
+
+    ' ── issue #45: documento cerrado o anulado ─────────────────────────
+
+    ' Ctrl+G en una venta cerrada (estado 3, Guardar deshabilitado) no reescribe su cabecera.
+    <Fact>
+    Public Sub Venta_CerradaNoSeGuardaConCtrlG()
+        Dim v = VentaAbierta()
+        Dim num = New MySqlParameter("@v", CInt(Miembro(Of TextBox)(v, "TxtDato2").Text))
+        Sql("UPDATE tbl_ventah SET Estado=3, Comentarios='CERRADA' WHERE TipDoc='03' AND id_terminal=1 AND id_venta=@v", num)
+        v.CargaDocumento(1, CInt(num.Value), "03")
+        Miembro(Of TextBox)(v, "TxtComent").Text = "NO SE GUARDA"
+        Llamar(v, "Venta_KeyDown", v, New KeyEventArgs(Keys.Control Or Keys.G))
+        Assert.Equal("CERRADA", Sql("SELECT Comentarios FROM tbl_ventah WHERE TipDoc='03' AND id_terminal=1 AND id_venta=@v", New MySqlParameter("@v", num.Value)))
+    End Sub
+
+    ' En el registro, una boleta anulada se puede ver, pero no anular ni emitirle notas otra vez.
+    <Fact>
+    Public Sub RegistroDeVentas_AnuladaSoloSeVe()
+        Dim boleta = Conexion.ComprobantePedido("03", 1, PedidoNuevo("45678912"), 0)
+        Sql("UPDATE tbl_ventah SET Estado=99 WHERE TipDoc='03' AND id_terminal=1 AND id_venta=@v", New MySqlParameter("@v", boleta))
+        Dim reg = Registro(boleta)
+        Llamar(reg, "MouseEvento")
+        Assert.False(Miembro(Of Qios.DevSuite.Components.QMenuItem)(reg, "mnuanular").Enabled)
+        Assert.False(Miembro(Of Qios.DevSuite.Components.QMenuItem)(reg, "mnuNCredito").Enabled)
+        Assert.False(Miembro(Of ToolStripButton)(reg, "btnanular").Enabled)
+        Assert.True(Miembro(Of Qios.DevSuite.Components.QMenuItem)(reg, "mnuVerPDF").Enabled)
+        reg.Close()
+    End Sub
 End Class

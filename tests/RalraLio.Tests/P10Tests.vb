@@ -724,4 +724,20 @@ Public Class P10Tests
         Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE justificacion=@j", Parametro("@j", just)))
         Assert.Equal(3D, Convert.ToDecimal(Sql("SELECT SUM(d.cantidad) FROM tbl_ajustes_inventario_detalle d JOIN tbl_ajustes_inventario a ON a.id=d.id_ajuste WHERE a.justificacion=@j", Parametro("@j", just))))
     End Sub
+
+    ' Issue #45: una promoción guardada con otro tipo queda con el tipo nuevo en su cabecera.
+    <Fact>
+    Public Sub Promocion_GuardadaConOtroTipoQuedaConElTipoNuevo()
+        Dim art = Articulo("PROMO TIPO"), d = Codigo("PT ")
+        Sql("INSERT INTO tbl_ofertas (tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) " &
+            "VALUES (1, @a, @d, 3, 0, CURRENT_DATE, CURRENT_DATE + INTERVAL 7 DAY, '00:00:00', '0')", Parametro("@a", art), Parametro("@d", d))
+        Dim id = CInt(Sql("SELECT id FROM tbl_ofertas WHERE Descripcion=@d", Parametro("@d", d)))
+        Using f As New Promocion()
+            f.Show()
+            f.cargar(id)
+            Miembro(Of ComboBox)(f, "CboTipo").SelectedValue = 7
+            Llamar(f, "CmdSave_Click", f, EventArgs.Empty)
+        End Using
+        Assert.Equal(7, CInt(Sql("SELECT tipo FROM tbl_ofertas WHERE id=@i", Parametro("@i", id))))
+    End Sub
 End Class

@@ -530,4 +530,36 @@ Public Class P04Tests
         Assert.Equal(30D, Convert.ToDecimal(Sql("SELECT SUM(Cantidad) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
     End Sub
 
+    ' Issue #45: la carga masiva de un pedido desde Excel no agrega una línea por un código que no
+    ' existe (antes con el precio de la línea anterior), y los componentes de un artículo padre siguen
+    ' su secuencia.
+    <Fact>
+    Public Sub CargaMasiva_CodigoInexistenteNoAgregaLineaYComponentesSiguenLaSecuencia()
+        Dim ruc As String = "", art As String = ""
+        Dim s = Preparar(ruc, art)
+        ' Its own price list (the serie's number), so list 1 that other jobs read is left alone.
+        Sql("UPDATE tbl_clientes SET id_listaprecios=@s WHERE ruc=@r", Parametro("@s", s), Parametro("@r", ruc))
+        Sql("REPLACE INTO tbl_listadepreciosdn (id, Id_Articulo, Valv, Precio, Igv, dscto) VALUES (@s, @a, 10, 11.8, 18, 0)", Parametro("@s", s), Parametro("@a", art & "A"))
+        Sql("REPLACE INTO tbl_artcomponente (id_padre, id_articulo, Cantidad) VALUES (@a, @b, 2)", Parametro("@a", art & "A"), Parametro("@b", art & "B"))
+        Dim hoja As New XlsxHoja("FORMULARIO")
+        hoja.PonerValor(4, 2, "V01") : hoja.PonerValor(8, 2, ruc)
+        hoja.PonerValor(15, 1, art & "A") : hoja.PonerValor(15, 3, 3)
+        hoja.PonerValor(16, 1, "NOEXISTE" & s) : hoja.PonerValor(16, 3, 1)
+        Dim ruta = Path.Combine(Path.GetTempPath(), "p04carga" & s & ".xlsx")
+        XlsxWriter.GuardarXlsx(ruta, {hoja})
+        Dim f = PorDefecto(Of PedidoCargaMasiva)()
+        f.Show()
+        Miembro(Of TextBox)(f, "TxtSerie").Text = s.ToString()
+        ConDialogos(Sub() Llamar(f, "CmdSave_Click", f, EventArgs.Empty),
+                    Function(d)
+                        If d.Text <> "Formulario de pedido (Excel)" Then Return Aceptar(d)
+                        TodosLosControles(d).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = ruta
+                        Dim abrir = TodosLosControles(d).OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Abrir")
+                        d.BeginInvoke(Sub() abrir.PerformClick())
+                        Return True
+                    End Function)
+        f.Close()
+        Dim lineas = DatabaseHelper.ExecuteQuery("SELECT CONCAT(Secuencia, ' ', id_articulo, ' ', Flag) FROM tbl_pedidod WHERE id_terminal=@s AND id_venta=1 ORDER BY Secuencia", {Parametro("@s", s)})
+        Assert.Equal({"1 " & art & "A P", "2 " & art & "B S"}, lineas.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray())
+    End Sub
 End Class

@@ -48,7 +48,9 @@ Public Module OrquestadorEsquema
                     Try
                         pend = ActualizadorEsquema.BuscarPendientes()
                         hayPend = (pend IsNot Nothing AndAlso pend.Count > 0)
-                    Catch
+                    Catch ex As Exception
+                        Try : EventLogHelper.LogError("OrquestadorEsquema.BuscarPendientes", ex, "") : Catch : End Try
+                        Return
                     End Try
 
                     ' Sin correctores pendientes: nada que aplicar.
@@ -733,8 +735,9 @@ Public Module OrquestadorEsquema
 
     ' ---- Lock global (serializa en todo el servidor sobre 'ralralio') -----
     Private Function TomarLockGlobal() As MySql.Data.MySqlClient.MySqlConnection
+        Dim cn As MySql.Data.MySqlClient.MySqlConnection = Nothing
         Try
-            Dim cn As New MySql.Data.MySqlClient.MySqlConnection(HubEmpresas.CsPara("ralralio"))
+            cn = New MySql.Data.MySqlClient.MySqlConnection(HubEmpresas.CsPara("ralralio"))
             cn.Open()
             Using cmd As New MySql.Data.MySqlClient.MySqlCommand("SELECT GET_LOCK('ralralio_orquestador', 5)", cn)
                 Dim o = cmd.ExecuteScalar()
@@ -742,6 +745,8 @@ Public Module OrquestadorEsquema
             End Using
             cn.Close()
         Catch
+            Try : If cn IsNot Nothing Then cn.Dispose()
+            Catch : End Try
         End Try
         Return Nothing
     End Function
@@ -754,6 +759,7 @@ Public Module OrquestadorEsquema
             End Using
             cn.Close()
         Catch
+            Try : cn.Dispose() : Catch : End Try
         End Try
     End Sub
 

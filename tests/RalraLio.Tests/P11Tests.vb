@@ -823,4 +823,25 @@ Public Class P11Tests
         End Try
     End Sub
 
+    ' ── Extensiones de la empresa: renombrar una clave ──────────────────
+
+    <Fact>
+    Public Sub ExtensionesDeLaEmpresa_RenombrarUnaClaveNoDejaLaVieja()
+        Dim vieja = "P11_VIEJA_" & NumeroNuevo(), nueva = "P11_NUEVA_" & NumeroNuevo()
+        ExtensionesEmpresaRepository.Upsert(TestDb.RucEmpresa, vieja, "x")
+        Try
+            Using frm = Abierto(New frmExtensionesEmpresa(TestDb.RucEmpresa, "EMPRESA DEMO")), r As New Respondedor()
+                Dim g = Miembro(Of SourceGrid.Grid)(frm, "grid")
+                g(Enumerable.Range(1, g.RowsCount - 1).First(Function(i) Convert.ToString(g(i, 0).Value) = vieja), 0).Value = nueva
+                Clic(frm, "btnGuardar_Click")
+                Assert.Contains(r.Mensajes, Function(m) m.Contains("Extensiones guardadas"))
+            End Using
+            Assert.Null(Sql("SELECT Contenido FROM tbl_extensiones_empresa WHERE id=@e AND Extension=@x", Parametro("@e", TestDb.RucEmpresa), Parametro("@x", vieja)))
+            Assert.Equal("x", Sql("SELECT Contenido FROM tbl_extensiones_empresa WHERE id=@e AND Extension=@x", Parametro("@e", TestDb.RucEmpresa), Parametro("@x", nueva)))
+        Finally
+            ExtensionesEmpresaRepository.Delete(TestDb.RucEmpresa, vieja)
+            ExtensionesEmpresaRepository.Delete(TestDb.RucEmpresa, nueva)
+        End Try
+    End Sub
+
 End Class

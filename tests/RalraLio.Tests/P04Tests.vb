@@ -562,4 +562,30 @@ Public Class P04Tests
         Dim lineas = DatabaseHelper.ExecuteQuery("SELECT CONCAT(Secuencia, ' ', id_articulo, ' ', Flag) FROM tbl_pedidod WHERE id_terminal=@s AND id_venta=1 ORDER BY Secuencia", {Parametro("@s", s)})
         Assert.Equal({"1 " & art & "A P", "2 " & art & "B S"}, lineas.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray())
     End Sub
+
+    ' ── Asignación manual de camión por zona ──────────────────────────
+
+    <Fact>
+    Public Sub AsignacionManual_UnCamionSinChoferNoSeLlevaElChoferDelAnterior()
+        Dim s As Integer = NumeroNuevo()
+        Dim dia As Date = Date.Today.AddDays(400 + s Mod 300)
+        Sql("INSERT INTO tbl_transportistas (Nombres) VALUES (@n)", Parametro("@n", "CHOFER P04 " & s))
+        Dim chofer = Sql("SELECT MAX(id) FROM tbl_transportistas WHERE Nombres=@n", Parametro("@n", "CHOFER P04 " & s))
+        Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Peso, Estado, id_chofer) VALUES (@p, 'CON CHOFER P04', 900, 1, @c)", Parametro("@p", "C" & s), Parametro("@c", chofer))
+        Sql("INSERT INTO tbl_movilidades (Placa, Descripcion, Peso, Estado) VALUES (@p, 'SIN CHOFER P04', 900, 1)", Parametro("@p", "S" & s))
+        Dim conChofer = Sql("SELECT id FROM tbl_movilidades WHERE Placa=@p", Parametro("@p", "C" & s))
+        Dim sinChofer = Sql("SELECT id FROM tbl_movilidades WHERE Placa=@p", Parametro("@p", "S" & s))
+        Sql("INSERT INTO tbl_pedidod_packing (id_terminal, id_venta, FechaEntrega, id_Zona) VALUES (904, @v, @d, 1)", Parametro("@v", s), Parametro("@d", dia))
+
+        Using f As New PlanificadorCamionesManual(), r As New Respondedor()
+            f.Show()
+            f.LoadZonas(dia)
+            Miembro(Of TextBox)(f, "TxtCamion").Text = conChofer.ToString()
+            Miembro(Of TextBox)(f, "TxtCamion").Text = sinChofer.ToString()   ' el camión elegido no tiene chofer
+            Clic(f, "BtnAsignar_Click")
+        End Using
+        Assert.Equal(Convert.ToInt64(sinChofer), Convert.ToInt64(Sql("SELECT id_Camion FROM tbl_pedidod_packing WHERE id_terminal=904 AND id_venta=@v", Parametro("@v", s))))
+        Assert.Equal(DBNull.Value, Sql("SELECT id_chofer FROM tbl_pedidod_packing WHERE id_terminal=904 AND id_venta=@v", Parametro("@v", s)))
+    End Sub
+
 End Class

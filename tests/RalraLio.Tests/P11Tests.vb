@@ -844,4 +844,43 @@ Public Class P11Tests
         End Try
     End Sub
 
+    ' ── Configuración de APIs: doble clic en un interruptor ────────────
+
+    <Fact>
+    Public Sub ConfiguracionDeApis_DobleClicEnUnInterruptorAbreElEditorSinCambiarlo()
+        Dim clave = "p11_switch_" & NumeroNuevo()
+        Sql("INSERT INTO tbl_config_apis_externas (clave, valor) VALUES (@c, '1')", Parametro("@c", clave))
+        Try
+            Dim editores As Integer = 0
+            Using frm As New frmConfigApisExternas() With {.StartPosition = FormStartPosition.Manual, .Location = New Drawing.Point(50, 50)},
+                  r As New Respondedor(Function(f)
+                                           If f.GetType().Name = "frmEditarClaveValor" Then editores += 1
+                                           f.DialogResult = DialogResult.Cancel
+                                           Return True
+                                       End Function)
+                frm.Show()
+                Dim lv = Miembro(Of ListView)(frm, "lv")
+                Dim it = lv.Items.Cast(Of ListViewItem)().First(Function(i) Convert.ToString(i.Tag) = clave)
+                it.EnsureVisible()
+                Bombear(800)
+                Dim p = lv.PointToScreen(New Drawing.Point(it.SubItems(1).Bounds.Left + 20, it.Bounds.Top + it.Bounds.Height \ 2))
+                Process.Start("xdotool", $"mousemove {p.X} {p.Y} click --repeat 2 --delay 60 1").WaitForExit()
+                Bombear(2000)
+                Assert.Equal(1, editores)
+                Assert.True(it.Checked)
+            End Using
+            Assert.Equal("1", Sql("SELECT valor FROM tbl_config_apis_externas WHERE clave=@c", Parametro("@c", clave)))
+        Finally
+            Sql("DELETE FROM tbl_config_apis_externas WHERE clave=@c", Parametro("@c", clave))
+        End Try
+    End Sub
+
+    Private Shared Sub Bombear(ms As Integer)
+        Dim hasta = Date.Now.AddMilliseconds(ms)
+        Do While Date.Now < hasta
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
 End Class

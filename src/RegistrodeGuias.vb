@@ -86,16 +86,16 @@ Public Class RegistrodeGuias
         If TxtIdSerie.Text.Length > 0 Then
             ' A comma list becomes an IN list after quotes are doubled. Example: "1,2" gives serie
             ' in('1','2').
-            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  serie in('" & TxtIdSerie.Text.Replace("'", "''").Replace(",", "','") & "')"
+            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  serie in('" & TxtIdSerie.Text.Replace("\", "\\").Replace("'", "''").Replace(",", "','") & "')"
         End If
         If TxtIdDocumento.Text.Length > 0 Then
-            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  documento in('" & TxtIdDocumento.Text.Replace("'", "''").Replace(",", "','") & "')"
+            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  documento in('" & TxtIdDocumento.Text.Replace("\", "\\").Replace("'", "''").Replace(",", "','") & "')"
         End If
         If TxtCliente.Text.Trim.Length > 0 Then
-            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  RazonSocial like '%" & TxtCliente.Text.Replace("'", "''") & "%'"
+            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  RazonSocial like '%" & TxtCliente.Text.Replace("\", "\\").Replace("'", "''") & "%'"
         End If
         If TxtCom.Text.Trim.Length > 0 Then
-            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  comentarios like '%" & TxtCom.Text.Replace("'", "''") & "%'"
+            vwhere = vwhere & IIf(Len(vwhere.Trim) > 0, " AND", "") & "  comentarios like '%" & TxtCom.Text.Replace("\", "\\").Replace("'", "''") & "%'"
         End If
         ' Both dates come from the pickers' text, formatted as yyyy-MM-dd; BETWEEN includes both
         ' ends.

@@ -134,6 +134,7 @@ Module CompensacionHelper
                 "LEFT JOIN tbl_compras_pago p ON p.id_compra = cc.id " &
                 $"WHERE cc.serie='{serieRef.Replace("'", "''")}' " &
                 $"AND cc.numero='{numeroRef.Replace("'", "''")}' " &
+                $"AND COALESCE(cc.ruc_proveedor,'')=(SELECT COALESCE(ruc_proveedor,'') FROM tbl_compras_cabecera WHERE id={idNC}) " &
                 "GROUP BY cc.id, cc.estado, cc.total LIMIT 1")
 
             If dsFact Is Nothing OrElse dsFact.Tables.Count = 0 OrElse dsFact.Tables(0).Rows.Count = 0 Then

@@ -548,10 +548,10 @@ Partial Public Class frmDescargaSIREv2
             Return
         End If
 
-        ' Row 0 is the header, so it does not count as a selected document.
-        Dim rowsSeleccionadas As Integer() = sgPropuesta.Selection.GetSelectionRegion().GetRowsIndex().Where(Function(r) r > 0).ToArray()
-        ' With no row selected, the user is offered every row of the period.
-        Dim sinSeleccion As Boolean = (rowsSeleccionadas.Length = 0)
+        Dim rowsSeleccionadas As Integer() = sgPropuesta.Selection.GetSelectionRegion().GetRowsIndex()
+        ' With no data row selected (row 0 is the header), the user is offered every row of the
+        ' period.
+        Dim sinSeleccion As Boolean = Not rowsSeleccionadas.Any(Function(r) r > 0)
 
         If sinSeleccion Then
             Dim respuesta As DialogResult = MessageBox.Show(

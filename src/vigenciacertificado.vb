@@ -10,13 +10,14 @@ Module vigenciacertificado
 
     Public Function ValidaVigenciaCertificado(certFilePath As String, certPassword As String) As Integer
         Try
-            Dim cert As New X509Certificate2(certFilePath, certPassword)
-            Dim expireUtc As DateTime = cert.NotAfter.ToUniversalTime()
-            Dim nowUtc As DateTime = DateTime.UtcNow
+            Using cert As New X509Certificate2(certFilePath, certPassword)
+                Dim expireUtc As DateTime = cert.NotAfter.ToUniversalTime()
+                Dim nowUtc As DateTime = DateTime.UtcNow
 
-            ' Floor rounds down. Example: 1.5 days left gives 1, and expired half a day ago gives
-            ' -1.
-            Return CInt(Math.Floor((expireUtc - nowUtc).TotalDays))
+                ' Floor rounds down. Example: 1.5 days left gives 1, and expired half a day ago gives
+                ' -1.
+                Return CInt(Math.Floor((expireUtc - nowUtc).TotalDays))
+            End Using
 
         Catch ex As Exception
             Return CERT_ERROR_LECTURA
@@ -25,8 +26,9 @@ Module vigenciacertificado
 
     Public Function FechaVencimientoCertificado(certFilePath As String, certPassword As String) As DateTime?
         Try
-            Dim cert As New X509Certificate2(certFilePath, certPassword)
-            Return cert.NotAfter
+            Using cert As New X509Certificate2(certFilePath, certPassword)
+                Return cert.NotAfter
+            End Using
         Catch
             Return Nothing
         End Try

@@ -329,7 +329,7 @@ Partial Public Class Main
     ''' This handler is wired to mnuDocumentosporcobrar and opens the accounts-receivable
     ''' register.
     ''' </summary>
-    Private Sub mnuDocumentosporpagar_Click(sender As Object, e As EventArgs) Handles mnuDocumentosporcobrar.Click
+    Private Sub mnuDocumentosporcobrar_Click(sender As Object, e As EventArgs) Handles mnuDocumentosporcobrar.Click
         Dim frm As New Registrodecuentasporcobrar
         frm.Show(DockPanel, DockState.Document)
     End Sub

@@ -1012,15 +1012,15 @@ Public Partial Module XlsxWriter
             ' 1 is left and 2 is center. Any other value is right; it is only called for nonzero
             ' values.
             Select Case n
-                Case 1 : Return "left"
-                Case 2 : Return "center"
+                Case XlsxAlinH.Izquierda : Return "left"
+                Case XlsxAlinH.Centro : Return "center"
             End Select
             Return "right"
         End Function
 
         Private Shared Function NombreAlinV(n As Integer) As String
             ' 1 is center and any other value is top. It is only called for nonzero values.
-            Return If(n = 1, "center", "top")
+            Return If(n = XlsxAlinV.Centro, "center", "top")
         End Function
 
     End Class

@@ -526,7 +526,7 @@ Partial Public Class Main
             ' Backslashes and single quotes are doubled to fit the MySQL string literal. The user
             ' is not trimmed here, but it is trimmed when the value is saved.
             Dim u As String = If(usuario, "").Replace("\", "\\").Replace("'", "''")
-            Dim v As String = Convert.ToString(BuscarDato("select Permiso from tbl_controlaccess where id='PANEL_ALERTAS' and id_user='" & u & "'", 0))
+            Dim v As String = BuscarDato("select Permiso from tbl_controlaccess where id='PANEL_ALERTAS' and id_user='" & u & "'", 0)
             If v Is Nothing OrElse v.Trim.Length = 0 Then Return -1
             ' Val returns 0 for text that does not start with a number, so a non-numeric value is
             ' read as "do not open". Any exception yields -1 instead.

@@ -84,8 +84,8 @@ Partial Public Class Main
             Dim baseDatos As String = ""
             Try
                 If BDTools.cnMySQL IsNot Nothing Then
-                    servidor = Convert.ToString(BDTools.cnMySQL.DataSource)
-                    baseDatos = Convert.ToString(BDTools.cnMySQL.Database)
+                    servidor = BDTools.cnMySQL.DataSource
+                    baseDatos = BDTools.cnMySQL.Database
                 End If
             Catch ex As Exception
             End Try
@@ -97,7 +97,7 @@ Partial Public Class Main
             _lblTopConexion.Text = String.Format("{0} · {1}", servidor, baseDatos)
             Dim rucBD As String = ""
             Try
-                rucBD = Convert.ToString(Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0)).Trim()
+                rucBD = Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0).Trim()
             Catch ex As Exception
             End Try
             ' The warning shows only when both RUCs are non-empty and differ after trimming,

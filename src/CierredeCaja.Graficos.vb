@@ -103,7 +103,7 @@ Partial Public Class CierredeCaja
                        String.Format("   AND h.fecha >= '{0:yyyy-MM-dd}' AND h.fecha <= '{1:yyyy-MM-dd}'", fechaDesde, fechaCaja) &
                        "  GROUP BY periodo ORDER BY periodo")
             ' Gastos por periodo: egresos de metodos del grupo 1 y movimientos de caja chica
-            Dim dsIngGrupoTend As DataSet = BDTools.CargaDS("SELECT periodo, SUM(total) total FROM ( " &
+            Dim dsGasTend As DataSet = BDTools.CargaDS("SELECT periodo, SUM(total) total FROM ( " &
                        " SELECT DATE_FORMAT(h.fecha,'%Y-%m') periodo, ABS(SUM(d.Monto)) total " &
                        "   FROM ((tbl_cajah h INNER JOIN tbl_cajad d ON d.id = h.id) " &
                        "         INNER JOIN tbl_metodos mt ON mt.id = d.id_medio)" &
@@ -145,8 +145,8 @@ Partial Public Class CierredeCaja
                 Next
             End If
             Dim gasPorMes As New Dictionary(Of String, Double)
-            If Not dsIngGrupoTend Is Nothing Then
-                For Each fila As DataRow In dsIngGrupoTend.Tables(0).Rows
+            If Not dsGasTend Is Nothing Then
+                For Each fila As DataRow In dsGasTend.Tables(0).Rows
                     gasPorMes(fila("periodo").ToString()) = Convert.ToDouble(fila("total"))
                 Next
             End If
@@ -160,9 +160,9 @@ Partial Public Class CierredeCaja
                     "GROUP BY periodo")
                 If Not dsCompTend Is Nothing Then
                     For Each fila As DataRow In dsCompTend.Tables(0).Rows
-                        Dim cptCTPer As String = fila("periodo").ToString()
+                        Dim periodoCompra As String = fila("periodo").ToString()
                         ' This adds to the month's existing expense total instead of replacing it.
-                        gasPorMes(cptCTPer) = If(gasPorMes.ContainsKey(cptCTPer), gasPorMes(cptCTPer), 0) + Convert.ToDouble(fila("total"))
+                        gasPorMes(periodoCompra) = If(gasPorMes.ContainsKey(periodoCompra), gasPorMes(periodoCompra), 0) + Convert.ToDouble(fila("total"))
                     Next
                 End If
             Catch
@@ -303,10 +303,10 @@ Partial Public Class CierredeCaja
 
             ' Para agregar el estado del efectivo en caja: Ingreso vs Gasto combinado de los últimos 6 meses
             AgregarAnalisisEfectivo(documentoPDF, idCaja, fechaCaja, facPorMes, gasPorMes)
-        Catch ExtCtre As Exception
+        Catch ex As Exception
             ' Unlike the statistical chart, a failure here adds nothing to the PDF and is only
             ' logged.
-            RegistrarError("Error al generar gráfico de tendencia de caja", ExtCtre)
+            RegistrarError("Error al generar gráfico de tendencia de caja", ex)
         Finally
             Try
                 ' The temp image is removed even after a failure. rutaTendencia stays empty if the

@@ -290,7 +290,7 @@ Partial Public Class CierredeCaja
 
             ' Pedidos del cajero y del día.
             Try
-                Dim usuario As String = Conexion.BuscarDato($"SELECT Usuario FROM tbl_cajah WHERE id={idCaja}", 0).ToString()
+                Dim usuario As String = Conexion.BuscarDato($"SELECT Usuario FROM tbl_cajah WHERE id={idCaja}", 0)
                 ' The filter is shared by both order queries. They use the calendar day, not the
                 ' shift window, so the cashier's figures are a subset of the day's.
                 Dim filtro As String = $"DATE(p.fechahora)='{fechaCaja:yyyy-MM-dd}' AND p.estado<>99"

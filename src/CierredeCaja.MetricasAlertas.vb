@@ -14,7 +14,7 @@ Partial Public Class CierredeCaja
             verdes.Add($"Todos los comprobantes del turno ya están aceptados por SUNAT ({m.TicketsEmitidos})")
         End If
 
-        ' Cobros reales vs. venta reconocida (t1).
+        ' Cobros reales vs. venta reconocida.
         If m.CobrosTotales > 0 Then
             ' Absolute gaps up to 0.50 on either side count as matching. Only a larger gap
             ' produces a red line.

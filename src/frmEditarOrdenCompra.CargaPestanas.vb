@@ -216,7 +216,7 @@ Partial Public Class frmEditarOrdenCompra
                     CambiarEstadoRecepcion(idRecep, nuevo, cdtEstado, viewEstado)
                 End Sub
             ' Column 4 is "Estado" in the header array built by CargarRecepciones.
-            _gridRecepciones(gridRow, 4) = cdtEstado
+            _gridRecepciones(gridRow, COL_REC_ESTADO) = cdtEstado
         Next
     End Sub
 
@@ -289,7 +289,7 @@ Partial Public Class frmEditarOrdenCompra
         Dim fld() As String = {"tipo_documento", "numero_documento", "fecha_documento", "fecha_recepcion",
                                 "adjunto_online", "estado_documento", "usuario_carga"}
         ' 2 and 3 are the "Fecha" and "Recepción" columns.
-        CargarGridGenerico(_gridDocumentos, dt, hdr, fld, {2, 3})
+        CargarGridGenerico(_gridDocumentos, dt, hdr, fld, {COL_FECHA, COL_RECEPCION})
         ' ComboBox inline para cambiar el estado del documento sin abrir el
         ' diálogo de edición. Sólo está disponible para roles de compras.
         If UsuarioPuedeRevisarDocumentos() Then HabilitarEdicionEstadoInline()
@@ -333,7 +333,7 @@ Partial Public Class frmEditarOrdenCompra
                     CambiarEstadoDocumentoInline(idDoc, nuevo, cdtEstado, viewEstado)
                 End Sub
             ' Column 5 is "Estado" in the documents header array.
-            _gridDocumentos(gridRow, 5) = cdtEstado
+            _gridDocumentos(gridRow, COL_ESTADO_DOC) = cdtEstado
         Next
     End Sub
 
@@ -380,8 +380,8 @@ Partial Public Class frmEditarOrdenCompra
             ' Columna Estado (5) tiene ComboBox inline propio, no necesita
             ' su propio handler de doble clic.
             Select Case pos.Column
-                Case 0 To 3 : AbrirEditorDocumento(rowIdx)
-                Case 4 : AbrirAdjuntoDocumento(rowIdx)
+                Case COL_TIPO To COL_RECEPCION : AbrirEditorDocumento(rowIdx)
+                Case COL_ADJUNTO : AbrirAdjuntoDocumento(rowIdx)
             End Select
         Catch ex As Exception
             EventLogHelper.LogError("GridDocumentos_MouseDoubleClick", ex)
@@ -472,7 +472,7 @@ Partial Public Class frmEditarOrdenCompra
                     CambiarEstadoGastoInline(idGasto, nuevo, cdtEstado, viewEstado)
                 End Sub
             ' Column 7 is "Estado" in the costs header array.
-            _gridGastos(gridRow, 7) = cdtEstado
+            _gridGastos(gridRow, COL_GASTO_ESTADO) = cdtEstado
         Next
     End Sub
 
@@ -513,7 +513,7 @@ Partial Public Class frmEditarOrdenCompra
             If _dtGastos Is Nothing OrElse rowIdx >= _dtGastos.Rows.Count Then Return
             ' Columna 7 (Estado) abre ComboBox inline propio; el resto del row
             ' se edita vía diálogo desde doble clic.
-            If pos.Column <> 7 Then AbrirEditorGasto(rowIdx)
+            If pos.Column <> COL_GASTO_ESTADO Then AbrirEditorGasto(rowIdx)
         Catch ex As Exception
             EventLogHelper.LogError("GridGastos_MouseDoubleClick", ex)
         End Try

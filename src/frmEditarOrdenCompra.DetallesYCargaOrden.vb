@@ -53,7 +53,7 @@ Partial Public Class frmEditarOrdenCompra
             CrearEncabezadosSourceGridDetalles()
 
             ' Redimensionar para accommodar encabezados + datos
-            sgDetalles.Redim(lista.Count + 1, 9)
+            sgDetalles.Redim(lista.Count + 1, TOTAL_COLUMNAS)
 
             ' Agregar cada detalle como fila
             For i As Integer = 0 To lista.Count - 1
@@ -101,24 +101,24 @@ Partial Public Class frmEditarOrdenCompra
                                                       ' The column number passed here must match a Case in
                                                       ' OnDetalleEditado, or the edit is only recalculated
                                                       ' and not stored.
-                                                      OnDetalleEditado(rowIndex, 3)
+                                                      OnDetalleEditado(rowIndex, COL_CANTIDAD)
                                                   End Sub
 
         Dim eventosPrecio As New CustomEvents()
         AddHandler eventosPrecio.ValueChanged, Sub(s, e)
-                                                   OnDetalleEditado(rowIndex, 5)
+                                                   OnDetalleEditado(rowIndex, COL_PRECIO)
                                                End Sub
 
         Dim eventosIva As New CustomEvents()
         AddHandler eventosIva.ValueChanged, Sub(s, e)
-                                                OnDetalleEditado(rowIndex, 6)
+                                                OnDetalleEditado(rowIndex, COL_IVA)
                                             End Sub
 
         ' ── Col 0: Codigo (solo lectura) ──
         Dim cellCodigo As New Cell(detalle.CodigoProducto, GetType(String))
         cellCodigo.Editor.EnableEdit = False
         cellCodigo.View = SourceGridStyleHelper.ObtenerVistaLookup(DevAge.Drawing.ContentAlignment.MiddleLeft)
-        sgDetalles(rowIndex, 0) = cellCodigo
+        sgDetalles(rowIndex, COL_PRODUCTO) = cellCodigo
 
         ' ── Col 1: Descripcion (Autocomplete en edicion) ──
         Dim cellDescripcion As New Cell(detalle.Descripcion, GetType(String))
@@ -135,12 +135,12 @@ Partial Public Class frmEditarOrdenCompra
                                                         End Sub
             cellDescripcion.AddController(eventosDescripcion)
         End If
-        sgDetalles(rowIndex, 1) = cellDescripcion
+        sgDetalles(rowIndex, COL_DESCRIPCION) = cellDescripcion
 
         ' ── Col 2: Cant. x Caja (editable, decimal, nullable) ──
         Dim eventosCxC As New CustomEvents()
         AddHandler eventosCxC.ValueChanged, Sub(s, e)
-                                                OnDetalleEditado(rowIndex, 2)
+                                                OnDetalleEditado(rowIndex, COL_CANT_CAJA)
                                             End Sub
 
         ' An empty Cant. x Caja stays empty in the cell instead of showing 0.
@@ -148,34 +148,34 @@ Partial Public Class frmEditarOrdenCompra
         cellCxC.Editor.EnableEdit = Not esSoloLectura
         cellCxC.View = If(esSoloLectura, SourceGridStyleHelper.ObtenerVistaSoloLectura(DevAge.Drawing.ContentAlignment.MiddleRight), SourceGridStyleHelper.ObtenerVistaEditable(DevAge.Drawing.ContentAlignment.MiddleRight))
         cellCxC.AddController(eventosCxC)
-        sgDetalles(rowIndex, 2) = cellCxC
+        sgDetalles(rowIndex, COL_CANT_CAJA) = cellCxC
 
         ' ── Col 3: Cant. (editable, decimal) ──
         Dim cellCantidad As New Cell(detalle.Cantidad, GetType(Decimal))
         cellCantidad.Editor.EnableEdit = Not esSoloLectura
         cellCantidad.View = If(esSoloLectura, SourceGridStyleHelper.ObtenerVistaSoloLectura(DevAge.Drawing.ContentAlignment.MiddleRight), SourceGridStyleHelper.ObtenerVistaEditable(DevAge.Drawing.ContentAlignment.MiddleRight))
         cellCantidad.AddController(eventosNumericos)
-        sgDetalles(rowIndex, 3) = cellCantidad
+        sgDetalles(rowIndex, COL_CANTIDAD) = cellCantidad
 
         ' ── Col 4: UM (solo lectura) ──
         Dim cellUM As New Cell(detalle.UnidadMedida, GetType(String))
         cellUM.Editor.EnableEdit = False
         cellUM.View = SourceGridStyleHelper.ObtenerVistaSoloLectura(DevAge.Drawing.ContentAlignment.MiddleCenter)
-        sgDetalles(rowIndex, 4) = cellUM
+        sgDetalles(rowIndex, COL_UNIDAD) = cellUM
 
         ' ── Col 5: P. Unit (editable, decimal) ──
         Dim cellPrecio As New Cell(detalle.PrecioUnitario, GetType(Decimal))
         cellPrecio.Editor.EnableEdit = Not esSoloLectura
         cellPrecio.View = If(esSoloLectura, SourceGridStyleHelper.ObtenerVistaSoloLectura(DevAge.Drawing.ContentAlignment.MiddleRight), SourceGridStyleHelper.ObtenerVistaEditable(DevAge.Drawing.ContentAlignment.MiddleRight))
         cellPrecio.AddController(eventosPrecio)
-        sgDetalles(rowIndex, 5) = cellPrecio
+        sgDetalles(rowIndex, COL_PRECIO) = cellPrecio
 
         ' ── Col 6: IVA% (editable, decimal) ──
         Dim cellIva As New Cell(detalle.IVAPorcentaje, GetType(Decimal))
         cellIva.Editor.EnableEdit = Not esSoloLectura
         cellIva.View = If(esSoloLectura, SourceGridStyleHelper.ObtenerVistaSoloLectura(DevAge.Drawing.ContentAlignment.MiddleRight), SourceGridStyleHelper.ObtenerVistaEditable(DevAge.Drawing.ContentAlignment.MiddleRight))
         cellIva.AddController(eventosIva)
-        sgDetalles(rowIndex, 6) = cellIva
+        sgDetalles(rowIndex, COL_IVA) = cellIva
 
         ' ── Col 7: Total (solo lectura, calculado) ──
         Dim vTotal As Decimal = If(detalle.TotalLinea.HasValue, detalle.TotalLinea.Value, 0D)
@@ -184,7 +184,7 @@ Partial Public Class frmEditarOrdenCompra
         Dim cellTotal As New Cell(vTotal.ToString("N2"), GetType(String))
         cellTotal.Editor.EnableEdit = False
         cellTotal.View = SourceGridStyleHelper.ObtenerVistaTotal()
-        sgDetalles(rowIndex, 7) = cellTotal
+        sgDetalles(rowIndex, COL_TOTAL) = cellTotal
 
         ' ── Col 8: Eliminar ──
         Dim cellEliminar As New SourceGrid.Cells.Button("")
@@ -207,7 +207,7 @@ Partial Public Class frmEditarOrdenCompra
                                              EliminarFilaSourceGrid(rowIndex)
                                          End Sub
         cellEliminar.Controller.AddController(eventoBoton)
-        sgDetalles(rowIndex, 8) = cellEliminar
+        sgDetalles(rowIndex, COL_ELIMINAR) = cellEliminar
     End Sub
 
     ''' <summary>
@@ -227,19 +227,19 @@ Partial Public Class frmEditarOrdenCompra
 
         Try
             Select Case columna
-                Case 3  ' Cantidad
+                Case COL_CANTIDAD  ' Cantidad
                     ' Empty or unparseable text becomes 0; negative numbers are kept as typed.
-                    detalle.Cantidad = ConvertirADecimal(sgDetalles(rowIndex, 3).Value)
+                    detalle.Cantidad = ConvertirADecimal(sgDetalles(rowIndex, COL_CANTIDAD).Value)
 
-                Case 2  ' Cantidad x Caja (nullable)
+                Case COL_CANT_CAJA  ' Cantidad x Caja (nullable)
                     ' Empty, unparseable, zero or negative values clear Cant. x Caja to Nothing.
-                    detalle.CantidadPorCaja = ValorOpcionalDecimal(sgDetalles(rowIndex, 2).Value)
+                    detalle.CantidadPorCaja = ValorOpcionalDecimal(sgDetalles(rowIndex, COL_CANT_CAJA).Value)
 
-                Case 5  ' Precio unitario
-                    detalle.PrecioUnitario = ConvertirADecimal(sgDetalles(rowIndex, 5).Value)
+                Case COL_PRECIO  ' Precio unitario
+                    detalle.PrecioUnitario = ConvertirADecimal(sgDetalles(rowIndex, COL_PRECIO).Value)
 
-                Case 6  ' IVA%
-                    detalle.IVAPorcentaje = ConvertirADecimal(sgDetalles(rowIndex, 6).Value)
+                Case COL_IVA  ' IVA%
+                    detalle.IVAPorcentaje = ConvertirADecimal(sgDetalles(rowIndex, COL_IVA).Value)
             End Select
 
             ' Recalcular y actualizar totales
@@ -248,8 +248,8 @@ Partial Public Class frmEditarOrdenCompra
             ' this method from re-entering itself.
             _sgDetallesActualizando = True
             Dim vTotalNuevo As Decimal = If(detalle.TotalLinea.HasValue, detalle.TotalLinea.Value, 0D)
-            sgDetalles(rowIndex, 7).Value = vTotalNuevo.ToString("N2")
-            sgDetalles.InvalidateRange(New Range(rowIndex, 7, rowIndex, 7))
+            sgDetalles(rowIndex, COL_TOTAL).Value = vTotalNuevo.ToString("N2")
+            sgDetalles.InvalidateRange(New Range(rowIndex, COL_TOTAL, rowIndex, COL_TOTAL))
             _sgDetallesActualizando = False
             ' Runs after the guard is cleared so order totals reflect the new line total.
             CalcularTotales()
@@ -304,7 +304,7 @@ Partial Public Class frmEditarOrdenCompra
         Dim detalle As DetalleOrden = lista(detalleIndex)
         ' Convert.ToString turns Nothing into an empty string, which the next check treats as no
         ' change.
-        Dim textoNuevo As String = Convert.ToString(sgDetalles(rowIndex, 1).Value)
+        Dim textoNuevo As String = Convert.ToString(sgDetalles(rowIndex, COL_DESCRIPCION).Value)
 
         ' Solo buscar si el texto cambió significativamente y tiene contenido
         If String.IsNullOrWhiteSpace(textoNuevo) OrElse
@@ -342,8 +342,8 @@ Partial Public Class frmEditarOrdenCompra
                 Else
                     ' Usuario canceló, revertir el texto al original
                     _sgDetallesActualizando = True
-                    sgDetalles(rowIndex, 1).Value = detalle.Descripcion
-                    sgDetalles.InvalidateRange(New Range(rowIndex, 1, rowIndex, 1))
+                    sgDetalles(rowIndex, COL_DESCRIPCION).Value = detalle.Descripcion
+                    sgDetalles.InvalidateRange(New Range(rowIndex, COL_DESCRIPCION, rowIndex, COL_DESCRIPCION))
                     _sgDetallesActualizando = False
                 End If
             End Using

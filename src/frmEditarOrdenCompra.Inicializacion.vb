@@ -345,7 +345,7 @@ Partial Public Class frmEditarOrdenCompra
         ' the VAT.
         If LeerTipoCompra().Trim().ToUpperInvariant() = "IMPORTADA" Then Return 0D
         If ivaDelProducto > 0D Then Return ivaDelProducto
-        Return 18D
+        Return IGV_GENERAL
     End Function
 
     ''' <summary>
@@ -365,7 +365,7 @@ Partial Public Class frmEditarOrdenCompra
             ' This uses the same rule as IVAQueCorresponde. Importada forces 0, and a local line
             ' keeps its rate or gets 18 when it has 0. Switching Importada to Local turns every 0%
             ' line into 18%.
-            Dim ivaNuevo As Decimal = If(esImportada, 0D, If(det.IVAPorcentaje > 0D, det.IVAPorcentaje, 18D))
+            Dim ivaNuevo As Decimal = If(esImportada, 0D, If(det.IVAPorcentaje > 0D, det.IVAPorcentaje, IGV_GENERAL))
             ' Only lines whose rate actually changes are recalculated. The grid and the totals are
             ' refreshed only if at least one line changed.
             If det.IVAPorcentaje <> ivaNuevo Then
@@ -774,7 +774,7 @@ Partial Public Class frmEditarOrdenCompra
             minPorCol.TryGetValue(col, minW)
             ' Techo: ancho máximo de la columna (la descripción admite más).
             ' Piso: el mínimo de la columna.
-            Dim techo As Integer = If(col = 1, 460, 190)
+            Dim techo As Integer = If(col = COL_DESCRIPCION, 460, 190)
             ' +22: padding y separador para que el texto no quede pegado al borde.
             sgDetalles.Columns(col).Width = Math.Min(techo, Math.Max(minW, maxAncho + 22))
         Next
@@ -786,7 +786,7 @@ Partial Public Class frmEditarOrdenCompra
     Private Sub CrearEncabezadosSourceGridDetalles()
         ' Redim leaves only the header row. Data rows are added by RefrescarSourceGridDetalles.
         ' The ninth column has an empty header.
-        sgDetalles.Redim(1, 9)
+        sgDetalles.Redim(1, TOTAL_COLUMNAS)
         sgDetalles.FixedRows = 1
         sgDetalles.FixedColumns = 0
 
@@ -806,15 +806,15 @@ Partial Public Class frmEditarOrdenCompra
             sgDetalles(0, i) = headerCell
         Next
 
-        sgDetalles.Columns(0).Width = 110
-        sgDetalles.Columns(1).Width = 280
-        sgDetalles.Columns(2).Width = 85
-        sgDetalles.Columns(3).Width = 90
-        sgDetalles.Columns(4).Width = 80
-        sgDetalles.Columns(5).Width = 110
-        sgDetalles.Columns(6).Width = 70
-        sgDetalles.Columns(7).Width = 110
-        sgDetalles.Columns(8).Width = 90
+        sgDetalles.Columns(COL_PRODUCTO).Width = 110
+        sgDetalles.Columns(COL_DESCRIPCION).Width = 280
+        sgDetalles.Columns(COL_CANT_CAJA).Width = 85
+        sgDetalles.Columns(COL_CANTIDAD).Width = 90
+        sgDetalles.Columns(COL_UNIDAD).Width = 80
+        sgDetalles.Columns(COL_PRECIO).Width = 110
+        sgDetalles.Columns(COL_IVA).Width = 70
+        sgDetalles.Columns(COL_TOTAL).Width = 110
+        sgDetalles.Columns(COL_ELIMINAR).Width = 90
     End Sub
 
 #End Region

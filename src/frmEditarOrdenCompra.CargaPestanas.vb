@@ -209,7 +209,7 @@ Partial Public Class frmEditarOrdenCompra
             AddHandler CType(cboEstado.Control, ComboBox).SelectedIndexChanged,
                 Sub(s As Object, e As EventArgs)
                     Dim combo As ComboBox = CType(s, ComboBox)
-                    Dim nuevo As String = CStr(combo.Text)
+                    Dim nuevo As String = combo.Text
                     ' The index is resolved against whatever table _dtRecepciones holds when the
                     ' event fires, not when the handler was attached.
                     Dim idRecep As Integer = Convert.ToInt32(_dtRecepciones.Rows(capturedRowIndex)("id_recepcion"))
@@ -328,7 +328,7 @@ Partial Public Class frmEditarOrdenCompra
             AddHandler CType(cboEstado.Control, ComboBox).SelectedIndexChanged,
                 Sub(s As Object, e As EventArgs)
                     Dim combo As ComboBox = CType(s, ComboBox)
-                    Dim nuevo As String = CStr(combo.Text)
+                    Dim nuevo As String = combo.Text
                     Dim idDoc As Integer = Convert.ToInt32(_dtDocumentos.Rows(capturedRowIndex)("id_documento"))
                     CambiarEstadoDocumentoInline(idDoc, nuevo, cdtEstado, viewEstado)
                 End Sub
@@ -467,7 +467,7 @@ Partial Public Class frmEditarOrdenCompra
             AddHandler CType(cboEstado.Control, ComboBox).SelectedIndexChanged,
                 Sub(s As Object, e As EventArgs)
                     Dim combo As ComboBox = CType(s, ComboBox)
-                    Dim nuevo As String = CStr(combo.Text)
+                    Dim nuevo As String = combo.Text
                     Dim idGasto As Integer = Convert.ToInt32(_dtGastos.Rows(capturedRowIndex)("id_gasto"))
                     CambiarEstadoGastoInline(idGasto, nuevo, cdtEstado, viewEstado)
                 End Sub

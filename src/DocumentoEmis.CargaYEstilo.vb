@@ -384,7 +384,7 @@ Partial Public Class DocumentoEmis
 #End Region
 
     Public Sub NuevaOrden()
-        '   NUE17 - cliente con RUC debe forzarse tipo Factura aunque el evento TextChanged no dispare
+        '   Cliente con RUC debe forzarse tipo Factura aunque el evento TextChanged no dispare
         '   (caso típico: pedido retomado donde TxtRuc ya viene con valor al llamar a Ticket)
         If EsRucContribuyente(TxtRuc.Text.Trim()) AndAlso Conexion.TipDoc = "03" Then
             Conexion.TipDoc = "01"
@@ -392,7 +392,6 @@ Partial Public Class DocumentoEmis
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Cliente con RUC: el tipo de doc se corrigió automáticamente a Factura.", MessageBoxEffects.MessageType.Warning)
             EditaHeader()
         End If
-        '   FIN NUE17
         If VerificarCaja() = True Then
             Ticket(Conexion.TipDoc)
         End If
@@ -517,7 +516,7 @@ Partial Public Class DocumentoEmis
                 Ds2.Dispose()
             Else
                 Try
-                    '   NCJ3 - auto-apertura de caja para usuarios no administradores al intentar emitir.
+                    '   Auto-apertura de caja para usuarios no administradores al intentar emitir.
                     UpdateRegistrosS("INSERT INTO tbl_cajah (serie, Usuario, Fecha, Horaa, Total, Estado, AbiertoPor) " &
                                      "VALUES (" & Lblterminal & ", " & IdentidadSesion.UsuarioParaSql() & ", CURRENT_DATE, CURRENT_TIME, 0, 0, " & IdentidadSesion.UsuarioParaSql() & ")")
                     Dim dsAuto As New DataSet
@@ -530,7 +529,6 @@ Partial Public Class DocumentoEmis
                         MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Caja aperturada automáticamente.", MessageBoxEffects.MessageType.Success)
                     End If
                     dsAuto.Dispose()
-                    '   FIN NCJ3
                 Catch ex As Exception
                     EventLogHelper.LogError("DocumentoEmis.VerificarCaja auto-apertura", ex, Nothing)
                     MessageBox.Show(Main, "No se pudo abrir la caja automáticamente: " & ex.Message, "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -546,7 +544,7 @@ Partial Public Class DocumentoEmis
         Ds.Dispose()
     End Function
 
-    '   NCLT4 - TxtRuc (panel superior izquierdo) se usa como CLIENTE en ventas
+    '   TxtRuc (panel superior izquierdo) se usa como CLIENTE en ventas
     '   y mesa/pedido en restaurante/pedido tactil. Se actualiza el hint "Cliente" <-> "Mesa"
     '   manteniendo visible el control.
     Public Sub AplicarTituloCampoCliente()
@@ -574,6 +572,5 @@ Partial Public Class DocumentoEmis
     Private Sub LblMesa_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LblMesa.TextChanged
         AplicarTituloCampoCliente()
     End Sub
-    '   FIN NCLT4
 
 End Class

@@ -14,7 +14,7 @@ Partial Public Class DocumentoEmis
     Public Sub ArticulosLoadSearchingHand(ByVal Dato As String)
         ' Terms shorter than 4 characters are ignored and the current cards stay. Backslashes and
         ' single quotes are doubled so the term stays inside the LIKE string literal.
-        If Dato.ToString.Length < 4 Then Return
+        If Dato.Length < 4 Then Return
         PintarArticulos(" and descripcion like '%" + Dato.Replace("\", "\\").Replace("'", "''") + "%'")
     End Sub
 

@@ -435,7 +435,7 @@ Partial Public Class DocumentoEmis
     Public Sub HabilitaEditar(ByVal Opcion As Boolean)
         ' Only the exact role "Usuario" has the document type and client field follow Opcion.
         ' Every other role keeps them enabled.
-        Dim Rol = BuscarDato("SELECT ROL FROM tbl_usuarios WHERE ID='" & Replace(Replace(CStr(_usuarioLogueado), "\", "\\"), "'", "''") & "'", 0)
+        Dim Rol = BuscarDato("SELECT ROL FROM tbl_usuarios WHERE ID='" & Replace(Replace(_usuarioLogueado, "\", "\\"), "'", "''") & "'", 0)
         If Rol = "Usuario" Then
             optBol.Enabled = Opcion
             optFac.Enabled = Opcion

@@ -131,8 +131,7 @@ Partial Public Class DocumentoEmis
 
     Private Function RandomColor() As System.Drawing.Color
         Dim colorRandom As System.Random = New System.Random()
-        Dim color As System.Drawing.Color = System.Drawing.Color.FromArgb(colorRandom.Next(0, 256), colorRandom.Next(0, 256), colorRandom.Next(0, 256))
-        Return color
+        Return System.Drawing.Color.FromArgb(colorRandom.Next(0, 256), colorRandom.Next(0, 256), colorRandom.Next(0, 256))
     End Function
 
     Private Function ColorCategoria(indice As Integer) As Color

@@ -394,7 +394,7 @@ Partial Public Class DocumentoEmis
     End Sub
 
     Private Sub RecargarPedidoDiferido()
-        Dim Correla As String = CStr(LblCorrelativo.ToString.PadLeft(6, "0"))
+        Dim Correla As String = LblCorrelativo.ToString.PadLeft(6, "0")
         ' BeginInvoke delays the reload until after CellEndEdit returns, so the grid is not
         ' rebuilt while it is still finishing the edit. Correla is computed beforehand.
         Me.BeginInvoke(Sub()

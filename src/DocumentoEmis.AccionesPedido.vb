@@ -11,7 +11,7 @@ Partial Public Class DocumentoEmis
     Private Sub Lstorden_KeyDown(sender As Object, e As KeyEventArgs) Handles Lstorden.KeyDown
         If e.KeyCode = Keys.Delete Then
           If Lstorden.CurrentRow Is Nothing Then Return
-          If EstadoPedido() = 2 Then
+          If EstadoPedido() = Enu_EstadoPedido.Impreso Then
                 MessageBox.Show(Main, "La cuenta ya está impresa y quedó bloqueada para edición. " & _
                                 "Para modificarla, reábrala o anúlela.", _
                                 "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

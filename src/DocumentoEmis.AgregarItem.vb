@@ -21,7 +21,7 @@ Partial Public Class DocumentoEmis
     Public Sub AgregarItemEnter(Optional CantidadVenta As Double = 1)
 
         ' Leaves without any message when EstadoPedido returns 2.
-        If EstadoPedido() = 2 Then Exit Sub
+        If EstadoPedido() = Enu_EstadoPedido.Impreso Then Exit Sub
         If ValidaPagoParcial() = True Then
             Exit Sub
         End If

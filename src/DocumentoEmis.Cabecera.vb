@@ -364,7 +364,7 @@ Partial Public Class DocumentoEmis
         st = EstadoPedido()
 
 
-        If st = 2 Then
+        If st = Enu_EstadoPedido.Impreso Then
             Exit Sub
         Else
             If TxtRuc.Text.Trim.Length = 0 Then

@@ -288,7 +288,7 @@ Partial Public Class DocumentoEmis
         ' or an expiry from today on.
         Dim dts As DataSet = BDTools.CargaDS(
             "Select id, descripcion, imagen from tbl_metodos " &
-            "where estado=1 AND GRUPO=0 AND (id <> " & 16 &
+            "where estado=1 AND GRUPO=0 AND (id <> " & CuponService.MEDIO_CUPON &
             " OR EXISTS(SELECT 1 FROM tbl_cuponh " &
             "WHERE Estado=0 AND (Vencimiento IS NULL OR Vencimiento>=CURDATE()))) order by descripcion")
         If dts IsNot Nothing AndAlso dts.Tables(0).Rows.Count > 0 Then

@@ -212,7 +212,7 @@ Partial Public Class DocumentoEmis
         ' un cupón anulado no debe quedar marcado como redimido eternamente.
         Try
             Dim _rowsCup As DataTable = DatabaseHelper.ExecuteQuery("SELECT Referencia FROM tbl_pagosp WHERE id_terminal=@t AND Id_venta=@v AND id_tpago=@m AND IFNULL(Referencia,'')<>''",
-                New MySql.Data.MySqlClient.MySqlParameter() {MySqlParameterHelper.CreateParameter("@t", serie), MySqlParameterHelper.CreateParameter("@v", pedido), MySqlParameterHelper.CreateParameter("@m", 16)})
+                New MySql.Data.MySqlClient.MySqlParameter() {MySqlParameterHelper.CreateParameter("@t", serie), MySqlParameterHelper.CreateParameter("@v", pedido), MySqlParameterHelper.CreateParameter("@m", CuponService.MEDIO_CUPON)})
             If _rowsCup IsNot Nothing Then
                 For Each _rCup As DataRow In _rowsCup.Rows
                     CuponService.AnularRedencion(Convert.ToString(_rCup("Referencia")), serie, pedido, BDTools._usuarioLogueado)
@@ -220,7 +220,7 @@ Partial Public Class DocumentoEmis
             End If
             ' This delete sits inside the Try. If a coupon reversion throws, the coupon payments
             ' stay and the error is only logged. The rest of the void still runs.
-            UpdateRegistrosS("delete from tbl_pagosp where id_terminal=" & serie & " and Id_venta=" & pedido & " and id_tpago=" & 16)
+            UpdateRegistrosS("delete from tbl_pagosp where id_terminal=" & serie & " and Id_venta=" & pedido & " and id_tpago=" & CuponService.MEDIO_CUPON)
         Catch exCup As Exception
             EventLogHelper.LogError("EjecutarAnulacionAutorizada: reversión de cupones", exCup, String.Format("{0}-{1}", serie, pedido))
         End Try

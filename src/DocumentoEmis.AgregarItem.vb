@@ -81,10 +81,10 @@ Partial Public Class DocumentoEmis
 
         Dim id_articulo As String = ""
         Dim id_padre As String = ""
-        Dim id_linea As Integer = 0
+        Dim id_oferta As Integer = 0
         Dim precio_item As Double = 0
         Dim descuentos As Double = 0
-        Dim tmp_tipo_imp As Integer = 0
+        Dim tmp_inventariable As Integer = 0
         Dim tmp_id_tax As Integer = 0
         Dim tmp_cantidad As Double = 0
         Dim dss As New DataSet
@@ -96,11 +96,11 @@ Partial Public Class DocumentoEmis
         ' branch.
         If dss.Tables(0).Rows.Count = 1 Then
             id_padre = dss.Tables(0).Rows(0).Item(0).ToString
-            id_linea = 0
+            id_oferta = 0
             precio_item = dss.Tables(0).Rows(0).Item(1).ToString
             descuentos = dss.Tables(0).Rows(0).Item(2).ToString
             tmp_id_tax = dss.Tables(0).Rows(0).Item(3).ToString
-            tmp_tipo_imp = dss.Tables(0).Rows(0).Item(4).ToString
+            tmp_inventariable = dss.Tables(0).Rows(0).Item(4).ToString
             If CantidadVenta > 1 Then
                 tmp_cantidad = CantidadVenta
             Else
@@ -112,11 +112,11 @@ Partial Public Class DocumentoEmis
             ' inventory flag is 0, so the parent stock check at 126 never applies to them.
             If TextBox1.Text = "000000A" Or TextBox1.Text = "6190000001" Then
                 id_padre = TextBox1.Text
-                id_linea = 0
+                id_oferta = 0
                 precio_item = 0
                 descuentos = 0
                 tmp_id_tax = 1
-                tmp_tipo_imp = 0
+                tmp_inventariable = 0
                 tmp_cantidad = CantidadVenta
                 MessageBox.Show(Main, "Ingrese el monto.", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
@@ -132,7 +132,7 @@ Partial Public Class DocumentoEmis
         If ChkDiferido.Checked = False Then
             ' Only inventoried parents (Inventariable = 1) are checked. A missing stock row counts
             ' as 0.
-            If tmp_tipo_imp = 1 And id_padre.Trim.Length > 0 Then
+            If tmp_inventariable = 1 And id_padre.Trim.Length > 0 Then
                 If BuscarDato("SELECT IFNULL((select stock_dispo from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & id_padre & "'),0)", 0) < tmp_cantidad Then ' que no exista en el producto 
                     MessageBox.Show(Main, "No hay stock en " & id_padre & "para poder atender este item", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
@@ -197,9 +197,9 @@ Partial Public Class DocumentoEmis
                         Forma = "R"
 
                         tmp_seccond_key = ods.Tables(0).Rows(0)("secuencia")
-                        id_linea = ods.Tables(0).Rows(0)("id")
+                        id_oferta = ods.Tables(0).Rows(0)("id")
                         descuentos = ods.Tables(0).Rows(0)("factor")
-                        UpdateRegistrosS("update tbl_pedidod set id_oferta=" & id_linea & ",porc_descuento=" & descuentos & ",descuentos=0, precio=precioO where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and flag='P' and secuencia=" & tmp_seccond_key & "")
+                        UpdateRegistrosS("update tbl_pedidod set id_oferta=" & id_oferta & ",porc_descuento=" & descuentos & ",descuentos=0, precio=precioO where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and flag='P' and secuencia=" & tmp_seccond_key & "")
 
                     ElseIf ods.Tables(0).Rows(0)("PrecioO") < precio_item Then
                         ' si la del flag 'p' "PrecioO" es menor que el item 
@@ -222,7 +222,7 @@ Partial Public Class DocumentoEmis
                  "id_padre,secu_padre, id_oferta, Flag, Inventario, id_tax,Pendiente, Cantidad, Precio,PrecioO,Total,Porc_descuento,descuentos,estado) " &
                  " VALUES (" & Lblterminal & ", " & LblCorrelativo & ", " & Secuencia & "+1 , '" & id_padre & "', '" & id_padre & "'," &
                  "case when " & tmp_seccond_key & " > 0 then " & tmp_seccond_key & " else " & Secuencia & "+1 end , " &
-                 id_linea & ", '" & Forma & "'," & tmp_tipo_imp & ", " & tmp_id_tax & ", " & tmp_cantidad & ", " &
+                 id_oferta & ", '" & Forma & "'," & tmp_inventariable & ", " & tmp_id_tax & ", " & tmp_cantidad & ", " &
                  tmp_cantidad & ", " & precio_item & ", " & precio_item & ",0," & descuentos & ",(total*(porc_descuento/100))," & id_motivo & ")")
 
             ' Reads back the highest sequence, which is the line just inserted. Components,
@@ -291,9 +291,9 @@ Partial Public Class DocumentoEmis
 
             ' id_oferta is nonzero only when the promo at 179 matched. Seri stays 0 when no
             ' current offer has that id as its codigo.
-            id_linea = BuscarDato("select id_oferta from tbl_pedidod where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & Secu_padre & "", 0)
+            id_oferta = BuscarDato("select id_oferta from tbl_pedidod where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & Secu_padre & "", 0)
             Dim Sqls As String = "SELECT IFNULL((select o.id from ((tbl_ofertas o inner join tbl_ofertasd on id=id_padre) inner join tbl_articulos a on id_articulo=a.id)" &
-                                   " where codigo='" & id_linea & "' and current_date between desde and hasta and current_time >= Hora and serie=" & Lblterminal & "),0)"
+                                   " where codigo='" & id_oferta & "' and current_date between desde and hasta and current_time >= Hora and serie=" & Lblterminal & "),0)"
             Dim Seri As Integer = BuscarDato(Sqls, 0)
 
             If VerificarRegistro("select CODIGO from (tbl_ofertas INNER JOIN tbl_ofertasd on id=id_padre) " &
@@ -333,9 +333,9 @@ Partial Public Class DocumentoEmis
                 id_ofer = 0
             End If
             If CInt(id_ofer) > 0 Then
-                id_linea = id_ofer
+                id_oferta = id_ofer
                 Sqls = "SELECT IFNULL((select o.id from ((tbl_ofertas o inner join tbl_ofertasd on id=id_padre) inner join tbl_articulos a on id_articulo=a.id)" &
-                       " where codigo='" & id_linea & "' and current_date between desde and hasta and current_time >= Hora and serie=" & Lblterminal & "),0)"
+                       " where codigo='" & id_oferta & "' and current_date between desde and hasta and current_time >= Hora and serie=" & Lblterminal & "),0)"
                 Seri = BuscarDato(Sqls, 0)
                 If VerificarRegistro("select CODIGO from (tbl_ofertas INNER JOIN tbl_ofertasd on id=id_padre) " &
                     " where id=" & Seri & " and current_date between desde and hasta and tipo=3 group by codigo") = True Then

@@ -299,22 +299,22 @@ Partial Public Class DocumentoEmis
     End Sub
 
     Private Sub EquilibrarPie()
-        Dim iaw As Integer = Me.Panel1.ClientSize.Width - 32
-        If iaw < 240 Then Exit Sub
+        Dim anchoUtil As Integer = Me.Panel1.ClientSize.Width - 32
+        If anchoUtil < 240 Then Exit Sub
         ' Usable width is the client width less two 16 px margins, split into three columns with
         ' two 14 px gutters. A 400 px panel gives 368 usable and (368-28)\3 = 113 per column.
         ' Below 240 px usable, or under 102 px per column, the last layout is kept.
-        Dim jbx As Integer = (iaw - 28) \ 3
-        If jbx < 102 Then Exit Sub
+        Dim anchoColumna As Integer = (anchoUtil - 28) \ 3
+        If anchoColumna < 102 Then Exit Sub
         Dim colY(2) As Integer
         colY(0) = 10 : colY(1) = 40 : colY(2) = 68
 
-        Ubicar(Label9, LblNro, 0, 0, 16, 14, jbx, 62, colY, 26)
-        Ubicar(Label8, LblCor, 1, 0, 16, 14, jbx, 62, colY, 26)
-        Ubicar(Label6, LblAnticipos, 2, 0, 16, 14, jbx, 62, colY, 26)
-        Ubicar(MetroLabel2, LblMesa, 1, 1, 16, 14, jbx, 62, colY, 26)
-        Ubicar(Label10, LblDscto, 2, 1, 16, 14, jbx, 62, colY, 26)
-        Ubicar(Label7, LblMonto, 2, 2, 16, 14, jbx, 46, colY, 30)
+        Ubicar(Label9, LblNro, 0, 0, 16, 14, anchoColumna, 62, colY, 26)
+        Ubicar(Label8, LblCor, 1, 0, 16, 14, anchoColumna, 62, colY, 26)
+        Ubicar(Label6, LblAnticipos, 2, 0, 16, 14, anchoColumna, 62, colY, 26)
+        Ubicar(MetroLabel2, LblMesa, 1, 1, 16, 14, anchoColumna, 62, colY, 26)
+        Ubicar(Label10, LblDscto, 2, 1, 16, 14, anchoColumna, 62, colY, 26)
+        Ubicar(Label7, LblMonto, 2, 2, 16, 14, anchoColumna, 46, colY, 30)
 
         AjustarParaQueEntre(LblMonto, 15, 9)
         Dim alis() As Label = {LblAnticipos, LblDscto, LblNro, LblCor, LblMesa}
@@ -330,19 +330,19 @@ Partial Public Class DocumentoEmis
     ''' </summary>
     Private Shared Sub AjustarParaQueEntre(etiqueta As Label, tamanoMaximo As Single, tamanoMinimo As Single)
         If etiqueta Is Nothing OrElse etiqueta.Width <= 0 Then Exit Sub
-        Dim icw As Integer = etiqueta.Width - 4
-        Dim one As Single = tamanoMaximo
+        Dim anchoDisponible As Integer = etiqueta.Width - 4
+        Dim tamano As Single = tamanoMaximo
         Do
-            Using f As New Font(etiqueta.Font.FontFamily, one, etiqueta.Font.Style)
-                Dim wa As Integer = TextRenderer.MeasureText(etiqueta.Text, f).Width
-                If wa <= icw OrElse one <= tamanoMinimo Then
+            Using f As New Font(etiqueta.Font.FontFamily, tamano, etiqueta.Font.Style)
+                Dim anchoTexto As Integer = TextRenderer.MeasureText(etiqueta.Text, f).Width
+                If anchoTexto <= anchoDisponible OrElse tamano <= tamanoMinimo Then
                     ' A new Font is assigned because the measuring font f is disposed at End
                     ' Using.
-                    etiqueta.Font = New Font(etiqueta.Font.FontFamily, one, etiqueta.Font.Style)
+                    etiqueta.Font = New Font(etiqueta.Font.FontFamily, tamano, etiqueta.Font.Style)
                     Exit Do
                 End If
             End Using
-            one -= 0.5F
+            tamano -= 0.5F
         Loop
     End Sub
 
@@ -354,13 +354,13 @@ Partial Public Class DocumentoEmis
         If fila < 0 OrElse fila >= filaY.Length Then Exit Sub
         ' The column's left edge is the margin plus the preceding columns and gutters. Column 2 at
         ' 113 px gives 16 + 2*127 = 270, and the value label gets 113 - 62 = 51 px.
-        Dim ric As Integer = margen + col * (colAncho + canaleta)
-        Dim rif As Integer = filaY(fila)
+        Dim izquierda As Integer = margen + col * (colAncho + canaleta)
+        Dim arriba As Integer = filaY(fila)
 
-        rotulo.SetBounds(ric, rif, anchoRotulo, alto)
+        rotulo.SetBounds(izquierda, arriba, anchoRotulo, alto)
         rotulo.TextAlign = ContentAlignment.MiddleLeft
 
-        valor.SetBounds(ric + anchoRotulo, rif, colAncho - anchoRotulo, alto)
+        valor.SetBounds(izquierda + anchoRotulo, arriba, colAncho - anchoRotulo, alto)
         valor.TextAlign = ContentAlignment.MiddleRight
     End Sub
 

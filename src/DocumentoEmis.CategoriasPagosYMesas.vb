@@ -237,13 +237,13 @@ Partial Public Class DocumentoEmis
 
         Try
             ' Only one terminal may charge a given order at a time. When the lock is refused, the
-            ' message names the holder from clVta.Detalle.
-            Dim clVta As BloqueoPedido.Resultado =
+            ' message names the holder from bloqueo.Detalle.
+            Dim bloqueo As BloqueoPedido.Resultado =
                 BloqueoPedido.Tomar(CInt(Val(Conexion.Lblterminal.ToString)),
                                    CInt(Val(Conexion.LblCorrelativo.ToString)))
-            If Not clVta.Concedido Then
+            If Not bloqueo.Concedido Then
                 System.Windows.Forms.MessageBox.Show(Main,
-                    $"Esta cuenta la está cobrando {clVta.Detalle}." & vbCrLf & vbCrLf &
+                    $"Esta cuenta la está cobrando {bloqueo.Detalle}." & vbCrLf & vbCrLf &
                     "Espere a que esa terminal termine para poder cobrarla aquí.",
                     "La cuenta está en cobro en otra terminal",
                     System.Windows.Forms.MessageBoxButtons.OK,
@@ -443,14 +443,14 @@ Partial Public Class DocumentoEmis
                 Dim colorHex As String = dtsAreas.Tables(0).Rows(i)("color").ToString()
                 Dim colorArea As Color = System.Drawing.ColorTranslator.FromHtml(colorHex)
 
-                Dim total As Integer = 0, libres As Integer = 0
+                Dim total As Integer = 0, ocupadas As Integer = 0
                 ' For each area this counts its tables and, within them, those whose computed
                 ' estado is 1.
                 If _mesasDataSet.Tables(0).Rows.Count > 0 Then
                     For Each fila As DataRow In _mesasDataSet.Tables(0).Rows
                         If CInt(fila("area")) = areaId Then
                             total += 1
-                            If CInt(fila("estado")) = 1 Then libres += 1
+                            If CInt(fila("estado")) = 1 Then ocupadas += 1
                         End If
                     Next
                 End If
@@ -458,7 +458,7 @@ Partial Public Class DocumentoEmis
                 Dim btn As New Button() With {
                     .Name      = "TabArea_" & areaId.ToString(),
                     .Tag       = areaId,
-                    .Text      = nombre & Chr(13) & Chr(10) & CStr(libres) & "/" & CStr(total),
+                    .Text      = nombre & Chr(13) & Chr(10) & CStr(ocupadas) & "/" & CStr(total),
                     .Width     = tabW, .Height    = tabH,
                     .Location  = New Point(xPos, 6),
                     .FlatStyle = FlatStyle.Flat}

@@ -87,9 +87,9 @@ Partial Public Class DocumentoEmis
                 Dim idVenta As Integer = Convert.ToInt32(dt.Rows(0)("id_venta"))
                 ' BLOQUEO: si esa cuenta ya la está editando otra terminal, no se
                 ' abre (para no pisar cambios).
-                Dim tres = BloqueoPedido.Tomar(idTerminal, idVenta)
-                If Not tres.Concedido Then
-                    MessageBox.Show(Main, String.Format("Esta cuenta la está atendiendo {0}.", tres.Detalle) & vbCrLf & vbCrLf & _
+                Dim bloqueo = BloqueoPedido.Tomar(idTerminal, idVenta)
+                If Not bloqueo.Concedido Then
+                    MessageBox.Show(Main, String.Format("Esta cuenta la está atendiendo {0}.", bloqueo.Detalle) & vbCrLf & vbCrLf & _
                         "Si esa terminal ya terminó, en unos minutos podrá abrirla.", _
                         "La cuenta está abierta en otra terminal", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
@@ -323,9 +323,9 @@ Partial Public Class DocumentoEmis
             ' The click is then ignored without a message.
             If ss.Trim.Length = 0 Then Return
             ' BLOQUEO: si esta cuenta ya la está editando otra terminal no se abre.
-            Dim tres = BloqueoPedido.Tomar(CInt(Val(idTerm)), CInt(Val(idVent)))
-            If Not tres.Concedido Then
-                MessageBox.Show(Main, String.Format("Esta cuenta la está atendiendo {0}.", tres.Detalle) & vbCrLf & vbCrLf & _
+            Dim bloqueo = BloqueoPedido.Tomar(CInt(Val(idTerm)), CInt(Val(idVent)))
+            If Not bloqueo.Concedido Then
+                MessageBox.Show(Main, String.Format("Esta cuenta la está atendiendo {0}.", bloqueo.Detalle) & vbCrLf & vbCrLf & _
                     "Si esa terminal ya terminó, en unos minutos podrá abrirla.", _
                     "La cuenta está abierta en otra terminal", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return

@@ -327,17 +327,17 @@ Partial Public Class DocumentoEmis
         ' example, "2,5" under a comma-decimal locale becomes "2.5" in the SQL.
         Dim _valorSql As String = _valorCelda.ToString(System.Globalization.CultureInfo.InvariantCulture)
         If e.ColumnIndex = 0 Then
-            Dim AlmComp As String = BuscarDato("select id_padre from tbl_pedidod where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & Lstorden.CurrentRow.Tag & "", 0)
+            Dim IdPadre As String = BuscarDato("select id_padre from tbl_pedidod where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & Lstorden.CurrentRow.Tag & "", 0)
             If ChkDiferido.Checked = False Then
                 Dim Inv As String = BuscarDato("select inventario from tbl_pedidod where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and secuencia=" & Lstorden.CurrentRow.Tag & "", 0)
-                If Val(Inv) = 1 And AlmComp.Trim.Length > 0 Then
+                If Val(Inv) = 1 And IdPadre.Trim.Length > 0 Then
                     ' Recargar, the line's quantity before the edit, is added back to stock_dispo.
                     ' For example, with 3 available, 2 already on the line and a new quantity of
                     ' 5, the check is 3+2=5, which is not below 5, so it passes. A missing stock
                     ' row counts as 0.
-                    If BuscarDato("SELECT IFNULL((select stock_dispo+" & Recargar & " from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & AlmComp & "'),0)", 0) < Lstorden.CurrentRow.Cells(e.ColumnIndex).Value Then
+                    If BuscarDato("SELECT IFNULL((select stock_dispo+" & Recargar & " from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & IdPadre & "'),0)", 0) < Lstorden.CurrentRow.Cells(e.ColumnIndex).Value Then
                         Lstorden.CurrentRow.Cells(e.ColumnIndex).Value = Recargar
-                        MessageBox.Show(Main, "No hay stock en " & AlmComp & " para poder atender este item", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(Main, "No hay stock en " & IdPadre & " para poder atender este item", "Prirorio Negocios", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                 End If
@@ -345,7 +345,7 @@ Partial Public Class DocumentoEmis
                 Dim DSComp As New DataSet
                 ' The required component quantity is the per-unit Cantidad times the new quantity,
                 ' for example 2 per unit × 3 = 6.
-                DSComp = CargaDS("select id_articulo,SUM(Cantidad)*" & _valorSql & "  from tbl_artcomponente  where id_padre='" & AlmComp & "' group by id_articulo")
+                DSComp = CargaDS("select id_articulo,SUM(Cantidad)*" & _valorSql & "  from tbl_artcomponente  where id_padre='" & IdPadre & "' group by id_articulo")
                 If DSComp.Tables(0).Rows.Count > 0 Then
                     For I As Integer = 0 To DSComp.Tables(0).Rows.Count - 1
                         ' Components and bonuses are checked against stock_dispo plus stock_comp,
@@ -358,7 +358,7 @@ Partial Public Class DocumentoEmis
                 End If
                 ' Verificando stock de artículos de bonificaciones
                 Dim DSBon As New DataSet
-                DSBon = CargaDS("select cod_bonif,Cantidad*" & _valorSql & "  from tbl_bonificaciones  where cod_padre='" & AlmComp & "' group by cod_bonif")
+                DSBon = CargaDS("select cod_bonif,Cantidad*" & _valorSql & "  from tbl_bonificaciones  where cod_padre='" & IdPadre & "' group by cod_bonif")
                 If DSBon.Tables(0).Rows.Count > 0 Then
                     For I As Integer = 0 To DSBon.Tables(0).Rows.Count - 1
                         If Val(BuscarDato("select (stock_dispo+stock_comp) from tbl_stock where id_almacen=" & id_almacen & " and id_articulo='" & DSBon.Tables(0).Rows(I)(0).ToString & "'", 0)) < DSBon.Tables(0).Rows(I)(1) Then

@@ -13,7 +13,7 @@ Imports RalraLio
 ''' comprobante con sus líneas y su Nuevo abre el formulario con sus listas, y el diálogo de tarjeta o
 ''' cupón del POS lista sus marcas; Almacenes abre y lista los almacenes.
 ''' </summary>
-Public Class P02Tests
+Public Class PuntoDeVentaTests
     Public Sub New()
         TestDb.ConectarEmpresa()
         Declaraciones.RucdeEmpresa = TestDb.RucEmpresa

@@ -11,7 +11,7 @@ Imports RalraLio
 ''' cierre, anulación y variaciones; la API HTTP que arranca el programa, probada con pedidos HTTP
 ''' reales en 127.0.0.1. Luego las reglas y errores en que se apoyan.
 ''' </summary>
-Public Class P09Tests
+Public Class RestauranteProduccionApiTests
     Private Shared _sec As Integer = 0
     Private Shared _api As String = ""
     Private Shared _token As String = ""

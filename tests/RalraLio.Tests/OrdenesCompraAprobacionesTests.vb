@@ -8,7 +8,7 @@ Imports RalraLio
 ''' editor, se guarda, se envía a aprobación, se aprueba y se imprime; luego las reglas de
 ''' niveles, estados y errores en que se apoya ese trabajo.
 ''' </summary>
-Public Class P05Tests
+Public Class OrdenesCompraAprobacionesTests
     Private Shared _sec As Integer = 0
 
     Public Sub New()

@@ -8,7 +8,7 @@ Imports RalraLio
 ''' errada, el chequeo de servidor rechaza un servidor inalcanzable, y la empresa elegida da su
 ''' propia conexión; luego las reglas en que se apoyan.
 ''' </summary>
-Public Class P01Tests
+Public Class InicioNucleoTests
 
     Public Sub New()
         TestDb.Configurar()

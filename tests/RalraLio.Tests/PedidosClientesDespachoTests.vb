@@ -12,7 +12,7 @@ Imports RalraLio
 ''' reglas y errores en que se apoyan. Los diálogos modales los contesta <see cref="Respondedor"/>.
 ''' </summary>
 <Collection("DB")>
-Public Class P04Tests
+Public Class PedidosClientesDespachoTests
     Private Shared _ruc As RucApi.RucApiServer
     Private Shared _gre As SunatGre.SunatGreServer
 
@@ -37,7 +37,7 @@ Public Class P04Tests
     ''' <summary>Serie propia (pedidos, guías, facturas y boletas) con almacén 1, un cliente a crédito
     ''' con dirección en una zona de reparto, y dos artículos con stock 100 y 50.</summary>
     Private Shared Function Preparar(ByRef ruc As String, ByRef art As String) As Integer
-        Dim s As Integer = 1000 + NumeroNuevo() Mod 8000   ' las series 900-999 son de P03
+        Dim s As Integer = 1000 + NumeroNuevo() Mod 8000   ' las series 900-999 son de ComprobantesSunatTests y RegistroVentasMonitorSunatTests
         For Each td In {"PD", "09", "01", "03"}
             Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion, Correlativo, id_almacen, Estado) VALUES (@s, @t, 'SERIE P04', 0, 1, 1)", Parametro("@s", s), Parametro("@t", td))
         Next

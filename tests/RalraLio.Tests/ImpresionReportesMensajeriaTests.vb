@@ -9,7 +9,7 @@ Imports RalraLio
 ''' por las clases de la parte; luego las reglas y los errores en que se apoyan.
 ''' </summary>
 <Collection("DB")>
-Public Class P12Tests
+Public Class ImpresionReportesMensajeriaTests
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-PE")

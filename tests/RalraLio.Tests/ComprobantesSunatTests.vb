@@ -9,7 +9,7 @@ Imports System.Xml
 ''' certificate made here with openssl, and the local SUNAT stand-in on the address the
 ''' program's own WCF configuration names.
 ''' </summary>
-Public Class P03Fixture
+Public Class ComprobantesSunatFixture
     Implements IDisposable
 
     Public Const RUC As String = TestDb.RucEmpresa
@@ -65,12 +65,12 @@ Public Class P03Fixture
     End Sub
 End Class
 
-Public Class P03Tests
-    Implements IClassFixture(Of P03Fixture)
+Public Class ComprobantesSunatTests
+    Implements IClassFixture(Of ComprobantesSunatFixture)
 
-    Private ReadOnly f As P03Fixture
+    Private ReadOnly f As ComprobantesSunatFixture
 
-    Public Sub New(fixture As P03Fixture)
+    Public Sub New(fixture As ComprobantesSunatFixture)
         f = fixture
     End Sub
 
@@ -94,7 +94,7 @@ Public Class P03Tests
         Assert.Equal("0", f.Dato("SELECT codigo FROM tbl_logsunverificador WHERE tip='01' AND serie=901 AND documento=45"))
 
         ' The monitor asks SUNAT for the CDR of its row and records the answer.
-        BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & P03Fixture.RUC & "','F','01',901,45,NOW())")
+        BDTools.UpdateRegistrosS("INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision) VALUES ('" & ComprobantesSunatFixture.RUC & "','F','01',901,45,NOW())")
         Dim id As Long = CLng(f.Dato("SELECT MAX(id) FROM tbl_monitor_sunat_pe"))
         Using m As New MonitorSunat()
             Dim t As Type = GetType(MonitorSunat)
@@ -148,7 +148,7 @@ Public Class P03Tests
     ' A document without lines to declare (F901-48) is not written, signed or sent.
     <Fact>
     Public Sub DocumentoSinLineas_NoSeGenera()
-        Assert.False(Invocador.MakeFileXMLSignPrint("01", 901, 48, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+        Assert.False(Invocador.MakeFileXMLSignPrint("01", 901, 48, Invocador.Creararchivo(ComprobantesSunatFixture.RUC, "Documentos", ""), False))
     End Sub
 
     ' Daily summary of a receipt: built and signed by the register, sent with sendSummary,
@@ -208,14 +208,14 @@ Public Class P03Tests
                 "INSERT INTO tbl_guiasd (id_terminal,id_venta,Secuencia,id_articulo,Cantidad) VALUES (901,1,1,'P03A1',2)"}
             BDTools.UpdateRegistrosS(sql)
         Next
-        Assert.True(Invocador.MakeFileXMLSignPrint("09", 901, 1, Invocador.Creararchivo(P03Fixture.RUC, "Documentos", ""), False))
+        Assert.True(Invocador.MakeFileXMLSignPrint("09", 901, 1, Invocador.Creararchivo(ComprobantesSunatFixture.RUC, "Documentos", ""), False))
         Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
-        Assert.EndsWith(P03Fixture.RUC & "-09-T901-0000001.zip", zip)
+        Assert.EndsWith(ComprobantesSunatFixture.RUC & "-09-T901-0000001.zip", zip)
         Using gre As New SunatGre.SunatGreServer(New Uri(f.Dato("SELECT urlbase FROM tbl_api_gre WHERE id=1")).GetLeftPart(UriPartial.Authority) & "/")
             Try : gre.Start() : Catch : End Try
             Assert.True(New SendGuiasApiSunat().SendGuia("token-p03", 901, 1, zip))
             Dim ticket As String = f.Dato("SELECT ticket FROM tbl_monitor_sunat_gre WHERE serie=901 AND correlativo=1")
-            Assert.Contains("""codRespuesta"":""0""", New TicketGuiaApiSunat("token-p03").ConsultarEnvio(P03Fixture.RUC, ticket))
+            Assert.Contains("""codRespuesta"":""0""", New TicketGuiaApiSunat("token-p03").ConsultarEnvio(ComprobantesSunatFixture.RUC, ticket))
         End Using
     End Sub
 
@@ -253,7 +253,7 @@ Public Class P03Tests
             Sql(q, p)
         Next
         Dim doc As Integer = CInt(DatabaseHelper.ExecuteQuery("CALL sp_pedidotofac_V2('01', 903, @p, 0)", Parametro("@p", pedido)).Rows(0)(0))
-        p = {Parametro("@p", pedido), Parametro("@c", condPago), Parametro("@r", P03Fixture.RUC), Parametro("@d", doc)}
+        p = {Parametro("@p", pedido), Parametro("@c", condPago), Parametro("@r", ComprobantesSunatFixture.RUC), Parametro("@d", doc)}
         For Each q As String In {
                 "UPDATE tbl_ventah SET id_caja=(SELECT MAX(id) FROM tbl_cajah WHERE serie=903 AND Estado=0) WHERE TipDoc='01' AND id_terminal=903 AND id_venta=@d",
                 "INSERT INTO tbl_pagos VALUES (903,@d,1,118,1,118,120,2,'',1,0,0,'01')",
@@ -352,7 +352,7 @@ Public Class P03Tests
         Dim factura As Integer = FacturaRechazada(condPago:=2)
         Dim nota As Integer = CInt(f.Dato($"CALL sp_ncreditoanula('01', 903, {factura}, '01-ANULACION')"))
         Sql($"CALL sp_Cuentasxcobrar(903, {nota}, '07')")
-        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{P03Fixture.RUC}','F','07',903,{nota},NOW(),'FIRMADO','RECHAZADO','RECHAZADO')")
+        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{ComprobantesSunatFixture.RUC}','F','07',903,{nota},NOW(),'FIRMADO','RECHAZADO','RECHAZADO')")
 
         Dim estado As String = ReemitirDesdeElMonitor("07", nota)
 
@@ -431,7 +431,7 @@ Public Class P03Tests
     <Fact>
     Public Sub AnularYReemitir_BoletaEstancadaYVerificadaDiceElMotivo()
         Dim doc As Integer = NumeroNuevo()
-        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{P03Fixture.RUC}','B','03',903,{doc},NOW() - INTERVAL 5 DAY,'FIRMADO','ENVIADO','PENDIENTE')")
+        Sql($"INSERT INTO tbl_monitor_sunat_pe (ruc_emisor, prefijo, tipo_documento, serie, numero, fecha_emision, estado_firmado, estado_envio_sunat, estado_comprobante) VALUES ('{ComprobantesSunatFixture.RUC}','B','03',903,{doc},NOW() - INTERVAL 5 DAY,'FIRMADO','ENVIADO','PENDIENTE')")
         ReemisionLocal.MarcarVerificadoSinCdr("03", 903, doc)
         Assert.Contains("Las boletas en proceso de envío no se pueden liberar", ReemisionLocal.MotivoBloqueoReemision("03", 903, doc))
     End Sub

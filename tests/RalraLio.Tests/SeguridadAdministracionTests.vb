@@ -11,7 +11,7 @@ Imports RalraLio
 ''' programa contra el repositorio local stubs/ActualizacionesRepo. Después las reglas en que se
 ''' apoyan.
 ''' </summary>
-Public Class P11Tests
+Public Class SeguridadAdministracionTests
     Implements IDisposable
 
     Public Sub New()

@@ -9,7 +9,7 @@ Imports RalraLio
 ''' el tipo de cambio (contra el servicio local stubs/TipoCambioApi), las promociones, los almacenes
 ''' y los catálogos; después las reglas y errores en que se apoyan esos trabajos.
 ''' </summary>
-Public Class P10Tests
+Public Class InventarioCatalogosTests
     Private Shared _sec As Integer = 0
 
     Public Sub New()

@@ -12,7 +12,7 @@ Imports RalraLio
 ''' Los diálogos modales los contesta <see cref="Respondedor"/>.
 ''' </summary>
 <Collection("DB")>
-Public Class P08Tests
+Public Class CajaCuentasTests
     Private Shared ReadOnly Asm As Assembly = GetType(caja).Assembly
 
     Public Sub New()

@@ -8,7 +8,7 @@ Imports RalraLio
 ''' Anular y reemitir), the credit-limit stop before Imprimir, Consultar estado en SUNAT with the
 ''' SOL user that the login reads for the demo company, and the user a baja change records.
 ''' </summary>
-Public Class P03RegistroTests
+Public Class RegistroVentasMonitorSunatTests
     Private Const RUC As String = TestDb.RucEmpresa
     Private Shared ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "p03r")
 

@@ -11,7 +11,7 @@ Imports RalraLio.JalraLia
 ''' ventas se descarga del servidor SUNAT local (stubs/SunatApi) y se importa; los comprobantes
 ''' descargados se ven en el monitor. Luego las reglas y errores en que se apoyan.
 ''' </summary>
-Public Class P06Tests
+Public Class RecepcionesComprasSireTests
     Private Shared _sec As Integer = 0
     Private Shared _sunat As SunatApi.SunatApiServer
 

@@ -10,7 +10,7 @@ Imports RalraLio
 ''' liquida, la cierra un administrador y se imprime (PDF A4 y ticket ESC/POS); un estado de cuenta
 ''' BCP se importa a tesorería. Luego las reglas y los errores en que se apoyan esos trabajos.
 ''' </summary>
-Public Class P07Tests
+Public Class CajaChicaTesoreriaTests
     Private Shared _sec As Integer = 0
 
     Public Sub New()

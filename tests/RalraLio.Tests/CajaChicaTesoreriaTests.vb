@@ -6,7 +6,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P07, caja chica y tesorería: una caja chica se abre, recibe su asignación y dos gastos, se
+''' Caja chica y tesorería: una caja chica se abre, recibe su asignación y dos gastos, se
 ''' liquida, la cierra un administrador y se imprime (PDF A4 y ticket ESC/POS); un estado de cuenta
 ''' BCP se importa a tesorería. Luego las reglas y los errores en que se apoyan esos trabajos.
 ''' </summary>

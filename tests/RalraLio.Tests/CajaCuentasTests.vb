@@ -5,10 +5,10 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P08, caja y cuentas: un cierre de caja con dos ventas y dos gastos (ticket y PDF), una cuenta
+''' Caja y cuentas: un cierre de caja con dos ventas y dos gastos (ticket y PDF), una cuenta
 ''' por cobrar cobrada en parte y del todo, el voucher de cobranza corregido, una cuenta por pagar
 ''' pagada, y las notas de crédito y débito, el vencimiento y la anulación de una factura a crédito en
-''' las cuentas por cobrar, todo por los formularios de la parte; luego las reglas y errores en que se apoyan.
+''' las cuentas por cobrar, todo por sus formularios; luego las reglas y errores en que se apoyan.
 ''' Los diálogos modales los contesta <see cref="Respondedor"/>.
 ''' </summary>
 <Collection("DB")>
@@ -651,9 +651,7 @@ Public Class CajaCuentasTests
         Assert.Equal(50D, SaldoCxC(nro))
     End Sub
 
-    ' ── issue 45 ───────────────────────────────────────────────────────
-
-    ' J19: a line blocked by a negative return that is then typed over the pending quantity is reset
+    ' A line blocked by a negative return that is then typed over the pending quantity is reset
     ' to 0, and with nothing blocked the note can be issued again.
     <Fact>
     Public Sub NotaDeCreditoPorDevolucion_LineaCorregidaDesbloqueaEmitir()
@@ -671,7 +669,7 @@ Public Class CajaCuentasTests
         Assert.True(emitir.Enabled)
     End Sub
 
-    ' ── issue #45: caja sin serie, cuentas por pagar de dos proveedores con el mismo número ──
+    ' ── caja sin serie, cuentas por pagar de dos proveedores con el mismo número ──
 
     <Fact>
     Public Sub Caja_UsuarioSinSerie_AbreElFormularioYAvisaQueFaltaLaSerie()

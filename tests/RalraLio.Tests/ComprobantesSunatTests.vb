@@ -74,7 +74,7 @@ Public Class ComprobantesSunatTests
         f = fixture
     End Sub
 
-    ' J13/J20: an invoice of the sales register is built, signed (the signature verifies with
+    ' An invoice of the sales register is built, signed (the signature verifies with
     ' the certificate), zipped, sent, and its CDR lands in the register's log and the monitor.
     <Fact>
     Public Sub Factura_SeFirmaEnviaYSuCdrLlegaAlMonitor()
@@ -108,7 +108,7 @@ Public Class ComprobantesSunatTests
         End Using
         Assert.Equal("ACEPTADO|0", f.Dato($"SELECT CONCAT(estado_comprobante,'|',codigo_respuesta_sunat) FROM tbl_monitor_sunat_pe WHERE id={id}"))
 
-        ' J19: the credit-note check (as Registro de ventas calls it) reads the monitor: the accepted
+        ' The credit-note check (as Registro de ventas calls it) reads the monitor: the accepted
         ' invoice passes without a notice; one the monitor does not hold is "not found".
         Using r As New Respondedor()
             Assert.True(ValidacionComprobanteBase.PuedeEmitirNota(Nothing, "01", "901", "45"))
@@ -168,8 +168,8 @@ Public Class ComprobantesSunatTests
         Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
     End Sub
 
-    ' J22: a dispatched guide (T901-1) is built by Guias21, signed, sent to the GRE API and its
-    ' ticket is read back as accepted. J23: the certificate is first uploaded in "Certificados
+    ' A dispatched guide (T901-1) is built by Guias21, signed, sent to the GRE API and its
+    ' ticket is read back as accepted. The certificate is first uploaded in "Certificados
     ' digitales" (file and password dialogs); signing then takes it, and its password, from there.
     <Fact>
     Public Sub Guia_SeFirmaEnviaYSuTicketEsAceptado()
@@ -219,7 +219,7 @@ Public Class ComprobantesSunatTests
         End Using
     End Sub
 
-    ' J13: the register's commissions and monthly-units modes list series 901's sales: the three
+    ' The register's commissions and monthly-units modes list series 901's sales: the three
     ' sold lines of F901-45/47 and B901-46, and the month's 2 + 1 + 1 units of their item.
     <Fact>
     Public Sub RegistroDeVentas_ModosComisionesYMensualListanFilas()
@@ -320,7 +320,7 @@ Public Class ComprobantesSunatTests
         End Using
     End Function
 
-    ' Issue 32 §1: a rejected invoice is put in zero and replaced with the series' next number, the same lines,
+    ' A rejected invoice is put in zero and replaced with the series' next number, the same lines,
     ' payment and cash box; its goods come back and go out again, and the replacement's ticket prints.
     <Fact>
     Public Sub AnularYReemitir_DesdeElRegistro_ReemplazaLaFacturaRechazadaYLaImprime()
@@ -345,7 +345,7 @@ Public Class ComprobantesSunatTests
         Assert.Equal(trabajos + 1, TrabajosEnCola())
     End Sub
 
-    ' Issue 32 §1, from Monitor SUNAT: a rejected credit note is reissued with the next note number; its link to
+    ' From Monitor SUNAT: a rejected credit note is reissued with the next note number; its link to
     ' the invoice and its receivable move to the new number, and the new note prints.
     <Fact>
     Public Sub AnularYReemitir_NotaDeCredito_SusEfectosPasanAlNuevoNumero()
@@ -379,7 +379,7 @@ Public Class ComprobantesSunatTests
         Assert.Equal("0", f.Dato($"SELECT COUNT(*) FROM tbl_ventah WHERE TipDoc='01' AND id_terminal=903 AND id_venta>{doc}"))
     End Sub
 
-    ' J13: an invoice and a receipt with a gifted line (flag B): the total without tax is the net
+    ' An invoice and a receipt with a gifted line (flag B): the total without tax is the net
     ' amount, the free-operations subtotal is the gift's net value, and the gifted line has a unit
     ' price of 0 with its value as referential price.
     <Fact>
@@ -401,7 +401,7 @@ Public Class ComprobantesSunatTests
         Next
     End Sub
 
-    ' J19: voiding an invoice of a company whose name holds "&": the notice stays XML and is signed.
+    ' Voiding an invoice of a company whose name holds "&": the notice stays XML and is signed.
     <Fact>
     Public Sub BajaDeFactura_NombreDeEmpresaConAmpersandSeFirma()
         Dim nombre As String = f.Dato("SELECT Nombre FROM tbl_empresa")
@@ -424,9 +424,7 @@ Public Class ComprobantesSunatTests
         End Try
     End Sub
 
-    ' ── issue 45 ───────────────────────────────────────────────────────
-
-    ' J20: a receipt stuck in sending for 5 days and just checked in SUNAT stays blocked, and the
+    ' A receipt stuck in sending for 5 days and just checked in SUNAT stays blocked, and the
     ' message says why (receipts go through their daily summary).
     <Fact>
     Public Sub AnularYReemitir_BoletaEstancadaYVerificadaDiceElMotivo()

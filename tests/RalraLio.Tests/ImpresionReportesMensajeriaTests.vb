@@ -4,9 +4,9 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P12, impresión, reportes y mensajería: el comprobante impreso en A4 y en ticket de 80 mm, la
+''' Impresión, reportes y mensajería: el comprobante impreso en A4 y en ticket de 80 mm, la
 ''' cola de impresión, las comisiones, la cobranza por vendedor y los avisos por correo y WhatsApp,
-''' por las clases de la parte; luego las reglas y los errores en que se apoyan.
+''' por las clases que los hacen; luego las reglas y los errores en que se apoyan.
 ''' </summary>
 <Collection("DB")>
 Public Class ImpresionReportesMensajeriaTests
@@ -380,7 +380,7 @@ Public Class ImpresionReportesMensajeriaTests
         Conexion.Lblterminal = 1
     End Sub
 
-    ''' <summary>J14: un cupón emitido con el correo del cliente le llega con su PDF, enviado por la empresa.</summary>
+    ''' <summary>Un cupón emitido con el correo del cliente le llega con su PDF, enviado por la empresa.</summary>
     <Fact>
     Public Sub Cupon_ConCorreoDelCliente_LeLlegaConSuPdf()
         CajaAbierta()
@@ -397,7 +397,7 @@ Public Class ImpresionReportesMensajeriaTests
         End Using
     End Sub
 
-    ''' <summary>J116: la copia de un pedido que deja el POS en la carpeta temporal la envía el temporizador de Main al cliente.</summary>
+    ''' <summary>La copia de un pedido que deja el POS en la carpeta temporal la envía el temporizador de Main al cliente.</summary>
     <Fact>
     Public Sub CopiaDelPedido_LaEnviaElTemporizadorDeMain()
         Dim ruc As String = Nothing
@@ -415,7 +415,7 @@ Public Class ImpresionReportesMensajeriaTests
         End Using
     End Sub
 
-    ''' <summary>J118: al cerrarse la ventana principal, el reporte que espera en la carpeta de correo sale a los
+    ''' <summary>Al cerrarse la ventana principal, el reporte que espera en la carpeta de correo sale a los
     ''' destinatarios del informe de caja y se borra.</summary>
     <Fact>
     Public Sub ReporteDeCaja_SeEnviaAlCerrarElProgramaYSeBorra()

@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P01, inicio y núcleo: el login central acepta al administrador sembrado y rechaza una clave
+''' Inicio y núcleo: el login central acepta al administrador sembrado y rechaza una clave
 ''' errada, el chequeo de servidor rechaza un servidor inalcanzable, y la empresa elegida da su
 ''' propia conexión; luego las reglas en que se apoyan.
 ''' </summary>
@@ -26,7 +26,7 @@ Public Class InicioNucleoTests
         End Using
     End Function
 
-    ' J3: usuario y clave sembrados → la empresa demo con su usuario local.
+    ' Usuario y clave sembrados → la empresa demo con su usuario local.
     <Fact>
     Public Sub LoginCentral_AceptaAlAdministradorSembrado()
         Dim msg As String = Nothing
@@ -38,7 +38,7 @@ Public Class InicioNucleoTests
         Assert.Equal(TestDb.Usuario, dt.Rows(0)("id_usuario_local").ToString())
     End Sub
 
-    ' J3: una clave errada no da ninguna empresa.
+    ' Una clave errada no da ninguna empresa.
     <Fact>
     Public Sub LoginCentral_RechazaClaveErrada()
         Dim msg As String = Nothing
@@ -47,7 +47,7 @@ Public Class InicioNucleoTests
         Assert.Equal("Credenciales incorrectas.", msg)
     End Sub
 
-    ' J2: el chequeo de inicio no acepta un servidor al que no se llega (y sí el local).
+    ' El chequeo de inicio no acepta un servidor al que no se llega (y sí el local).
     <Fact>
     Public Sub ConfigServidor_RechazaServidorInalcanzable()
         Assert.False(ConfigServidorMod.PuedeConectar(TestDb.Servidor, "1", TestDb.Empresa))
@@ -55,7 +55,7 @@ Public Class InicioNucleoTests
         Assert.True(ConfigServidorMod.PuedeConectar(TestDb.Servidor, TestDb.Puerto, TestDb.Empresa))
     End Sub
 
-    ' J4: la fila de la empresa elegida abre la conexión de esa empresa, la que usan todos los módulos.
+    ' La fila de la empresa elegida abre la conexión de esa empresa, la que usan todos los módulos.
     <Fact>
     Public Sub SeleccionEmpresa_DaLaConexionDeEsaEmpresa()
         Dim msg As String = Nothing
@@ -67,7 +67,7 @@ Public Class InicioNucleoTests
         Assert.Equal(TestDb.Empresa, New MySqlConnectionStringBuilder(HubEmpresas.CsPara(TestDb.Empresa)).Database)
     End Sub
 
-    ' Regla de J3: el tercer intento fallido bloquea la identidad un minuto, aun con la clave buena.
+    ' Regla del ingreso: el tercer intento fallido bloquea la identidad un minuto, aun con la clave buena.
     <Fact>
     Public Sub LoginCentral_TercerFalloBloqueaLaIdentidad()
         Dim msg As String = Nothing
@@ -79,7 +79,7 @@ Public Class InicioNucleoTests
         Assert.Contains("bloqueado", msg)
     End Sub
 
-    ' Regla de J2: la cuenta nanouser ve "sociedades" y las BD de empresa del servidor.
+    ' Regla del chequeo de inicio: la cuenta nanouser ve "sociedades" y las BD de empresa del servidor.
     <Fact>
     Public Sub ConfigServidor_EscaneoEncuentraSociedadesYEmpresa()
         Dim tiene As Boolean = False
@@ -91,7 +91,7 @@ Public Class InicioNucleoTests
         Assert.Contains(TestDb.Empresa, bases)
     End Sub
 
-    ' Regla de J3/J6: la clave central se compara por su SHA-256 y el cambio obligatorio se lee de la identidad.
+    ' Regla del ingreso: la clave central se compara por su SHA-256 y el cambio obligatorio se lee de la identidad.
     <Fact>
     Public Sub ClaveCentral_ValidaPorHashYSinCambioObligatorio()
         Assert.True(LoginCentral.ValidarClaveCentral(TestDb.Usuario, TestDb.Clave))
@@ -99,7 +99,7 @@ Public Class InicioNucleoTests
         Assert.False(LoginCentral.RequiereCambioPassword(TestDb.Usuario))
     End Sub
 
-    ' J6: la empresa publica una versión más nueva que la del programa: el ingreso avisa y lo
+    ' La empresa publica una versión más nueva que la del programa: el ingreso avisa y lo
     ' notifica por correo, corre el actualizador que está junto al programa y el programa termina.
     ' Como el programa termina (End), corre en su propio proceso y se maneja con xdotool.
     <Fact>
@@ -151,7 +151,7 @@ Public Class InicioNucleoTests
         Throw New TimeoutException("xdotool " & args)
     End Sub
 
-    ' J89, Reportes varios: los cuatro reportes del formulario listan la venta de un periodo, y "Ventas por
+    ' Reportes varios: los cuatro reportes del formulario listan la venta de un periodo, y "Ventas por
     ' artículo" da el artículo con su descripción, cantidad y total.
     <Fact>
     Public Sub ReportesVarios_ListanLasVentasDelPeriodo()
@@ -181,7 +181,7 @@ Public Class InicioNucleoTests
         End Try
     End Sub
 
-    ' Las exportaciones a Excel (J30, J34...) escriben un .xlsx que el propio lector abre de nuevo.
+    ' Las exportaciones a Excel escriben un .xlsx que el propio lector abre de nuevo.
     <Fact>
     Public Sub ExportarDataTable_EscribeUnXlsxLegible()
         Dim dt As New DataTable("Ventas")

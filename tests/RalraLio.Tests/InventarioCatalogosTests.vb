@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports RalraLio
 
 ''' <summary>
-''' P10, inventario y catálogos: un artículo se crea, se pone en una lista de precios, entra a un
+''' Inventario y catálogos: un artículo se crea, se pone en una lista de precios, entra a un
 ''' almacén, sale por un ajuste aprobado y muestra el stock correcto; luego el conteo físico, los
 ''' tipos de movimiento, el stock a una fecha, el ingreso sin orden de compra, la tabla 10 SUNAT,
 ''' el tipo de cambio (contra el servicio local stubs/TipoCambioApi), las promociones, los almacenes
@@ -90,11 +90,11 @@ Public Class InventarioCatalogosTests
 
     ' ── los trabajos ───────────────────────────────────────────────────
 
-    ' J67 + J17 + J37 + J39/J40 + J36: el artículo se crea, se precia, entra, sale y muestra su stock.
+    ' El artículo se crea, se precia, entra, sale y muestra su stock.
     <Fact>
     Public Sub Articulo_SeCreaSePreciaEntraSaleYMuestraSuStock()
         Dim cod = Codigo("ART")
-        ' J67: la ficha del artículo, marcada en la lista general.
+        ' La ficha del artículo, marcada en la lista general.
         Using frm As New Articulo()
             frm.Tag = "Nuevo"
             Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
@@ -111,7 +111,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal("GALLETA DE AVENA", Sql("SELECT Descripcion FROM tbl_articulos WHERE id=@i", Parametro("@i", cod)))
         Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
 
-        ' J17: el precio con IGV se escribe en la lista; el valor sin IGV sale de él.
+        ' El precio con IGV se escribe en la lista; el valor sin IGV sale de él.
         Using frm As New PreciosLista()
             frm.Show()
             Application.DoEvents()
@@ -126,7 +126,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(11.8D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
         Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", cod))))
 
-        ' J37: un ingreso por compra de 12 unidades a 4.50 desde Movimientos.
+        ' Un ingreso por compra de 12 unidades a 4.50 desde Movimientos.
         Dim inv = PorDefecto(Of Inventario)()
         Dim vale As Integer
         Try
@@ -158,14 +158,14 @@ Public Class InventarioCatalogosTests
         Assert.Equal(12D, Stock(1, cod))
         Assert.Equal("FACTURA F001-77", Sql("SELECT Referencia1 FROM tbl_inventah WHERE id_almacen=1 AND ClaseMov='Ingreso' AND Voucher=@v", Parametro("@v", vale)))
 
-        ' J39/J40: una merma de 5 se pide, se aprueba y descuenta el stock al costo promedio.
+        ' Una merma de 5 se pide, se aprueba y descuenta el stock al costo promedio.
         Dim idAj = AjustePendiente(cod, 0, "5")
         Assert.Equal("PENDIENTE", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", Parametro("@i", idAj)))
         Aprobar(idAj)
         Assert.Equal("APROBADO", Sql("SELECT estado FROM tbl_ajustes_inventario WHERE id=@i", Parametro("@i", idAj)))
         Assert.Equal(22.5D, Convert.ToDecimal(Sql("SELECT Total FROM tbl_inventad d JOIN tbl_ajustes_inventario a ON a.Voucher=d.Voucher AND d.ClaseMov='Salida' AND d.id_almacen=a.id_almacen WHERE a.id=@i", Parametro("@i", idAj))))
 
-        ' J36: la consulta de stock muestra las 7 que quedan y su costo promedio.
+        ' La consulta de stock muestra las 7 que quedan y su costo promedio.
         Using frm As New Stock()
             frm.Show()
             Application.DoEvents()
@@ -178,7 +178,7 @@ Public Class InventarioCatalogosTests
         End Using
     End Sub
 
-    ' J67: en la ficha de un artículo guardado se agregan dos componentes desde su pestaña y se
+    ' En la ficha de un artículo guardado se agregan dos componentes desde su pestaña y se
     ' elimina una de sus dos zonas.
     <Fact>
     Public Sub Articulo_AgregaDosComponentesYEliminaUnaZona()
@@ -218,7 +218,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos_logistica WHERE id_material=@i", Parametro("@i", padre))))
     End Sub
 
-    ' J17: en una lista de precios se agregan dos artículos escribiendo su código en la fila nueva y
+    ' En una lista de precios se agregan dos artículos escribiendo su código en la fila nueva y
     ' luego su precio; un código que no existe se rechaza con el aviso del programa.
     <Fact>
     Public Sub ListaPrecios_AgregaDosArticulosYRechazaUnCodigoDesconocido()
@@ -255,7 +255,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", falso))))
     End Sub
 
-    ' J42: el stock a una fecha no cuenta lo que entró después.
+    ' El stock a una fecha no cuenta lo que entró después.
     <Fact>
     Public Sub StockFecha_ReconstruyeElStockDeUnDiaPasado()
         Dim art = Articulo("HARINA A FECHA")
@@ -274,7 +274,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(13D, Stock(1, art))
     End Sub
 
-    ' J36: el kárdex (PDF de Stock) de un almacén que no es el de la sesión lleva en su cabecera ese almacén.
+    ' El kárdex (PDF de Stock) de un almacén que no es el de la sesión lleva en su cabecera ese almacén.
     <Fact>
     Public Sub Kardex_DeOtroAlmacenNombraEseAlmacen()
         Dim art = Articulo("AZUCAR KARDEX")
@@ -292,7 +292,7 @@ Public Class InventarioCatalogosTests
         End Using
     End Sub
 
-    ' J38: una toma de inventario se registra, se inicia y muestra lo contado contra el stock.
+    ' Una toma de inventario se registra, se inicia y muestra lo contado contra el stock.
     <Fact>
     Public Sub ConteoFisico_SeRegistraSeIniciaYCompara()
         Dim art = Articulo("ACEITE CONTEO")
@@ -324,7 +324,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal("Salida", Sql("SELECT Clase FROM vw_toma_ajustes_inventario WHERE id_inventario=@i", Parametro("@i", id)))
     End Sub
 
-    ' J41: un tipo de movimiento nuevo se guarda y el ingreso manual lo ofrece.
+    ' Un tipo de movimiento nuevo se guarda y el ingreso manual lo ofrece.
     <Fact>
     Public Sub TipoMovimiento_NuevoSeGuardaYSeOfreceEnElIngreso()
         Dim id = 500 + (Now.Second Mod 50) * 10 + _sec Mod 10
@@ -345,7 +345,7 @@ Public Class InventarioCatalogosTests
         Sql("DELETE FROM tbl_tipmov WHERE id=@i", Parametro("@i", id))
     End Sub
 
-    ' J49: un ingreso sin orden de compra entra al almacén descontando la merma y fija el costo.
+    ' Un ingreso sin orden de compra entra al almacén descontando la merma y fija el costo.
     <Fact>
     Public Sub IngresoAlmacen_EntraNetoDeMermaYFijaElCosto()
         Dim art = Articulo("AZUCAR RUBIA")
@@ -370,7 +370,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(1, Convert.ToInt32(Sql("SELECT estado FROM tbl_ingresos_almacen WHERE id=(SELECT MAX(id) FROM tbl_ingresos_almacen)")))
     End Sub
 
-    ' J24: la tabla 10 SUNAT se edita y la lista muestra el cambio.
+    ' La tabla 10 SUNAT se edita y la lista muestra el cambio.
     <Fact>
     Public Sub Tabla10_SeEditaYLaListaLoMuestra()
         Sql("INSERT IGNORE INTO tbl_sunat_tabla10 (codigo, descripcion_corta, descripcion, vigente) VALUES ('91','OTROS','Comprobante no domiciliado',1)")
@@ -389,7 +389,7 @@ Public Class InventarioCatalogosTests
         End Using
     End Sub
 
-    ' J57: el tipo de cambio se trae del servicio (local) por mes y queda guardado como SUNAT.
+    ' El tipo de cambio se trae del servicio (local) por mes y queda guardado como SUNAT.
     <Fact>
     Public Sub TipoCambio_SeTraeDelServicioYQuedaGuardado()
         Dim mes = New Date(2024, 2, 1)
@@ -410,7 +410,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(esperado.Venta, r.Venta)
     End Sub
 
-    ' J16: en Ofertas y promociones, "Nueva" crea dos promociones de precio especial (guardadas con el
+    ' En Ofertas y promociones, "Nueva" crea dos promociones de precio especial (guardadas con el
     ' botón Guardar de su barra) y "Editar" abre una, la cambia y la guarda; la lista de vigentes las muestra.
     <Fact>
     Public Sub Promociones_DosNuevasYUnaEditadaSeGuardan()
@@ -451,7 +451,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(3.2D, Convert.ToDecimal(Sql("SELECT Factor FROM tbl_ofertas WHERE Descripcion=@d", Parametro("@d", n.ToUpper() & " UNO REBAJADA"))))
     End Sub
 
-    ' J75: un almacén nuevo se guarda y la lista de almacenes lo muestra.
+    ' Un almacén nuevo se guarda y la lista de almacenes lo muestra.
     <Fact>
     Public Sub Almacen_NuevoSeGuardaYSeLista()
         Dim nombre = Codigo("ALM ")
@@ -472,7 +472,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal("AV. LOS OLIVOS 300", Sql("SELECT Direccion FROM tbl_almacenes WHERE id=@i", Parametro("@i", id)))
     End Sub
 
-    ' J68–J74: cada catálogo crea (Nuevo) y edita (doble clic) desde su lista lo que el artículo luego
+    ' Cada catálogo crea (Nuevo) y edita (doble clic) desde su lista lo que el artículo luego
     ' valida, en una sesión que sigue viva: cada diálogo se libera al cerrarse (sin eso, su finalizador
     ' hacía layout con su fuente ya liberada y el error GDI+ tumbaba el programa).
     <Fact>
@@ -650,7 +650,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_tc WHERE id_moneda=2 AND Fecha=@f", Parametro("@f", viernes.AddDays(2)))))
     End Sub
 
-    ' J37: los dos artículos de un ingreso nuevo quedan en el mismo vale.
+    ' Los dos artículos de un ingreso nuevo quedan en el mismo vale.
     <Fact>
     Public Sub IngresoAlmacen_DosArticulosQuedanEnUnVale()
         Dim arts = {Articulo("AZUCAR DEL VALE"), Articulo("SAL DEL VALE")}
@@ -686,7 +686,7 @@ Public Class InventarioCatalogosTests
                                              Parametro("@v", vale), Parametro("@a", arts(0)), Parametro("@b", arts(1)))))
     End Sub
 
-    ' J69: guardar una categoría cuya imagen guardada no se puede mostrar (WebP) no borra la imagen.
+    ' Guardar una categoría cuya imagen guardada no se puede mostrar (WebP) no borra la imagen.
     <Fact>
     Public Sub Categoria_GuardarConservaUnaImagenQueNoSeMuestra()
         Dim d = "CAT WEBP " & Codigo("W")
@@ -700,9 +700,9 @@ Public Class InventarioCatalogosTests
         Assert.Equal(imagen, CType(Sql("SELECT Imagen FROM tbl_categorias WHERE id=@i", Parametro("@i", id)), Byte()))
     End Sub
 
-    ' ── issue 45: ajustes de inventario ─────────────────────────
+    ' ── ajustes de inventario ─────────────────────────
 
-    ' J39: un borrador que luego se envía a aprobación sigue siendo un solo ajuste, con sus líneas al día.
+    ' Un borrador que luego se envía a aprobación sigue siendo un solo ajuste, con sus líneas al día.
     <Fact>
     Public Sub AjusteBorradorLuegoEnviado_EsUnSoloAjuste()
         Dim art = Articulo("TE BORRADOR")
@@ -725,7 +725,7 @@ Public Class InventarioCatalogosTests
         Assert.Equal(3D, Convert.ToDecimal(Sql("SELECT SUM(d.cantidad) FROM tbl_ajustes_inventario_detalle d JOIN tbl_ajustes_inventario a ON a.id=d.id_ajuste WHERE a.justificacion=@j", Parametro("@j", just))))
     End Sub
 
-    ' Issue #45: una promoción guardada con otro tipo queda con el tipo nuevo en su cabecera.
+    ' Una promoción guardada con otro tipo queda con el tipo nuevo en su cabecera.
     <Fact>
     Public Sub Promocion_GuardadaConOtroTipoQuedaConElTipoNuevo()
         Dim art = Articulo("PROMO TIPO"), d = Codigo("PT ")

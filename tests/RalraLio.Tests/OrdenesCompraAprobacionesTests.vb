@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P05, órdenes de compra y aprobaciones: una orden de dos líneas se totaliza con el código del
+''' Órdenes de compra y aprobaciones: una orden de dos líneas se totaliza con el código del
 ''' editor, se guarda, se envía a aprobación, se aprueba y se imprime; luego las reglas de
 ''' niveles, estados y errores en que se apoya ese trabajo.
 ''' </summary>
@@ -207,7 +207,7 @@ Public Class OrdenesCompraAprobacionesTests
         Assert.True(OCEstadosHelper.PermiteRecepcion("APROBADA"))
     End Sub
 
-    ' ── gestión de órdenes: panel de filtros (issue #45) ──────────
+    ' ── gestión de órdenes: panel de filtros ──────────
 
     <Fact>
     Public Sub GestionDeOrdenes_MuestraLaFilaDeFiltrosPorFecha()
@@ -221,7 +221,7 @@ Public Class OrdenesCompraAprobacionesTests
         End Using
     End Sub
 
-    ' ── issue #45: el diálogo de una aprobación que no existe ──
+    ' ── el diálogo de una aprobación que no existe ──
 
     <Fact>
     Public Sub ProcesarAprobacion_QueNoExiste_SeCierraConCancelar()

@@ -5,7 +5,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P04, pedidos, clientes y despacho: un pedido reservado y facturado desde el registro de
+''' Pedidos, clientes y despacho: un pedido reservado y facturado desde el registro de
 ''' pedidos, otro guiado, una guía manual despachada cuyo ticket acepta el servidor GRE local, el
 ''' planificador de rutas, el control de carga, la etiqueta QR de packing, un cliente verificado
 ''' con el servicio RUC local y los maestros de camiones, choferes y transportistas; luego las
@@ -499,7 +499,7 @@ Public Class PedidosClientesDespachoTests
         Assert.Empty(New SunatScraper().ObtenerEstablecimientosAnexos(mal, "X"))
     End Sub
 
-    ' ── issue 45: guía manual ─────────────────────────────────────
+    ' ── guía manual ─────────────────────────────────────
 
     ' Una línea de guía de un artículo con control de inventario no pasa del stock disponible.
     <Fact>
@@ -530,7 +530,7 @@ Public Class PedidosClientesDespachoTests
         Assert.Equal(30D, Convert.ToDecimal(Sql("SELECT SUM(Cantidad) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
     End Sub
 
-    ' Issue #45: la carga masiva de un pedido desde Excel no agrega una línea por un código que no
+    ' La carga masiva de un pedido desde Excel no agrega una línea por un código que no
     ' existe (antes con el precio de la línea anterior), y los componentes de un artículo padre siguen
     ' su secuencia.
     <Fact>

@@ -6,10 +6,10 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P02, punto de venta: un pedido se cobra desde los medios de pago del POS y termina en un
-''' comprobante guardado con sus pagos (J11); un cupón prepagado se emite, se cobra en caja y se
-''' imprime (J14) y el reporte de cupones muestra su situación (J15). Luego las reglas del cupón y
-''' del cobro en que se apoyan esos trabajos. Además el formulario de venta (J13): el registro abre un
+''' Punto de venta: un pedido se cobra desde los medios de pago del POS y termina en un
+''' comprobante guardado con sus pagos; un cupón prepagado se emite, se cobra en caja y se
+''' imprime y el reporte de cupones muestra su situación. Luego las reglas del cupón y
+''' del cobro en que se apoyan esos trabajos. Además el formulario de venta: el registro abre un
 ''' comprobante con sus líneas y su Nuevo abre el formulario con sus listas, y el diálogo de tarjeta o
 ''' cupón del POS lista sus marcas; Almacenes abre y lista los almacenes.
 ''' </summary>
@@ -307,7 +307,7 @@ Public Class PuntoDeVentaTests
         Assert.Equal(2, mensajes.Where(Function(m) m.Contains("No tiene Items el pedido")).Count())
     End Sub
 
-    ' J11: an item made of two components is refused when one of them is out of stock, whichever one it is.
+    ' An item made of two components is refused when one of them is out of stock, whichever one it is.
     <Fact>
     Public Sub PuntoDeVenta_ComponenteSinStockNoDejaAgregarElArticulo()
         Dim clave = (Date.Now.Ticks Mod 100000000).ToString()
@@ -348,7 +348,7 @@ Public Class PuntoDeVentaTests
         Assert.Equal(7.5D, Convert.ToDecimal(Sql("SELECT Venta FROM tbl_pedidoh WHERE id_terminal=1 AND id_venta=@n", New MySqlParameter("@n", pedido))))
     End Sub
 
-    ' ── issue #45: documento cerrado o anulado ─────────────────────────
+    ' ── documento cerrado o anulado ─────────────────────────
 
     ' Ctrl+G en una venta cerrada (estado 3, Guardar deshabilitado) no reescribe su cabecera.
     <Fact>

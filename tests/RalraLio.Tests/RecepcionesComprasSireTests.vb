@@ -5,7 +5,7 @@ Imports RalraLio
 Imports RalraLio.JalraLia
 
 ''' <summary>
-''' P06, recepciones, proveedores, SIRE y registro de compras: una recepción contra una orden
+''' Recepciones, proveedores, SIRE y registro de compras: una recepción contra una orden
 ''' aprobada de dos líneas se guarda, registra, verifica (mueve el stock) e imprime; un proveedor
 ''' se da de alta; un documento entra al registro de compras; la propuesta SIRE de compras y de
 ''' ventas se descarga del servidor SUNAT local (stubs/SunatApi) y se importa; los comprobantes
@@ -108,7 +108,7 @@ Public Class RecepcionesComprasSireTests
         ' La factura del proveedor quedó en el registro de compras, enlazada a la orden.
         Assert.Equal(1, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_compras_cabecera WHERE id_orden_compra = @o", New MySqlParameter("@o", idOC))))
 
-        ' J36/J37: la recepción entró como vale de ingreso de compra: el kardex de cada artículo
+        ' La recepción entró como vale de ingreso de compra: el kardex de cada artículo
         ' (Stock, en el área de documentos) la imprime y Movimientos lista su vale por 55.00.
         Dim numRec As String = Sql("SELECT numero_recepcion FROM tbl_oc_recepciones WHERE id_recepcion = @r", New MySqlParameter("@r", idRec)).ToString()
         Dim numOC As String = Sql("SELECT numero_oc FROM tbl_oc_ordenes_compra WHERE id_oc = @o", New MySqlParameter("@o", idOC)).ToString()
@@ -359,7 +359,7 @@ Public Class RecepcionesComprasSireTests
         Assert.Equal(d.RazonEmisor, contrib.RazonSocial)
     End Sub
 
-    ' ── recepciones: cierre de la orden y tipo TOTAL (issue #45) ──
+    ' ── recepciones: cierre de la orden y tipo TOTAL ──
 
     <Fact>
     Public Sub UltimaRecepcionVerificada_CierraLaOrdenAunqueLaAnteriorEsteContabilizada()

@@ -5,7 +5,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P09, restaurante, cocina, delivery, producción y servidor de la API: salones, mesas, áreas de
+''' Restaurante, cocina, delivery, producción y servidor de la API: salones, mesas, áreas de
 ''' preparación con PIN de estación, modificadores; el pedido de una mesa llega al monitor de
 ''' cocina como comanda, se divide y se cobra; recetas, producción por lote (consume los insumos),
 ''' cierre, anulación y variaciones; la API HTTP que arranca el programa, probada con pedidos HTTP
@@ -89,10 +89,10 @@ Public Class RestauranteProduccionApiTests
         Return pin
     End Function
 
-    ' ── J59–J63, J5: restaurante y cocina ─────────────────────────────
+    ' ── restaurante y cocina ─────────────────────────────
 
     <Fact>
-    Public Sub J59_SalonSeCreaYUnNombreRepetidoSeRechaza()
+    Public Sub SalonSeCreaYUnNombreRepetidoSeRechaza()
         Dim nombre As String = "SALON P09 " & Clave()
         Using f As New frmSalonEdicion(0)
             DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = nombre
@@ -116,7 +116,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J60_MesasEnLoteSaltanLosNumerosQueYaTieneElSalon()
+    Public Sub MesasEnLoteSaltanLosNumerosQueYaTieneElSalon()
         Dim salon As Integer = Area(1, "SALON LOTE " & Clave())
         Using f As New frmMesasLote(salon, "SALON")
             DirectCast(Miembro(f, "_numDesde"), NumericUpDown).Value = 1
@@ -135,7 +135,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J61_J5_AreaConPinDejaEntrarComoEstacion()
+    Public Sub AreaConPinDejaEntrarComoEstacion()
         Dim nombre As String = "COCINA P09 " & Clave()
         Dim pin As String = Azar.Next(100000, 999999).ToString()
         Dim t = Responder(DialogResult.OK)
@@ -166,7 +166,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J62_ModificadorElegidoViajaEnLaNotaDeLaComanda()
+    Public Sub ModificadorElegidoViajaEnLaNotaDeLaComanda()
         Dim grupo As String = "TERMINO P09 " & Clave()
         Using f As New frmModificadorGrupo(0)
             DirectCast(Miembro(f, "_txtNombre"), TextBox).Text = grupo
@@ -197,10 +197,10 @@ Public Class RestauranteProduccionApiTests
         Assert.Equal(grupo & ": TRES CUARTOS", c.Lineas.Single().Nota)
     End Sub
 
-    ''' <summary>J63: el pedido de una mesa llega al monitor de cocina como comanda, avanza hasta
+    ''' <summary>El pedido de una mesa llega al monitor de cocina como comanda, avanza hasta
     ''' entregada, la cuenta se divide y la parte nueva se cobra (boleta).</summary>
     <Fact>
-    Public Sub J63_PedidoDeMesaAlMonitorSeDivideYSeCobra()
+    Public Sub PedidoDeMesaAlMonitorSeDivideYSeCobra()
         Dim cocina As Integer = Area(2, "COCINA MON " & Clave())
         Dim ceviche As String = Articulo("T9C", "CEVICHE", 25D)
         Dim chicha As String = Articulo("T9B", "CHICHA", 8D)
@@ -240,7 +240,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     ''' <summary>Un área con destino impresora: la comanda sale por su impresora (ComandasService desde
-    ''' el punto de venta; EscPosComanda en la cola de impresión, J111).</summary>
+    ''' el punto de venta; EscPosComanda en la cola de impresión).</summary>
     <Fact>
     Public Sub ComandaDeAreaConImpresoraSaleImpresa()
         Dim impresora As String = "COCINA-P09-" & Clave()
@@ -318,7 +318,7 @@ Public Class RestauranteProduccionApiTests
         Assert.Equal("Av. Lima 1", DeliveryEntrega.PrefillPorTelefono(tel).Direccion)
     End Sub
 
-    ' ── J46–J50: producción ────────────────────────────────────────────
+    ' ── producción ────────────────────────────────────────────
 
     ''' <summary>Insumos con stock en el almacén 1 y una receta que rinde 10 con 0.5 de A y 0.2 de B (+5 % de merma).</summary>
     Private Shared Function RecetaConStock(ByRef prod As String, ByRef insA As String, ByRef insB As String) As Integer
@@ -347,22 +347,22 @@ Public Class RestauranteProduccionApiTests
     End Function
 
     <Fact>
-    Public Sub J46_RecetaGuardaSusInsumosYSuCosto()
+    Public Sub RecetaGuardaSusInsumosYSuCosto()
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Assert.True(rec > 0)
         Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_recetas_detalle WHERE id_receta=@r", Parametro("@r", rec))))
         ' 0.5 x 1.00 + 0.2 x 1.05 x 1.00 (costo estándar 1) = 0.71 por lote de 10.
         Assert.Equal(0.71D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_std_total FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))), 2))
-        ' Recalcular costos (J50) toma el costo real del inventario (2.5 y 4).
+        ' Recalcular costos toma el costo real del inventario (2.5 y 4).
         Sql("CALL sp_recalcular_costo_real(@a); CALL sp_recalcular_costo_real(@b)", Parametro("@a", a), Parametro("@b", b))
         Assert.Equal(0.209D, Math.Round(Convert.ToDecimal(Sql("SELECT costo_real_unit FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))), 3))
     End Sub
 
-    ''' <summary>J47 y J48: el lote consume los insumos de su receta e ingresa el terminado; el cierre
+    ''' <summary>El lote consume los insumos de su receta e ingresa el terminado; el cierre
     ''' registra la merma real y ajusta el inventario a lo real.</summary>
     <Fact>
-    Public Sub J47_J48_ProduccionConsumeSusInsumosYElCierreAjustaALoReal()
+    Public Sub ProduccionConsumeSusInsumosYElCierreAjustaALoReal()
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Dim pin As String = Supervisor("EJECUTARPRODUCCION", "CERRARPRODUCCION")
@@ -408,7 +408,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J47_AnularDevuelveInsumosYNoSePuedeSiElTerminadoYaSalio()
+    Public Sub AnularDevuelveInsumosYNoSePuedeSiElTerminadoYaSalio()
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Dim run As Func(Of Integer) = Function()
@@ -433,7 +433,7 @@ Public Class RestauranteProduccionApiTests
         Assert.Contains("Stock insuficiente", Assert.ThrowsAny(Of MySqlException)(Sub() Sql("CALL sp_ejecutar_produccion(@i)", Parametro("@i", tres))).Message)
     End Sub
 
-    ' ── J105–J110: el servidor de la API, con pedidos HTTP reales ─────
+    ' ── el servidor de la API, con pedidos HTTP reales ─────
 
     ''' <summary>Arranca la API como la arranca el programa (ApiServer.Iniciar, con el puerto de
     ''' tbl_servidor_impresion de este equipo) y da de alta un dispositivo.</summary>
@@ -488,7 +488,7 @@ Public Class RestauranteProduccionApiTests
     End Function
 
     <Fact>
-    Public Sub J105_J106_ApiArrancaYSusRutasPublicasResponden()
+    Public Sub ApiArrancaYSusRutasPublicasResponden()
         Assert.Equal(200, Http("GET", "/api/health").Codigo)
         Assert.Equal(Environment.MachineName, CStr(Http("GET", "/api/health").Json("equipo")))
         Assert.Contains("<html", Http("GET", "/app").Texto)
@@ -498,7 +498,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J107_DispositivoSeIdentificaYElMozoEntraConSuPin()
+    Public Sub DispositivoSeIdentificaYElMozoEntraConSuPin()
         Assert.Equal(TestDb.RucEmpresa, CStr(Http("GET", "/api/whoami").Json("empresa")))
         Assert.Equal(401, Http("GET", "/api/whoami", token:="token-falso").Codigo)
         Dim pin As String = Supervisor()
@@ -509,7 +509,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J108_MenuMesasYCuentasAbiertas()
+    Public Sub MenuMesasYCuentasAbiertas()
         Dim sopa As String = Articulo("T9S", "SOPA P09", 12D)
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, sopa, 1D)
@@ -527,7 +527,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J108_CuentaAbiertaConMediaPorcionMuestraSuCantidad()
+    Public Sub CuentaAbiertaConMediaPorcionMuestraSuCantidad()
         Dim sopa As String = Articulo("T9H", "SOPA MEDIA P09", 12D)
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, sopa, 0.5D)
@@ -535,10 +535,10 @@ Public Class RestauranteProduccionApiTests
         Assert.Equal(0.5D, CDec(o("items").Single()("cantidad")))
     End Sub
 
-    ''' <summary>J109: la tablet abre la cuenta de una mesa, la ronda se comanda sola a la cocina,
+    ''' <summary>La tablet abre la cuenta de una mesa, la ronda se comanda sola a la cocina,
     ''' se anota, se anula un ítem con PIN de supervisor, se divide y se entrega la comanda.</summary>
     <Fact>
-    Public Sub J109_PedidoDeTabletSeComandaAnotaAnulaDivideYEntrega()
+    Public Sub PedidoDeTabletSeComandaAnotaAnulaDivideYEntrega()
         Dim cocina As Integer = Area(2, "COCINA API " & Clave())
         Dim arroz As String = Articulo("T9R", "ARROZ P09", 20D)
         Dim jugo As String = Articulo("T9J", "JUGO P09", 6D)
@@ -584,7 +584,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J109_PedidoDeliveryExigeLaDireccionDeEntrega()
+    Public Sub PedidoDeliveryExigeLaDireccionDeEntrega()
         Dim canal As Integer = Area(1, "DELIVERY API " & Clave())
         Sql("UPDATE tbl_areas SET es_delivery=1 WHERE id=@a", Parametro("@a", canal))
         Dim moto As Integer = CInt(Sql("INSERT INTO tbl_mesas (Descripcion, Numero, id_area, Estado) VALUES ('MOTO', '1', @a, 0); SELECT LAST_INSERT_ID();", Parametro("@a", canal)))
@@ -599,7 +599,7 @@ Public Class RestauranteProduccionApiTests
     End Sub
 
     <Fact>
-    Public Sub J110_TicketSeEncolaYUnaBonificacionSinAutorizarLoFrena()
+    Public Sub TicketSeEncolaYUnaBonificacionSinAutorizarLoFrena()
         Dim te As String = Articulo("T9T", "TE P09", 4D)
         Dim mesa As Integer
         Dim venta As Integer = PedidoEnMesa(mesa, te, 1D)
@@ -610,7 +610,7 @@ Public Class RestauranteProduccionApiTests
         Assert.Equal(409, Http("POST", "/api/print/ticket", $"{{""tipo"":""PRECUENTA"",""id_terminal"":1,""id_venta"":{venta}}}").Codigo)
     End Sub
 
-    ''' <summary>J111: la precuenta de un pedido de ayer lleva la fecha y hora del pedido, no las de la impresión.</summary>
+    ''' <summary>La precuenta de un pedido de ayer lleva la fecha y hora del pedido, no las de la impresión.</summary>
     <Fact>
     Public Sub PrecuentaDeUnPedidoAnteriorLlevaSuFecha()
         Dim impresora As String = "CAJA-P09-" & Clave()
@@ -622,12 +622,12 @@ Public Class RestauranteProduccionApiTests
         Assert.Contains("FECHA: " & hora.ToString("dd/MM/yyyy HH:mm"), IO.File.ReadAllText(RawPrinterHelper.ArchivoDe(impresora), Text.Encoding.GetEncoding(858)))
     End Sub
 
-    ' ── issue 45: recetas ─────────────────────────────────────────
+    ' ── recetas ─────────────────────────────────────────
 
-    ''' <summary>J46: editar y guardar una receta con porciones fraccionarias y una cantidad de cinco
+    ''' <summary>Editar y guardar una receta con porciones fraccionarias y una cantidad de cinco
     ''' decimales guarda los mismos valores, sin redondearlos.</summary>
     <Fact>
-    Public Sub J46_RecetaEditadaConservaPorcionesYCantidadesConDecimales()
+    Public Sub RecetaEditadaConservaPorcionesYCantidadesConDecimales()
         Dim prod As String = "", a As String = "", b As String = ""
         Dim rec As Integer = RecetaConStock(prod, a, b)
         Sql("UPDATE tbl_recetas SET porciones=2.5, unidad_porcion='tajada' WHERE id=@r; UPDATE tbl_recetas_detalle SET cantidad=0.12345 WHERE id_receta=@r AND sec=1", Parametro("@r", rec))

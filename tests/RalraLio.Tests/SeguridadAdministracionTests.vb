@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P11, seguridad, empresa y administración: un usuario nuevo con perfil entra y ve solo los menús
+''' Seguridad, empresa y administración: un usuario nuevo con perfil entra y ve solo los menús
 ''' que su perfil permite; perfiles, permisos por usuario y de venta, accesos a empresas;
 ''' autorizaciones con PIN; cambio de contraseña; configuración de empresa y bloqueo por
 ''' inactividad; series y vendedores; tareas diarias; y las actualizaciones de esquema y del
@@ -767,7 +767,7 @@ Public Class SeguridadAdministracionTests
         Assert.Equal(2D, Convert.ToDecimal(Sql("SELECT cantidad FROM tbl_auditoria_anulaciones_detalle WHERE id_aud=@a AND sec=1 AND id_articulo='ART-P11'", Parametro("@a", idAud))))
     End Sub
 
-    ' ── unificar identidades (issue #45) ────────────────────────────────
+    ' ── unificar identidades ────────────────────────────────
 
     <Fact>
     Public Sub UnificarDuplicados_NoFundeAOtraPersonaConElMismoUsuarioEnOtraEmpresa()
@@ -808,7 +808,7 @@ Public Class SeguridadAdministracionTests
         Assert.Equal(0L, Sql("SELECT COUNT(*) FROM tbl_usuterminal WHERE id_usuario=@u", Parametro("@u", u)))
     End Sub
 
-    ' ── issue #45: la vista previa guardada de la terminal ──
+    ' ── la vista previa guardada de la terminal ──
 
     <Fact>
     Public Sub Terminal_CargadaAntesDeAbrir_MuestraLaVistaPreviaGuardada()

@@ -5,14 +5,14 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio
 
 ''' <summary>
-''' P04, pedidos, clientes y despacho: un pedido reservado y facturado desde el registro de
+''' Pedidos, clientes y despacho: un pedido reservado y facturado desde el registro de
 ''' pedidos, otro guiado, una guía manual despachada cuyo ticket acepta el servidor GRE local, el
 ''' planificador de rutas, el control de carga, la etiqueta QR de packing, un cliente verificado
 ''' con el servicio RUC local y los maestros de camiones, choferes y transportistas; luego las
 ''' reglas y errores en que se apoyan. Los diálogos modales los contesta <see cref="Respondedor"/>.
 ''' </summary>
 <Collection("DB")>
-Public Class P04Tests
+Public Class PedidosClientesDespachoTests
     Private Shared _ruc As RucApi.RucApiServer
     Private Shared _gre As SunatGre.SunatGreServer
 
@@ -37,7 +37,7 @@ Public Class P04Tests
     ''' <summary>Serie propia (pedidos, guías, facturas y boletas) con almacén 1, un cliente a crédito
     ''' con dirección en una zona de reparto, y dos artículos con stock 100 y 50.</summary>
     Private Shared Function Preparar(ByRef ruc As String, ByRef art As String) As Integer
-        Dim s As Integer = 1000 + NumeroNuevo() Mod 8000   ' las series 900-999 son de P03
+        Dim s As Integer = 1000 + NumeroNuevo() Mod 8000   ' las series 900-999 son de ComprobantesSunatTests y RegistroVentasMonitorSunatTests
         For Each td In {"PD", "09", "01", "03"}
             Sql("INSERT INTO tbl_terminales (id, tipdoc, Descripcion, Correlativo, id_almacen, Estado) VALUES (@s, @t, 'SERIE P04', 0, 1, 1)", Parametro("@s", s), Parametro("@t", td))
         Next
@@ -499,7 +499,7 @@ Public Class P04Tests
         Assert.Empty(New SunatScraper().ObtenerEstablecimientosAnexos(mal, "X"))
     End Sub
 
-    ' ── issue 45: guía manual ─────────────────────────────────────
+    ' ── guía manual ─────────────────────────────────────
 
     ' Una línea de guía de un artículo con control de inventario no pasa del stock disponible.
     <Fact>
@@ -530,7 +530,7 @@ Public Class P04Tests
         Assert.Equal(30D, Convert.ToDecimal(Sql("SELECT SUM(Cantidad) FROM tbl_guiasd WHERE id_terminal=@s AND id_venta=1", Parametro("@s", s))))
     End Sub
 
-    ' Issue #45: la carga masiva de un pedido desde Excel no agrega una línea por un código que no
+    ' La carga masiva de un pedido desde Excel no agrega una línea por un código que no
     ' existe (antes con el precio de la línea anterior), y los componentes de un artículo padre siguen
     ' su secuencia.
     <Fact>

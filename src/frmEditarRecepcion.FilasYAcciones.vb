@@ -180,17 +180,17 @@ Partial Public Class frmEditarRecepcion
                                                 totalPreviamenteRechazado - totalRecibido - totalRechazado
 
                 ' Calcular porcentajes de la recepción actual y acumulada
-                Dim porcentajeRecepcionType As Decimal = If(totalSolicitado > 0,
+                Dim porcentajeRecepcionAcumulado As Decimal = If(totalSolicitado > 0,
                                ((totalPreviamenteRecibido + totalRecibido) / totalSolicitado) * 100, 0)
 
                 ' Both percentages are 0 when nothing was requested, which avoids dividing by
                 ' zero.
-                Dim porcentajeRecepcionAcumulado As Decimal = If(totalSolicitado > 0,
+                Dim porcentajeRecepcionActual As Decimal = If(totalSolicitado > 0,
                                     (totalRecibido / totalSolicitado) * 100, 0)
 
                 ' Mostrar información detallada, incluyendo el total de la recepción actual
-                Me.Text = $"Editar Recepción - Esta recepción: {totalRecibido:N2} ({porcentajeRecepcionAcumulado:N1}%) | " &
-                          $"Total recibido: {totalPreviamenteRecibido + totalRecibido:N2} ({porcentajeRecepcionType:N1}%) | " &
+                Me.Text = $"Editar Recepción - Esta recepción: {totalRecibido:N2} ({porcentajeRecepcionActual:N1}%) | " &
+                          $"Total recibido: {totalPreviamenteRecibido + totalRecibido:N2} ({porcentajeRecepcionAcumulado:N1}%) | " &
                           $"Pendiente: {totalPendiente:N2}"
             End If
         Catch ex As Exception

@@ -215,7 +215,7 @@ Partial Public Class frmEditarRecepcion
                 ' listed because it is above 0.6. A price of 7 in PEN gives -0.65 and is listed
                 ' too.
                 Dim dif As Decimal = (precioPEN - cPromedio) / cPromedio
-                If Math.Abs(dif) > 0.6D Then
+                If Math.Abs(dif) > DESVIO_COSTO_AVISO Then
                     detalles.AppendLine($"  · {row("descripcion")}: entra a {precioPEN:N2} y su promedio es {cPromedio:N2} " &
                                          $"({If(dif > 0, "+", "")}{dif * 100:N0} %)")
                 End If
@@ -248,7 +248,7 @@ Partial Public Class frmEditarRecepcion
             If monedaOC.Trim.ToUpperInvariant() = "PEN" Then
                 Return Nothing
             End If
-            Dim r = TipoCambioService.Obtener(fecha, 2, True)
+            Dim r = TipoCambioService.Obtener(fecha, TipoCambioService.MONEDA_DOLAR, True)
 
             If Not r.Hay Then
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje,

@@ -300,8 +300,7 @@ Public Class JalraLiaApiClient
                 Return ConsultaCpeResult.Fallido("No se pudo deserializar la respuesta de la API GEM.")
             End If
 
-            Dim resultado As ConsultaCpeResult = ConsultaCpeResult.Exito(apiResponse)
-            Return resultado
+            Return ConsultaCpeResult.Exito(apiResponse)
 
         Catch ex As System.Net.Http.HttpRequestException
             Return ConsultaCpeResult.Fallido($"Error de conexión con SUNAT: {ex.Message}")
@@ -355,8 +354,7 @@ Public Class JalraLiaApiClient
             Dim xmlBytes As Byte() = Convert.FromBase64String(descargaResponse.arcCpe)
             Dim xmlContenido As String = System.Text.Encoding.UTF8.GetString(xmlBytes)
 
-            Dim resultado As DescargaXmlResult = DescargaXmlResult.Exito(xmlContenido, nombreArchivo, descargaResponse.estadoCpe, descargaResponse.fecEmision)
-            Return resultado
+            Return DescargaXmlResult.Exito(xmlContenido, nombreArchivo, descargaResponse.estadoCpe, descargaResponse.fecEmision)
 
         Catch ex As System.Net.Http.HttpRequestException
             Return DescargaXmlResult.Fallido($"Error de conexión con SUNAT: {ex.Message}")
@@ -401,8 +399,7 @@ Public Class JalraLiaApiClient
             Dim xmlBytes As Byte() = Convert.FromBase64String(descargaResponse.arcCpe)
             Dim xmlContenido As String = System.Text.Encoding.UTF8.GetString(xmlBytes)
 
-            Dim resultado As DescargaXmlResult = DescargaXmlResult.Exito(xmlContenido, nombreArchivo, descargaResponse.estadoCpe, descargaResponse.fecEmision)
-            Return resultado
+            Return DescargaXmlResult.Exito(xmlContenido, nombreArchivo, descargaResponse.estadoCpe, descargaResponse.fecEmision)
 
         Catch ex As System.Net.Http.HttpRequestException
             Return DescargaXmlResult.Fallido($"Error de conexión con SUNAT: {ex.Message}")
@@ -682,8 +679,7 @@ Public Class JalraLiaApiClient
             Dim json = Await EjecutarGetAsync(config, token, url)
 
             Dim apiResponse As ContribuyenteApiResponse = JsonSerializer.Deserialize(Of ContribuyenteApiResponse)(json)
-            Dim resultado As ContribuyenteResult = ContribuyenteResult.Exito(apiResponse)
-            Return resultado
+            Return ContribuyenteResult.Exito(apiResponse)
         Catch ex As HttpRequestException
             Return ContribuyenteResult.Fallido($"Error de conexión con SUNAT: {ex.Message}")
         Catch ex As Exception

@@ -68,9 +68,7 @@ Public Class JalraLiaTokenService
             form.Headers.ContentType = New MediaTypeHeaderValue("application/x-www-form-urlencoded")
 
             Dim response = Await http.PostAsync(tokenUrl, form)
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         End Using
 
     End Function
@@ -216,8 +214,7 @@ Public Class JalraLiaTokenService
             form.Headers.ContentType = New MediaTypeHeaderValue("application/x-www-form-urlencoded")
 
             Dim response = Await http.PostAsync(tokenUrl, form)
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         End Using
     End Function
 

@@ -47,7 +47,7 @@ Public Class Compra
             Exit Sub
         End If
         If IsDate(TxtfVence.Text) = False Then TxtfVence.Text = "01-01-0001"
-        Dim Vencimiento As String = Format(CDate(TxtfVence.Text), "yyyy-MM-dd").ToString
+        Dim Vencimiento As String = Format(CDate(TxtfVence.Text), "yyyy-MM-dd")
         If IsDate(TxtfVence.Text) = False Then Vencimiento = "0001-01-01"
         BDTools.UpdateRegistrosS(("INSERT INTO tbl_regcompras (id_proveedor, tipdoc, serie, correlativo, femision, fvencimiento, subtotal, igv, total, facigv,tcambio) VALUES ('" & EscaparSql(TxtRuc.Text) & "', '" & dtTipo.SelectedValue & "', '" & EscaparSql(TxtSerie.Text.ToUpper) & "', " & CInt(TxtCorre.Text) & ", '" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', '" & Vencimiento & "', " & Str(CDbl(LblSubTotal.Text)) & ", " & Str(CDbl(LblIgv.Text)) & ", " & Str(CDbl(TxtTotal.Text)) & "," & Str(CDbl(TxtFactor.Text)) & "," & Str(CDbl(TxtTc.Text)) & ") ON DUPLICATE KEY UPDATE subtotal=" & Str(CDbl(LblSubTotal.Text)) & ",igv=" & Str(CDbl(LblIgv.Text)) & ",total=" & Str(CDbl(TxtTotal.Text)) & ", femision='" & Format(CDate(TxtfEmision.Text), "yyyy-MM-dd") & "', fvencimiento='" & Vencimiento & "', facigv=" & Str(CDbl(TxtFactor.Text)) & ", tcambio=" & Str(CDbl(TxtTc.Text)) & ""))
 

@@ -162,7 +162,7 @@ Friend Class frmRegistroCompras
     Private Sub btnAnularCompra_Click(sender As Object, e As EventArgs) Handles btnAnularCompra.Click
         If LstCompras.SelectedItems.Count = 0 Then Return
         Dim idCompra = Convert.ToInt32(LstCompras.SelectedItems(0).Text)
-        Dim doc = LstCompras.SelectedItems(0).SubItems(4).Text
+        Dim doc = LstCompras.SelectedItems(0).SubItems(COL_DOCUMENTO).Text
         If MessageBox.Show($"¿Anular el documento {doc}?", "Confirmar anulación",
                            MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
             BDTools.UpdateRegistrosS($"UPDATE tbl_compras_cabecera SET estado='ANULADO' WHERE id={idCompra}")

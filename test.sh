@@ -46,7 +46,7 @@ runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.conso
 # The program keeps its session in shared modules, so each test class runs in its own process.
 : > /tmp/ralralio-tests.log
 total=0; failed=0; skipped=0; rc=0
-for f in tests/RalraLio.Tests/P*Tests.vb; do
+for f in tests/RalraLio.Tests/*Tests.vb; do
   cls=RalraLio.Tests.$(basename "$f" .vb)
   set +e
   LANG=${RALRALIO_LANG:-es_PE.UTF-8} timeout 1200 mono "$runner" tests/RalraLio.Tests/bin/Debug/net48/RalraLio.Tests.dll \

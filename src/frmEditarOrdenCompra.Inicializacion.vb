@@ -300,7 +300,7 @@ Partial Public Class frmEditarOrdenCompra
             If tcActual > 1 Then Return   ' ya hay un TC digitado / parametrizado
 
             Dim fecha As Date = dtpFechaEmision.Value.Date
-            Dim r As TipoCambioService.Resultado = TipoCambioService.Obtener(fecha, 2, True)
+            Dim r As TipoCambioService.Resultado = TipoCambioService.Obtener(fecha, TipoCambioService.MONEDA_DOLAR, True)
             ' When the service has no rate for the date or earlier, the field keeps whatever it
             ' had, including a placeholder.
             If Not r.Hay Then Return      ' sin dato: el campo se queda como está

@@ -519,7 +519,7 @@ Public Class Articulo
         ConfigurarAutoComplete(Txtentrada, LblEntradaDescripcion, "tbl_um_conversion", "Descripcion", {"id", "Descripcion"}, Nothing, Nothing, "activo=1", 4, False, False)
     End Sub
 
-    ' S10: Áreas de atención / Modificadores sólo para PuntoVenta y Restaurante
+    ' Áreas de atención / Modificadores sólo para PuntoVenta y Restaurante
     Private _gbAreas As GroupBox
     Private _gbModif As GroupBox
 
@@ -617,7 +617,7 @@ Public Class Articulo
         ' =======================================================
         ModListview.ListViewLS(LstDetalle, $"SELECT id, descripcion,cantidad FROM (tbl_articulos inner join tbl_artcomponente on id=id_articulo) where id_padre='{MySqlHelper.EscapeString(Me.TxtCodigo.Text)}'", False, "", 0, -1)
         ' =======================================================
-        ' S10: listado de áreas de atención / modificadores
+        ' Listado de áreas de atención / modificadores
         If BDTools.ModoTrabajo = 1 Then CargarAreasAtencion(Me.TxtCodigo.Text)
         If BDTools.ModoTrabajo = 1 Then CargarModificadores(Me.TxtCodigo.Text)
         ' Areas and modificadores are loaded only in ModoTrabajo 1, matching when they are saved.
@@ -742,7 +742,7 @@ Public Class Articulo
             'Eliminar el artículo como componente de sí mismo
             BDTools.UpdateRegistrosS($"delete FROM tbl_artcomponente WHERE id_padre='{MySqlHelper.EscapeString(Me.TxtCodigo.Text)}' AND id_articulo='{MySqlHelper.EscapeString(Me.TxtCodigo.Text)}'")
 
-            ' S10: áreas de atención y modificadores sólo en PuntoVenta/Restaurante
+            ' Áreas de atención y modificadores sólo en PuntoVenta/Restaurante
             If BDTools.ModoTrabajo = 1 Then GuardarAreasAtencion()
             If BDTools.ModoTrabajo = 1 Then GuardarModificadores()
 
@@ -796,7 +796,7 @@ Public Class Articulo
 
     Private _areasIds As List(Of Integer) = New List(Of Integer)
 
-    ''' <summary>S10: Lista las áreas de atención (tipo=2) marcando las que el artículo ya tiene.</summary>
+    ''' <summary>Lista las áreas de atención (tipo=2) marcando las que el artículo ya tiene.</summary>
     Private Sub CargarAreasAtencion(ByVal idArticulo As String)
         Me.ChkLstAreasAtencion.Items.Clear()
         _areasIds.Clear()
@@ -822,7 +822,7 @@ Public Class Articulo
         Next
     End Sub
 
-    ''' <summary>S10: Persiste las Áreas de atención marcadas del artículo.</summary>
+    ''' <summary>Persiste las Áreas de atención marcadas del artículo.</summary>
     Private Sub GuardarAreasAtencion()
         ' Replaces the whole set: every assignment is deleted, then only the checked items are
         ' re-inserted. If the list was never filled, or CargarAreasAtencion returned early, the
@@ -841,7 +841,7 @@ Public Class Articulo
 
     Private _modificadoresIds As List(Of Integer) = New List(Of Integer)
 
-    ''' <summary>S10: Lista las preguntas (grupos de modificadores) marcando las que el artículo tiene.</summary>
+    ''' <summary>Lista las preguntas (grupos de modificadores) marcando las que el artículo tiene.</summary>
     Private Sub CargarModificadores(ByVal idArticulo As String)
         Me.ChkLstModificadores.Items.Clear()
         _modificadoresIds.Clear()
@@ -892,7 +892,7 @@ Public Class Articulo
         Next
     End Sub
 
-    ''' <summary>S10: Persiste las Preguntas marcadas del artículo.</summary>
+    ''' <summary>Persiste las Preguntas marcadas del artículo.</summary>
     Private Sub GuardarModificadores()
         ' Same delete-then-insert pattern as GuardarAreasAtencion. _modificadoresIds(i) must stay
         ' aligned with item i of ChkLstModificadores.
@@ -1136,7 +1136,7 @@ Public Class Articulo
         ' After the reorganization the group boxes are hidden; without it, the original tabs are
         ' removed or added back instead.
         If _layoutAplicado Then
-            ' S10: oculto si ModoTrabajo <> 1
+            ' Oculto si ModoTrabajo <> 1
             If _gbAreas IsNot Nothing Then _gbAreas.Visible = (BDTools.ModoTrabajo = 1)
             If _gbModif IsNot Nothing Then _gbModif.Visible = (BDTools.ModoTrabajo = 1)
         Else

@@ -89,7 +89,7 @@ Public Module AccesoDiscoverer
                 $"SELECT 1 FROM tbl_modulos_catalogo WHERE codigo='{codigo.Replace("'", "''")}'", 0)
 
             ' Any non-empty result means the code is already in the catalog.
-            If existeObj IsNot Nothing AndAlso existeObj.ToString().Length > 0 Then
+            If existeObj IsNot Nothing AndAlso existeObj.Length > 0 Then
                 ' Ya existe: actualizar descripcion + categoria por si cambio el Text
                 ' del menu o la nomenclatura.
                 BDTools.UpdateRegistrosS(

@@ -659,7 +659,7 @@ Public Class Articulo
                         ' CDbl raises on text that is not numeric. The exception is caught below
                         ' and shown as a save error.
                         .Parameters.AddWithValue("@comision", CDbl(Me.TxtComis.Text))
-                        .Parameters.AddWithValue("@base", CStr(Me.Txtentrada.Text))
+                        .Parameters.AddWithValue("@base", Me.Txtentrada.Text)
 
                         ' 🔹 Nuevas medidas físicas del paquete o presentación
                         .Parameters.AddWithValue("@alto", CDbl(Me.TxtAlto.Text))
@@ -700,7 +700,7 @@ Public Class Articulo
                         .Parameters.AddWithValue("@id_modelo", Me.TxtModelo.Text)
                         .Parameters.AddWithValue("@Imagen", Conexion.Imagen_Bytes(Me.pic_foto.Image))
                         .Parameters.AddWithValue("@comision", CDbl(Me.TxtComis.Text))
-                        .Parameters.AddWithValue("@base", CStr(Me.Txtentrada.Text))
+                        .Parameters.AddWithValue("@base", Me.Txtentrada.Text)
                         .Parameters.AddWithValue("@alto", CDbl(Me.TxtAlto.Text))
                         .Parameters.AddWithValue("@largo", CDbl(Me.Txtlargo.Text))
                         .Parameters.AddWithValue("@ancho", CDbl(Me.TxtAncho.Text))

@@ -487,7 +487,7 @@ Module Eprint
         ' CDbl reads the text using the current culture and throws on non-numeric input. The
         ' result is right-aligned in 20 columns; for example, "1234.5" becomes "1,234.50" with 12
         ' leading spaces.
-        Return Format(CDbl(Numero), "##,##0.00").ToString().Trim().PadLeft(20, " "c)
+        Return Format(CDbl(Numero), "##,##0.00").Trim().PadLeft(20, " "c)
     End Function
 
     Public Sub OpenGaveta()
@@ -1047,13 +1047,13 @@ Module Eprint
                     ' The description is padded and then cut to a fixed 28 characters so the
                     ' amount column lines up.
                     Dim desc As String = Left(fila("descripcion").ToString().PadRight(29, " "c), 28)
-                    PrintA(Format(fila("id"), "###00").ToString())
-                    PrintA(" " & desc.ToString())
+                    PrintA(Format(fila("id"), "###00"))
+                    PrintA(" " & desc)
                     Dim referencia As String = fila("referencia").ToString()
                     ' A row whose referencia is "Vacio" prints no amount, stays out of the total,
                     ' and later replaces the caja total with the no-movement message.
                     If referencia <> "Vacio" Then
-                        Dim importe As String = Format(CDbl(fila("importe")), "###,##0.00").ToString()
+                        Dim importe As String = Format(CDbl(fila("importe")), "###,##0.00")
                         totalEfectivo += CDbl(fila("importe"))
                         Print(importe.PadLeft(9, " "c))
                     Else
@@ -1062,7 +1062,7 @@ Module Eprint
                 Next
                 Print("-".PadRight(ANCHO_DESC, "-"c))
                 PrintA("TOTAL EN EFECTIVO".PadLeft(22, " "c))
-                Dim sTotal As String = Format(totalEfectivo, "###,##0.00").ToString()
+                Dim sTotal As String = Format(totalEfectivo, "###,##0.00")
                 Print(sTotal.PadLeft(18, " "c))
             End If
             dsMov.Dispose()
@@ -1080,11 +1080,11 @@ Module Eprint
                 Print("-".PadRight(ANCHO_DESC, "-"c))
                 For Each fila As Object In dsMov.Tables(0).Rows
                     Dim desc As String = Left(fila("descripcion").ToString().PadRight(29, " "c), 28)
-                    PrintA(Format(fila("id"), "###00").ToString())
-                    PrintA(" " & desc.ToString())
+                    PrintA(Format(fila("id"), "###00"))
+                    PrintA(" " & desc)
                     Dim referencia As String = fila("referencia").ToString()
                     If referencia <> "Vacio" Then
-                        Dim importe As String = Format(CDbl(fila("importe")), "###,##0.00").ToString()
+                        Dim importe As String = Format(CDbl(fila("importe")), "###,##0.00")
                         totalOtros += CDbl(fila("importe"))
                         Print(importe.PadLeft(9, " "c))
                     Else
@@ -1093,7 +1093,7 @@ Module Eprint
                 Next
                 Print("-".PadRight(ANCHO_DESC, "-"c))
                 PrintA("TOTAL OTROS PAGOS".PadLeft(22, " "c))
-                Dim sOtros As String = Format(totalOtros, "###,##0.00").ToString()
+                Dim sOtros As String = Format(totalOtros, "###,##0.00")
                 Print(sOtros.PadLeft(18, " "c))
             End If
             dsMov.Dispose()
@@ -1106,7 +1106,7 @@ Module Eprint
                 Print("-".PadRight(ANCHO_DESC, "-"c))
             Else
                 Dim mensaje As String = "**** No hubo mivimiento de caja ****"
-                Print(Space(Conexion.Espacios(CStr(mensaje.ToString().ToUpper().Trim().Length))) & mensaje.ToUpper())
+                Print(Space(Conexion.Espacios(CStr(mensaje.ToUpper().Trim().Length))) & mensaje.ToUpper())
                 Print("-".PadRight(ANCHO_DESC, "-"c))
             End If
             Print("")
@@ -1191,7 +1191,7 @@ L0:
                 Dim descripcion As String = fila("id_Articulo").ToString().Trim() & " " & fila("Descripcion").ToString().Trim()
                 PrintA(moveXY(40, 0) & descripcion)
                 PrintA(moveXY(80, 1) & fila("umedida").ToString())
-                PrintA(moveXY(0, 0) & Format(CDbl(fila("Cantidad")), "##0.00").ToString().Trim().PadLeft(7, " "c))
+                PrintA(moveXY(0, 0) & Format(CDbl(fila("Cantidad")), "##0.00").Trim().PadLeft(7, " "c))
                 PrintA(moveXY(80, 1) & Numbersp(CStr(fila("Precio"))))
                 Print(moveXY(130, 1) & Numbersp(fila("Importe").ToString()))
             Next
@@ -1270,7 +1270,7 @@ L0:
             Print(hDesc.PadLeft(COL_IMPORTE, " "c))
             Print("------------------------------------------")
             For Each fila As Object In ds.Tables(0).Rows
-                Dim cant As String = Format(CDbl(fila("Cantidad")), "##,##0.00").ToString().Trim().PadLeft(6, " "c).ToString()
+                Dim cant As String = Format(CDbl(fila("Cantidad")), "##,##0.00").Trim().PadLeft(6, " "c)
                 PrintA(cant.PadLeft(5, " "c))
                 Dim desc As String = Left(fila("Descripcion").ToString().Trim().PadRight(30, " "c), 30)
                 Print(desc.PadLeft(35, " "c))
@@ -1327,7 +1327,7 @@ L0:
             Print(hDesc.PadLeft(COL_IMPORTE, " "c))
             Print("------------------------------------------")
             For Each fila As Object In ds.Tables(0).Rows
-                Dim cant As String = Format(CDbl(fila("Cantidad")), "##,##0.00").ToString().Trim().PadLeft(6, " "c).ToString()
+                Dim cant As String = Format(CDbl(fila("Cantidad")), "##,##0.00").Trim().PadLeft(6, " "c)
                 PrintA(cant.PadLeft(5, " "c))
                 Dim desc As String = Left(fila("Descripcion").ToString().Trim().PadRight(30, " "c), 30)
                 Print(desc.PadLeft(35, " "c))

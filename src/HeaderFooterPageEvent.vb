@@ -567,7 +567,7 @@ Public Class HeaderFooterPageEvent
                 Dim reper As String = BuscarDato("select concat(' ',distrito,' ',provincia,' ',region,' ',pais) codpos from vw_ubigeo where id='" + Left(ds2.Tables(0).Rows(0)(3).ToString.Replace(" ", ""), 6) + "'", 0)
                 direccionEntrega = ds2.Tables(0).Rows(0)(2).ToString() & " - " & reper
                 dirvendedor = "Teléfono: " & ds2.Tables(0).Rows(0)("telefonos").ToString() & " / Email: " & ds2.Tables(0).Rows(0)("email").ToString()
-                fechasys = Format(ds2.Tables(0).Rows(0)("Fecha"), "dd/MMM/yyyy").ToString() & " " & ds2.Tables(0).Rows(0)("Hora").ToString()
+                fechasys = Format(ds2.Tables(0).Rows(0)("Fecha"), "dd/MMM/yyyy") & " " & ds2.Tables(0).Rows(0)("Hora").ToString()
                 contectoCliente = ds2.Tables(0).Rows(0)("Contacto1").ToString()
 
                 Dim ds1 As DataSet = New DataSet()
@@ -643,7 +643,7 @@ Public Class HeaderFooterPageEvent
             itableCli.AddCell(CreateCell("VENDEDOR", FontDocument, 15, 1, Element.ALIGN_LEFT, TableDetailBackGroundColor))
             itableCli.AddCell(CreateCell(vendedor, FontBody))
 
-            If contectoCliente.Trim().ToString().Length > 0 Then
+            If contectoCliente.Trim().Length > 0 Then
                 itableCli.AddCell(CreateCell("CONTACTO", FontDocument, 15, 1, Element.ALIGN_LEFT, TableDetailBackGroundColor))
                 itableCli.AddCell(CreateCell(contectoCliente, FontBody))
             End If
@@ -861,11 +861,11 @@ Public Class HeaderFooterPageEvent
 
                 itableCab.AddCell(CreateCell(producto("umedida").ToString().Trim(), FontBody, 15, 1, Element.ALIGN_CENTER))
 
-                itableCab.AddCell(CreateCell(Format(CDbl(producto("Cantidad")), "##,##0.00").ToString().Trim().PadLeft(6, " "c).ToString(), FontBody, 15, 1, Element.ALIGN_RIGHT))
+                itableCab.AddCell(CreateCell(Format(CDbl(producto("Cantidad")), "##,##0.00").Trim().PadLeft(6, " "c), FontBody, 15, 1, Element.ALIGN_RIGHT))
 
                 '======Agrega el volumen
                 Dim VolReve As Double = producto("Volumen")
-                itableCab.AddCell(CreateCell(Format(VolReve, "##,##0.00").ToString().Trim().PadLeft(6, " "c).ToString(), FontBody, 15, 1, Element.ALIGN_RIGHT))
+                itableCab.AddCell(CreateCell(Format(VolReve, "##,##0.00").Trim().PadLeft(6, " "c), FontBody, 15, 1, Element.ALIGN_RIGHT))
 
                 ' Discount per unit is precioO minus precio. When precio exceeds precioO, the
                 ' price column shows precio and the discount is 0. Example: precioO 10.00, precio
@@ -879,7 +879,7 @@ Public Class HeaderFooterPageEvent
                     PrecioFinal = 0
                 End If
 
-                itableCab.AddCell(CreateCell(Format(CDbl(producto(CampoPrecio)), "##,##0.000").ToString().Trim().PadLeft(10, " "c).ToString(), FontBody, 15, 1, Element.ALIGN_RIGHT))
+                itableCab.AddCell(CreateCell(Format(CDbl(producto(CampoPrecio)), "##,##0.000").Trim().PadLeft(10, " "c), FontBody, 15, 1, Element.ALIGN_RIGHT))
 
                 Dim precioSi As Double = producto("precioO")
                 Dim cantSi As Double = producto("Cantidad")
@@ -895,7 +895,7 @@ Public Class HeaderFooterPageEvent
                 End If
                 itableCab.AddCell(CreateCell(txtDscto, FontBody, 15, 1, Element.ALIGN_RIGHT))
 
-                itableCab.AddCell(CreateCell(Format(CDbl(producto("Importe")), "##,##0.00").ToString().Trim().PadLeft(10, " "c).ToString(), FontBody, 15, 1, Element.ALIGN_RIGHT))
+                itableCab.AddCell(CreateCell(Format(CDbl(producto("Importe")), "##,##0.00").Trim().PadLeft(10, " "c), FontBody, 15, 1, Element.ALIGN_RIGHT))
                 it = it + 1
 
             Next
@@ -922,9 +922,9 @@ Public Class HeaderFooterPageEvent
                     ' 100 with FactorIGV 18 prints -118.00. Other types print the stored amount
                     ' negated.
                     If TipoDocumento = "03" Then
-                        vala = Format(CDbl(anti("monto")) * (1 + FactorIGV / 100) * -1, "##,##0.00").ToString()
+                        vala = Format(CDbl(anti("monto")) * (1 + FactorIGV / 100) * -1, "##,##0.00")
                     Else
-                        vala = Format(CDbl(anti("monto")) * -1, "##,##0.00").ToString().Trim().PadLeft(10, " "c).ToString()
+                        vala = Format(CDbl(anti("monto")) * -1, "##,##0.00").Trim().PadLeft(10, " "c)
 
                     End If
 

@@ -226,7 +226,7 @@ Public Class HeaderGuiasPageEvent
                 TelefonoCliente = "Teléfono: " & dspcliente.Tables(0).Rows(0).Item("telefonos").ToString + " / " & "Email: " & dspcliente.Tables(0).Rows(0).Item("email").ToString
                 ' "MMM" prints the month abbreviation of the current culture. The time part is
                 ' already 12-hour text from TIME_FORMAT.
-                fecha = Format(dspcliente.Tables(0).Rows(0).Item("Fecha"), "dd/MMM/yyyy").ToString() & " " & dspcliente.Tables(0).Rows(0).Item("Hora").ToString
+                fecha = Format(dspcliente.Tables(0).Rows(0).Item("Fecha"), "dd/MMM/yyyy") & " " & dspcliente.Tables(0).Rows(0).Item("Hora").ToString
 
             End If
 
@@ -747,7 +747,7 @@ Public Class HeaderGuiasPageEvent
                 ' The quantity is formatted with thousands separators and two decimals: 1234.5
                 ' becomes "1,234.50". PadLeft(6) only pads shorter text, so "5.00" becomes "
                 ' 5.00". A null Cantidad makes CDbl throw.
-                Dim row6 = New PdfPCell(New Phrase(Format(CDbl(dr("Cantidad")), "##,##0.00").ToString().Trim.PadLeft(6, " "c), Declaraciones.FontBody)) With {
+                Dim row6 = New PdfPCell(New Phrase(Format(CDbl(dr("Cantidad")), "##,##0.00").Trim.PadLeft(6, " "c), Declaraciones.FontBody)) With {
                 .HorizontalAlignment = 2
                 }
                 row6.PaddingLeft = 10
@@ -888,8 +888,8 @@ Public Class HeaderGuiasPageEvent
             End If
         End If
         ' Tramo2 va al pie de la columna izquierda, con salto de linea.
-        If Tramo2 IsNot Nothing AndAlso Tramo2.ToString().Trim().Length > 0 Then
-            leftTxt.Add(New Chunk(vbLf & Tramo2.ToString(), Declaraciones.FontTitle))
+        If Tramo2 IsNot Nothing AndAlso Tramo2.Trim().Length > 0 Then
+            leftTxt.Add(New Chunk(vbLf & Tramo2, Declaraciones.FontTitle))
         End If
 
         Dim CL1 = New PdfPCell(leftTxt) With {

@@ -230,7 +230,7 @@ Public Class HeaderPedidoPageEvent
                 ClienteDir = cliente.Tables(0).Rows(0)(2).ToString & " - " & CodPos
                 Telefono = "Teléfono: " & cliente.Tables(0).Rows(0)("telefonos").ToString & " / Email: " & cliente.Tables(0).Rows(0)("email").ToString
                 ' "MMM" uses the current culture's abbreviated month name.
-                FechaPedido = Format(cliente.Tables(0).Rows(0)("Fecha"), "dd/MMM/yyyy").ToString & " " & cliente.Tables(0).Rows(0)("Hora").ToString
+                FechaPedido = Format(cliente.Tables(0).Rows(0)("Fecha"), "dd/MMM/yyyy") & " " & cliente.Tables(0).Rows(0)("Hora").ToString
                 ' Moneda y condición de pago
                 Dim MonedaB = New DataSet
                 MonedaB = BDTools.CargaDS("select descripcion, simbolo from tbl_monedas where id=" & cliente.Tables(0).Rows(0)("id_moneda") & "")
@@ -532,14 +532,14 @@ Public Class HeaderPedidoPageEvent
 
                 ' "##,##0.00" prints 1234.5 as "1,234.50". PadLeft only pads strings shorter than
                 ' the given width and never truncates. CDbl fails if the column is DBNull.
-                Dim cell24 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("Cantidad")), "##,##0.00").ToString.Trim.PadLeft(6, " ").ToString, FontBody))
+                Dim cell24 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("Cantidad")), "##,##0.00").Trim.PadLeft(6, " "), FontBody))
                 cell24.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell24.PaddingLeft = 10
                 cell24.BorderColor = BorderColor
                 cell24.Border = 8 + 4
                 tblDetalles.AddCell(cell24)
 
-                Dim cell25 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("precioO")), "##,##0.00").ToString.Trim.PadLeft(10, " ").ToString, FontBody))
+                Dim cell25 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("precioO")), "##,##0.00").Trim.PadLeft(10, " "), FontBody))
                 cell25.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell25.PaddingLeft = 10
                 cell25.BorderColor = BorderColor
@@ -547,14 +547,14 @@ Public Class HeaderPedidoPageEvent
                 tblDetalles.AddCell(cell25)
                 ' The discount shown is the per-unit difference precioO - precio. For example,
                 ' 10.00 - 8.50 prints "1.50".
-                Dim cell26 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("precioO") - row2("precio")), "##,##0.00").ToString.Trim.PadLeft(10, " ").ToString, FontBody))
+                Dim cell26 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("precioO") - row2("precio")), "##,##0.00").Trim.PadLeft(10, " "), FontBody))
                 cell26.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell26.PaddingLeft = 10
                 cell26.BorderColor = BorderColor
                 cell26.Border = 8 + 4 'DER + IZQ
                 tblDetalles.AddCell(cell26)
 
-                Dim cell27 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("Importe")), "##,##0.00").ToString.Trim.PadLeft(10, " ").ToString, FontBody))
+                Dim cell27 As PdfPCell = New PdfPCell(New Phrase(Format(CDbl(row2("Importe")), "##,##0.00").Trim.PadLeft(10, " "), FontBody))
                 cell27.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell27.Border = 8 + 4 ' derecha izquierda
                 cell27.BorderColor = BorderColor

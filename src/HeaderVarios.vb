@@ -406,7 +406,7 @@ Public Class HeaderVarios
                 ' CDbl fails on a DBNull value, so Cantidad, Costo and Total must be filled for
                 ' every line. Example: 1234.5 formats as "1,234.50", using the current culture's
                 ' separators. PadLeft(6) turns "5.00" into "  5.00".
-                Dim celda7 = Format(CDbl(Fila1("Cantidad")), "##,##0.00").ToString.Trim.PadLeft(6, " ")
+                Dim celda7 = Format(CDbl(Fila1("Cantidad")), "##,##0.00").Trim.PadLeft(6, " ")
                 detail = New PdfPCell(New Phrase(celda7.ToString, FontBody))
 
 
@@ -416,7 +416,7 @@ Public Class HeaderVarios
                 detail.Border = iTextSharp.text.Rectangle.LEFT_BORDER Or iTextSharp.text.Rectangle.RIGHT_BORDER
                 Detalle.AddCell(detail)
 
-                Dim celda8 = Format(CDbl(Fila1("Costo")), "##,##0.00").ToString.Trim.PadLeft(6, " ")
+                Dim celda8 = Format(CDbl(Fila1("Costo")), "##,##0.00").Trim.PadLeft(6, " ")
                 detail = New PdfPCell(New Phrase(celda8.ToString, FontBody))
 
                 detail.HorizontalAlignment = Element.ALIGN_RIGHT
@@ -426,7 +426,7 @@ Public Class HeaderVarios
                 Detalle.AddCell(detail)
 
 
-                Dim celda12 = Format(CDbl(Fila1("Total")), "##,##0.00").ToString.Trim.PadLeft(6, " ")
+                Dim celda12 = Format(CDbl(Fila1("Total")), "##,##0.00").Trim.PadLeft(6, " ")
                 detail = New PdfPCell(New Phrase(celda12.ToString, FontBody))
 
 

@@ -273,7 +273,7 @@ Module PDFInvocador
 
             Dim identificador As Guid = Guid.NewGuid()
 
-            Dim nombre As String = Ruta + "\" + RucdeEmpresa + "-" + IdArticulo.ToString().Replace("/", "") + "-" + IdAlmacen.ToString().PadLeft(3, "0") + "-" + identificador.ToString + ".pdf"
+            Dim nombre As String = Ruta + "\" + RucdeEmpresa + "-" + IdArticulo.Replace("/", "") + "-" + IdAlmacen.ToString().PadLeft(3, "0") + "-" + identificador.ToString + ".pdf"
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)
@@ -554,7 +554,7 @@ Module PDFInvocador
 
                 For Each Fila As DataRow In dsReporte.Tables(0).Rows
                     Dim cadena() = Fila(0).ToString.Split("-")
-                    If Clie.ToString.Length > 0 Then
+                    If Clie.Length > 0 Then
                         If Clie <> cadena(0).ToString Then
                             Dim val As PdfPCell = New PdfPCell(New Phrase("", FontDocument))
                             val.BackgroundColor = TableDetailBackGroundColor
@@ -660,7 +660,7 @@ Module PDFInvocador
             FontDocument = FontFactory.GetFont("VERDANA", 6, Font.BOLD, BaseColor.BLACK)
             FontBody = FontFactory.GetFont("VERDANA", 6)
 
-            Dim nombre As String = Ruta + "\Estado_de_cuenta_al_" + Format(Now(), "dd-MM-yyyy") + "-" + IdCliente.ToString().PadLeft(3, "0") + ".pdf"
+            Dim nombre As String = Ruta + "\Estado_de_cuenta_al_" + Format(Now(), "dd-MM-yyyy") + "-" + IdCliente.PadLeft(3, "0") + ".pdf"
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 150.0F, 90.0F)

@@ -192,7 +192,7 @@ Module PDFTicket
             If DSValid2.Tables(0).Rows.Count = 1 Then
                 FechaEmision = DSValid2.Tables(0).Rows(0)(0)
                 ' The time prints in 12-hour form with AM/PM, and it is upper-cased when added.
-                HoraEmision = Format(CDate(DSValid2.Tables(0).Rows(0)(1).ToString()), "hh:mm tt").ToString
+                HoraEmision = Format(CDate(DSValid2.Tables(0).Rows(0)(1).ToString()), "hh:mm tt")
                 CliNum = DSValid2.Tables(0).Rows(0)(2).ToString
                 Dim DSValid3 As New DataSet
                 DSValid3 = BDTools.CargaDS("select descripcion,simbolo  from tbl_monedas where id=" & DSValid2.Tables(0).Rows(0)(3) & "")
@@ -386,9 +386,9 @@ Module PDFTicket
                 ' converted to words, so 1234.567 becomes 1234.57. The currency description is
                 ' appended after the words.
                 totLetras = MoneyToText.Enletras(CDec(Format(CDbl(ds.Tables(0).Rows(0)("Venta")), "#######0.00"))) & " " & MonTip
-                subt = Format(CDbl(ds.Tables(0).Rows(0)("SubTotal")), "###,##0.00").ToString
-                igb = Format(CDbl(ds.Tables(0).Rows(0)("Impuestos")), "###,##0.00").ToString
-                cmas = Format(CDbl(ds.Tables(0).Rows(0)("Venta")), "###,##0.00").ToString
+                subt = Format(CDbl(ds.Tables(0).Rows(0)("SubTotal")), "###,##0.00")
+                igb = Format(CDbl(ds.Tables(0).Rows(0)("Impuestos")), "###,##0.00")
+                cmas = Format(CDbl(ds.Tables(0).Rows(0)("Venta")), "###,##0.00")
 
                 For Each row As Object In ds.Tables(0).Rows
 
@@ -417,18 +417,18 @@ Module PDFTicket
                     cabcar0.HorizontalAlignment = PdfPCell.ALIGN_LEFT
                     cabcar0.Border = 0
                     t.AddCell(cabcar0)
-                    Dim cabcar As New PdfPCell(New Phrase(Format(CDbl(row.Item("Cantidad")), "##,##0.00").ToString, Declaraciones.FontDeatilTik))
+                    Dim cabcar As New PdfPCell(New Phrase(Format(CDbl(row.Item("Cantidad")), "##,##0.00"), Declaraciones.FontDeatilTik))
                     cabcar.HorizontalAlignment = PdfPCell.ALIGN_RIGHT
                     cabcar.Border = 0
                     t.AddCell(cabcar)
 
-                    cabcar = New PdfPCell(New Phrase(Format(CDbl(row.Item("precio")), "##,##0.00").ToString, Declaraciones.FontDeatilTik))
+                    cabcar = New PdfPCell(New Phrase(Format(CDbl(row.Item("precio")), "##,##0.00"), Declaraciones.FontDeatilTik))
                     cabcar.HorizontalAlignment = PdfPCell.ALIGN_RIGHT
                     cabcar.Border = 0
                     t.AddCell(cabcar)
 
 
-                    cabcar = New PdfPCell(New Phrase(Format(CDbl(row.Item("Importe")), "##,##0.00").ToString, Declaraciones.FontDeatilTik))
+                    cabcar = New PdfPCell(New Phrase(Format(CDbl(row.Item("Importe")), "##,##0.00"), Declaraciones.FontDeatilTik))
                     cabcar.HorizontalAlignment = PdfPCell.ALIGN_RIGHT
                     cabcar.Border = 0
                     t.AddCell(cabcar)
@@ -477,7 +477,7 @@ Module PDFTicket
                     Dim apliant As String = 0
                     ' The stored advance is net of tax. It is grossed up by FactorIGV and shown
                     ' negative: a monto of 100 with FactorIGV 18 prints -118.00.
-                    apliant = Format(CDbl(row.Item("monto")) * (1 + Conexion.FactorIGV / 100) * (-1), "##,##0.00").ToString
+                    apliant = Format(CDbl(row.Item("monto")) * (1 + Conexion.FactorIGV / 100) * (-1), "##,##0.00")
 
                     Dim cabcar3 As New PdfPCell(New Phrase(apliant, Declaraciones.NegaFont))
                     cabcar3.HorizontalAlignment = PdfPCell.ALIGN_RIGHT

@@ -174,7 +174,7 @@ Module PDFTicket80mm
         dsVenta = BDTools.CargaDS("select cast(fechahora as date) Fecha, Cast(fechahora as time) Hora, id_cliente, Id_moneda, Id_condPago from tbl_ventah where id_terminal=" & Serie & " and id_venta=" & Correlativo & " and tipdoc='" & tipdoc & "'")
         If dsVenta.Tables(0).Rows.Count = 1 Then
             fechHoy = dsVenta.Tables(0).Rows(0).Item(0)
-            horHoy = Format(CDate(dsVenta.Tables(0).Rows(0).Item(1).ToString), "hh:mm tt").ToString
+            horHoy = Format(CDate(dsVenta.Tables(0).Rows(0).Item(1).ToString), "hh:mm tt")
             rucCli = dsVenta.Tables(0).Rows(0).Item(2).ToString
             Dim dsMon As New DataSet
             dsMon = BDTools.CargaDS("select descripcion,simbolo  from tbl_monedas where id=" & dsVenta.Tables(0).Rows(0).Item(3) & "")
@@ -399,9 +399,9 @@ Module PDFTicket80mm
 
         If dsT.Tables(0).Rows.Count > 0 Then
             sonLetras = MoneyToText.Enletras(CDec(Format(CDbl(dsT.Tables(0).Rows(0).Item("Venta")), "#######0.00"))) & " " & nomMoneda
-            subTotalF = Format(CDbl(dsT.Tables(0).Rows(0).Item("SubTotal")), SimMonda & Space(4) & "##,##0.00").ToString
-            impuestosF = Format(CDbl(dsT.Tables(0).Rows(0).Item("Impuestos")), SimMonda & Space(4) & "##,##0.00").ToString
-            totalVentaF = Format(CDbl(dsT.Tables(0).Rows(0).Item("Venta")), SimMonda & Space(4) & "##,##0.00").ToString
+            subTotalF = Format(CDbl(dsT.Tables(0).Rows(0).Item("SubTotal")), SimMonda & Space(4) & "##,##0.00")
+            impuestosF = Format(CDbl(dsT.Tables(0).Rows(0).Item("Impuestos")), SimMonda & Space(4) & "##,##0.00")
+            totalVentaF = Format(CDbl(dsT.Tables(0).Rows(0).Item("Venta")), SimMonda & Space(4) & "##,##0.00")
             For Each row In dsT.Tables(0).Rows
                 If row("flag").ToString = "B" Or row("flag").ToString = "R" Or row("flag").ToString = "V" Then
                     If Not bonifHeaderWritten Then
@@ -428,19 +428,19 @@ Module PDFTicket80mm
                 cell1.Border = 0
                 tableDet.AddCell(cell1)
 
-                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("Cantidad")), "##,##0.00").ToString, FontDeatilTik))
+                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("Cantidad")), "##,##0.00"), FontDeatilTik))
                 cell1.SetLeading(0.0F, 0.5F)
                 cell1.HorizontalAlignment = 2
                 cell1.Border = 0
                 tableDet.AddCell(cell1)
 
-                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("precio")), "##,##0.00").ToString, FontDeatilTik))
+                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("precio")), "##,##0.00"), FontDeatilTik))
                 cell1.SetLeading(0.0F, 0.5F)
                 cell1.HorizontalAlignment = 2
                 cell1.Border = 0
                 tableDet.AddCell(cell1)
 
-                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("Importe")), "##,##0.00").ToString, FontDeatilTik))
+                cell1 = New PdfPCell(New Phrase(Format(CDbl(row("Importe")), "##,##0.00"), FontDeatilTik))
                 cell1.SetLeading(0.0F, 0.5F)
                 cell1.HorizontalAlignment = 2
                 cell1.Border = 0
@@ -493,7 +493,7 @@ Module PDFTicket80mm
                 cell1.Colspan = 3
                 tableDet.AddCell(cell1)
                 Dim ddz As String = 0
-                ddz = Format(CDbl(rowa("monto")) * (1 + FactorIGV / 100) * -1, SimMonda & Space(4) & "##,##0.00").ToString
+                ddz = Format(CDbl(rowa("monto")) * (1 + FactorIGV / 100) * -1, SimMonda & Space(4) & "##,##0.00")
                 cell1 = New PdfPCell(New Phrase(ddz, FontDeatilTikN))
                 cell1.SetLeading(0.0F, 0.5F)
                 cell1.HorizontalAlignment = 2
@@ -525,7 +525,7 @@ Module PDFTicket80mm
             cell4.Border = 0
             tableTot.AddCell(cell4)
 
-            cell4 = New PdfPCell(New Phrase("-" & Format(descuentoTotal, SimMonda & Space(4) & "##,##0.00").ToString, FontHeaderTik))
+            cell4 = New PdfPCell(New Phrase("-" & Format(descuentoTotal, SimMonda & Space(4) & "##,##0.00"), FontHeaderTik))
             cell4.SetLeading(0.0F, 0.5F)
             cell4.HorizontalAlignment = 2
             cell4.Colspan = 2
@@ -854,7 +854,7 @@ Module PDFTicket80mm
 
             'Quitamos los retornos de linea que hemos obtenido al leer por separador de linea
             If _wLine.Trim.Length > 0 Then
-                Dim _LineaxImprimir As String = Right(_wLine, _wLine.ToString.Length - 1).ToString.Trim
+                Dim _LineaxImprimir As String = Right(_wLine, _wLine.Length - 1).Trim
                 If Trim(_LineaxImprimir) = "IZIPAY" Then
                     Exit For
                 Else

@@ -912,11 +912,11 @@ Public Class Promocion
                     Dim ccell1 As New PdfPCell(New Phrase(dr.Item("ID_articulo").ToString, fuente2))
                     ccell1.BorderWidth = borde
 
-                    Dim ccell2 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("Cantidad")), "###,##0.00").ToString, fuente2))
+                    Dim ccell2 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("Cantidad")), "###,##0.00"), fuente2))
                     ccell2.BorderWidth = borde
                     ccell2.HorizontalAlignment = Element.ALIGN_RIGHT
 
-                    Dim ccell3 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("precio")), "###,##0.00").ToString, fuente2))
+                    Dim ccell3 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("precio")), "###,##0.00"), fuente2))
                     ccell3.BorderWidth = borde
                     ccell3.HorizontalAlignment = Element.ALIGN_RIGHT
 
@@ -974,10 +974,10 @@ Public Class Promocion
                     cell1.BorderWidth = borde
                     Dim cell2 As New PdfPCell(New Phrase(dr.Item("MARCA").ToString, fuente2))
                     cell2.BorderWidth = borde
-                    Dim cell3 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("Cantidad")), "###,##0.00").ToString, fuente2))
+                    Dim cell3 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("Cantidad")), "###,##0.00"), fuente2))
                     cell3.BorderWidth = borde
                     cell3.HorizontalAlignment = Element.ALIGN_RIGHT
-                    Dim cell4 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("precio")), "###,##0.00").ToString, fuente2))
+                    Dim cell4 As New PdfPCell(New Phrase(Format(CDbl(dr.Item("precio")), "###,##0.00"), fuente2))
                     cell4.BorderWidth = borde
                     cell4.HorizontalAlignment = Element.ALIGN_RIGHT
                     tabla.AddCell(cell1)

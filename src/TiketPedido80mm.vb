@@ -125,7 +125,7 @@ Module TiketPedido80mm
             If BDTools.ModoTrabajo = 0 Then
                 Dim fechaentrega As String = "FECHA DE DESPACHO: " & Strings.Format(CDate(ds.Tables(0).Rows(0).Item("FechaDespacho").ToString), "dd/MM/yyyy")
                 Eprint.Print("-".PadRight(CantColumnas, "-"))
-                Eprint.Print(Space(Espacios(fechaentrega.ToString.Trim.Length)) & fechaentrega)
+                Eprint.Print(Space(Espacios(fechaentrega.Trim.Length)) & fechaentrega)
             End If
 
             Dim flagBonif As Boolean = False

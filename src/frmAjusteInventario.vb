@@ -47,7 +47,7 @@ Public Class frmAjusteInventario
                     Dim desc As String = BuscarDatoArticulo("SELECT Descripcion FROM tbl_articulos WHERE id=@id", idArt)
                     ' Only a found description rewrites the cell and refreshes UM and cost. An
                     ' unknown id leaves the row's text, UM and cost as they were.
-                    If desc IsNot Nothing AndAlso desc.ToString().Length > 0 Then
+                    If desc IsNot Nothing AndAlso desc.Length > 0 Then
                         row.Cells("Articulo").Value = String.Format("{0} — {1}", idArt, desc)
                         Dim um As String = BuscarDatoArticulo("SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id=@id", idArt)
                         row.Cells("UM").Value = If(um, "").ToString()

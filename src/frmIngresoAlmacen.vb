@@ -177,9 +177,9 @@ Partial Public Class frmIngresoAlmacen
         If id = "" Then Return ("", "", "")
         Dim idEsc As String = id.Replace("'", "''")
         Dim desc = Conexion.BuscarDato(String.Format("SELECT Descripcion FROM tbl_articulos WHERE id='{0}'", idEsc), 0)
-        If desc Is Nothing OrElse desc.ToString().Length = 0 Then Return ("", "", "")
+        If desc Is Nothing OrElse desc.Length = 0 Then Return ("", "", "")
         Dim um = (If(Conexion.BuscarDato(String.Format("SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id='{0}'", idEsc), 0), "")).ToString()
-        Return (id, desc.ToString(), um)
+        Return (id, desc, um)
     End Function
 
     Private Sub AplicarArticulo(row As DataGridViewRow, id As String, desc As String, um As String)

@@ -96,7 +96,7 @@ Public Class reporteCobrarVendedor
 
             Dim DataR As String = ""
             DataR = Path.GetFileName(RutaDoc)
-            If Not DataR.Trim.ToString.Length = 0 Then
+            If Not DataR.Trim.Length = 0 Then
                 Dim Temp() As String = DataR.Split("-")
                 Dim ds As New DataSet
                 ' Single quotes are doubled so the name fits inside the SQL literal. The address
@@ -110,7 +110,7 @@ Public Class reporteCobrarVendedor
                 ds.Dispose()
 
                 'REVISANDO QUE HAY EN EL CORREO
-                If CorreoDestino.ToString.Length > 0 Then
+                If CorreoDestino.Length > 0 Then
                     Dim CorreoSinComas As String
                     If Not InStr(CorreoDestino, ",") = 0 Then
                         Dim PruebaVar() As String = CorreoDestino.Split(",")
@@ -160,7 +160,7 @@ Public Class reporteCobrarVendedor
                         TipoDocumento = "Factura Electronica"
                         ' The document-type cases need the file name to be at least 27 characters
                         ' long (30 for "DI", 29 for "RC"/"RA"); a shorter name throws here.
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ' Bcc recipients come from tbl_email rows flagged for this document kind.
                         ' No rows means no Bcc.
@@ -173,7 +173,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "03"
                         TipoDocumento = "Boleta de Venta Electronica"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -185,7 +185,7 @@ Public Class reporteCobrarVendedor
 
                     Case "09"
                         TipoDocumento = "Guía de remisión electronica"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -196,7 +196,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "PD"
                         TipoDocumento = "Orden de Venta"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Notificaciones=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -207,7 +207,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "DI"
                         TipoDocumento = "Cierre de caja"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 30)
+                        CodigoEnviado = VarDocumento.Substring(0, 30)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where InformeCaja=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -218,7 +218,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "07"
                         TipoDocumento = "Nota de Credito Electronica"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -229,7 +229,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "08"
                         TipoDocumento = "Nota de debito Electronica"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 27)
+                        CodigoEnviado = VarDocumento.Substring(0, 27)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -240,7 +240,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "RC"
                         TipoDocumento = "Resumen diario de Boletas"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 29)
+                        CodigoEnviado = VarDocumento.Substring(0, 29)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -251,7 +251,7 @@ Public Class reporteCobrarVendedor
                         ds.Dispose()
                     Case "RA"
                         TipoDocumento = "Baja de documentos"
-                        CodigoEnviado = VarDocumento.ToString.Substring(0, 29)
+                        CodigoEnviado = VarDocumento.Substring(0, 29)
                         Dim ds As New DataSet
                         ds = BDTools.CargaDS("select email,tipo from tbl_email where Documentos=1")
                         If ds.Tables(0).Rows.Count > 0 Then
@@ -264,7 +264,7 @@ Public Class reporteCobrarVendedor
                     ' one of the codes above. The subject then carries the whole file name.
                     Case Else
                         TipoDocumento = "Informe de cuentas por cobrar"
-                        CodigoEnviado = VarDocumento.ToString
+                        CodigoEnviado = VarDocumento
 
                 End Select
 

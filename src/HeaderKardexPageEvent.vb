@@ -148,8 +148,8 @@ Public Class HeaderKardexPageEvent
 
             tablaEncabezado.AddCell(celltitle)
 
-            Dim labeladrticulonombre As String = "DESCRIPCIÓN"
-            Dim labeladrticuludArticulo As String = "CÓDIGO"
+            Dim labelArticuloNombre As String = "DESCRIPCIÓN"
+            Dim labelArticuloCodigo As String = "CÓDIGO"
 
             Dim dsitem As New DataSet
 
@@ -179,7 +179,7 @@ Public Class HeaderKardexPageEvent
             cellAlmacendescripcion.HorizontalAlignment = Element.ALIGN_LEFT
             tablaEncabezado.AddCell(cellAlmacendescripcion)
 
-            Dim cellarticuloCodigo As PdfPCell = New PdfPCell(New Phrase(labeladrticuludArticulo, Declaraciones.FontDocument))
+            Dim cellarticuloCodigo As PdfPCell = New PdfPCell(New Phrase(labelArticuloCodigo, Declaraciones.FontDocument))
             cellarticuloCodigo.SetLeading(0.0F, 1.0F)
             cellarticuloCodigo.Border = 0
             cellarticuloCodigo.HorizontalAlignment = Element.ALIGN_LEFT
@@ -191,7 +191,7 @@ Public Class HeaderKardexPageEvent
             cellarticuloCodValor.HorizontalAlignment = Element.ALIGN_LEFT
             tablaEncabezado.AddCell(cellarticuloCodValor)
 
-            Dim cellarticulonombre As PdfPCell = New PdfPCell(New Phrase(labeladrticulonombre, Declaraciones.FontDocument))
+            Dim cellarticulonombre As PdfPCell = New PdfPCell(New Phrase(labelArticuloNombre, Declaraciones.FontDocument))
             cellarticulonombre.SetLeading(0.0F, 1.0F)
             cellarticulonombre.HorizontalAlignment = Element.ALIGN_LEFT
             cellarticulonombre.Border = 0

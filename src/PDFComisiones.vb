@@ -109,7 +109,7 @@ Public Class PDFComisiones
             tbComision.AddCell(_LiquidacionComision)
 
             Dim tituloCliente = "NOMBRE"
-            Dim tituloRufc = "CODIGO"
+            Dim tituloCodigo = "CODIGO"
             Dim ds1_cliente As New DataSet
             ds1_cliente = CargaDS("SELECT Id, Nombres, email FROM TBL_VENDEDORES WHERE id='" & EscaparTexto(v_Id_Vendedor) & "'")
             If ds1_cliente.Tables(0).Rows.Count = 1 Then
@@ -118,17 +118,17 @@ Public Class PDFComisiones
             End If
             ds1_cliente.Dispose()
 
-            Dim tituloRufcCliente As New PdfPCell(New Phrase(tituloRufc, FontDocument))
-            tituloRufcCliente.SetLeading(0.0F, 1.0F)
-            tituloRufcCliente.Border = 0
-            tituloRufcCliente.HorizontalAlignment = Element.ALIGN_LEFT
-            tbComision.AddCell(tituloRufcCliente)
+            Dim tituloCodigoCliente As New PdfPCell(New Phrase(tituloCodigo, FontDocument))
+            tituloCodigoCliente.SetLeading(0.0F, 1.0F)
+            tituloCodigoCliente.Border = 0
+            tituloCodigoCliente.HorizontalAlignment = Element.ALIGN_LEFT
+            tbComision.AddCell(tituloCodigoCliente)
 
-            Dim rufcCliente As New PdfPCell(New Phrase(CodigoCliente, FontBody))
-            rufcCliente.SetLeading(0.0F, 1.0F)
-            rufcCliente.Border = 0
-            rufcCliente.HorizontalAlignment = Element.ALIGN_LEFT
-            tbComision.AddCell(rufcCliente)
+            Dim celdaCodigoCliente As New PdfPCell(New Phrase(CodigoCliente, FontBody))
+            celdaCodigoCliente.SetLeading(0.0F, 1.0F)
+            celdaCodigoCliente.Border = 0
+            celdaCodigoCliente.HorizontalAlignment = Element.ALIGN_LEFT
+            tbComision.AddCell(celdaCodigoCliente)
 
             Dim tituloNombreCliente As New PdfPCell(New Phrase(tituloCliente, FontDocument))
             tituloNombreCliente.SetLeading(0.0F, 1.0F)

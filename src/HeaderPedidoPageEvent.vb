@@ -69,7 +69,7 @@ Public Class HeaderPedidoPageEvent
         Dim razon As String = ""
         Dim ructxt As String = ""
         Dim direcct As String = ""
-        Dim emaidld As String = ""
+        Dim emailEmpresa As String = ""
         Dim tlft As String = ""
         Dim elec As Boolean = False
         Dim empresa As DataSet = New DataSet
@@ -81,7 +81,7 @@ Public Class HeaderPedidoPageEvent
             ructxt = "R.U.C. " & empresa.Tables(0).Rows(0)(0).ToString
             direcct = empresa.Tables(0).Rows(0)(2).ToString & vbCrLf & empresa.Tables(0).Rows(0)(3).ToString
             razon = empresa.Tables(0).Rows(0)(4).ToString
-            emaidld = empresa.Tables(0).Rows(0)(6).ToString
+            emailEmpresa = empresa.Tables(0).Rows(0)(6).ToString
             tlft = empresa.Tables(0).Rows(0)(5).ToString
             ' The column text must convert with CBool, such as "True", "False" or a number. Any
             ' other text raises an exception and aborts the page.
@@ -124,7 +124,7 @@ Public Class HeaderPedidoPageEvent
         phrasedatosnombre.Add(New Chunk(nombrecomercial & vbCrLf, FontTitle))
         phrasedatosnombre.Add(New Chunk(razon & vbCrLf, Fontheaders))
         phrasedatosnombre.Add(New Chunk(direcct & vbCrLf, FontBody))
-        phrasedatosnombre.Add(New Chunk(emaidld & vbCrLf, FontBody))
+        phrasedatosnombre.Add(New Chunk(emailEmpresa & vbCrLf, FontBody))
         phrasedatosnombre.Add(New Chunk(tlft, FontBody))
         Dim cellcentro As PdfPCell = New PdfPCell(New Phrase(phrasedatosnombre))
         cellcentro.Border = PdfPCell.NO_BORDER
@@ -151,7 +151,7 @@ Public Class HeaderPedidoPageEvent
 
         ' Celda del numero de pedido
         Dim strSerie As String = "select * from vw_detallepedido where serie=" & Serie & " and documento=" & Documento & " AND flag in('P','B','R','V')  ORDER BY CASE WHEN FLAG='P' THEN 'A' ELSE FLAG END ASC, SECU_PADRE,secuencia"
-        Dim graunabonificacion As Boolean = False
+        Dim bonificacionImpresa As Boolean = False
         Dim nropedido As DataSet = New DataSet
         nropedido = BDTools.CargaDS(strSerie)
         ' When the order has no detail rows, only the RUC cell fills the third header column;
@@ -478,7 +478,7 @@ Public Class HeaderPedidoPageEvent
                 If row2("flag").ToString = "B" Or row2("flag").ToString = "R" Or row2("flag").ToString = "V" Then
                     ' The banner is added only once per page render. This works only because the
                     ' query ordering places all gift-type rows after the 'P' rows.
-                    If Not (graunabonificacion) Then
+                    If Not (bonificacionImpresa) Then
                         Dim anexostxt = New Phrase()
                         anexostxt.Add(New Chunk("BONIFICACION - TRANSFERENCIA GRATUITA" & vbCrLf, EmailFont))
                         anexostxt.Add(New Chunk("(Art. 2 Núm. 3 del reglamento de ley del IGV)", FontBody))
@@ -493,7 +493,7 @@ Public Class HeaderPedidoPageEvent
                         cell32.Border = 12 + 1 + 2 ' IZQ + DER + TOP + BOTTOM
                         tblDetalles.AddCell(cell32)
 
-                        graunabonificacion = True
+                        bonificacionImpresa = True
                     End If
                 End If
 

@@ -401,10 +401,10 @@ Module PDFInvocador
             Dim startTime As DateTime = New DateTime(Now.Year, Now.Month, Now.Day)
             Dim Ticks As Long = startTime.Ticks
             Dim EndTime As DateTime = DateTime.Now
-            Dim May As Long = EndTime.Ticks - Ticks
-            Dim Mah As String = May.ToString("x")
+            Dim ticksDelDia As Long = EndTime.Ticks - Ticks
+            Dim ticksHex As String = ticksDelDia.ToString("x")
 
-            Dim nombre As String = Ruta + "\Comisiones_" + Mah + ".pdf"
+            Dim nombre As String = Ruta + "\Comisiones_" + ticksHex + ".pdf"
 
             'Iniciando documento
             Dim doc_pdf As New Document(PageSize.A4, 40.0F, 10.0F, 130.0F, 90.0F)

@@ -446,14 +446,14 @@ Public Class Usuario
                     Dim codigo As String = If(fila.Cells("Codigo").Value, "").ToString()
                     If codigo.Length = 0 Then Continue For
                     ' Lo que el perfil ya concede solo (cargado en la pestaña).
-                    Dim lopf = If(_concedidoPorPerfil.ContainsKey(codigo),
+                    Dim concedidoPerfil = If(_concedidoPorPerfil.ContainsKey(codigo),
                                   _concedidoPorPerfil(codigo), New Boolean() {False, False, False, False})
 
                     ' Cada casilla se decide aparte contra lo que da el perfil.
-                    Dim pv As Integer = ValorPermiso(CBool(fila.Cells("Ver").Value), lopf(0))
-                    Dim pi As Integer = ValorPermiso(CBool(fila.Cells("Insertar").Value), lopf(1))
-                    Dim pe As Integer = ValorPermiso(CBool(fila.Cells("Editar").Value), lopf(2))
-                    Dim pd As Integer = ValorPermiso(CBool(fila.Cells("Eliminar").Value), lopf(3))
+                    Dim pv As Integer = ValorPermiso(CBool(fila.Cells("Ver").Value), concedidoPerfil(0))
+                    Dim pi As Integer = ValorPermiso(CBool(fila.Cells("Insertar").Value), concedidoPerfil(1))
+                    Dim pe As Integer = ValorPermiso(CBool(fila.Cells("Editar").Value), concedidoPerfil(2))
+                    Dim pd As Integer = ValorPermiso(CBool(fila.Cells("Eliminar").Value), concedidoPerfil(3))
 
                     ' Nivel grueso de la excepción.
                     Dim nivel As Integer =

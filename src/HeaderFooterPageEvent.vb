@@ -299,7 +299,7 @@ Public Class HeaderFooterPageEvent
         Dim electronica As Boolean = False
         Dim Condiciones As String = ""
         Dim comentar As String = ""
-        Dim vtasurdsTramo3 As String = ""
+        Dim direccionPedido As String = ""
         Dim zonaEntrega As String = ""
         Dim srctable As New PdfPTable(3)
         ' TotalWidth must be set for TotalHeight to be computed, and the header placement at the
@@ -394,15 +394,15 @@ Public Class HeaderFooterPageEvent
             ' The first row's comentarios must hold ':' followed by "<terminal>-<order>". For
             ' example, "X:12-345" gives terminal 12 and order 345. A text without ':', or without
             ' '-' after it, leaves the order blank.
-            Dim ptox As String() = If(tramo3.Length > 1, tramo3(1), "").Split("-"c)
-            Dim pedidotxt As String = If(ptox.Length > 1, ptox(1), "")
+            Dim partesPedido As String() = If(tramo3.Length > 1, tramo3(1), "").Split("-"c)
+            Dim pedidotxt As String = If(partesPedido.Length > 1, partesPedido(1), "")
             Dim vpedido As Integer
             Dim vterminal As Integer
             Dim respuesta As Boolean
 
             ' Both parts must parse as integers; otherwise no delivery lookup is done and ENTREGA
             ' and ZONA stay blank.
-            respuesta = Integer.TryParse(pedidotxt, vpedido) AndAlso Integer.TryParse(ptox(0), vterminal)  ' Guardará true y propagará el numero válido
+            respuesta = Integer.TryParse(pedidotxt, vpedido) AndAlso Integer.TryParse(partesPedido(0), vterminal)  ' Guardará true y propagará el numero válido
 
             If respuesta Then
                 Dim ds02 = New DataSet()
@@ -410,7 +410,7 @@ Public Class HeaderFooterPageEvent
                 ' Only an exact single match is used; zero or several rows leave the address, the
                 ' zone and the highlighted Id under DATOS COMERCIALES blank.
                 If ds02.Tables(0).Rows.Count = 1 Then
-                    vtasurdsTramo3 = $"{ds02.Tables(0).Rows(0)("direccion").ToString()} - {ds02.Tables(0).Rows(0)("region").ToString()} - {ds02.Tables(0).Rows(0)("provincia").ToString()} - {ds02.Tables(0).Rows(0)("distrito").ToString()}"
+                    direccionPedido = $"{ds02.Tables(0).Rows(0)("direccion").ToString()} - {ds02.Tables(0).Rows(0)("region").ToString()} - {ds02.Tables(0).Rows(0)("provincia").ToString()} - {ds02.Tables(0).Rows(0)("distrito").ToString()}"
                     zonaEntrega = ds02.Tables(0).Rows(0)("zona").ToString()
                     comentar = ds02.Tables(0).Rows(0)("Id").ToString()
                 End If
@@ -420,7 +420,7 @@ Public Class HeaderFooterPageEvent
 
             ' Fallback al dato directo de tbl_pedidoentrega cuando vw_pedido_despachos_zona
             ' no devuelve dirección.
-            If String.IsNullOrWhiteSpace(vtasurdsTramo3) AndAlso respuesta Then
+            If String.IsNullOrWhiteSpace(direccionPedido) AndAlso respuesta Then
                 Try
                     Dim dsPed = CargaDS("SELECT IFNULL(Direccion,'') Direccion, IFNULL(Distrito,'') Distrito, " &
                                         "IFNULL(referencia,'') referencia, IFNULL(Telefono,'') Telefono " &
@@ -433,10 +433,10 @@ Public Class HeaderFooterPageEvent
                             Dim telPed As String = dsPed.Tables(0).Rows(0)("Telefono").ToString().Trim()
                             ' Each part is appended only when non-blank, so there are no dangling
                             ' separators. The zone is not filled by this fallback.
-                            vtasurdsTramo3 = dirPed
-                            If distritoPed.Length > 0 Then vtasurdsTramo3 &= " - " & distritoPed
-                            If referPed.Length > 0 Then vtasurdsTramo3 &= " - Ref: " & referPed
-                            If telPed.Length > 0 Then vtasurdsTramo3 &= " - Tel: " & telPed
+                            direccionPedido = dirPed
+                            If distritoPed.Length > 0 Then direccionPedido &= " - " & distritoPed
+                            If referPed.Length > 0 Then direccionPedido &= " - Ref: " & referPed
+                            If telPed.Length > 0 Then direccionPedido &= " - Tel: " & telPed
                         End If
                     End If
                     dsPed.Dispose()
@@ -675,7 +675,7 @@ Public Class HeaderFooterPageEvent
             ' Delivery and zone rows are printed only for invoices (01) and receipts (03).
             If TipoDocumento = "01" Or TipoDocumento = "03" Then
                 itableCli.AddCell(CreateCell("ENTREGA", FontDocument, 15, 1, Element.ALIGN_LEFT, TableDetailBackGroundColor))
-                itableCli.AddCell(CreateCell(vtasurdsTramo3, FontBody))
+                itableCli.AddCell(CreateCell(direccionPedido, FontBody))
 
                 itableCli.AddCell(CreateCell("ZONA", FontDocument, 15, 1, Element.ALIGN_LEFT, TableDetailBackGroundColor))
                 itableCli.AddCell(CreateCell(zonaEntrega.ToUpper(), FontDocument, 15))

@@ -100,16 +100,16 @@ Public Class HeaderVarios
         LogoCell.BorderWidthBottom = 0.8
         Encabezado.AddCell(LogoCell)
 
-        Dim Intimo As New Phrase()
+        Dim datosEmpresa As New Phrase()
 
-        Intimo.Add(New Chunk(Titulo & vbNewLine, FontTitle))
-        Intimo.Add(New Chunk(Titulo2 & vbNewLine, Fontheaders))
-        Intimo.Add(New Chunk(derecha & vbNewLine, FontBody))
+        datosEmpresa.Add(New Chunk(Titulo & vbNewLine, FontTitle))
+        datosEmpresa.Add(New Chunk(Titulo2 & vbNewLine, Fontheaders))
+        datosEmpresa.Add(New Chunk(derecha & vbNewLine, FontBody))
 
-        Intimo.Add(New Chunk(Empresa_Telefonos & vbNewLine, FontBody))
-        Intimo.Add(New Chunk(Empresa_Email, FontBody))
+        datosEmpresa.Add(New Chunk(Empresa_Telefonos & vbNewLine, FontBody))
+        datosEmpresa.Add(New Chunk(Empresa_Email, FontBody))
 
-        Dim HeaderCell = New PdfPCell(New Phrase(Intimo))
+        Dim HeaderCell = New PdfPCell(New Phrase(datosEmpresa))
         HeaderCell.Border = 0
         HeaderCell.HorizontalAlignment = PdfPCell.ALIGN_CENTER
         Encabezado.AddCell(HeaderCell)

@@ -178,7 +178,7 @@ Module Eprint
     ' Logo con mejor calidad en impresora termica: upscale para mas definicion,
     ' interpolacion bicubica, deteccion de borde oscuro para imprimir logos en negativo
     ' y umbral 128. Anchura por defecto = ancho del papel (576).
-    Public Sub PrintLogoEscPosRaster(ByVal pngPath As String, Optional ByVal maxWidth As Integer = 576)
+    Public Sub PrintLogoEscPosRaster(ByVal pngPath As String, Optional ByVal maxWidth As Integer = PUNTOS_80MM)
         Try
             If String.IsNullOrEmpty(pngPath) OrElse Not System.IO.File.Exists(pngPath) Then Exit Sub
             ' centrar
@@ -242,7 +242,7 @@ Module Eprint
     End Sub
 
     ' Igual que PrintLogoEscPosRaster, pero devuelve los bytes en lugar de enviarlos.
-    Public Function RasterLogoBytes(ByVal pngPath As String, Optional ByVal maxWidth As Integer = 576) As Byte()
+    Public Function RasterLogoBytes(ByVal pngPath As String, Optional ByVal maxWidth As Integer = PUNTOS_80MM) As Byte()
         Try
             If String.IsNullOrEmpty(pngPath) OrElse Not System.IO.File.Exists(pngPath) Then Return Nothing
             Using origin As System.Drawing.Image = System.Drawing.Image.FromFile(pngPath)

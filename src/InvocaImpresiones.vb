@@ -63,8 +63,8 @@ Module InvocaImpresiones
                         ' Papeles 1 y 4 usan el ancho estrecho; los demás, el ancho estándar.
                         Dim PageWidth As Integer
                         Select Case IdPapel
-                            Case 1, 4 : PageWidth = 384
-                            Case Else : PageWidth = 576
+                            Case 1, 4 : PageWidth = Eprint.PUNTOS_58MM
+                            Case Else : PageWidth = Eprint.PUNTOS_80MM
                         End Select
 
                         TicketComprobante80mm.Comprobante80mm(

@@ -288,7 +288,7 @@ Public Class Terminal
                 If IO.File.Exists(rutaLogo) Then
                     ' The logo width is 384 dots for widths up to 42 and 576 otherwise, scaled by
                     ' 0.58. For example, 384 × 0.58 = 222.72 → 223 and 576 × 0.58 = 334.08 → 334.
-                    Eprint.PrintLogoEscPosRaster(rutaLogo, CInt((If(ancho <= 42, 384, 576)) * 0.58))
+                    Eprint.PrintLogoEscPosRaster(rutaLogo, CInt((If(ancho <= 42, Eprint.PUNTOS_58MM, Eprint.PUNTOS_80MM)) * 0.58))
                     Eprint.Print("")
                 End If
             Catch

@@ -153,7 +153,7 @@ Module TicketComprobante80mm
                 Declaraciones.LogoEmpresaPath)
                 If File.Exists(rutaBrand) Then
 
-                    Dim wPx As Integer = If(anchoPuntos > 0, anchoPuntos, 576)
+                    Dim wPx As Integer = If(anchoPuntos > 0, anchoPuntos, Eprint.PUNTOS_80MM)
 
                     ' Example: the default 576 dots × 0.58 gives a logo 334 dots wide.
                     Eprint.PrintLogoEscPosRaster(Eprint.RutaLogoRecortada(rutaBrand), CInt(wPx * FRACCION_LOGO))

@@ -225,7 +225,7 @@ Partial Public Class frmActualizarEsquema
                 ' description.
                 If i < res.Count Then
                     Dim r = res(i)
-                    lst.Items(i).SubItems(2).Text = Select_(r.Estado) & If((Not r.Mensaje Is Nothing AndAlso r.Mensaje.Length > 0), " — " & r.Mensaje, "")
+                    lst.Items(i).SubItems(2).Text = TextoDe(r.Estado) & If((Not r.Mensaje Is Nothing AndAlso r.Mensaje.Length > 0), " — " & r.Mensaje, "")
                     lst.Items(i).ForeColor = ColorDe(r.Estado)
                 End If
             Next
@@ -252,7 +252,7 @@ Partial Public Class frmActualizarEsquema
         End Try
     End Sub
 
-    Private Shared Function Select_(est As ActualizadorEsquema.EstadoAplicacion) As String
+    Private Shared Function TextoDe(est As ActualizadorEsquema.EstadoAplicacion) As String
         Select Case est
             Case ActualizadorEsquema.EstadoAplicacion.OK : Return "✓ Aplicada"
             Case ActualizadorEsquema.EstadoAplicacion.YaEstaba : Return "• Ya estaba"

@@ -13,15 +13,15 @@ Public Class Download
 
     End Sub
     Public Function Isx64Architecture() As Boolean
-        Dim pAddressWidth As String = String.Empty
+        Dim arquitectura As String = String.Empty
         Dim mc As New ManagementClass("Win32_Processor")
         Dim moc As ManagementObjectCollection = mc.GetInstances()
         For Each item As ManagementObject In moc
-            If pAddressWidth = String.Empty Then
-                pAddressWidth = item.Properties("Architecture").Value.ToString()
+            If arquitectura = String.Empty Then
+                arquitectura = item.Properties("Architecture").Value.ToString()
             End If
         Next
-        Return If(Convert.ToInt32(pAddressWidth) = 9, True, False) ' 0 = i386; 5 = ARM; 6 = ia64; 9 = x64
+        Return If(Convert.ToInt32(arquitectura) = 9, True, False) ' 0 = i386; 5 = ARM; 6 = ia64; 9 = x64
     End Function
     Private Function EscaparSQL(ByVal Valor As String) As String
         If Valor Is Nothing Then Return Valor

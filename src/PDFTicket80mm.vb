@@ -908,11 +908,11 @@ Module PDFTicket80mm
     Private Sub SendPrintJobTick(ByVal fileName As String, ByVal Impresora As String)
 
         Try
-            Dim Acobat As String = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("App Paths").OpenSubKey("AcroRd32.exe").GetValue(String.Empty).ToString
+            Dim rutaAcrobat As String = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("App Paths").OpenSubKey("AcroRd32.exe").GetValue(String.Empty).ToString
 
             Dim info As New ProcessStartInfo()
             info.Verb = "print"
-            info.FileName = Acobat
+            info.FileName = rutaAcrobat
             info.Arguments = String.Format("/s /o /h /p /t ""{0}"" ""{1}""", fileName, Impresora)
             info.WindowStyle = ProcessWindowStyle.Hidden
             info.CreateNoWindow = True

@@ -344,11 +344,11 @@ Partial Public Class CajaChica
                     rowsLoaded += 1
 
                     If Not IsDBNull(drRow("seq")) Then
-                        EstablecerValorCelda(iFila, 0, Convert.ToInt32(drRow("seq")))
+                        EstablecerValorCelda(iFila, COL_SECUENCIA, Convert.ToInt32(drRow("seq")))
                     End If
 
                     Dim tipoDoc As String = drRow("tipdoc").ToString().Trim()
-                    EstablecerValorCelda(iFila, 2, tipoDoc)
+                    EstablecerValorCelda(iFila, COL_ID_TIPODOC, tipoDoc)
 
                     ' On a cache miss the description is read from tbl_tipcomp and added to the
                     ' cache, the autocomplete list and the index. The prefix comes from the
@@ -394,13 +394,13 @@ Partial Public Class CajaChica
                     End If
 
                     If Not String.IsNullOrEmpty(descTipo) Then
-                        EstablecerValorCelda(iFila, 1, descTipo)
+                        EstablecerValorCelda(iFila, COL_TIPODOC, descTipo)
                     Else
-                        EstablecerValorCelda(iFila, 1, tipoDoc)
+                        EstablecerValorCelda(iFila, COL_TIPODOC, tipoDoc)
                     End If
 
                     If Not IsDBNull(drRow("documento")) Then
-                        EstablecerValorCelda(iFila, 3, drRow("documento").ToString().Trim())
+                        EstablecerValorCelda(iFila, COL_DOCUMENTO, drRow("documento").ToString().Trim())
                     End If
 
                     If dsRow.Tables(0).Columns.Contains("estado_sunat") AndAlso
@@ -415,11 +415,11 @@ Partial Public Class CajaChica
 
                     If Not IsDBNull(drRow("id_proveedor")) Then
                         Dim idProv = drRow("id_proveedor").ToString().Trim()
-                        EstablecerValorCelda(iFila, 4, idProv)
+                        EstablecerValorCelda(iFila, COL_ID_PROVEEDOR, idProv)
                     End If
 
                     If Not IsDBNull(drRow("proveedor")) Then
-                        EstablecerValorCelda(iFila, 5, drRow("proveedor").ToString().Trim())
+                        EstablecerValorCelda(iFila, COL_PROVEEDOR, drRow("proveedor").ToString().Trim())
                     End If
 
                     If Not IsDBNull(drRow("monto")) Then
@@ -427,27 +427,27 @@ Partial Public Class CajaChica
                         ' A zero amount is written as "0.00". Other amounts use the grouped
                         ' format, for example 2500.5 becomes "2,500.50".
                         If montoValor = 0 Then
-                            EstablecerValorCelda(iFila, 6, "0.00")
+                            EstablecerValorCelda(iFila, COL_MONTO, "0.00")
                         Else
-                            EstablecerValorCelda(iFila, 6, Format(montoValor, "##,##0.00"))
+                            EstablecerValorCelda(iFila, COL_MONTO, Format(montoValor, "##,##0.00"))
                         End If
                     Else
-                        EstablecerValorCelda(iFila, 6, "0.00")
+                        EstablecerValorCelda(iFila, COL_MONTO, "0.00")
                     End If
 
                     If Not IsDBNull(drRow("ceco")) Then
-                        EstablecerValorCelda(iFila, 7, drRow("ceco").ToString().Trim())
+                        EstablecerValorCelda(iFila, COL_CECO, drRow("ceco").ToString().Trim())
                     End If
 
                     If dsRow.Tables(0).Columns.Contains("fecha_operacion") Then
                         If Not IsDBNull(drRow("fecha_operacion")) Then
-                            EstablecerValorCelda(iFila, 8, Convert.ToDateTime(drRow("fecha_operacion")))
+                            EstablecerValorCelda(iFila, COL_FECHA_OP, Convert.ToDateTime(drRow("fecha_operacion")))
                         End If
                     End If
 
                     If dsRow.Tables(0).Columns.Contains("referencia") Then
                         If Not IsDBNull(drRow("referencia")) Then
-                            EstablecerValorCelda(iFila, 9, drRow("referencia").ToString())
+                            EstablecerValorCelda(iFila, COL_REFERENCIA, drRow("referencia").ToString())
                         End If
                     End If
 
@@ -561,7 +561,7 @@ Partial Public Class CajaChica
 
                         ' Repetir formateadores específicos para ganar tiempo
                         ' Formateo rápido para Monto (6)
-                        If cell.ColumnIndex = 6 Then
+                        If cell.ColumnIndex = COL_MONTO Then
                             Dim sMonto As String = cell.Value.ToString()
                             If Not String.IsNullOrWhiteSpace(sMonto) Then
                                 Dim dMonto As Decimal
@@ -596,7 +596,7 @@ Partial Public Class CajaChica
         ' Posicionar foco en la primera celda editable para evitar parpadeo de foco
         If MGrid.Rows.Count > 0 AndAlso Not MGrid.Rows(0).IsNewRow Then
             ' Cargar later moves the current cell again to the first visible column.
-            MGrid.CurrentCell = MGrid(1, 0)
+            MGrid.CurrentCell = MGrid(COL_TIPODOC, 0)
         End If
     End Sub
 
@@ -630,7 +630,7 @@ Partial Public Class CajaChica
 
             ' Si el valor es NULL o está vacío, mostrar contenido según tipo de columna
             If e.Value Is Nothing OrElse IsDBNull(e.Value) Then
-                If e.ColumnIndex = 6 Then
+                If e.ColumnIndex = COL_MONTO Then
                     ' Forzar 0.00 para Monto
                     e.Value = "0.00"
                     e.CellStyle.ForeColor = Color.Gray
@@ -639,10 +639,10 @@ Partial Public Class CajaChica
                     e.Value = "(Vacío - Sin documento)"
                     e.CellStyle.ForeColor = Color.Gray
                     e.CellStyle.Font = _fontItalic
-                ElseIf e.ColumnIndex = 1 Then
+                ElseIf e.ColumnIndex = COL_TIPODOC Then
                     ' Tipo: Blanco si no hay nada
                     e.Value = ""
-                ElseIf e.ColumnIndex = 5 Then
+                ElseIf e.ColumnIndex = COL_PROVEEDOR Then
                     ' Proveedor: Blanco si no hay nada
                     e.Value = ""
                 End If
@@ -665,7 +665,7 @@ Partial Public Class CajaChica
                 ' Resaltar SIRE por color (fila)
                 ' Buscar inmediatamente por el valor de Documento
                 If _colorSire.Count > 0 Then
-                    Dim docActual As String = Convert.ToString(ObtenerValorCelda(e.RowIndex, 3)).Trim()
+                    Dim docActual As String = Convert.ToString(ObtenerValorCelda(e.RowIndex, COL_DOCUMENTO)).Trim()
                     If docActual.Length > 0 Then
                         Dim colorAsignado As Color
                         If _colorSire.TryGetValue(docActual, colorAsignado) Then
@@ -688,7 +688,7 @@ Partial Public Class CajaChica
             End If
 
             ' Formatear tipos de documento
-            If e.ColumnIndex = 1 Then
+            If e.ColumnIndex = COL_TIPODOC Then
                 Dim valor As String = e.Value.ToString()
 
                 ' Si es un valor vacío, mostrar como en blanco
@@ -711,7 +711,7 @@ Partial Public Class CajaChica
             End If
 
             ' Formatear números en columna de monto (6)
-            If e.ColumnIndex = 6 Then
+            If e.ColumnIndex = COL_MONTO Then
                 Dim valor As String = e.Value.ToString()
 
                 ' Si no hay valor o es vacío, mostrar 0.00

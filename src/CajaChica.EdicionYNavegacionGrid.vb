@@ -20,10 +20,10 @@ Partial Public Class CajaChica
 
         ' This is the committed document type for the row, while e.FormattedValue is the text
         ' still being typed into the cell under validation.
-        Dim tipoActual As String = ObtenerValorCelda(e.RowIndex, 1)
+        Dim tipoActual As String = ObtenerValorCelda(e.RowIndex, COL_TIPODOC)
 
         Select Case e.ColumnIndex
-            Case 1
+            Case COL_TIPODOC
                 Dim nuevoTipo As String = e.FormattedValue?.ToString()
                 ' An unchanged or blank type clears the error without looking it up again.
                 If String.IsNullOrWhiteSpace(nuevoTipo) OrElse nuevoTipo = tipoActual Then
@@ -37,7 +37,7 @@ Partial Public Class CajaChica
                         fila.ErrorText = String.Empty
                     End If
                 End If
-            Case 5 ' proveedor
+            Case COL_PROVEEDOR ' proveedor
                 ' Supplier, number, amount and description become required only once the row has a
                 ' document type.
                 If Not String.IsNullOrWhiteSpace(tipoActual) Then
@@ -56,7 +56,7 @@ Partial Public Class CajaChica
                     End If
                 End If
 
-            Case 3
+            Case COL_DOCUMENTO
                 If Not String.IsNullOrWhiteSpace(tipoActual) Then
                     Dim nuevoNumeroDoc As String = e.FormattedValue?.ToString()
                     If String.IsNullOrWhiteSpace(nuevoNumeroDoc) Then
@@ -82,7 +82,7 @@ Partial Public Class CajaChica
                 End If
 
 
-            Case 6
+            Case COL_MONTO
                 Dim nuevoMontoTexto As String = e.FormattedValue?.ToString()
                 ' A blank entry or the literal "0.00" counts as no amount, and is an error only
                 ' when the row has a type. Any other text must parse to a positive number, whether
@@ -112,7 +112,7 @@ Partial Public Class CajaChica
                     e.Cancel = False
                 End If
 
-            Case 8
+            Case COL_FECHA_OP
                 Dim nuevaFechaOperacion As String = e.FormattedValue?.ToString()
                 If Not String.IsNullOrWhiteSpace(nuevaFechaOperacion) Then
                     Dim fechaParseada As Date
@@ -126,8 +126,8 @@ Partial Public Class CajaChica
                     fila.ErrorText = String.Empty
                 End If
 
-            Case 9
-                Dim fechaOperacionActual As String = ObtenerValorCelda(e.RowIndex, 8)
+            Case COL_REFERENCIA
+                Dim fechaOperacionActual As String = ObtenerValorCelda(e.RowIndex, COL_FECHA_OP)
                 ' A reference is demanded only when the committed operation date in column 8
                 ' parses. An unparsable date does not make it required.
                 If Not String.IsNullOrWhiteSpace(fechaOperacionActual) Then
@@ -225,7 +225,7 @@ Partial Public Class CajaChica
         If resultado = MsgBoxResult.Yes Then
             ' Si el registro existe en la base de datos, eliminarlo
             If LblNumero.Text <> "" Then
-                Dim idRegistro As String = ObtenerValorCelda(rowIndex, 0)
+                Dim idRegistro As String = ObtenerValorCelda(rowIndex, COL_SECUENCIA)
                 If Not String.IsNullOrEmpty(idRegistro) Then
                     Try
                         DatabaseHelper.ExecuteNonQuery("DELETE FROM tbl_cajachicad WHERE id=" & CLng(LblNumero.Text) & " AND seq=" & CLng(idRegistro))
@@ -276,23 +276,23 @@ Partial Public Class CajaChica
             txtEdicion.Multiline = False
 
             Select Case MGrid.CurrentCell.ColumnIndex
-                Case 1 ' Tipo Documento
+                Case COL_TIPODOC ' Tipo Documento
                     ConfigurarAutocomplete(txtEdicion, _autoCompleteTipoDoc)
                     AddHandler txtEdicion.KeyDown, AddressOf TextBoxAutocomplete_KeyDown
                     AddHandler txtEdicion.KeyUp, AddressOf TextBoxAutocomplete_KeyUp
 
-                Case 5 ' Proveedor
+                Case COL_PROVEEDOR ' Proveedor
                     ConfigurarAutocomplete(txtEdicion, _autoCompleteProveedores)
                     AddHandler txtEdicion.KeyDown, AddressOf TextBoxAutocomplete_KeyDown
                     AddHandler txtEdicion.KeyUp, AddressOf TextBoxAutocomplete_KeyUp
 
-                Case 6 ' Monto
+                Case COL_MONTO ' Monto
                     AddHandler txtEdicion.KeyPress, AddressOf MontoTextBox_KeyPress
                     AddHandler txtEdicion.Enter, AddressOf MontoTextBox_Enter
                     AddHandler txtEdicion.KeyDown, AddressOf TextBoxAutocomplete_KeyDown
                     AddHandler txtEdicion.KeyUp, AddressOf TextBoxAutocomplete_KeyUp
 
-                Case 7 ' CentroCosto
+                Case COL_CECO ' CentroCosto
                     ' Rebuilt from _listaCentrosCosto on every edit, so changes to that list take
                     ' effect the next time a cost-center cell is edited.
                     Dim acCentroCosto As New AutoCompleteStringCollection()
@@ -303,7 +303,7 @@ Partial Public Class CajaChica
                     AddHandler txtEdicion.KeyDown, AddressOf TextBoxAutocomplete_KeyDown
                     AddHandler txtEdicion.KeyUp, AddressOf TextBoxAutocomplete_KeyUp
 
-                Case 10 ' Descripción
+                Case COL_DESCRIPCION ' Descripción
                     txtEdicion.Multiline = True
                     txtEdicion.ScrollBars = ScrollBars.Vertical
                     AddHandler txtEdicion.KeyDown, AddressOf TextBoxAutocomplete_KeyDown
@@ -380,7 +380,7 @@ Partial Public Class CajaChica
                 For i As Integer = rowIdx + 1 To MGrid.Rows.Count - 1
                     If MGrid.Rows(i).IsNewRow Then Exit For
                     If EsFilaVacia(i) Then
-                        IrACelda(1, i)
+                        IrACelda(COL_TIPODOC, i)
                         Exit Sub
                     End If
                 Next
@@ -391,7 +391,7 @@ Partial Public Class CajaChica
                     ' that text as an empty description.
                     Dim nuevaFila As Integer = MGrid.Rows.Add()
                     EstablecerValorCelda(nuevaFila, COL_DESCRIPCION, "(Vacío - Sin documento)")
-                    IrACelda(1, nuevaFila)
+                    IrACelda(COL_TIPODOC, nuevaFila)
                 End If
             End If
         End If
@@ -405,7 +405,7 @@ Partial Public Class CajaChica
             MGrid.BeginEdit(True)
             ' BeginEdit(True) already selects the text. The amount box is selected again so that
             ' typing replaces the old value instead of adding to it.
-            If colIdx = 6 Then
+            If colIdx = COL_MONTO Then
                 Dim txtMonto As TextBox = TryCast(MGrid.EditingControl, TextBox)
                 If txtMonto IsNot Nothing Then txtMonto.SelectAll()
             End If
@@ -429,33 +429,33 @@ Partial Public Class CajaChica
         If rowIndex < 0 OrElse rowIndex >= MGrid.Rows.Count Then Return -1
         If MGrid.Rows(rowIndex).IsNewRow Then Return -1
 
-        Dim tipoDoc As String = ObtenerValorCelda(rowIndex, 1)
+        Dim tipoDoc As String = ObtenerValorCelda(rowIndex, COL_TIPODOC)
         If String.IsNullOrWhiteSpace(tipoDoc) Then Return -1
 
         ' Si hay fecha de operación, la referencia es requerida
-        Dim fechaOperacion As String = ObtenerValorCelda(rowIndex, 8)
+        Dim fechaOperacion As String = ObtenerValorCelda(rowIndex, COL_FECHA_OP)
         Dim fechaOp As Date
         ' The reference check ignores the current column's position. A parsable date with an empty
         ' reference returns 9 even when the cursor is on column 3.
-        If columnaActual <> 9 AndAlso Not String.IsNullOrWhiteSpace(fechaOperacion) Then
+        If columnaActual <> COL_REFERENCIA AndAlso Not String.IsNullOrWhiteSpace(fechaOperacion) Then
             If TryParseFechaOperacion(fechaOperacion, fechaOp) Then
-                Dim referencia As String = ObtenerValorCelda(rowIndex, 9)
-                If String.IsNullOrWhiteSpace(referencia) Then Return 9
+                Dim referencia As String = ObtenerValorCelda(rowIndex, COL_REFERENCIA)
+                If String.IsNullOrWhiteSpace(referencia) Then Return COL_REFERENCIA
             End If
         End If
 
-        Dim columnasRequeridas As Integer() = {3, 5, 6, COL_DESCRIPCION}
+        Dim columnasRequeridas As Integer() = {COL_DOCUMENTO, COL_PROVEEDOR, COL_MONTO, COL_DESCRIPCION}
         For Each col As Integer In columnasRequeridas
             If col = columnaActual Then Continue For
             If col > columnaActual Then Continue For
 
             Select Case col
-                Case 3
-                    If String.IsNullOrWhiteSpace(ObtenerValorCelda(rowIndex, 3)) Then Return col
-                Case 5
-                    If String.IsNullOrWhiteSpace(ObtenerValorCelda(rowIndex, 5)) Then Return col
-                Case 6
-                    Dim montoTexto As String = ObtenerValorCelda(rowIndex, 6)
+                Case COL_DOCUMENTO
+                    If String.IsNullOrWhiteSpace(ObtenerValorCelda(rowIndex, COL_DOCUMENTO)) Then Return col
+                Case COL_PROVEEDOR
+                    If String.IsNullOrWhiteSpace(ObtenerValorCelda(rowIndex, COL_PROVEEDOR)) Then Return col
+                Case COL_MONTO
+                    Dim montoTexto As String = ObtenerValorCelda(rowIndex, COL_MONTO)
                     Dim monto As Decimal
                     If Not Decimal.TryParse(montoTexto.Replace(",", ""), monto) OrElse monto <= 0 Then Return col
                 Case COL_DESCRIPCION
@@ -473,24 +473,24 @@ Partial Public Class CajaChica
     ''' </summary>
     Private Function ObtenerSiguienteColumna(currentCol As Integer) As Integer
         Select Case currentCol
-            Case 1
-                Return 3
-            Case 3
-                Return 5
-            Case 5
-                Return 6
-            Case 6
-                Return 7
-            Case 7
-                Return 8
-            Case 8
-                Return 9
-            Case 9
+            Case COL_TIPODOC
+                Return COL_DOCUMENTO
+            Case COL_DOCUMENTO
+                Return COL_PROVEEDOR
+            Case COL_PROVEEDOR
+                Return COL_MONTO
+            Case COL_MONTO
+                Return COL_CECO
+            Case COL_CECO
+                Return COL_FECHA_OP
+            Case COL_FECHA_OP
+                Return COL_REFERENCIA
+            Case COL_REFERENCIA
                 Return COL_DESCRIPCION
-            Case 10
+            Case COL_DESCRIPCION
                 Return -1
             Case Else
-                Return 1
+                Return COL_TIPODOC
         End Select
     End Function
 
@@ -514,8 +514,8 @@ Partial Public Class CajaChica
             End If
 
             ' Agregar validación para monto sin tipo de documento
-            Dim montoTexto As String = ObtenerValorCelda(e.RowIndex, 6)
-            Dim tipoDocumento As String = ObtenerValorCelda(e.RowIndex, 1)
+            Dim montoTexto As String = ObtenerValorCelda(e.RowIndex, COL_MONTO)
+            Dim tipoDocumento As String = ObtenerValorCelda(e.RowIndex, COL_TIPODOC)
 
             ' An amount without a document type is reset to "0.00" instead of being kept, whatever
             ' column was just edited.
@@ -523,19 +523,19 @@ Partial Public Class CajaChica
                 Dim montoDecimal As Decimal
                 If Decimal.TryParse(montoTexto.Replace(",", ""), montoDecimal) AndAlso montoDecimal > 0 Then
                     If String.IsNullOrWhiteSpace(tipoDocumento) Then
-                        EstablecerValorCelda(e.RowIndex, 6, "0.00")  ' Restablecer el valor a 0.00
+                        EstablecerValorCelda(e.RowIndex, COL_MONTO, "0.00")  ' Restablecer el valor a 0.00
                         MessageBox.Show("No se puede ingresar monto sin tipo de documento. El monto ha sido limpiado.", "Validación", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                 End If
             End If
 
             ' Validar tipo de documento individualmente
-            If e.ColumnIndex = 1 Then ' TIPO DOCUMENTO
-                Dim tipoTexto As String = ObtenerValorCelda(e.RowIndex, 1)
+            If e.ColumnIndex = COL_TIPODOC Then ' TIPO DOCUMENTO
+                Dim tipoTexto As String = ObtenerValorCelda(e.RowIndex, COL_TIPODOC)
                 If Not String.IsNullOrWhiteSpace(tipoTexto) Then
                     Dim idTipo As String = ObtenerIdTipoDocumento(tipoTexto)
                     If Not String.IsNullOrEmpty(idTipo) Then
-                        EstablecerValorCelda(e.RowIndex, 2, idTipo) ' Actualizar columna oculta
+                        EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, idTipo) ' Actualizar columna oculta
                     Else
                         ' With no exact match, the first cached type whose description contains
                         ' the typed text, in cache order, replaces it. If nothing contains it, the
@@ -543,26 +543,26 @@ Partial Public Class CajaChica
                         Dim textoBuscado As String = tipoTexto.ToUpper()
                         For Each tipo In _tiposDocumentoCache
                             If tipo.DescripcionUpper.Contains(textoBuscado) Then
-                                EstablecerValorCelda(e.RowIndex, 1, tipo.Descripcion)
-                                EstablecerValorCelda(e.RowIndex, 2, tipo.Id)
+                                EstablecerValorCelda(e.RowIndex, COL_TIPODOC, tipo.Descripcion)
+                                EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, tipo.Id)
                                 Exit For
                             End If
                         Next
                     End If
                 Else
-                    EstablecerValorCelda(e.RowIndex, 2, "") ' Limpiar columna oculta
+                    EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, "") ' Limpiar columna oculta
                 End If
             End If
 
             ' Validar duplicidad del número de documento y buscar datos en SIRE si aplica
-            If e.ColumnIndex = 3 Then ' NUMERO DE DOCUMENTO
-                Dim numeroDoc As String = ObtenerValorCelda(e.RowIndex, 3)
+            If e.ColumnIndex = COL_DOCUMENTO Then ' NUMERO DE DOCUMENTO
+                Dim numeroDoc As String = ObtenerValorCelda(e.RowIndex, COL_DOCUMENTO)
                 If Not String.IsNullOrWhiteSpace(numeroDoc) Then
                     ' A duplicate number is cleared, and SIRE is queried only for numbers that are
                     ' not duplicates.
                     If DocumentoDuplicado(numeroDoc, e.RowIndex) Then
                         MessageBox.Show($"El documento '{numeroDoc}' ya está registrado en esta caja o en otra caja activa.", "Documento duplicado", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                        EstablecerValorCelda(e.RowIndex, 3, "")
+                        EstablecerValorCelda(e.RowIndex, COL_DOCUMENTO, "")
                     Else
                         ' Solo para tipos electrónicos: consultar la tabla SIRE
                         If EsTipoElectronico(e.RowIndex) Then
@@ -626,41 +626,41 @@ Partial Public Class CajaChica
                             If sireInfo IsNot Nothing Then
                                 ' Autocompletar Proveedor (si viene en el SIRE)
                                 If Not String.IsNullOrWhiteSpace(sireInfo.RazonSocial) Then
-                                    EstablecerValorCelda(e.RowIndex, 5, sireInfo.RazonSocial)
+                                    EstablecerValorCelda(e.RowIndex, COL_PROVEEDOR, sireInfo.RazonSocial)
                                     ' Buscar el id del proveedor en la lista
                                     Dim idProv As Integer = ObtenerIdProveedor(sireInfo.RazonSocial)
-                                    EstablecerValorCelda(e.RowIndex, 4, If(idProv > 0, idProv, 0))
+                                    EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, If(idProv > 0, idProv, 0))
                                 End If
 
                                 ' Autocompletar Tipo de Documento (si viene en el SIRE)
                                 If Not String.IsNullOrWhiteSpace(sireInfo.TipoCp) Then
                                     Dim descTipo As String = ObtenerDescripcionTipoDocumento(sireInfo.TipoCp)
                                     If Not String.IsNullOrWhiteSpace(descTipo) Then
-                                        EstablecerValorCelda(e.RowIndex, 1, descTipo)
-                                        EstablecerValorCelda(e.RowIndex, 2, sireInfo.TipoCp)
+                                        EstablecerValorCelda(e.RowIndex, COL_TIPODOC, descTipo)
+                                        EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, sireInfo.TipoCp)
                                     End If
                                 End If
 
                                 ' Autocompletar Monto (si el monto en grilla es 0.00 o vacío)
                                 If sireInfo.MontoTotal > 0 Then
-                                    Dim montoActual As String = ObtenerValorCelda(e.RowIndex, 6)
+                                    Dim montoActual As String = ObtenerValorCelda(e.RowIndex, COL_MONTO)
                                     Dim montoActualDecimal As Decimal
                                     ' The SIRE amount replaces only an empty, zero or unparsable
                                     ' amount. A value the user typed is kept.
                                     If Not Decimal.TryParse(montoActual.Replace(",", ""), montoActualDecimal) OrElse montoActualDecimal = 0 Then
-                                        EstablecerValorCelda(e.RowIndex, 6, Format(sireInfo.MontoTotal, "0.00"))
+                                        EstablecerValorCelda(e.RowIndex, COL_MONTO, Format(sireInfo.MontoTotal, "0.00"))
                                     End If
                                 End If
 
                                 ' Autocompletar Fecha de Operación (si la fecha en grilla está vacía)
                                 If Not String.IsNullOrWhiteSpace(sireInfo.FechaEmision) Then
-                                    Dim fechaActual As String = ObtenerValorCelda(e.RowIndex, 8)
+                                    Dim fechaActual As String = ObtenerValorCelda(e.RowIndex, COL_FECHA_OP)
                                     ' The SIRE date is used only when the operation date is still
                                     ' empty.
                                     If String.IsNullOrWhiteSpace(fechaActual) Then
                                         Dim fechaParseada As Date
                                         If TryParseFechaOperacion(sireInfo.FechaEmision, fechaParseada) Then
-                                            EstablecerValorCelda(e.RowIndex, 8, fechaParseada)
+                                            EstablecerValorCelda(e.RowIndex, COL_FECHA_OP, fechaParseada)
                                         End If
                                     End If
                                 End If
@@ -688,34 +688,34 @@ Partial Public Class CajaChica
             End If
 
             ' Validar proveedor individualmente
-            If e.ColumnIndex = 5 Then ' PROVEEDOR
-                Dim proveedorTexto As String = ObtenerValorCelda(e.RowIndex, 5)
+            If e.ColumnIndex = COL_PROVEEDOR Then ' PROVEEDOR
+                Dim proveedorTexto As String = ObtenerValorCelda(e.RowIndex, COL_PROVEEDOR)
                 If Not String.IsNullOrWhiteSpace(proveedorTexto) Then
                     ' Same fallback as for the document type: on no exact match, the first
                     ' supplier whose name contains the typed text replaces it. Blank text sets the
                     ' hidden id back to 0.
                     Dim idProveedor As Integer = ObtenerIdProveedor(proveedorTexto)
                     If idProveedor > 0 Then
-                        EstablecerValorCelda(e.RowIndex, 4, idProveedor) ' Actualizar columna oculta
+                        EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, idProveedor) ' Actualizar columna oculta
                     Else
                         Dim textoBuscado As String = proveedorTexto.ToUpper()
                         For Each proveedorItem In _listaProveedores
                             If proveedorItem.Nombre.ToUpper().Contains(textoBuscado) Then
-                                EstablecerValorCelda(e.RowIndex, 5, proveedorItem.Nombre)
-                                EstablecerValorCelda(e.RowIndex, 4, proveedorItem.Id)
+                                EstablecerValorCelda(e.RowIndex, COL_PROVEEDOR, proveedorItem.Nombre)
+                                EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, proveedorItem.Id)
                                 Exit For
                             End If
                         Next
                     End If
                 Else
-                    EstablecerValorCelda(e.RowIndex, 4, 0)
+                    EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, 0)
                 End If
             End If
 
             ' Forzar el formato del monto después de editar la celda
-            If e.ColumnIndex = 6 Then
+            If e.ColumnIndex = COL_MONTO Then
                 ' Dar formato al monto después de editar
-                Dim montoActual As String = ObtenerValorCelda(e.RowIndex, 6)
+                Dim montoActual As String = ObtenerValorCelda(e.RowIndex, COL_MONTO)
                 If Not String.IsNullOrWhiteSpace(montoActual) Then
                     Dim montoDecimal As Decimal
                     ' Commas are stripped before parsing and "N2" adds them back as group
@@ -723,9 +723,9 @@ Partial Public Class CajaChica
                     ' "1,500.00", and later reads strip the comma again. Text that does not parse
                     ' becomes "0.00".
                     If Decimal.TryParse(montoActual.Replace(",", ""), montoDecimal) Then
-                        EstablecerValorCelda(e.RowIndex, 6, montoDecimal.ToString("N2"))
+                        EstablecerValorCelda(e.RowIndex, COL_MONTO, montoDecimal.ToString("N2"))
                     Else
-                        EstablecerValorCelda(e.RowIndex, 6, "0.00")
+                        EstablecerValorCelda(e.RowIndex, COL_MONTO, "0.00")
                     End If
                 End If
             End If

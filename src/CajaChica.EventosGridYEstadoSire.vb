@@ -34,7 +34,7 @@ Partial Public Class CajaChica
                     MGrid.BeginEdit(False)
 
                     ' Seleccionar todo automáticamente
-                    If e.ColumnIndex = 6 Then
+                    If e.ColumnIndex = COL_MONTO Then
                         Dim ctl = MGrid.EditingControl
                         If ctl IsNot Nothing AndAlso TypeOf ctl Is TextBox Then
                             DirectCast(ctl, TextBox).SelectAll()
@@ -42,7 +42,7 @@ Partial Public Class CajaChica
                     End If
 
                     ' ✅ Limpiar texto placeholder al entrar en Descripcion
-                    If e.ColumnIndex = 10 Then ' COL_DESCRIPCION
+                    If e.ColumnIndex = COL_DESCRIPCION Then ' COL_DESCRIPCION
                         Dim ctl = MGrid.EditingControl
                         If ctl IsNot Nothing AndAlso TypeOf ctl Is TextBox Then
                             Dim txtBox = DirectCast(ctl, TextBox)
@@ -63,8 +63,8 @@ Partial Public Class CajaChica
         If _isLoadingData Or e.ColumnIndex < 0 Or e.RowIndex < 0 Then Return
 
         '=====Manejo tipo de documento
-        If e.ColumnIndex = 1 Then
-            Dim tipoDocumentoIngresado As String = ObtenerValorCelda(e.RowIndex, 1)
+        If e.ColumnIndex = COL_TIPODOC Then
+            Dim tipoDocumentoIngresado As String = ObtenerValorCelda(e.RowIndex, COL_TIPODOC)
 
             If Not String.IsNullOrWhiteSpace(tipoDocumentoIngresado) Then
                 ' Buscar ID en caché
@@ -79,24 +79,24 @@ Partial Public Class CajaChica
 
                     For Each td In _tiposDocumentoCache
                         If td.DescripcionUpper.Contains(tdBuscado) Then
-                            EstablecerValorCelda(e.RowIndex, 1, td.Descripcion)
-                            EstablecerValorCelda(e.RowIndex, 2, td.Id)
+                            EstablecerValorCelda(e.RowIndex, COL_TIPODOC, td.Descripcion)
+                            EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, td.Id)
                             Exit For
                         End If
                     Next
                 Else
                     ' Encontrado, establecer ID
-                    EstablecerValorCelda(e.RowIndex, 2, tdId)
+                    EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, tdId)
                 End If
             Else
                 ' Vacío, limpiar ID
-                EstablecerValorCelda(e.RowIndex, 2, "")
+                EstablecerValorCelda(e.RowIndex, COL_ID_TIPODOC, "")
             End If
         End If
 
         ' ===== Manejo Proveedor =====
-        If e.ColumnIndex = 5 Then
-            Dim proveedorIngresado As String = ObtenerValorCelda(e.RowIndex, 5)
+        If e.ColumnIndex = COL_PROVEEDOR Then
+            Dim proveedorIngresado As String = ObtenerValorCelda(e.RowIndex, COL_PROVEEDOR)
             If Not String.IsNullOrWhiteSpace(proveedorIngresado) Then
                 ' Buscar ID en caché
                 Dim provId = ObtenerIdProveedor(proveedorIngresado)
@@ -107,18 +107,18 @@ Partial Public Class CajaChica
                     Dim provBuscado = proveedorIngresado.ToUpper()
                     For Each prov In _listaProveedores
                         If prov.Nombre.ToUpper().Contains(provBuscado) Then
-                            EstablecerValorCelda(e.RowIndex, 5, prov.Nombre)
-                            EstablecerValorCelda(e.RowIndex, 4, prov.Id)
+                            EstablecerValorCelda(e.RowIndex, COL_PROVEEDOR, prov.Nombre)
+                            EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, prov.Id)
                             Exit For
                         End If
                     Next
                 Else
                     ' Encontrado, establecer ID
-                    EstablecerValorCelda(e.RowIndex, 4, provId)
+                    EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, provId)
                 End If
             Else
                 ' Vacío, limpiar ID
-                EstablecerValorCelda(e.RowIndex, 4, 0)
+                EstablecerValorCelda(e.RowIndex, COL_ID_PROVEEDOR, 0)
 
             End If
         End If
@@ -131,17 +131,17 @@ Partial Public Class CajaChica
         Dim row As DataGridViewRow = MGrid.Rows(rowIndex)
         If row.IsNewRow Then Return
 
-        Dim tieneTipoDocumento As String = ObtenerValorCelda(rowIndex, 1)
+        Dim tieneTipoDocumento As String = ObtenerValorCelda(rowIndex, COL_TIPODOC)
         ' A line counts as active only when column 1 has text.
         Dim lineaActivada As Boolean = Not String.IsNullOrWhiteSpace(tieneTipoDocumento)
 
         ' Solo validar si la línea tiene tipo de documento (fue activada)
         If lineaActivada Then
             ' Línea ACTIVADA: validar campos obligatorios
-            Dim numeroDoc As String = ObtenerValorCelda(rowIndex, 3)
-            Dim proveedor As String = ObtenerValorCelda(rowIndex, 5)
-            Dim monto As String = ObtenerValorCelda(rowIndex, 6)
-            Dim descripcion As String = ObtenerValorCelda(rowIndex, 10)
+            Dim numeroDoc As String = ObtenerValorCelda(rowIndex, COL_DOCUMENTO)
+            Dim proveedor As String = ObtenerValorCelda(rowIndex, COL_PROVEEDOR)
+            Dim monto As String = ObtenerValorCelda(rowIndex, COL_MONTO)
+            Dim descripcion As String = ObtenerValorCelda(rowIndex, COL_DESCRIPCION)
 
             ' Validar campos y establecer mensaje específico
             If String.IsNullOrWhiteSpace(numeroDoc) Then
@@ -180,8 +180,8 @@ Partial Public Class CajaChica
             ' Solo prevenir contradicciones
 
             ' Obtener valores actuales de la fila
-            Dim monto As String = ObtenerValorCelda(rowIndex, 6)
-            Dim descripcion As String = ObtenerValorCelda(rowIndex, 10)
+            Dim monto As String = ObtenerValorCelda(rowIndex, COL_MONTO)
+            Dim descripcion As String = ObtenerValorCelda(rowIndex, COL_DESCRIPCION)
 
             ' Prevenir monto ingresado sin tipo de documento
             If Not String.IsNullOrWhiteSpace(monto) AndAlso monto <> "0.00" Then
@@ -191,7 +191,7 @@ Partial Public Class CajaChica
 
             ' Auto-corrección: descripción personalizada con fila vacía
             If descripcion <> "(Vacío - Sin documento)" Then
-                EstablecerValorCelda(rowIndex, 10, "(Vacío - Sin documento)")
+                EstablecerValorCelda(rowIndex, COL_DESCRIPCION, "(Vacío - Sin documento)")
                 ' Aplicar estilo al placeholder
                 MGrid.Rows(rowIndex).Cells(COL_DESCRIPCION).Style.ForeColor = Color.Gray
                 MGrid.Rows(rowIndex).Cells(COL_DESCRIPCION).Style.Font = _fontItalic
@@ -269,18 +269,18 @@ Partial Public Class CajaChica
             Dim seqSig As Integer = SafeInteger(seqMax)
             For Each r As DataGridViewRow In MGrid.Rows
                 If Not r.IsNewRow AndAlso r.Index <> posInsert Then
-                    seqSig = Math.Max(seqSig, SafeInteger(ObtenerValorCelda(r.Index, 0)) + 1)
+                    seqSig = Math.Max(seqSig, SafeInteger(ObtenerValorCelda(r.Index, COL_SECUENCIA)) + 1)
                 End If
             Next
-            EstablecerValorCelda(posInsert, 0, seqSig) ' Columna de Secuencia
+            EstablecerValorCelda(posInsert, COL_SECUENCIA, seqSig) ' Columna de Secuencia
         End If
 
         ' Establecer Descripción por defecto
         EstablecerValorCelda(posInsert, COL_DESCRIPCION, "(Vacío - Sin documento)") ' Columna de Descripción
 
         ' ✅ MEJORA: Navegar a la segunda celda y entrar en modo edición
-        If CeldaExiste(posInsert, 1) Then
-            MGrid.CurrentCell = MGrid.Rows(posInsert).Cells(1)
+        If CeldaExiste(posInsert, COL_TIPODOC) Then
+            MGrid.CurrentCell = MGrid.Rows(posInsert).Cells(COL_TIPODOC)
             MGrid.BeginEdit(True) ' ← Entra en modo edición automáticamente
         End If
 
@@ -294,9 +294,9 @@ Partial Public Class CajaChica
         Dim prevRow = currentRow - 1
 
         ' Copiar valores celda por celda
-        For col = 1 To COL_DESCRIPCION
+        For col = COL_TIPODOC To COL_DESCRIPCION
             ' Column 4 (provider id) is skipped here and derived again from the provider name.
-            If col <> 4 Then
+            If col <> COL_ID_PROVEEDOR Then
                 If CeldaExiste(prevRow, col) AndAlso CeldaExiste(currentRow, col) Then
                     Dim val = ObtenerValorCelda(prevRow, col)
                     EstablecerValorCelda(currentRow, col, val)
@@ -304,33 +304,33 @@ Partial Public Class CajaChica
             End If
         Next
 
-        If CeldaExiste(prevRow, 2) AndAlso CeldaExiste(currentRow, 2) Then
-            Dim val = ObtenerValorCelda(prevRow, 2)
-            EstablecerValorCelda(currentRow, 2, val)
+        If CeldaExiste(prevRow, COL_ID_TIPODOC) AndAlso CeldaExiste(currentRow, COL_ID_TIPODOC) Then
+            Dim val = ObtenerValorCelda(prevRow, COL_ID_TIPODOC)
+            EstablecerValorCelda(currentRow, COL_ID_TIPODOC, val)
         End If
 
         ' Tratamiento especial del proveedor
-        If CeldaExiste(prevRow, 5) AndAlso CeldaExiste(currentRow, 5) Then
-            Dim proveedorNombre = ObtenerValorCelda(prevRow, 5)
+        If CeldaExiste(prevRow, COL_PROVEEDOR) AndAlso CeldaExiste(currentRow, COL_PROVEEDOR) Then
+            Dim proveedorNombre = ObtenerValorCelda(prevRow, COL_PROVEEDOR)
             If Not String.IsNullOrWhiteSpace(proveedorNombre) Then
                 Dim provId = ObtenerIdProveedor(proveedorNombre)
                 ' When the name is not found, column 4 keeps the value the current row already
                 ' had.
                 If provId > 0 Then
-                    EstablecerValorCelda(currentRow, 4, provId)
+                    EstablecerValorCelda(currentRow, COL_ID_PROVEEDOR, provId)
                 End If
             End If
         End If
 
         If LblNumero.Text <> "" Then
             Dim seqMax As String = Conexion.BuscarDato("select IFNULL((SELECT max(seq) FROM tbl_cajachicad WHERE id=" & CLng(Val(LblNumero.Text)) & "),0) +1", 0)
-            EstablecerValorCelda(currentRow, 0, seqMax) ' Columna de Secuencia
+            EstablecerValorCelda(currentRow, COL_SECUENCIA, seqMax) ' Columna de Secuencia
         End If
 
 
         ' ✅ MEJORA: Navegar a la segunda celda y entrar en modo edición
-        If CeldaExiste(currentRow, 1) Then
-            MGrid.CurrentCell = MGrid.Rows(currentRow).Cells(1)
+        If CeldaExiste(currentRow, COL_TIPODOC) Then
+            MGrid.CurrentCell = MGrid.Rows(currentRow).Cells(COL_TIPODOC)
             MGrid.BeginEdit(True) ' ← Entra en modo edición automáticamente
         End If
 
@@ -357,14 +357,14 @@ Partial Public Class CajaChica
             If rowIndex >= MGrid.Rows.Count Then Continue For
             If MGrid.Rows(rowIndex).IsNewRow Then Continue For
 
-            Dim existingSeq As String = ObtenerValorCelda(rowIndex, 0)
+            Dim existingSeq As String = ObtenerValorCelda(rowIndex, COL_SECUENCIA)
             ' The sequence is filled only when empty, so rows that already carry one keep it.
             If String.IsNullOrEmpty(existingSeq) Then
                 Dim nextSeq As Integer = SafeInteger(Conexion.BuscarDato("select IFNULL((SELECT max(seq) FROM tbl_cajachicad WHERE id=" & CLng(Val(LblNumero.Text)) & "),0) +1", 0))
                 ' The count query reads only saved lines, so it returns the same value for every
                 ' row in one batch. Adding the row offset keeps them distinct: with a saved
                 ' maximum of 7, three rows added together get 8, 9 and 10.
-                EstablecerValorCelda(rowIndex, 0, nextSeq + (rowIndex - e.RowIndex))
+                EstablecerValorCelda(rowIndex, COL_SECUENCIA, nextSeq + (rowIndex - e.RowIndex))
 
                 ' ========== AGREGAR: PLACEHOLDER AUTOMÁTICO ==========
                 EstablecerValorCelda(rowIndex, COL_DESCRIPCION, "(Vacío - Sin documento)")
@@ -412,7 +412,7 @@ Partial Public Class CajaChica
                 If Not row.IsNewRow Then
                     ' ✅ Usar función consolidada en lugar de condiciones duplicadas
                     If EsFilaValida(row.Index) Then
-                        Dim montoStr As String = ObtenerValorCelda(row.Index, 6)
+                        Dim montoStr As String = ObtenerValorCelda(row.Index, COL_MONTO)
                         ' The same "0.00" text that marks an inactive line is skipped here.
                         If Not String.IsNullOrWhiteSpace(montoStr) AndAlso montoStr <> "0.00" Then
                             Dim monto As Decimal
@@ -541,8 +541,8 @@ Partial Public Class CajaChica
 
                 ' Column 2 holds the type id set from the cache, not the description shown in
                 ' column 1.
-                Dim tipo As String = Convert.ToString(ObtenerValorCelda(gr.Index, 2)).Trim()
-                Dim nroCp As String = Convert.ToString(ObtenerValorCelda(gr.Index, 3)).Trim()
+                Dim tipo As String = Convert.ToString(ObtenerValorCelda(gr.Index, COL_ID_TIPODOC)).Trim()
+                Dim nroCp As String = Convert.ToString(ObtenerValorCelda(gr.Index, COL_DOCUMENTO)).Trim()
 
                 ' Fila vacia: donde no hay tipo ni numero no pintamos aun
                 If tipo.Length = 0 AndAlso nroCp.Length = 0 Then Continue For
@@ -628,7 +628,7 @@ Partial Public Class CajaChica
                 End If
 
                 ' The tooltip goes on the document number column.
-                gr.Cells(3).ToolTipText = tooltip
+                gr.Cells(COL_DOCUMENTO).ToolTipText = tooltip
             Next
 
             ' One repaint after all rows are processed.

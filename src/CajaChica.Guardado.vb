@@ -50,7 +50,7 @@ Partial Public Class CajaChica
         Dim totalFilas As Decimal = 0
         For Each row As DataGridViewRow In MGrid.Rows
             If row.IsNewRow OrElse Not EsFilaValida(row.Index) Then Continue For
-            Dim mTxt = ObtenerValorCelda(row.Index, 6)
+            Dim mTxt = ObtenerValorCelda(row.Index, COL_MONTO)
             ' Blank cells, "0.00" and unparseable amounts add nothing to the total.
             If Not String.IsNullOrWhiteSpace(mTxt) AndAlso mTxt <> "0.00" Then
                 Dim mTmp As Decimal
@@ -208,7 +208,7 @@ Partial Public Class CajaChica
                 ' saved lines), so new numbers start above every seq in the grid and a repeated one
                 ' is renumbered; otherwise the later row would overwrite the earlier one.
                 Dim seqUsados As New HashSet(Of Integer)
-                For Each r As DataGridViewRow In MGrid.Rows : seqMax = Math.Max(seqMax, SafeInteger(ObtenerValorCelda(r.Index, 0))) : Next
+                For Each r As DataGridViewRow In MGrid.Rows : seqMax = Math.Max(seqMax, SafeInteger(ObtenerValorCelda(r.Index, COL_SECUENCIA))) : Next
 
                 For Each row As DataGridViewRow In MGrid.Rows
                     If row.IsNewRow OrElse Not EsFilaValida(row.Index) Then Continue For
@@ -218,7 +218,7 @@ Partial Public Class CajaChica
                     ' same way.
                     If vDesc = "(Vacío - Sin documento)" Then Continue For
 
-                    Dim vSec As Integer = SafeInteger(ObtenerValorCelda(row.Index, 0))
+                    Dim vSec As Integer = SafeInteger(ObtenerValorCelda(row.Index, COL_SECUENCIA))
                     If vSec <= 0 OrElse Not seqUsados.Add(vSec) Then
                         seqMax += 1
                         vSec = seqMax
@@ -226,19 +226,19 @@ Partial Public Class CajaChica
                     ' Writing the sequence back into column 0 matters beyond the display.
                     ' SincronizarComprasPagoTx reads column 0 for id_cajachica_fila, so the
                     ' payment row and the detail row share the same seq.
-                    EstablecerValorCelda(row.Index, 0, vSec) ' Actualizar el grid
+                    EstablecerValorCelda(row.Index, COL_SECUENCIA, vSec) ' Actualizar el grid
 
-                    Dim tipdoc As String = ObtenerValorCelda(row.Index, 2)
-                    Dim docDescrip As String = ObtenerValorCelda(row.Index, 1)
+                    Dim tipdoc As String = ObtenerValorCelda(row.Index, COL_ID_TIPODOC)
+                    Dim docDescrip As String = ObtenerValorCelda(row.Index, COL_TIPODOC)
                     ' When the type id is missing, it is resolved from the document description.
                     ' The same fallback applies to the provider on the following lines.
                     If String.IsNullOrEmpty(tipdoc) AndAlso Not String.IsNullOrWhiteSpace(docDescrip) Then tipdoc = ObtenerIdTipoDocumento(docDescrip)
-                    Dim idProv As Integer = SafeInteger(ObtenerValorCelda(row.Index, 4))
+                    Dim idProv As Integer = SafeInteger(ObtenerValorCelda(row.Index, COL_ID_PROVEEDOR))
                     If idProv = 0 Then
-                        Dim provTexto = ObtenerValorCelda(row.Index, 5)
+                        Dim provTexto = ObtenerValorCelda(row.Index, COL_PROVEEDOR)
                         If Not String.IsNullOrWhiteSpace(provTexto) Then idProv = ObtenerIdProveedor(provTexto)
                     End If
-                    Dim monto As Decimal = SafeDecimal(ObtenerValorCelda(row.Index, 6))
+                    Dim monto As Decimal = SafeDecimal(ObtenerValorCelda(row.Index, COL_MONTO))
 
                     ' Sincronizar el id_compra persistido para esta fila
                     Dim idCompraFila As Integer = ObtenerIdCompraFila(row, tx)
@@ -249,7 +249,7 @@ Partial Public Class CajaChica
 
                     ' fecha_operacion: NULL si la fila está vacía (columna FECHA)
                     Dim objFechaOp As Object = DBNull.Value
-                    Dim fechaStr As String = ObtenerValorCelda(row.Index, 8)
+                    Dim fechaStr As String = ObtenerValorCelda(row.Index, COL_FECHA_OP)
                     If Not String.IsNullOrWhiteSpace(fechaStr) Then
                         Dim dtFila As DateTime
                         ' A date that cannot be parsed is stored as NULL without stopping the
@@ -258,10 +258,10 @@ Partial Public Class CajaChica
                     End If
 
                     ' referencia libre para filas sin comprobante (COMISIONES/TICKETS/LUZ)
-                    Dim vRef As String = ObtenerValorCelda(row.Index, 9)
+                    Dim vRef As String = ObtenerValorCelda(row.Index, COL_REFERENCIA)
 
                     ' Estado SUNAT del comprobante, tomado del diccionario por documento.
-                    Dim filaDoc = ObtenerValorCelda(row.Index, 3).Trim()
+                    Dim filaDoc = ObtenerValorCelda(row.Index, COL_DOCUMENTO).Trim()
                     Dim paramEstadoSunat As Object = DBNull.Value
                     Dim estadoSunatTexto As String = Nothing
                     ' A document with no entry, or an empty entry, stores estado_sunat as NULL.
@@ -278,12 +278,12 @@ Partial Public Class CajaChica
                         {P("@id", idCaja),
                          P("@seq", vSec),
                          P("@tipdoc", tipdoc),
-                         P("@doc", ObtenerValorCelda(row.Index, 3)),
+                         P("@doc", ObtenerValorCelda(row.Index, COL_DOCUMENTO)),
                          P("@idprov", idProv),
-                         P("@prov", ObtenerValorCelda(row.Index, 5)),
+                         P("@prov", ObtenerValorCelda(row.Index, COL_PROVEEDOR)),
                          P("@desc", vDesc),
                          MySqlParameterHelper.CreateDecimalParameter("@monto", monto),
-                         P("@ceco", ObtenerValorCelda(row.Index, 7)),
+                         P("@ceco", ObtenerValorCelda(row.Index, COL_CECO)),
                          P("@fecop", objFechaOp),
                          P("@ref", If(String.IsNullOrWhiteSpace(vRef), CType(DBNull.Value, Object), CType(vRef, Object))),
                          paramIdCompra,
@@ -375,7 +375,7 @@ Partial Public Class CajaChica
             Return Convert.ToInt32(meta("id_compra"))
         End If
         ' Ruta 2: re-vincular por serie+numero (cubre filas cargadas de BD)
-        Dim documento = ObtenerValorCelda(row.Index, 3).Trim()
+        Dim documento = ObtenerValorCelda(row.Index, COL_DOCUMENTO).Trim()
         If documento.Length > 0 AndAlso documento.Contains("-") Then
             ' The split is on the last hyphen, so a series can contain hyphens. "F001-00012" gives
             ' series "F001" and number 12. The CAST in the query makes stored "00012" match 12.
@@ -435,8 +435,8 @@ Partial Public Class CajaChica
             Dim meta = TryCast(row.Tag, Dictionary(Of String, Object))
             If meta Is Nothing OrElse Not meta.ContainsKey("id_compra") Then Continue For
             Dim idCompra As Integer = Convert.ToInt32(meta("id_compra"))
-            Dim monto As Decimal = SafeDecimal(ObtenerValorCelda(row.Index, 6))
-            Dim seq As Integer = SafeInteger(ObtenerValorCelda(row.Index, 0))
+            Dim monto As Decimal = SafeDecimal(ObtenerValorCelda(row.Index, COL_MONTO))
+            Dim seq As Integer = SafeInteger(ObtenerValorCelda(row.Index, COL_SECUENCIA))
             ' Rows with a zero or negative amount create no payment. INSERT IGNORE skips silently
             ' any row the table rejects as a duplicate.
             If idCompra > 0 AndAlso monto > 0 Then
@@ -534,12 +534,12 @@ Partial Public Class CajaChica
             Dim descripcion As String = Convert.ToString(ObtenerValorCelda(r.Index, COL_DESCRIPCION))
             If descripcion = "(Vacío - Sin documento)" Then Continue For
 
-            Dim doc As String = Convert.ToString(ObtenerValorCelda(r.Index, 3)).Trim()
+            Dim doc As String = Convert.ToString(ObtenerValorCelda(r.Index, COL_DOCUMENTO)).Trim()
             If doc.Length = 0 Then Continue For
 
-            Dim idProv As Integer = SafeInteger(ObtenerValorCelda(r.Index, 4))
+            Dim idProv As Integer = SafeInteger(ObtenerValorCelda(r.Index, COL_ID_PROVEEDOR))
             If idProv = 0 Then
-                Dim provTexto = Convert.ToString(ObtenerValorCelda(r.Index, 5))
+                Dim provTexto = Convert.ToString(ObtenerValorCelda(r.Index, COL_PROVEEDOR))
                 If Not String.IsNullOrWhiteSpace(provTexto) Then idProv = ObtenerIdProveedor(provTexto)
             End If
             ' Rows whose provider cannot be resolved skip both the grid check and the database

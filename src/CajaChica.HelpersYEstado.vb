@@ -114,9 +114,9 @@ Partial Public Class CajaChica
     End Function
 
     Private Function EsTipoElectronico(rowIndex As Integer) As Boolean
-        Dim idTipo = ObtenerValorCelda(rowIndex, 2)
+        Dim idTipo = ObtenerValorCelda(rowIndex, COL_ID_TIPODOC)
         ' Uses the id in column 2 when present. Otherwise it resolves the description in column 1.
-        If String.IsNullOrEmpty(idTipo) Then idTipo = ObtenerIdTipoDocumento(ObtenerValorCelda(rowIndex, 1))
+        If String.IsNullOrEmpty(idTipo) Then idTipo = ObtenerIdTipoDocumento(ObtenerValorCelda(rowIndex, COL_TIPODOC))
         Dim tipo As TipoDocumentoCache = Nothing
         If Not String.IsNullOrEmpty(idTipo) AndAlso _dicTipoDocPorId.TryGetValue(idTipo, tipo) Then Return tipo.EsFactura OrElse tipo.EsBoleta
         Return False
@@ -194,7 +194,7 @@ Partial Public Class CajaChica
             ' Only valid data rows add to the total. Amounts come from column 6, with thousands
             ' commas stripped, and unparsable text counts as zero.
             If r.IsNewRow OrElse Not EsFilaValida(r.Index) Then Continue For
-            Dim v = ObtenerValorCelda(r.Index, 6) : Dim m As Decimal
+            Dim v = ObtenerValorCelda(r.Index, COL_MONTO) : Dim m As Decimal
             If Decimal.TryParse(v.Replace(",", ""), m) Then totalGasto += m
         Next
         ' Worked example: entregado 500 and presupuesto 400 give a limit of 400. Spending 350

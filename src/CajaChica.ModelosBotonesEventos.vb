@@ -588,11 +588,11 @@ Partial Public Class CajaChica
                         Dim row = If(MGrid IsNot Nothing, MGrid.CurrentRow, Nothing)
                         If row IsNot Nothing AndAlso Not row.IsNewRow Then
                             ' Column 5 holds the provider name and column 4 its hidden id.
-                            EstablecerValorCelda(row.Index, 5, nuevoNombre)
+                            EstablecerValorCelda(row.Index, COL_PROVEEDOR, nuevoNombre)
 
                             ' Obtener y establecer ID de proveedor para no recalcular después
                             Dim idProveedor As Integer = ObtenerIdProveedor(nuevoNombre)
-                            EstablecerValorCelda(row.Index, 4, idProveedor)
+                            EstablecerValorCelda(row.Index, COL_ID_PROVEEDOR, idProveedor)
                         End If
                     End If
                 End If
@@ -664,8 +664,8 @@ Partial Public Class CajaChica
             ' The current row is reused only when both its number (column 3) and its provider
             ' (column 5) are empty.
             If MGrid.CurrentRow IsNot Nothing AndAlso Not MGrid.CurrentRow.IsNewRow Then
-                If String.IsNullOrWhiteSpace(ObtenerValorCelda(MGrid.CurrentRow.Index, 5)) AndAlso
-                   String.IsNullOrWhiteSpace(ObtenerValorCelda(MGrid.CurrentRow.Index, 3)) Then
+                If String.IsNullOrWhiteSpace(ObtenerValorCelda(MGrid.CurrentRow.Index, COL_PROVEEDOR)) AndAlso
+                   String.IsNullOrWhiteSpace(ObtenerValorCelda(MGrid.CurrentRow.Index, COL_DOCUMENTO)) Then
                     rowIdx = MGrid.CurrentRow.Index
                 End If
             End If
@@ -685,15 +685,15 @@ Partial Public Class CajaChica
             Dim nombreTipoDocSel As String = ObtenerDescripcionTipoDocumento(tipoDocSel)
             ' Without a document type, columns 1 and 2 keep whatever the reused row already held.
             If Not String.IsNullOrEmpty(tipoDocSel) Then
-                EstablecerValorCelda(rowIdx, 1, If(String.IsNullOrEmpty(nombreTipoDocSel), tipoDocSel, nombreTipoDocSel))
-                EstablecerValorCelda(rowIdx, 2, tipoDocSel)
+                EstablecerValorCelda(rowIdx, COL_TIPODOC, If(String.IsNullOrEmpty(nombreTipoDocSel), tipoDocSel, nombreTipoDocSel))
+                EstablecerValorCelda(rowIdx, COL_ID_TIPODOC, tipoDocSel)
             End If
-            EstablecerValorCelda(rowIdx, 3, numeroDocSel)
-            EstablecerValorCelda(rowIdx, 5, dlg.NombreProveedorSeleccionado)
+            EstablecerValorCelda(rowIdx, COL_DOCUMENTO, numeroDocSel)
+            EstablecerValorCelda(rowIdx, COL_PROVEEDOR, dlg.NombreProveedorSeleccionado)
             ' The name is set before its id, the same order used when adding a provider.
-            EstablecerValorCelda(rowIdx, 4, ObtenerIdProveedor(dlg.NombreProveedorSeleccionado))
+            EstablecerValorCelda(rowIdx, COL_ID_PROVEEDOR, ObtenerIdProveedor(dlg.NombreProveedorSeleccionado))
             ' For example, 1234.5 becomes "1,234.50"; separators follow the current culture.
-            EstablecerValorCelda(rowIdx, 6, Format(dlg.MontoSaldoSeleccionado, "##,##0.00"))
+            EstablecerValorCelda(rowIdx, COL_MONTO, Format(dlg.MontoSaldoSeleccionado, "##,##0.00"))
             EstablecerValorCelda(rowIdx, COL_DESCRIPCION, "Pago doc. " & numeroDocSel)
 
             ' 6. Vincular fila con el ID de compra que se salda (para actualizar estado tras guardar)

@@ -49,8 +49,8 @@ Partial Public Class CajaChica
                 If row.IsNewRow Then Continue For
 
                 ' Serie-Número (serie-numero): "T001-000123".
-                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(row.Index, 3)).Trim()
-                Dim archivos As String = Convert.ToString(ObtenerValorCelda(row.Index, 2)).Trim()
+                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(row.Index, COL_DOCUMENTO)).Trim()
+                Dim archivos As String = Convert.ToString(ObtenerValorCelda(row.Index, COL_ID_TIPODOC)).Trim()
 
                 ' Necesitamos ambos campos.
                 If serieNumero.Length = 0 OrElse archivos.Length = 0 Then Continue For
@@ -103,11 +103,11 @@ Partial Public Class CajaChica
 
             ' Requests run one at a time, and each row waits for the previous one to finish.
             For Each idxFila As Integer In filasObjetivo
-                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(idxFila, 3)).Trim()
-                Dim archivos As String = Convert.ToString(ObtenerValorCelda(idxFila, 2)).Trim()
-                Dim docProveedor As String = Convert.ToString(ObtenerValorCelda(idxFila, 5)).Trim()
-                Dim montoTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, 6)).Trim()
-                Dim fechaTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, 8)).Trim()
+                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_DOCUMENTO)).Trim()
+                Dim archivos As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_ID_TIPODOC)).Trim()
+                Dim docProveedor As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_PROVEEDOR)).Trim()
+                Dim montoTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_MONTO)).Trim()
+                Dim fechaTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_FECHA_OP)).Trim()
 
                 Dim idxGuion As Integer = serieNumero.LastIndexOf("-"c)
                 Dim serieComp As String = serieNumero.Substring(0, idxGuion).Trim().ToUpperInvariant()
@@ -129,7 +129,7 @@ Partial Public Class CajaChica
                 End If
                 If rucProv Is Nothing OrElse rucProv.Trim.Length <> COL_ACCIONES Then
                     cntSinDatos += 1
-                    MGrid.Rows(idxFila).Cells(3).ToolTipText = "No se pudo validar en SUNAT: falta el RUC del proveedor (agréguelo en el maestro de proveedores)."
+                    MGrid.Rows(idxFila).Cells(COL_DOCUMENTO).ToolTipText = "No se pudo validar en SUNAT: falta el RUC del proveedor (agréguelo en el maestro de proveedores)."
                     Continue For
                 End If
                 rucProv = rucProv.Trim
@@ -217,7 +217,7 @@ Partial Public Class CajaChica
                 ' Colour and state are keyed by serie-número, so duplicate rows with the same
                 ' number share one result.
                 _colorSire(serieNumero) = colorNuevo
-                MGrid.Rows(idxFila).Cells(3).ToolTipText = tooltipSunat
+                MGrid.Rows(idxFila).Cells(COL_DOCUMENTO).ToolTipText = tooltipSunat
 
                 ' Persistir el estado SUNAT.
                 _estadoSunat(serieNumero) = resultado.EstadoCpe

@@ -42,7 +42,7 @@ Partial Public Class CajaChica
             If row.IsNewRow OrElse row.Index = rowIndexActual Then Continue For
             ' The grid check ignores case but does not trim, so "f001-1" matches "F001-1" and "
             ' F001-1" does not.
-            If ObtenerValorCelda(row.Index, 3).Equals(documento, StringComparison.OrdinalIgnoreCase) Then
+            If ObtenerValorCelda(row.Index, COL_DOCUMENTO).Equals(documento, StringComparison.OrdinalIgnoreCase) Then
                 Return True
             End If
         Next
@@ -135,8 +135,8 @@ Partial Public Class CajaChica
         Dim row = MGrid.Rows(rowIndex)
         If row.IsNewRow Then Return False
 
-        Dim tipoDoc = ObtenerValorCelda(rowIndex, 1)
-        Dim monto = ObtenerValorCelda(rowIndex, 6)
+        Dim tipoDoc = ObtenerValorCelda(rowIndex, COL_TIPODOC)
+        Dim monto = ObtenerValorCelda(rowIndex, COL_MONTO)
         Dim descripcion = ObtenerValorCelda(rowIndex, COL_DESCRIPCION)
 
         If String.IsNullOrWhiteSpace(tipoDoc) AndAlso
@@ -146,8 +146,8 @@ Partial Public Class CajaChica
 
         ' Si tiene tipo de documento, validar campos críticos
         If Not String.IsNullOrWhiteSpace(tipoDoc) Then
-            Dim numDoc = ObtenerValorCelda(rowIndex, 3)
-            Dim proveedor = ObtenerValorCelda(rowIndex, 5)
+            Dim numDoc = ObtenerValorCelda(rowIndex, COL_DOCUMENTO)
+            Dim proveedor = ObtenerValorCelda(rowIndex, COL_PROVEEDOR)
 
             ' Validar que tenga número de documento
             If String.IsNullOrWhiteSpace(numDoc) Then Return False
@@ -171,13 +171,13 @@ Partial Public Class CajaChica
             If String.IsNullOrWhiteSpace(proveedor) Then Return False
 
             ' Validar Fecha Operación y Referencia (solo si la fecha tiene valor)
-            Dim fechaOpStr = ObtenerValorCelda(rowIndex, 8)
+            Dim fechaOpStr = ObtenerValorCelda(rowIndex, COL_FECHA_OP)
             ' The operation date is optional. If present, it must parse and a reference becomes
             ' required.
             If Not String.IsNullOrWhiteSpace(fechaOpStr) Then
                 Dim fechaValidar As DateTime = Nothing
                 If Not TryParseFechaOperacion(fechaOpStr, fechaValidar) Then Return False
-                Dim referencia = ObtenerValorCelda(rowIndex, 9)
+                Dim referencia = ObtenerValorCelda(rowIndex, COL_REFERENCIA)
                 If String.IsNullOrWhiteSpace(referencia) Then Return False
             End If
         End If
@@ -192,11 +192,11 @@ Partial Public Class CajaChica
     Private Function EsFilaVacia(rowIndex As Integer) As Boolean
         ' An out-of-range index returns False, so it is never treated as empty.
         If rowIndex < 0 Or rowIndex >= MGrid.Rows.Count Then Return False
-        Dim t = ObtenerValorCelda(rowIndex, 1)
-        Dim n = ObtenerValorCelda(rowIndex, 3)
-        Dim p = ObtenerValorCelda(rowIndex, 5)
-        Dim m = ObtenerValorCelda(rowIndex, 6)
-        Dim ce = ObtenerValorCelda(rowIndex, 7)
+        Dim t = ObtenerValorCelda(rowIndex, COL_TIPODOC)
+        Dim n = ObtenerValorCelda(rowIndex, COL_DOCUMENTO)
+        Dim p = ObtenerValorCelda(rowIndex, COL_PROVEEDOR)
+        Dim m = ObtenerValorCelda(rowIndex, COL_MONTO)
+        Dim ce = ObtenerValorCelda(rowIndex, COL_CECO)
         Dim d = ObtenerValorCelda(rowIndex, COL_DESCRIPCION)
         ' Placeholder values count as empty: amount "0.00" and the no-document description. Date
         ' and reference (8, 9) are not checked.
@@ -223,21 +223,21 @@ Partial Public Class CajaChica
                 ' and no type. Other invalid rows are left for the user to fix.
                 If Not EsFilaValida(i) AndAlso Not EsFilaVacia(i) Then
                     ' Fila con datos inválidos - limpiar
-                    Dim tipoDocCell = ObtenerValorCelda(i, 1)
-                    Dim montoCell = ObtenerValorCelda(i, 6)
+                    Dim tipoDocCell = ObtenerValorCelda(i, COL_TIPODOC)
+                    Dim montoCell = ObtenerValorCelda(i, COL_MONTO)
                     If String.IsNullOrWhiteSpace(tipoDocCell) AndAlso
                        Not String.IsNullOrWhiteSpace(montoCell) AndAlso montoCell <> "0.00" Then
                         ' Tiene monto pero sin tipo de documento - limpiar toda la fila
-                        EstablecerValorCelda(i, 1, "")
-                        EstablecerValorCelda(i, 2, "")
-                        EstablecerValorCelda(i, 3, "")
-                        EstablecerValorCelda(i, 5, "")
+                        EstablecerValorCelda(i, COL_TIPODOC, "")
+                        EstablecerValorCelda(i, COL_ID_TIPODOC, "")
+                        EstablecerValorCelda(i, COL_DOCUMENTO, "")
+                        EstablecerValorCelda(i, COL_PROVEEDOR, "")
                         ' The supplier id is set to 0, not "". With amount "0.00" and the
                         ' placeholder description, the row now counts as empty. Date and reference
                         ' are kept.
-                        EstablecerValorCelda(i, 4, 0)
-                        EstablecerValorCelda(i, 6, "0.00")
-                        EstablecerValorCelda(i, 7, "")
+                        EstablecerValorCelda(i, COL_ID_PROVEEDOR, 0)
+                        EstablecerValorCelda(i, COL_MONTO, "0.00")
+                        EstablecerValorCelda(i, COL_CECO, "")
                         EstablecerValorCelda(i, COL_DESCRIPCION, "(Vacío - Sin documento)")
                     End If
                 End If

@@ -192,7 +192,7 @@ Partial Public Class CajaChica
             If nuevoEstado2 = CajaChicaEstados.EST_APROBADA AndAlso _estadoCargado <> CajaChicaEstados.EST_APROBADA Then
                 EjecutarNonQueryTx(tx, "UPDATE tbl_cajachicah SET aprobado_por=@u, fecha_aprobacion=NOW() WHERE id=@id",
                                    {P("@u", BDTools._usuarioLogueado), P("@id", idCaja)})
-            ElseIf nuevoEstado2 = 4 AndAlso _estadoCargado = CajaChicaEstados.EST_APROBADA Then
+            ElseIf nuevoEstado2 = CajaChicaEstados.EST_OBSERVADA AndAlso _estadoCargado = CajaChicaEstados.EST_APROBADA Then
                 EjecutarNonQueryTx(tx, "UPDATE tbl_cajachicah SET aprobado_por=NULL, fecha_aprobacion=NULL WHERE id=@id",
                                    {P("@id", idCaja)})
             End If

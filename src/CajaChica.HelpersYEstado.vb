@@ -248,7 +248,7 @@ Partial Public Class CajaChica
         _autorizadorCierre = ""
         ' States 3 and 99 need an administrator. A logged-in administrator authorizes as themself;
         ' anyone else must enter a PIN.
-        If nuevo = 3 OrElse nuevo = 99 Then
+        If nuevo = CajaChicaEstados.EST_CERRADA OrElse nuevo = CajaChicaEstados.EST_ANULADA Then
             If CajaChicaEstados.EsAdministradorActual() Then
                 _autorizadorCierre = BDTools._usuarioLogueado
             Else

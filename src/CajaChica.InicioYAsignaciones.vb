@@ -92,10 +92,10 @@ Partial Public Class CajaChica
         ' Enlazar manejador de evento para el cambio de estado
         AddHandler cbEstado.SelectedIndexChanged, AddressOf cbEstado_SelectedIndexChanged
 
-        SeleccionarEstado(0)
+        SeleccionarEstado(CajaChicaEstados.EST_BORRADOR)
         ' Later steps gate migration and sync on _estadoCargado through
         ' CajaChicaEstados.EsEditable. It starts at 0 here, before any box is loaded.
-        _estadoCargado = 0
+        _estadoCargado = CajaChicaEstados.EST_BORRADOR
 
         Dim ID As Integer
         If Not String.IsNullOrEmpty(LblNumero.Text) AndAlso IsNumeric(LblNumero.Text) Then
@@ -552,7 +552,7 @@ Partial Public Class CajaChica
                 P("@moneda", Convert.ToInt32(dtmoneda.SelectedValue)),
                 P("@gestor", TxtUsuario.Text.Trim().ToUpper()),
                 P("@motivo", TxtComent.Text.Trim().ToUpper()),
-                P("@estado", 0),
+                P("@estado", CajaChicaEstados.EST_BORRADOR),
                 MySqlParameterHelper.CreateDateParameter("@flim", vFechaLimite),
                 MySqlParameterHelper.CreateDecimalParameter("@mlim", vMontoLimite)
             )
@@ -560,7 +560,7 @@ Partial Public Class CajaChica
             ' is stored in LblNumero after the commit, and IdCajaActual reads it from then on.
             Dim nuevoId As String = Convert.ToString(EjecutarScalarTx(tx, "SELECT LAST_INSERT_ID()"))
             ' A new box is editable, so migration and sync are allowed for it.
-            _estadoCargado = 0
+            _estadoCargado = CajaChicaEstados.EST_BORRADOR
             DatabaseHelper.CommitTransaction(tx)
             tx = Nothing
             LblNumero.Text = nuevoId

@@ -259,7 +259,7 @@ Public Module CajaChicaOrigen
             "SELECT id, Fecha, IFNULL(id_Usuario,'') id_Usuario, " &
             "IFNULL(Gestor,'') Gestor, IFNULL(MontoEntregado,0) MontoEntregado " &
             "FROM tbl_cajachicah WHERE Estado = @e ORDER BY id DESC",
-            MySqlParameterHelper.CreateParameter("@e", 0))
+            MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_BORRADOR))
     End Function
 
     ''' <summary>
@@ -465,7 +465,7 @@ Public Module CajaChicaOrigen
                     MySqlParameterHelper.CreateParameter("@u", usuarioCaja),
                     MySqlParameterHelper.CreateParameter("@g", gestorCaja),
                     MySqlParameterHelper.CreateParameter("@m", $"EFECTIVO CAPTURADO AL CIERRE DE CAJA NRO {serieCaja}"),
-                    MySqlParameterHelper.CreateParameter("@e", 0))
+                    MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_BORRADOR))
                 itemCC = Convert.ToInt32(DatabaseHelper.ExecuteScalar(tx, "SELECT LAST_INSERT_ID()"))
             End If
 
@@ -508,7 +508,7 @@ Public Module CajaChicaOrigen
                 "SELECT IFNULL(SUM(SaldoaDevolver),0) FROM tbl_cajachicah " &
                 "WHERE Gestor = @g AND Estado = @e AND id <> @id",
                 MySqlParameterHelper.CreateParameter("@g", gestorCC),
-                MySqlParameterHelper.CreateParameter("@e", 3),
+                MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_CERRADA),
                 MySqlParameterHelper.CreateParameter("@id", itemCC)))
             DatabaseHelper.ExecuteNonQuery(tx,
                 "UPDATE tbl_cajachicah SET MontoEntregado = @t WHERE id = @id",

@@ -80,7 +80,7 @@ Module NotificadorCajaChica
             Dim rutaPdf As String = Nothing
             ' Only approval (2) attaches the settlement PDF. If generation fails, the error is
             ' logged and the mail is still sent without the attachment.
-            If estadoNuevo = 2 Then
+            If estadoNuevo = CajaChicaEstados.EST_APROBADA Then
                 Try
                     rutaPdf = PdfCajaChicaA4.PdfCajaChicaA4Gen(idCaja)
                 Catch exP As Exception
@@ -243,32 +243,32 @@ Module NotificadorCajaChica
 
     Private Function Plantilla(ByVal estado As Integer) As InfoPlantilla
         Select Case estado
-            Case 1 'Pendiente
+            Case CajaChicaEstados.EST_ENVIADA 'Pendiente
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "PENDIENTE DE APROBACIÓN",
                     .Color = "#1F618D",
                     .AsuntoFn = Function(d) $"[Caja Chica #{d.NumeroDoc}] Pendiente de aprobación"}
-            Case 4 'Observada
+            Case CajaChicaEstados.EST_OBSERVADA 'Observada
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "OBSERVADA",
                     .Color = "#B9770E",
                     .AsuntoFn = Function(d) $"[Caja Chica #{d.NumeroDoc}] Observada"}
-            Case 2 'Aprobada
+            Case CajaChicaEstados.EST_APROBADA 'Aprobada
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "APROBADA",
                     .Color = "#1E8449",
                     .AsuntoFn = Function(d) $"[Caja Chica #{d.NumeroDoc}] Aprobada"}
-            Case 5 'Liquidada
+            Case CajaChicaEstados.EST_LIQUIDADA 'Liquidada
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "LIQUIDADA",
                     .Color = "#2C3E50",
                     .AsuntoFn = Function(d) $"[Caja Chica #{d.NumeroDoc}] Liquidada"}
-            Case 3 'Cerrada
+            Case CajaChicaEstados.EST_CERRADA 'Cerrada
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "CERRADA",
                     .Color = "#566573",
                     .AsuntoFn = Function(d) $"[Caja Chica #{d.NumeroDoc}] Cerrada"}
-            Case 99 'Anulada
+            Case CajaChicaEstados.EST_ANULADA 'Anulada
                 Return New InfoPlantilla With {
                     .Notificar = True, .Etiqueta = "ANULADA",
                     .Color = "#B03A2E",
@@ -351,10 +351,10 @@ Module NotificadorCajaChica
         sb.Append("</tr></table>")
 
         ' Nota adicional para fases específicas
-        If estadoNuevo = 2 Then
+        If estadoNuevo = CajaChicaEstados.EST_APROBADA Then
             sb.Append("<p style='margin:8px 0 0;color:#555;font-size:12px;'>" &
                       "Se adjunta la liquidación en formato PDF.</p>")
-        ElseIf estadoNuevo = 1 Then
+        ElseIf estadoNuevo = CajaChicaEstados.EST_ENVIADA Then
             sb.Append("<p style='margin:8px 0 0;color:#555;font-size:12px;'>" &
                       "Por favor, revisar y aprobar/observar en el sistema.</p>")
         End If

@@ -665,7 +665,7 @@ Partial Public Class CajaChica
                 ' Resaltar SIRE por color (fila)
                 ' Buscar inmediatamente por el valor de Documento
                 If _colorSire.Count > 0 Then
-                    Dim docActual As String = Convert.ToString(ObtenerValorCelda(e.RowIndex, COL_DOCUMENTO)).Trim()
+                    Dim docActual As String = ObtenerValorCelda(e.RowIndex, COL_DOCUMENTO).Trim()
                     If docActual.Length > 0 Then
                         Dim colorAsignado As Color
                         If _colorSire.TryGetValue(docActual, colorAsignado) Then

@@ -541,8 +541,8 @@ Partial Public Class CajaChica
 
                 ' Column 2 holds the type id set from the cache, not the description shown in
                 ' column 1.
-                Dim tipo As String = Convert.ToString(ObtenerValorCelda(gr.Index, COL_ID_TIPODOC)).Trim()
-                Dim nroCp As String = Convert.ToString(ObtenerValorCelda(gr.Index, COL_DOCUMENTO)).Trim()
+                Dim tipo As String = ObtenerValorCelda(gr.Index, COL_ID_TIPODOC).Trim()
+                Dim nroCp As String = ObtenerValorCelda(gr.Index, COL_DOCUMENTO).Trim()
 
                 ' Fila vacia: donde no hay tipo ni numero no pintamos aun
                 If tipo.Length = 0 AndAlso nroCp.Length = 0 Then Continue For

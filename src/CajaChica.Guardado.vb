@@ -531,15 +531,15 @@ Partial Public Class CajaChica
         For Each r As DataGridViewRow In MGrid.Rows
             If r.IsNewRow OrElse Not EsFilaValida(r.Index) Then Continue For
 
-            Dim descripcion As String = Convert.ToString(ObtenerValorCelda(r.Index, COL_DESCRIPCION))
+            Dim descripcion As String = ObtenerValorCelda(r.Index, COL_DESCRIPCION)
             If descripcion = "(Vacío - Sin documento)" Then Continue For
 
-            Dim doc As String = Convert.ToString(ObtenerValorCelda(r.Index, COL_DOCUMENTO)).Trim()
+            Dim doc As String = ObtenerValorCelda(r.Index, COL_DOCUMENTO).Trim()
             If doc.Length = 0 Then Continue For
 
             Dim idProv As Integer = SafeInteger(ObtenerValorCelda(r.Index, COL_ID_PROVEEDOR))
             If idProv = 0 Then
-                Dim provTexto = Convert.ToString(ObtenerValorCelda(r.Index, COL_PROVEEDOR))
+                Dim provTexto = ObtenerValorCelda(r.Index, COL_PROVEEDOR)
                 If Not String.IsNullOrWhiteSpace(provTexto) Then idProv = ObtenerIdProveedor(provTexto)
             End If
             ' Rows whose provider cannot be resolved skip both the grid check and the database

@@ -49,8 +49,8 @@ Partial Public Class CajaChica
                 If row.IsNewRow Then Continue For
 
                 ' Serie-Número (serie-numero): "T001-000123".
-                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(row.Index, COL_DOCUMENTO)).Trim()
-                Dim archivos As String = Convert.ToString(ObtenerValorCelda(row.Index, COL_ID_TIPODOC)).Trim()
+                Dim serieNumero As String = ObtenerValorCelda(row.Index, COL_DOCUMENTO).Trim()
+                Dim archivos As String = ObtenerValorCelda(row.Index, COL_ID_TIPODOC).Trim()
 
                 ' Necesitamos ambos campos.
                 If serieNumero.Length = 0 OrElse archivos.Length = 0 Then Continue For
@@ -103,11 +103,11 @@ Partial Public Class CajaChica
 
             ' Requests run one at a time, and each row waits for the previous one to finish.
             For Each idxFila As Integer In filasObjetivo
-                Dim serieNumero As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_DOCUMENTO)).Trim()
-                Dim archivos As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_ID_TIPODOC)).Trim()
-                Dim docProveedor As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_PROVEEDOR)).Trim()
-                Dim montoTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_MONTO)).Trim()
-                Dim fechaTxtGrid As String = Convert.ToString(ObtenerValorCelda(idxFila, COL_FECHA_OP)).Trim()
+                Dim serieNumero As String = ObtenerValorCelda(idxFila, COL_DOCUMENTO).Trim()
+                Dim archivos As String = ObtenerValorCelda(idxFila, COL_ID_TIPODOC).Trim()
+                Dim docProveedor As String = ObtenerValorCelda(idxFila, COL_PROVEEDOR).Trim()
+                Dim montoTxtGrid As String = ObtenerValorCelda(idxFila, COL_MONTO).Trim()
+                Dim fechaTxtGrid As String = ObtenerValorCelda(idxFila, COL_FECHA_OP).Trim()
 
                 Dim idxGuion As Integer = serieNumero.LastIndexOf("-"c)
                 Dim serieComp As String = serieNumero.Substring(0, idxGuion).Trim().ToUpperInvariant()

@@ -334,7 +334,7 @@ Module PdfCChicaTicket
                     cellco.Border = 0
                     tablet.AddCell(cellco)
 
-                    Dim celdesno As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(New iTextSharp.text.Phrase(Format(CDbl(dr("Monto")), "##,##0.00").ToString(), Fontdeatiltik))
+                    Dim celdesno As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(New iTextSharp.text.Phrase(Format(CDbl(dr("Monto")), "##,##0.00"), Fontdeatiltik))
                     celdesno.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                     celdesno.Border = 0
                     tablet.AddCell(celdesno)

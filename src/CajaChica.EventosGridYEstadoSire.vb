@@ -529,8 +529,8 @@ Partial Public Class CajaChica
                 Return
             End Try
 
-            Dim verdeOscuro As Color = Color.FromArgb(&HE8, &HF5, &HE9)
-            Dim verdeClaro As Color = Color.FromArgb(&HFF, &HF3, &HE0)
+            Dim verdeClaro As Color = Color.FromArgb(&HE8, &HF5, &HE9)
+            Dim naranjaClaro As Color = Color.FromArgb(&HFF, &HF3, &HE0)
             Dim rojoClaro As Color = Color.FromArgb(&HFD, &HE7, &HE7)
             Dim moradoClaro As Color = Color.FromArgb(&HED, &HDD, &HF6)
 
@@ -571,9 +571,9 @@ Partial Public Class CajaChica
                                                                                tipo, serieSola, numSolo))
                 ' Los tipos que deben estar registrados en SIRE para generar crédito
                 ' deducible.
-                Dim soloNotas As Boolean = (tipo = "01") OrElse (tipo = "03") OrElse (tipo = "07")
+                Dim tipoConCredito As Boolean = (tipo = "01") OrElse (tipo = "03") OrElse (tipo = "07")
                 ' Four types are expected in the propuesta: the three above plus 08.
-                Dim deberiaEstar As Boolean = soloNotas OrElse (tipo = "08")
+                Dim deberiaEstar As Boolean = tipoConCredito OrElse (tipo = "08")
 
                 ' Comprobante que debería figurar en SIRE y tiene serie y número
                 Dim comprobaenValido As Boolean = deberiaEstar AndAlso serieSola.Length > 0 AndAlso numSolo > 0
@@ -581,12 +581,12 @@ Partial Public Class CajaChica
                 Dim estadoSire As Color
                 ' Presence in the propuesta takes precedence over the type rule.
                 If estaEnProp Then
-                    estadoSire = verdeOscuro
+                    estadoSire = verdeClaro
                 Else
                     If comprobaenValido Then
                         estadoSire = rojoClaro
                     Else
-                        estadoSire = verdeClaro
+                        estadoSire = naranjaClaro
                     End If
 
 
@@ -609,7 +609,7 @@ Partial Public Class CajaChica
                 If Not String.IsNullOrWhiteSpace(nroCp) AndAlso _estadoSunat.TryGetValue(nroCp, estadoS) AndAlso Not String.IsNullOrEmpty(estadoS) Then
                     Select Case estadoS
                         Case "1", "3" ' ACEPTADO por SUNAT: sí es crédito válido
-                            estadoSire = verdeOscuro
+                            estadoSire = verdeClaro
                             tooltip = "SUNAT: ACEPTADO (validado en línea)."
                         Case "2" ' ANULADO: no sirve ni de gasto
                             estadoSire = moradoClaro

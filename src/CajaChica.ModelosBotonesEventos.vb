@@ -482,12 +482,12 @@ Partial Public Class CajaChica
             Dim printerName As String = ""
             Using p As New PrintDialog
                 p.PrinterSettings = New System.Drawing.Printing.PrinterSettings
-                Dim ip As String = ResolverImpresoraTicket()
-                If Not String.IsNullOrWhiteSpace(ip) Then
+                Dim impresora As String = ResolverImpresoraTicket()
+                If Not String.IsNullOrWhiteSpace(impresora) Then
                     ' If the stored name cannot be applied, the dialog opens on its default
                     ' printer instead of failing.
                     Try
-                        p.PrinterSettings.PrinterName = ip
+                        p.PrinterSettings.PrinterName = impresora
                     Catch
                     End Try
                 End If

@@ -124,9 +124,9 @@ Partial Public Class CajaChica
         ' changes nothing.
         AddHandler ComboCajas.SelectedIndexChanged,
             Sub(s, ev)
-                Dim idCajaSeleccionada = DirectCast(ComboCajas.SelectedItem, ComboBoxItem).Value
-                If idCajaSeleccionada > 0 Then
-                    Dim idCajaParaConsulta = GetIdCajaFromSerie(idCajaSeleccionada)
+                Dim serieSeleccionada = DirectCast(ComboCajas.SelectedItem, ComboBoxItem).Value
+                If serieSeleccionada > 0 Then
+                    Dim idCajaParaConsulta = GetIdCajaFromSerie(serieSeleccionada)
                     If idCajaParaConsulta > 0 Then
                         Dim efectivoDisponible = CajaChicaOrigen.EfectivoDisponible(idCajaParaConsulta)
                         Dim montoActual As Decimal

@@ -50,10 +50,10 @@ Partial Public Class CajaChica
 
                 ' Serie-Número (serie-numero): "T001-000123".
                 Dim serieNumero As String = ObtenerValorCelda(row.Index, COL_DOCUMENTO).Trim()
-                Dim archivos As String = ObtenerValorCelda(row.Index, COL_ID_TIPODOC).Trim()
+                Dim codComp As String = ObtenerValorCelda(row.Index, COL_ID_TIPODOC).Trim()
 
                 ' Necesitamos ambos campos.
-                If serieNumero.Length = 0 OrElse archivos.Length = 0 Then Continue For
+                If serieNumero.Length = 0 OrElse codComp.Length = 0 Then Continue For
 
                 ' Position 0 is rejected as well as -1, so a leading dash never gives an empty
                 ' serie when the value is split again below.
@@ -104,7 +104,7 @@ Partial Public Class CajaChica
             ' Requests run one at a time, and each row waits for the previous one to finish.
             For Each idxFila As Integer In filasObjetivo
                 Dim serieNumero As String = ObtenerValorCelda(idxFila, COL_DOCUMENTO).Trim()
-                Dim archivos As String = ObtenerValorCelda(idxFila, COL_ID_TIPODOC).Trim()
+                Dim codComp As String = ObtenerValorCelda(idxFila, COL_ID_TIPODOC).Trim()
                 Dim docProveedor As String = ObtenerValorCelda(idxFila, COL_PROVEEDOR).Trim()
                 Dim montoTxtGrid As String = ObtenerValorCelda(idxFila, COL_MONTO).Trim()
                 Dim fechaTxtGrid As String = ObtenerValorCelda(idxFila, COL_FECHA_OP).Trim()
@@ -161,7 +161,7 @@ Partial Public Class CajaChica
                 Dim resultado As ComprobanteResult =
                     Await sunat.ValidarComprobanteOficialAsync(
                         rucProv,
-                        archivos,
+                        codComp,
                         serieComp,
                         numeroComp_Long.ToString(),
                         fechaValidar,

@@ -124,10 +124,10 @@ Partial Public Class CajaChica
 
                 ' RUC de PROVEEDOR.  Vía 1: fila SIRE; Vía 2: maestro de BD.
                 Dim rucProv As String = If(hallandoEncontrado, datosSireProv(0).RucProveedor, "")
-                If rucProv Is Nothing OrElse rucProv.Trim.Length <> COL_ACCIONES Then
+                If rucProv Is Nothing OrElse rucProv.Trim.Length <> 11 Then
                     rucProv = ObtenerRucProveedorDesdeBD(docProveedor)
                 End If
-                If rucProv Is Nothing OrElse rucProv.Trim.Length <> COL_ACCIONES Then
+                If rucProv Is Nothing OrElse rucProv.Trim.Length <> 11 Then
                     cntSinDatos += 1
                     MGrid.Rows(idxFila).Cells(COL_DOCUMENTO).ToolTipText = "No se pudo validar en SUNAT: falta el RUC del proveedor (agréguelo en el maestro de proveedores)."
                     Continue For

@@ -113,7 +113,7 @@ Partial Public Class CajaChica
         Dim tx As MySqlTransaction = Nothing
 
         ' ─────────────────────────────────────────────────────────────────────────
-        ' T4: Todas las escrituras (cabecera, detalle, pagos, moneda y estado)
+        ' Todas las escrituras (cabecera, detalle, pagos, moneda y estado)
         ' van en UNA transacción. Si cualquier paso falla se revierte entero y
         ' el usuario no queda con datos a medias.
         ' ─────────────────────────────────────────────────────────────────────────
@@ -295,7 +295,7 @@ Partial Public Class CajaChica
             End If
 
             ' ─────────────────────────────────────────────────────────────────────────
-            ' T4: Recrear tbl_compras_pago en la misma tx antes de recalcular totales.
+            ' Recrear tbl_compras_pago en la misma tx antes de recalcular totales.
             ' ─────────────────────────────────────────────────────────────────────────
             SincronizarComprasPagoTx(tx, idCaja)
 
@@ -404,7 +404,7 @@ Partial Public Class CajaChica
     End Function
 
     ''' <summary>
-    ''' T4: Dentro de una transacción existente, reescribe los pagos vinculados a la
+    ''' Dentro de una transacción existente, reescribe los pagos vinculados a la
     ''' caja y actualiza el estado de cada compra afectada (PAGADO / PARCIAL / PENDIENTE).
     ''' </summary>
     ''' <remarks>Recalcula los pagos y el estado de la compra dentro de la misma transacción.</remarks>
@@ -453,7 +453,7 @@ Partial Public Class CajaChica
         Next
     End Sub
 
-    ''' <summary>T4 (tx): Actualiza estado agregado total_pagado y estado de una compra.</summary>
+    ''' <summary>Actualiza (en la tx) estado agregado total_pagado y estado de una compra.</summary>
     Private Sub ActualizarEstadoCompraTx(tx As MySqlTransaction, idCompra As Integer)
         ' For example, with total 500: payments of 200 give PARCIAL, and 500 or more give PAGADO.
         ' No payments give total_pagado 0 and PENDIENTE.

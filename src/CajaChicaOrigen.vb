@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' "Caja chica" como origen de las cajas (core del rediseño M1).
+''' "Caja chica" como origen de las cajas (core del rediseño).
 '''
 ''' En lugar de declarar un aporte, la directora <b>deposita</b> efectivo en
 ''' una caja chica abierta (<see cref="ViewItemCajaChica"/>): al cerrar la caja
@@ -26,7 +26,7 @@ Public Module CajaChicaOrigen
     ''' <summary>tbl_cajad.Tipo del egreso de caja del día hacia caja chica.</summary>
     Public Const TIPO_CAJAD As String = "CC"
 
-    ''' <summary>Columna de tbl_empresa con la configuración (meta M3).</summary>
+    ''' <summary>Columna de tbl_empresa con la configuración.</summary>
     Public Const COL_CONFIG As String = "CapturaEfectivoCC"
 
     ''' <summary>
@@ -38,7 +38,7 @@ Public Module CajaChicaOrigen
 
     ''' <summary>
     ''' La directora transfiere lo que queda de la caja del día a caja chica al
-    ''' cerrar, en vez de declarar un aporte (meta M3).
+    ''' cerrar, en vez de declarar un aporte.
     ''' Falso por defecto o si la columna no existe aún.
     ''' </summary>
     Public Function CapturaAlCierreActiva() As Boolean
@@ -63,7 +63,7 @@ Public Module CajaChicaOrigen
     End Function
 
     ''' <summary>
-    ''' Garantiza el esquema completo de tbl_cajachica_asignaciones (M1). Si la
+    ''' Garantiza el esquema completo de tbl_cajachica_asignaciones. Si la
     ''' tabla legacy ya existía sin las columnas id_caja / id_cajah / caja_serie /
     ''' cajad_sec, las agrega. Es seguro invocarlo más de una vez.
     ''' </summary>

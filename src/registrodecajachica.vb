@@ -301,7 +301,7 @@ Public Class registrodecajachica
     End Sub
 
     ''' <summary>
-    ''' HU-CCH-008: anula una caja chica desde el listado.
+    ''' Anula una caja chica desde el listado.
     ''' Solo procede si el usuario logueado es ADMINISTRADOR. Si no lo es, pide su
     ''' PIN para autorizar y luego registra en tbl_cajachica_auditoria el usuario
     ''' que autorizó la anulación.

@@ -192,9 +192,9 @@ Partial Public Class CajaChica
 
         ' Validamos solo para facturas y boletas
         If prefijo = "F"c AndAlso primerCaracter <> "F"c Then
-            Return $"Las facturas deben comenzar con '{"F"}'. Ejemplo: F001-123456"
+            Return $"Las facturas deben comenzar con '{PREFIJO_FACTURA}'. Ejemplo: F001-123456"
         ElseIf prefijo = "B"c AndAlso primerCaracter <> "B"c Then
-            Return $"Las boletas deben comenzar con '{"B"}'. Ejemplo: B001-789012"
+            Return $"Las boletas deben comenzar con '{PREFIJO_BOLETA}'. Ejemplo: B001-789012"
         End If
 
         Return String.Empty

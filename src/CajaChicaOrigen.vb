@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' "Caja chica" como origen de las cajas (core del rediseño M1).
+''' "Caja chica" como origen de las cajas (core del rediseño).
 '''
 ''' En lugar de declarar un aporte, la directora <b>deposita</b> efectivo en
 ''' una caja chica abierta (<see cref="ViewItemCajaChica"/>): al cerrar la caja
@@ -26,7 +26,7 @@ Public Module CajaChicaOrigen
     ''' <summary>tbl_cajad.Tipo del egreso de caja del día hacia caja chica.</summary>
     Public Const TIPO_CAJAD As String = "CC"
 
-    ''' <summary>Columna de tbl_empresa con la configuración (meta M3).</summary>
+    ''' <summary>Columna de tbl_empresa con la configuración.</summary>
     Public Const COL_CONFIG As String = "CapturaEfectivoCC"
 
     ''' <summary>
@@ -38,7 +38,7 @@ Public Module CajaChicaOrigen
 
     ''' <summary>
     ''' La directora transfiere lo que queda de la caja del día a caja chica al
-    ''' cerrar, en vez de declarar un aporte (meta M3).
+    ''' cerrar, en vez de declarar un aporte.
     ''' Falso por defecto o si la columna no existe aún.
     ''' </summary>
     Public Function CapturaAlCierreActiva() As Boolean
@@ -63,7 +63,7 @@ Public Module CajaChicaOrigen
     End Function
 
     ''' <summary>
-    ''' Garantiza el esquema completo de tbl_cajachica_asignaciones (M1). Si la
+    ''' Garantiza el esquema completo de tbl_cajachica_asignaciones. Si la
     ''' tabla legacy ya existía sin las columnas id_caja / id_cajah / caja_serie /
     ''' cajad_sec, las agrega. Es seguro invocarlo más de una vez.
     ''' </summary>
@@ -259,7 +259,7 @@ Public Module CajaChicaOrigen
             "SELECT id, Fecha, IFNULL(id_Usuario,'') id_Usuario, " &
             "IFNULL(Gestor,'') Gestor, IFNULL(MontoEntregado,0) MontoEntregado " &
             "FROM tbl_cajachicah WHERE Estado = @e ORDER BY id DESC",
-            MySqlParameterHelper.CreateParameter("@e", 0))
+            MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_BORRADOR))
     End Function
 
     ''' <summary>
@@ -465,7 +465,7 @@ Public Module CajaChicaOrigen
                     MySqlParameterHelper.CreateParameter("@u", usuarioCaja),
                     MySqlParameterHelper.CreateParameter("@g", gestorCaja),
                     MySqlParameterHelper.CreateParameter("@m", $"EFECTIVO CAPTURADO AL CIERRE DE CAJA NRO {serieCaja}"),
-                    MySqlParameterHelper.CreateParameter("@e", 0))
+                    MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_BORRADOR))
                 itemCC = Convert.ToInt32(DatabaseHelper.ExecuteScalar(tx, "SELECT LAST_INSERT_ID()"))
             End If
 
@@ -508,7 +508,7 @@ Public Module CajaChicaOrigen
                 "SELECT IFNULL(SUM(SaldoaDevolver),0) FROM tbl_cajachicah " &
                 "WHERE Gestor = @g AND Estado = @e AND id <> @id",
                 MySqlParameterHelper.CreateParameter("@g", gestorCC),
-                MySqlParameterHelper.CreateParameter("@e", 3),
+                MySqlParameterHelper.CreateParameter("@e", CajaChicaEstados.EST_CERRADA),
                 MySqlParameterHelper.CreateParameter("@id", itemCC)))
             DatabaseHelper.ExecuteNonQuery(tx,
                 "UPDATE tbl_cajachicah SET MontoEntregado = @t WHERE id = @id",

@@ -1,4 +1,4 @@
-Imports System.IO
+﻿Imports System.IO
 Imports System.IO.Compression
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography.Xml
@@ -220,7 +220,8 @@ Public Class ComprobantesSunatTests
     End Sub
 
     ' The register's commissions and monthly-units modes list series 901's sales: the three
-    ' sold lines of F901-45/47 and B901-46, and the month's 2 + 1 + 1 units of their item.
+    ' sold lines of F901-45/47 and B901-46, and the day's units of their item (2 + 1 + 1 of
+    ' theirs, with those that other tests of this class sold today).
     <Fact>
     Public Sub RegistroDeVentas_ModosComisionesYMensualListanFilas()
         Using r As New RegistrodeVentas()
@@ -228,11 +229,15 @@ Public Class ComprobantesSunatTests
             Dim h = r.TxtDesde.Handle : h = r.TxtHasta.Handle
             r.dtModo.SelectedIndex = 2
             r.TxtIdSerie.Text = "901"
+            r.TxtIdDocumento.Text = "45,46,47"
             GetType(RegistrodeVentas).GetMethod("Documentos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, Nothing)
             Assert.Equal(3, r.LstDetalle.Items.Count)
             r.dtModo.SelectedIndex = 3
             GetType(RegistrodeVentas).GetMethod("Documentos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, Nothing)
-            Assert.Equal("4.000", f.Dato("SELECT Unidades FROM tbl_tmpreport2 WHERE id_articulo='P03A1'"))
+            Dim vendidas As String = f.Dato("SELECT SUM(d.Cantidad) FROM tbl_ventah h JOIN tbl_ventad d ON d.TipDoc=h.TipDoc AND d.id_terminal=h.id_terminal AND d.id_venta=h.id_venta " &
+                                            "WHERE h.TipDoc IN ('01','03') AND h.Estado<>99 AND d.Flag='P' AND d.id_articulo='P03A1' AND h.Fecha=CURDATE()")
+            Assert.True(CDec(vendidas) >= 4D)
+            Assert.Equal(vendidas, f.Dato("SELECT Unidades FROM tbl_tmpreport2 WHERE id_articulo='P03A1'"))
             Assert.True(r.LstDetalle.Items.Count >= 1)
         End Using
     End Sub

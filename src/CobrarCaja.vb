@@ -254,7 +254,7 @@ Public Class CobrarCaja
     ' Dibuja un botón-radio por cada medio de pago activo (el cupón sólo si hay cupones vigentes)
     Public Sub MetodosLoad(Optional autoSeleccionar As Boolean = True)
         Dim ds As New DataSet
-        ds = BDTools.CargaDS("Select id, descripcion from tbl_metodos where estado=1 AND GRUPO=0   AND (id <> " & 16 & " OR EXISTS(        SELECT 1 FROM tbl_cuponh WHERE Estado=0 AND (Vencimiento IS NULL OR Vencimiento>=CURDATE()))) order by descripcion")
+        ds = BDTools.CargaDS("Select id, descripcion from tbl_metodos where estado=1 AND GRUPO=0   AND (id <> " & CuponService.MEDIO_CUPON & " OR EXISTS(        SELECT 1 FROM tbl_cuponh WHERE Estado=0 AND (Vencimiento IS NULL OR Vencimiento>=CURDATE()))) order by descripcion")
         pan_pag.Controls.Clear()
         Dim primero As RadioButton = Nothing
         Dim efectivo As RadioButton = Nothing
@@ -303,7 +303,7 @@ Public Class CobrarCaja
         Dim rb As RadioButton = TryCast(sender, RadioButton)
         If rb IsNot Nothing AndAlso Not rb.Checked Then Exit Sub
         MetodoPago = sender.Tag
-        If Val(sender.Tag) = 16 Then
+        If Val(sender.Tag) = CuponService.MEDIO_CUPON Then
             If Not _cargandoMetodos Then RedimirCuponEnCaja()
         Else
             TxtPago.Enabled = True
@@ -554,7 +554,7 @@ Public Class CobrarCaja
             Dim red As CuponService.ResultadoRedencion = fRedim.Redimido
             Dim iu As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
             Dim sec As Integer = Val(Conexion.BuscarDato("select max(Secuencia) from tbl_pagosp where id_terminal=" & Conexion.Lblterminal & " and Id_venta=" & Conexion.LblCorrelativo & " and tipdoc='" & Conexion.TipDoc & "'", 0)) + 1
-            BDTools.UpdateRegistrosS("insert ignore into tbl_pagosp values(" & Conexion.Lblterminal & "," & Conexion.LblCorrelativo & "," & sec & "," & CDbl(LblTotal.Text) & "," & 16 & "," & red.Aplicado.ToString(iu) & "," & red.Aplicado.ToString(iu) & ",0,'" & red.IdCupon.Replace("'", "") & "',1,0," & Conexion.Tc & ",'" & Conexion.TipDoc & "','CUPON','')")
+            BDTools.UpdateRegistrosS("insert ignore into tbl_pagosp values(" & Conexion.Lblterminal & "," & Conexion.LblCorrelativo & "," & sec & "," & CDbl(LblTotal.Text) & "," & CuponService.MEDIO_CUPON & "," & red.Aplicado.ToString(iu) & "," & red.Aplicado.ToString(iu) & ",0,'" & red.IdCupon.Replace("'", "") & "',1,0," & Conexion.Tc & ",'" & Conexion.TipDoc & "','CUPON','')")
 
             ' Imprime la constancia de uso del cupón y actualiza el saldo visible
             ImprimirUsoCupon(red)
@@ -1074,7 +1074,7 @@ Public Class CobrarCaja
         ' Si la ventana se cerró sola, el pedido se concluyó; si sigue abierta verifica
         If Not Me.IsDisposed Then
             Dim cnO = Conexion.BuscarDato("select Estado from tbl_pedidoh where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo, 0)
-            If cnO IsNot Nothing AndAlso IsNumeric(cnO) AndAlso CInt(cnO) <> 6 Then
+            If cnO IsNot Nothing AndAlso IsNumeric(cnO) AndAlso CInt(cnO) <> Enu_EstadoPedido.Cobrado Then
                 MessageBox.Show(Me, "NO se registró el cobro: la mesa sigue ABIERTA." & vbCrLf & "Revise que la caja esté abierta e intente nuevamente.", "Anotar el cobro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If

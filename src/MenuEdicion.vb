@@ -205,7 +205,7 @@ Module MenuEdicion
         Try
             ' A missing header reads as estado 1 and a query error returns False, so in both cases
             ' the order is treated as not locked.
-            Return Val(BuscarDato("select ifnull((select estado from tbl_pedidoh where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & "),1)", 0)) = 2
+            Return Val(BuscarDato("select ifnull((select estado from tbl_pedidoh where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & "),1)", 0)) = Enu_EstadoPedido.Impreso
         Catch
             Return False
         End Try

@@ -238,11 +238,11 @@ Public Class frmBuscarOrden
 
                 ' States 0–4 and any other value keep the default colour.
                 Select Case estado
-                    Case 5, 6
+                    Case Enu_EstadoPedido.Facturado, Enu_EstadoPedido.Cobrado
                         item.ForeColor = Color.FromArgb(120, 120, 120)  ' ya cobrada
-                    Case 7
+                    Case Enu_EstadoPedido.ListoParaRecoger
                         item.ForeColor = Color.FromArgb(13, 110, 106)   ' lista para cobrar
-                    Case 99
+                    Case Enu_EstadoPedido.Anulado
                         item.ForeColor = Color.FromArgb(192, 57, 43)    ' anulada
                 End Select
 
@@ -295,12 +295,12 @@ Public Class frmBuscarOrden
     ' Nombres de los estados de tbl_pedidoh; los demás se muestran por número.
     Private Shared Function NombreEstado(e As Integer) As String
         Select Case e
-            Case 0, 1, 2 : Return "Abierta"
-            Case 4       : Return "Guiada"
-            Case 5       : Return "Cobrada"
-            Case 6       : Return "Cobrada s/comp."
-            Case 7       : Return "Lista"
-            Case 99      : Return "Anulada"
+            Case Enu_EstadoPedido.Pendiente, Enu_EstadoPedido.Nuevo, Enu_EstadoPedido.Impreso : Return "Abierta"
+            Case Enu_EstadoPedido.Guiado : Return "Guiada"
+            Case Enu_EstadoPedido.Facturado : Return "Cobrada"
+            Case Enu_EstadoPedido.Cobrado : Return "Cobrada s/comp."
+            Case Enu_EstadoPedido.ListoParaRecoger : Return "Lista"
+            Case Enu_EstadoPedido.Anulado : Return "Anulada"
             Case Else    : Return "Estado " & CStr(e)
         End Select
     End Function

@@ -110,7 +110,7 @@ Public Class frmEmitirCupon
             ' Medios que pueden cobrar la venta del cupón.
             Dim dt = DatabaseHelper.ExecuteQuery(
                 "SELECT id, descripcion FROM tbl_metodos WHERE grupo = 0 AND Estado = 1 AND id <> @c ORDER BY id",
-                {MySqlParameterHelper.CreateParameter("@c", 16, Nothing)})
+                {MySqlParameterHelper.CreateParameter("@c", CuponService.MEDIO_CUPON, Nothing)})
             cboMedio.DisplayMember = "descripcion"
             cboMedio.ValueMember = "id"
             cboMedio.DataSource = dt

@@ -232,11 +232,11 @@ Public Class Acuenta
             CmdAperturar.Enabled = False
         Else
             If monto > total Then
-                LblVuelto.Text = Format(CDbl(monto - total), "N2")
+                LblVuelto.Text = Format(monto - total, "N2")
                 LblSaldo.Text = "0.00"
             ElseIf monto < total Then
                 LblVuelto.Text = "0.00"
-                LblSaldo.Text = Format(CDbl(total - monto), "N2")
+                LblSaldo.Text = Format(total - monto, "N2")
             Else
                 LblVuelto.Text = "0.00"
                 LblSaldo.Text = "0.00"

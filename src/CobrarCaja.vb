@@ -819,7 +819,7 @@ Public Class CobrarCaja
         ' Cobro SIN comprobante ("anotar el cobro"): se concluye el pedido sin documento
         ' (Estado 6 + caja consolidada) y se libera la mesa
         If SoloCobrar OrElse tmpr = 1 AndAlso clts > 0 And TipDoc = "03" Or clto = 1 Then
-            Dim cort As String = If(Val(TxtDocumento.Text) > 0, TxtDocumento.Text.ToString.PadLeft(6, "0"), LblCorrelativo.ToString.PadLeft(6, "0"))
+            Dim cort As String = If(Val(TxtDocumento.Text) > 0, TxtDocumento.Text.PadLeft(6, "0"), LblCorrelativo.ToString.PadLeft(6, "0"))
             BDTools.UpdateRegistrosS("update tbl_pedidod set estado=6 where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=6, comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & cort & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             ' Registra el cobro (todos los pagos que ya entraron por esta mesa) en la caja
@@ -1107,7 +1107,7 @@ Public Class CobrarCaja
             TxtPago.Enabled = False
 
             BDTools.UpdateRegistrosS("update tbl_pedidod set estado=5 where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
-            BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=5,comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & TxtDocumento.Text.ToString.PadLeft(6, "0") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
+            BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=5,comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & TxtDocumento.Text.PadLeft(6, "0") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             BDTools.UpdateRegistrosS("update tbl_ventah set estado=3 where id_terminal=" & Lblterminal & " and id_venta=" & TxtDocumento.Text & " and tipdoc='" & Conexion.TipDoc & "'")
             BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(" & Lblterminal & ", " & TxtDocumento.Text & ", '" & Conexion.TipDoc & "');")
             Dim objApert As Object = Conexion.BuscarDato(String.Format("SELECT id FROM tbl_cajah WHERE estado=0 AND serie={0} ORDER BY id DESC LIMIT 1", Lblterminal), 0)

@@ -155,7 +155,7 @@ Public Class ValidarTarjeta
                         idFatorOferta = row("factor")
                         ' "##,#00.00" keeps at least two integer digits: 5 shows "05.00", 1234.5
                         ' shows "1,234.50".
-                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
                         CmdValidar.Enabled = True
                     Next
                 End If
@@ -172,7 +172,7 @@ Public Class ValidarTarjeta
                         IdOfertadisponible = row("id")
                         IdTipoOferta = row("tipo")
                         idFatorOferta = row("factor")
-                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
                         CmdValidar.Enabled = True
                     Next
                 End If
@@ -238,13 +238,13 @@ Public Class ValidarTarjeta
             reader.Load(ReceiveStream)
             ' A missing node makes Item(0) Nothing and throws. Fields set before the failure keep
             ' their new values, and the error is only logged.
-            Dim bank As String = reader.SelectNodes("/result/bank").Item(0).InnerText.ToString.ToUpper
+            Dim bank As String = reader.SelectNodes("/result/bank").Item(0).InnerText.ToUpper
             Lblbanco.Text = bank
-            Card = reader.SelectNodes("/result/card").Item(0).InnerText.ToString.ToUpper
-            [Type] = reader.SelectNodes("/result/type").Item(0).InnerText.ToString.ToUpper
-            Level = reader.SelectNodes("/result/level").Item(0).InnerText.ToString.ToUpper
-            Country = reader.SelectNodes("/result/country").Item(0).InnerText.ToString.ToUpper
-            Valid = reader.SelectNodes("/result/valid").Item(0).InnerText.ToString.ToUpper
+            Card = reader.SelectNodes("/result/card").Item(0).InnerText.ToUpper
+            [Type] = reader.SelectNodes("/result/type").Item(0).InnerText.ToUpper
+            Level = reader.SelectNodes("/result/level").Item(0).InnerText.ToUpper
+            Country = reader.SelectNodes("/result/country").Item(0).InnerText.ToUpper
+            Valid = reader.SelectNodes("/result/valid").Item(0).InnerText.ToUpper
             End Using
             End Using
 
@@ -306,7 +306,7 @@ Public Class ValidarTarjeta
             IdOfertadisponible = ds.Tables(0).Rows(0)("id")
             IdTipoOferta = ds.Tables(0).Rows(0)("tipo")
             idFatorOferta = ds.Tables(0).Rows(0)("factor")
-            LblOferta.Text = LblOferta.Text & " " & ds.Tables(0).Rows(0)("DESCRIPCION").ToString & " de " & Format(CDbl(ds.Tables(0).Rows(0)("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+            LblOferta.Text = LblOferta.Text & " " & ds.Tables(0).Rows(0)("DESCRIPCION").ToString & " de " & Format(CDbl(ds.Tables(0).Rows(0)("factor")), "##,#00.00").Trim & "%" & vbCrLf
             CmdValidar.Enabled = True
 
         End If

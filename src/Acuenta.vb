@@ -126,17 +126,17 @@ Public Class Acuenta
         End If
 
         ' Guardar pago en tbl_pagoacuenta
-        Dim vuelto As Double = 0
+        Dim montoAplicado As Double = 0
         ' Stores the amount applied to the order, not the change. Total 100 paid with 150 gives
         ' Saldo 0, so 100 is stored. Total 100 paid with 40 gives Saldo 60, so 40 is stored.
         If Saldo = 0 Then
-            vuelto = Total - Saldo
+            montoAplicado = Total - Saldo
         ElseIf Saldo > 0 Then
-            vuelto = Monto
+            montoAplicado = Monto
         End If
 
         ' INSERT IGNORE skips a row that hits an existing key without raising an error.
-        BDTools.UpdateRegistrosS("INSERT IGNORE INTO tbl_pagoacuenta (`id_terminal`, `Pedido`, `Tipdoc`, `id_Venta`, `Monto`) VALUES (" + LblSerie.Text + ", " + LblPedido.Text + ", '" & DtTipo.SelectedValue & "', " & Lbldocumento.Text & ", " & vuelto.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")")
+        BDTools.UpdateRegistrosS("INSERT IGNORE INTO tbl_pagoacuenta (`id_terminal`, `Pedido`, `Tipdoc`, `id_Venta`, `Monto`) VALUES (" + LblSerie.Text + ", " + LblPedido.Text + ", '" & DtTipo.SelectedValue & "', " & Lbldocumento.Text & ", " & montoAplicado.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")")
 
         ' Generar flujo de documentos de pago a cuenta (Evento='Y')
         Try
@@ -175,9 +175,9 @@ Public Class Acuenta
         If rs4.Tables(0).Rows.Count = 1 Then
             ' The change is formatted with two decimals and a dot so the SQL literal parses under
             ' comma cultures. Paying 150 on 100 gives 50.00.
-            BDTools.UpdateRegistrosS("INSERT IGNORE INTO tbl_pagos VALUES(" & Lblterminal & "," & Lbldocumento.Text & "," & Secuencia & "," & Total.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & MetodoPago & "," & vuelto.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Monto.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & (Monto - Total).ToString("F2").Replace(",", ".") & ",'" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(TxtCardnumber.Text.ToUpper) & "',1,0," & Tc.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & TipDoc & "')")
+            BDTools.UpdateRegistrosS("INSERT IGNORE INTO tbl_pagos VALUES(" & Lblterminal & "," & Lbldocumento.Text & "," & Secuencia & "," & Total.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & MetodoPago & "," & montoAplicado.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Monto.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & (Monto - Total).ToString("F2").Replace(",", ".") & ",'" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(TxtCardnumber.Text.ToUpper) & "',1,0," & Tc.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & TipDoc & "')")
         ElseIf rs4.Tables(0).Rows.Count = 0 Then
-            BDTools.UpdateRegistrosS("INSERT INTO tbl_temporales (id_serie, id_pedido, id_tpago, FechaHora, Monto) VALUES (" & Lblterminal & ", " & LblCorrelativo & "," & MetodoPago & ", now(), " & vuelto.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") ON DUPLICATE KEY UPDATE Monto = Monto + VALUES(Monto)")
+            BDTools.UpdateRegistrosS("INSERT INTO tbl_temporales (id_serie, id_pedido, id_tpago, FechaHora, Monto) VALUES (" & Lblterminal & ", " & LblCorrelativo & "," & MetodoPago & ", now(), " & montoAplicado.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") ON DUPLICATE KEY UPDATE Monto = Monto + VALUES(Monto)")
         End If
 
         ' Imprimir el ticket del pago a cuenta

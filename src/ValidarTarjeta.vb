@@ -5,7 +5,7 @@ Imports System.Xml
 Public Class ValidarTarjeta
     Private IdOfertadisponible As Integer = 0
     Private IdTipoOferta As Integer = 0
-    Private idFatorOferta As Double = 0
+    Private FactorOferta As Double = 0
     Private Salta As Boolean = False
     Private CuentaChar As Integer = 0
     Private Card As String = ""
@@ -112,7 +112,7 @@ Public Class ValidarTarjeta
         ' validamos si debemos eliminar o aceptar la tarjeta
 
         If CmdValidar.Text = "Aceptar" Then
-            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & idFatorOferta.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
+            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & FactorOferta.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
         End If
         If CmdValidar.Text = "Eliminar" Then
             BDTools.UpdateRegistrosC("DELETE FROM tbl_cardpromo WHERE  serie=" & Conexion.Lblterminal & " AND pedido=" & Conexion.LblCorrelativo & " and bin='" & EscapeSql(TxtCard.Text) & "'")
@@ -152,7 +152,7 @@ Public Class ValidarTarjeta
                     For Each row In ds.Tables(0).Rows
                         IdOfertadisponible = row("id")
                         IdTipoOferta = row("tipo")
-                        idFatorOferta = row("factor")
+                        FactorOferta = row("factor")
                         ' "##,#00.00" keeps at least two integer digits: 5 shows "05.00", 1234.5
                         ' shows "1,234.50".
                         LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
@@ -171,7 +171,7 @@ Public Class ValidarTarjeta
                     For Each row In ds.Tables(0).Rows
                         IdOfertadisponible = row("id")
                         IdTipoOferta = row("tipo")
-                        idFatorOferta = row("factor")
+                        FactorOferta = row("factor")
                         LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
                         CmdValidar.Enabled = True
                     Next
@@ -305,7 +305,7 @@ Public Class ValidarTarjeta
         If ds.Tables(0).Rows.Count >= 1 Then
             IdOfertadisponible = ds.Tables(0).Rows(0)("id")
             IdTipoOferta = ds.Tables(0).Rows(0)("tipo")
-            idFatorOferta = ds.Tables(0).Rows(0)("factor")
+            FactorOferta = ds.Tables(0).Rows(0)("factor")
             LblOferta.Text = LblOferta.Text & " " & ds.Tables(0).Rows(0)("DESCRIPCION").ToString & " de " & Format(CDbl(ds.Tables(0).Rows(0)("factor")), "##,#00.00").Trim & "%" & vbCrLf
             CmdValidar.Enabled = True
 

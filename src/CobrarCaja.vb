@@ -960,19 +960,19 @@ Public Class CobrarCaja
         ' comprobante; el resto, si se anota también, concluye el pedido y se libera la mesa.
         Dim pagoCapturable As Double = 0
         Double.TryParse(TxtPago.Text, pagoCapturable)
-        Dim nos1 As String
+        Dim aviso As String
         If Not PedidoYaCubierto() AndAlso pagoCapturable > 0 AndAlso pagoCapturable < Conexion.SaldoPago - 0.005 Then
-            nos1 = "Se va a anotar un pago de S/ " & Format(pagoCapturable, "##,##0.00") & " SIN emitir comprobante." & vbCrLf & vbCrLf & _
+            aviso = "Se va a anotar un pago de S/ " & Format(pagoCapturable, "##,##0.00") & " SIN emitir comprobante." & vbCrLf & vbCrLf & _
                    "• Faltarán S/ " & Format(Conexion.SaldoPago - pagoCapturable, "##,##0.00") & " por cobrar: el pedido sigue abierto hasta cubrirlos." & vbCrLf & _
                    "• Si después se cobra el resto con Anotar, el pedido se concluye sin boleta ni factura." & vbCrLf & vbCrLf & "¿Continuar?"
         Else
-            nos1 = "Se va a cobrar SIN emitir comprobante." & vbCrLf & vbCrLf & _
+            aviso = "Se va a cobrar SIN emitir comprobante." & vbCrLf & vbCrLf & _
                    "• El cobro entra al arqueo de caja, con el pedido como referencia." & vbCrLf & _
                    "• La mercadería se descarga del almacén." & vbCrLf & _
                    "• El pedido queda concluido: después no se le puede emitir boleta ni factura." & vbCrLf & vbCrLf & _
                    "¿Continuar?"
         End If
-        If MessageBox.Show(Me, nos1, "Anotar el cobro", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Exit Sub
+        If MessageBox.Show(Me, aviso, "Anotar el cobro", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Exit Sub
 
         ' Si el cajero tecleó y aún no dio el botón del medio, se toma ese medio como el elegido
         If Not PedidoYaCubierto() Then
@@ -1073,8 +1073,8 @@ Public Class CobrarCaja
 
         ' Si la ventana se cerró sola, el pedido se concluyó; si sigue abierta verifica
         If Not Me.IsDisposed Then
-            Dim cnO = Conexion.BuscarDato("select Estado from tbl_pedidoh where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo, 0)
-            If cnO IsNot Nothing AndAlso IsNumeric(cnO) AndAlso CInt(cnO) <> Enu_EstadoPedido.Cobrado Then
+            Dim estadoPedido = Conexion.BuscarDato("select Estado from tbl_pedidoh where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo, 0)
+            If estadoPedido IsNot Nothing AndAlso IsNumeric(estadoPedido) AndAlso CInt(estadoPedido) <> Enu_EstadoPedido.Cobrado Then
                 MessageBox.Show(Me, "NO se registró el cobro: la mesa sigue ABIERTA." & vbCrLf & "Revise que la caja esté abierta e intente nuevamente.", "Anotar el cobro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If

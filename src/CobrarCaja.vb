@@ -254,7 +254,7 @@ Public Class CobrarCaja
     ' Dibuja un botón-radio por cada medio de pago activo (el cupón sólo si hay cupones vigentes)
     Public Sub MetodosLoad(Optional autoSeleccionar As Boolean = True)
         Dim ds As New DataSet
-        ds = BDTools.CargaDS("Select id, descripcion from tbl_metodos where estado=1 AND GRUPO=0   AND (id <> " & 16 & " OR EXISTS(        SELECT 1 FROM tbl_cuponh WHERE Estado=0 AND (Vencimiento IS NULL OR Vencimiento>=CURDATE()))) order by descripcion")
+        ds = BDTools.CargaDS("Select id, descripcion from tbl_metodos where estado=1 AND GRUPO=0   AND (id <> " & CuponService.MEDIO_CUPON & " OR EXISTS(        SELECT 1 FROM tbl_cuponh WHERE Estado=0 AND (Vencimiento IS NULL OR Vencimiento>=CURDATE()))) order by descripcion")
         pan_pag.Controls.Clear()
         Dim primero As RadioButton = Nothing
         Dim efectivo As RadioButton = Nothing
@@ -303,7 +303,7 @@ Public Class CobrarCaja
         Dim rb As RadioButton = TryCast(sender, RadioButton)
         If rb IsNot Nothing AndAlso Not rb.Checked Then Exit Sub
         MetodoPago = sender.Tag
-        If Val(sender.Tag) = 16 Then
+        If Val(sender.Tag) = CuponService.MEDIO_CUPON Then
             If Not _cargandoMetodos Then RedimirCuponEnCaja()
         Else
             TxtPago.Enabled = True
@@ -554,7 +554,7 @@ Public Class CobrarCaja
             Dim red As CuponService.ResultadoRedencion = fRedim.Redimido
             Dim iu As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
             Dim sec As Integer = Val(Conexion.BuscarDato("select max(Secuencia) from tbl_pagosp where id_terminal=" & Conexion.Lblterminal & " and Id_venta=" & Conexion.LblCorrelativo & " and tipdoc='" & Conexion.TipDoc & "'", 0)) + 1
-            BDTools.UpdateRegistrosS("insert ignore into tbl_pagosp values(" & Conexion.Lblterminal & "," & Conexion.LblCorrelativo & "," & sec & "," & CDbl(LblTotal.Text) & "," & 16 & "," & red.Aplicado.ToString(iu) & "," & red.Aplicado.ToString(iu) & ",0,'" & red.IdCupon.Replace("'", "") & "',1,0," & Conexion.Tc & ",'" & Conexion.TipDoc & "','CUPON','')")
+            BDTools.UpdateRegistrosS("insert ignore into tbl_pagosp values(" & Conexion.Lblterminal & "," & Conexion.LblCorrelativo & "," & sec & "," & CDbl(LblTotal.Text) & "," & CuponService.MEDIO_CUPON & "," & red.Aplicado.ToString(iu) & "," & red.Aplicado.ToString(iu) & ",0,'" & red.IdCupon.Replace("'", "") & "',1,0," & Conexion.Tc & ",'" & Conexion.TipDoc & "','CUPON','')")
 
             ' Imprime la constancia de uso del cupón y actualiza el saldo visible
             ImprimirUsoCupon(red)
@@ -819,7 +819,7 @@ Public Class CobrarCaja
         ' Cobro SIN comprobante ("anotar el cobro"): se concluye el pedido sin documento
         ' (Estado 6 + caja consolidada) y se libera la mesa
         If SoloCobrar OrElse tmpr = 1 AndAlso clts > 0 And TipDoc = "03" Or clto = 1 Then
-            Dim cort As String = If(Val(TxtDocumento.Text) > 0, TxtDocumento.Text.ToString.PadLeft(6, "0"), LblCorrelativo.ToString.PadLeft(6, "0"))
+            Dim cort As String = If(Val(TxtDocumento.Text) > 0, TxtDocumento.Text.PadLeft(6, "0"), LblCorrelativo.ToString.PadLeft(6, "0"))
             BDTools.UpdateRegistrosS("update tbl_pedidod set estado=6 where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=6, comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & cort & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             ' Registra el cobro (todos los pagos que ya entraron por esta mesa) en la caja
@@ -960,19 +960,19 @@ Public Class CobrarCaja
         ' comprobante; el resto, si se anota también, concluye el pedido y se libera la mesa.
         Dim pagoCapturable As Double = 0
         Double.TryParse(TxtPago.Text, pagoCapturable)
-        Dim nos1 As String
+        Dim aviso As String
         If Not PedidoYaCubierto() AndAlso pagoCapturable > 0 AndAlso pagoCapturable < Conexion.SaldoPago - 0.005 Then
-            nos1 = "Se va a anotar un pago de S/ " & Format(pagoCapturable, "##,##0.00") & " SIN emitir comprobante." & vbCrLf & vbCrLf & _
+            aviso = "Se va a anotar un pago de S/ " & Format(pagoCapturable, "##,##0.00") & " SIN emitir comprobante." & vbCrLf & vbCrLf & _
                    "• Faltarán S/ " & Format(Conexion.SaldoPago - pagoCapturable, "##,##0.00") & " por cobrar: el pedido sigue abierto hasta cubrirlos." & vbCrLf & _
                    "• Si después se cobra el resto con Anotar, el pedido se concluye sin boleta ni factura." & vbCrLf & vbCrLf & "¿Continuar?"
         Else
-            nos1 = "Se va a cobrar SIN emitir comprobante." & vbCrLf & vbCrLf & _
+            aviso = "Se va a cobrar SIN emitir comprobante." & vbCrLf & vbCrLf & _
                    "• El cobro entra al arqueo de caja, con el pedido como referencia." & vbCrLf & _
                    "• La mercadería se descarga del almacén." & vbCrLf & _
                    "• El pedido queda concluido: después no se le puede emitir boleta ni factura." & vbCrLf & vbCrLf & _
                    "¿Continuar?"
         End If
-        If MessageBox.Show(Me, nos1, "Anotar el cobro", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Exit Sub
+        If MessageBox.Show(Me, aviso, "Anotar el cobro", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Exit Sub
 
         ' Si el cajero tecleó y aún no dio el botón del medio, se toma ese medio como el elegido
         If Not PedidoYaCubierto() Then
@@ -1073,8 +1073,8 @@ Public Class CobrarCaja
 
         ' Si la ventana se cerró sola, el pedido se concluyó; si sigue abierta verifica
         If Not Me.IsDisposed Then
-            Dim cnO = Conexion.BuscarDato("select Estado from tbl_pedidoh where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo, 0)
-            If cnO IsNot Nothing AndAlso IsNumeric(cnO) AndAlso CInt(cnO) <> 6 Then
+            Dim estadoPedido = Conexion.BuscarDato("select Estado from tbl_pedidoh where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo, 0)
+            If estadoPedido IsNot Nothing AndAlso IsNumeric(estadoPedido) AndAlso CInt(estadoPedido) <> Enu_EstadoPedido.Cobrado Then
                 MessageBox.Show(Me, "NO se registró el cobro: la mesa sigue ABIERTA." & vbCrLf & "Revise que la caja esté abierta e intente nuevamente.", "Anotar el cobro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If
@@ -1107,7 +1107,7 @@ Public Class CobrarCaja
             TxtPago.Enabled = False
 
             BDTools.UpdateRegistrosS("update tbl_pedidod set estado=5 where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
-            BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=5,comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & TxtDocumento.Text.ToString.PadLeft(6, "0") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
+            BDTools.UpdateRegistrosS("update tbl_pedidoh set estado=5,comentarios='" & TipDoc & ":" & Lblterminal.ToString.PadLeft(3, "0") & "-" & TxtDocumento.Text.PadLeft(6, "0") & "' where id_terminal=" & Lblterminal & " and id_venta=" & LblCorrelativo & " and estado NOT IN (5,6,96,99)")
             BDTools.UpdateRegistrosS("update tbl_ventah set estado=3 where id_terminal=" & Lblterminal & " and id_venta=" & TxtDocumento.Text & " and tipdoc='" & Conexion.TipDoc & "'")
             BDTools.UpdateRegistrosS("CALL sp_Cuentasxcobrar(" & Lblterminal & ", " & TxtDocumento.Text & ", '" & Conexion.TipDoc & "');")
             Dim objApert As Object = Conexion.BuscarDato(String.Format("SELECT id FROM tbl_cajah WHERE estado=0 AND serie={0} ORDER BY id DESC LIMIT 1", Lblterminal), 0)

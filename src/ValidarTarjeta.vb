@@ -5,7 +5,7 @@ Imports System.Xml
 Public Class ValidarTarjeta
     Private IdOfertadisponible As Integer = 0
     Private IdTipoOferta As Integer = 0
-    Private idFatorOferta As Double = 0
+    Private FactorOferta As Double = 0
     Private Salta As Boolean = False
     Private CuentaChar As Integer = 0
     Private Card As String = ""
@@ -112,7 +112,7 @@ Public Class ValidarTarjeta
         ' validamos si debemos eliminar o aceptar la tarjeta
 
         If CmdValidar.Text = "Aceptar" Then
-            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & idFatorOferta.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
+            BDTools.UpdateRegistrosC("INSERT ignore INTO tbl_cardpromo (serie,pedido,id_oferta, tipo, factor,Bin,Brand,BANCO) VALUES (" & Conexion.Lblterminal & ", " & Conexion.LblCorrelativo & ", " & IdOfertadisponible & "," & IdTipoOferta & "," & FactorOferta.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & EscapeSql(TxtCard.Text) & "', '" & EscapeSql(dtCupon.Text) & "','" & EscapeSql(Lblbanco.Text) & "')")
         End If
         If CmdValidar.Text = "Eliminar" Then
             BDTools.UpdateRegistrosC("DELETE FROM tbl_cardpromo WHERE  serie=" & Conexion.Lblterminal & " AND pedido=" & Conexion.LblCorrelativo & " and bin='" & EscapeSql(TxtCard.Text) & "'")
@@ -152,10 +152,10 @@ Public Class ValidarTarjeta
                     For Each row In ds.Tables(0).Rows
                         IdOfertadisponible = row("id")
                         IdTipoOferta = row("tipo")
-                        idFatorOferta = row("factor")
+                        FactorOferta = row("factor")
                         ' "##,#00.00" keeps at least two integer digits: 5 shows "05.00", 1234.5
                         ' shows "1,234.50".
-                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
                         CmdValidar.Enabled = True
                     Next
                 End If
@@ -171,8 +171,8 @@ Public Class ValidarTarjeta
                     For Each row In ds.Tables(0).Rows
                         IdOfertadisponible = row("id")
                         IdTipoOferta = row("tipo")
-                        idFatorOferta = row("factor")
-                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+                        FactorOferta = row("factor")
+                        LblOferta.Text = LblOferta.Text & " " & row("DESCRIPCION").ToString & " de " & Format(CDbl(row("factor")), "##,#00.00").Trim & "%" & vbCrLf
                         CmdValidar.Enabled = True
                     Next
                 End If
@@ -238,13 +238,13 @@ Public Class ValidarTarjeta
             reader.Load(ReceiveStream)
             ' A missing node makes Item(0) Nothing and throws. Fields set before the failure keep
             ' their new values, and the error is only logged.
-            Dim bank As String = reader.SelectNodes("/result/bank").Item(0).InnerText.ToString.ToUpper
+            Dim bank As String = reader.SelectNodes("/result/bank").Item(0).InnerText.ToUpper
             Lblbanco.Text = bank
-            Card = reader.SelectNodes("/result/card").Item(0).InnerText.ToString.ToUpper
-            [Type] = reader.SelectNodes("/result/type").Item(0).InnerText.ToString.ToUpper
-            Level = reader.SelectNodes("/result/level").Item(0).InnerText.ToString.ToUpper
-            Country = reader.SelectNodes("/result/country").Item(0).InnerText.ToString.ToUpper
-            Valid = reader.SelectNodes("/result/valid").Item(0).InnerText.ToString.ToUpper
+            Card = reader.SelectNodes("/result/card").Item(0).InnerText.ToUpper
+            [Type] = reader.SelectNodes("/result/type").Item(0).InnerText.ToUpper
+            Level = reader.SelectNodes("/result/level").Item(0).InnerText.ToUpper
+            Country = reader.SelectNodes("/result/country").Item(0).InnerText.ToUpper
+            Valid = reader.SelectNodes("/result/valid").Item(0).InnerText.ToUpper
             End Using
             End Using
 
@@ -305,8 +305,8 @@ Public Class ValidarTarjeta
         If ds.Tables(0).Rows.Count >= 1 Then
             IdOfertadisponible = ds.Tables(0).Rows(0)("id")
             IdTipoOferta = ds.Tables(0).Rows(0)("tipo")
-            idFatorOferta = ds.Tables(0).Rows(0)("factor")
-            LblOferta.Text = LblOferta.Text & " " & ds.Tables(0).Rows(0)("DESCRIPCION").ToString & " de " & Format(CDbl(ds.Tables(0).Rows(0)("factor")), "##,#00.00").ToString.Trim & "%" & vbCrLf
+            FactorOferta = ds.Tables(0).Rows(0)("factor")
+            LblOferta.Text = LblOferta.Text & " " & ds.Tables(0).Rows(0)("DESCRIPCION").ToString & " de " & Format(CDbl(ds.Tables(0).Rows(0)("factor")), "##,#00.00").Trim & "%" & vbCrLf
             CmdValidar.Enabled = True
 
         End If

@@ -88,7 +88,7 @@ Module Baja
         BajarXML += " </cac:AccountingSupplierParty>" & vbCrLf
 
 
-        Dim Detste As String = ""
+        Dim lineasBaja As String = ""
 
         Dim dsD As New DataSet
 
@@ -109,10 +109,10 @@ Module Baja
             ' Lines are numbered from 1 in the order the query returns them. When nothing matches,
             ' the notice is still written, just with no VoidedDocumentsLine.
             K += 1
-            Detste += Detalle(K, Actual(0), Actual(1), Actual(2))
+            lineasBaja += Detalle(K, Actual(0), Actual(1), Actual(2))
         Next
 
-        BajarXML += Detste
+        BajarXML += lineasBaja
 
         BajarXML += "</VoidedDocuments>"
 
@@ -212,7 +212,7 @@ Module Baja
         BajarXML += " </cac:AccountingSupplierParty>" & vbCrLf
 
 
-        Dim Detste As String = ""
+        Dim lineasBaja As String = ""
 
         Dim dsD As New DataSet
 
@@ -223,10 +223,10 @@ Module Baja
 
         For Each Actual As DataRow In dsD.Tables(0).Rows
             K += 1
-            Detste += Detalle(K, Actual(0), Actual(1), Actual(2))
+            lineasBaja += Detalle(K, Actual(0), Actual(1), Actual(2))
         Next
 
-        BajarXML += Detste
+        BajarXML += lineasBaja
 
         BajarXML += "</VoidedDocuments>"
 
@@ -250,17 +250,17 @@ Module Baja
     ''' reason.
     ''' </summary>
     Private Function Detalle(ByVal linea As Integer, ByVal td As String, ByVal sr As String, ByVal cr As String) As String
-        Dim Desga As String = ""
+        Dim lineaBaja As String = ""
 
-        Desga += " <sac:VoidedDocumentsLine>" & vbCrLf
-        Desga += "<cbc:LineID>" & linea & "</cbc:LineID>" & vbCrLf
-        Desga += " <cbc:DocumentTypeCode>" & td & "</cbc:DocumentTypeCode>" & vbCrLf
-        Desga += " <sac:DocumentSerialID>" & sr & "</sac:DocumentSerialID>" & vbCrLf
-        Desga += "<sac:DocumentNumberID>" & cr & "</sac:DocumentNumberID>" & vbCrLf
-        Desga += " <sac:VoidReasonDescription>ANULACIÓN DE OPERACIÓN</sac:VoidReasonDescription>" & vbCrLf
-        Desga += " </sac:VoidedDocumentsLine>" & vbCrLf
+        lineaBaja += " <sac:VoidedDocumentsLine>" & vbCrLf
+        lineaBaja += "<cbc:LineID>" & linea & "</cbc:LineID>" & vbCrLf
+        lineaBaja += " <cbc:DocumentTypeCode>" & td & "</cbc:DocumentTypeCode>" & vbCrLf
+        lineaBaja += " <sac:DocumentSerialID>" & sr & "</sac:DocumentSerialID>" & vbCrLf
+        lineaBaja += "<sac:DocumentNumberID>" & cr & "</sac:DocumentNumberID>" & vbCrLf
+        lineaBaja += " <sac:VoidReasonDescription>ANULACIÓN DE OPERACIÓN</sac:VoidReasonDescription>" & vbCrLf
+        lineaBaja += " </sac:VoidedDocumentsLine>" & vbCrLf
 
-        Return Desga
+        Return lineaBaja
     End Function
 
 

@@ -348,9 +348,9 @@ Module Boleta21
 
             'AGREGAMOS EL DETALLE DE LA FACTURA ELECTRONICA
             '/////////////////////////////////////////////////////////////////////////////////////////
-            Dim igy As Integer = 0, tafe As String = "10", tafa As String = "01", codaf As String = "1000", gravado As String = "IGV"
+            Dim nroLinea As Integer = 0, tafe As String = "10", tafa As String = "01", codaf As String = "1000", gravado As String = "IGV"
             Dim vfor As String = "VAT", vaf As String = "S", iuni As Double = 0
-            Dim il As UblLarsen.Ubl2.Cac.InvoiceLineType, n4 As String, log As New List(Of UblLarsen.Ubl2.Cac.InvoiceLineType)
+            Dim il As UblLarsen.Ubl2.Cac.InvoiceLineType, n4 As String, lineas As New List(Of UblLarsen.Ubl2.Cac.InvoiceLineType)
             ' The count includes both taxed and free rows, matching the number of InvoiceLine
             ' entries built below.
             NuevoInvoice.LineCountNumeric = ds.Tables(0).Rows.Count
@@ -361,7 +361,7 @@ Module Boleta21
                 If row2("flag").ToString = "B" Or row2("flag").ToString = "R" Or row2("flag").ToString = "V" Then tafe = "31" : gravado = "GRA" : vfor = "FRE" : vaf = "Z" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00")) Else tafe = "10" : gravado = "IGV" : vfor = "VAT" : vaf = "S" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00"))
                 If tafe = "31" Then tafa = "02" Else tafa = "01"
                 If tafa = "01" Then codaf = "1000" Else codaf = "9996"
-                igy = igy + 1
+                nroLinea = nroLinea + 1
                 Dim monv As Double
                 ' monv is the unit price without IGV. With precio 59 and FactorIGV 18, monv is
                 ' 50.00. Free lines get 0: their value goes in the alternative price.
@@ -371,7 +371,7 @@ Module Boleta21
                 n4 = Conexion.BuscarDato("select ifnull((select sunat from tbl_umedida where abreviatura='" & SqlTexto(row2("umedida").ToString) & "'),' ')", 0)
                 il = New UblLarsen.Ubl2.Cac.InvoiceLineType()
                 ' Line IDs run from 1 in the order the query sorted the rows.
-                il.ID = igy
+                il.ID = nroLinea
                 il.InvoicedQuantity = New UblLarsen.Ubl2.Udt.QuantityType With {.unitCode = n4, .Value = CDec(Format(row2.Item("cantidad"), "###,##00.00"))}
                 il.LineExtensionAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(row2.Item("subtot"), "###,##00.00"))}
 
@@ -397,9 +397,9 @@ Module Boleta21
                 'INGRESAMOS EL PRECIO DE LA UNIDAD
                 il.Price = New UblLarsen.Ubl2.Cac.PriceType With {.PriceAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(monv), "###,##00.00"))}}
 
-                log.Add(il)
+                lineas.Add(il)
             Next
-            NuevoInvoice.InvoiceLine = log.ToArray
+            NuevoInvoice.InvoiceLine = lineas.ToArray
             Return NuevoInvoice
         Else
             Return Nothing

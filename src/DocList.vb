@@ -21,8 +21,8 @@ Public Class DocList
         Dim Docu As New MySqlParameter("?Documento", MySqlDbType.Int32)
         Docu.Value = Documento : Docu.Direction = ParameterDirection.Input : cmd.Parameters.Add(Docu)
 
-        Dim jnulak As New MySqlParameter("?Liberar", MySqlDbType.Int32)
-        jnulak.Value = Anula : jnulak.Direction = ParameterDirection.Input : cmd.Parameters.Add(jnulak)
+        Dim liberar As New MySqlParameter("?Liberar", MySqlDbType.Int32)
+        liberar.Value = Anula : liberar.Direction = ParameterDirection.Input : cmd.Parameters.Add(liberar)
 
         Try
             registros = cmd.ExecuteReader()

@@ -27,25 +27,25 @@ Module Invocador
         Else
 
         End If
-        Dim nginx As String
+        Dim subcarpeta As String
         If make.Length = 0 Then
-            nginx = System.Guid.NewGuid.ToString & "\"
+            subcarpeta = System.Guid.NewGuid.ToString & "\"
         Else
-            nginx = make & "\"
+            subcarpeta = make & "\"
         End If
 
 
-        existe = Directory.Exists(direcc & nginx)
+        existe = Directory.Exists(direcc & subcarpeta)
         If existe = False Then
-            My.Computer.FileSystem.CreateDirectory(direcc & nginx)
+            My.Computer.FileSystem.CreateDirectory(direcc & subcarpeta)
         Else
         End If
         ' The file is opened for append, so calling again with the same make adds another line
         ' instead of replacing the first.
-        Dim archi As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(direcc & nginx & "\ruc.dni", True)
+        Dim archi As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(direcc & subcarpeta & "\ruc.dni", True)
         archi.WriteLine(idcli)
         archi.Close()
-        Return direcc & nginx
+        Return direcc & subcarpeta
     End Function
     ''' <summary>
     ''' The behavior is the same as Creararchivo: folder creation, the ruc.dni append and a returned
@@ -60,23 +60,23 @@ Module Invocador
         Else
 
         End If
-        Dim nginx As String
+        Dim subcarpeta As String
         If make.Length = 0 Then
-            nginx = System.Guid.NewGuid.ToString & "\"
+            subcarpeta = System.Guid.NewGuid.ToString & "\"
         Else
-            nginx = make & "\"
+            subcarpeta = make & "\"
         End If
 
 
-        existe = Directory.Exists(direcc & nginx)
+        existe = Directory.Exists(direcc & subcarpeta)
         If existe = False Then
-            My.Computer.FileSystem.CreateDirectory(direcc & nginx)
+            My.Computer.FileSystem.CreateDirectory(direcc & subcarpeta)
         Else
         End If
-        Dim archi As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(direcc & nginx & "\ruc.dni", True)
+        Dim archi As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(direcc & subcarpeta & "\ruc.dni", True)
         archi.WriteLine(idcli)
         archi.Close()
-        Return direcc & nginx
+        Return direcc & subcarpeta
     End Function
     ''' <summary>
     ''' Each call gets a new GUID folder under Tmp with no ruc.dni, so temporary work from different
@@ -89,14 +89,14 @@ Module Invocador
             My.Computer.FileSystem.CreateDirectory(direcc)
         Else
         End If
-        Dim nginx As String = System.Guid.NewGuid.ToString & "\"
-        existe = Directory.Exists(direcc & nginx)
+        Dim subcarpeta As String = System.Guid.NewGuid.ToString & "\"
+        existe = Directory.Exists(direcc & subcarpeta)
         If existe = False Then
-            My.Computer.FileSystem.CreateDirectory(direcc & nginx)
+            My.Computer.FileSystem.CreateDirectory(direcc & subcarpeta)
         Else
 
         End If
-        Return direcc & nginx
+        Return direcc & subcarpeta
     End Function
     Public Function MakeFileXMLSignPrint(ByVal Tp As String, ByVal Sr As Integer, ByVal Cr As Integer, ByVal RutaDoc As String, Optional ByVal print As Boolean = True) As Boolean
         Dim nro_serie As String = ""

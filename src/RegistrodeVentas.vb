@@ -807,7 +807,7 @@ Public Class RegistrodeVentas
         Dim CFact As String = "0%"
 
         If Edocument.AcesoGerente() Then
-            Dim mener As New DataSet
+            Dim dsTotales As New DataSet
             ' The detail view has descripcion where the header view has comentarios. Swapping "
             ' comentarios " turns " AND comentarios like '%x%'" into " AND descripcion like
             ' '%x%'". The surrounding spaces keep other column names untouched.
@@ -816,16 +816,16 @@ Public Class RegistrodeVentas
             ' over sales as a whole percentage. For example, sales 1000, cost 700 and margin 280
             ' give a difference of 300, Redondeo 20 and Factor "28%". NULLIF turns zero sales into
             ' NULL, so the IFNULL shows "0%" instead of dividing by zero.
-            mener = BDTools.CargaDS("SELECT round(SUM(Totalv),2) TotalVenta, round(SUM(TotalC),2) TotalCosto, round(SUM(Totalv)-SUM(TotalC),2) RestaTotales, ifnull(round(SUM(margen),2),0) Margen, ifnull(round((SUM(Totalv)-SUM(TotalC)) -SUM(Margen),2),0) Redondeo, ifnull(concat(ROUND((sum(margen)/NULLIF(SUM(Totalv),0)*100),0),'%'),'0%') Factor FROM vw_detalleventaconsulta d WHERE d." & SQLVentas & filtroDetalle)
-            If mener.Tables(0).Rows.Count = 1 Then
-                TotR = mener.Tables(0).Rows(0).Item("Redondeo")
-                TotM = mener.Tables(0).Rows(0).Item("Margen")
-                CFact = mener.Tables(0).Rows(0).Item("Factor").ToString
+            dsTotales = BDTools.CargaDS("SELECT round(SUM(Totalv),2) TotalVenta, round(SUM(TotalC),2) TotalCosto, round(SUM(Totalv)-SUM(TotalC),2) RestaTotales, ifnull(round(SUM(margen),2),0) Margen, ifnull(round((SUM(Totalv)-SUM(TotalC)) -SUM(Margen),2),0) Redondeo, ifnull(concat(ROUND((sum(margen)/NULLIF(SUM(Totalv),0)*100),0),'%'),'0%') Factor FROM vw_detalleventaconsulta d WHERE d." & SQLVentas & filtroDetalle)
+            If dsTotales.Tables(0).Rows.Count = 1 Then
+                TotR = dsTotales.Tables(0).Rows(0).Item("Redondeo")
+                TotM = dsTotales.Tables(0).Rows(0).Item("Margen")
+                CFact = dsTotales.Tables(0).Rows(0).Item("Factor").ToString
                 LblRedondeo.Text = FormatNumber(TotR, 2)
                 LblMarneto.Text = FormatNumber(TotM, 2)
                 LblPorc.Text = CFact
             End If
-            mener.Dispose()
+            dsTotales.Dispose()
         End If
 
         ' Resumen en barra de estado: conteo de documentos y total
@@ -1083,11 +1083,11 @@ Public Class RegistrodeVentas
                             For Each ro In dtEnvio.Tables(0).Rows
                                 My.Application.DoEvents()
                                 Dim Rutas As String = Declaraciones.Ruta
-                                Dim revizap As New SendSunat
+                                Dim consultaSunat As New SendSunat
                                 ' Every pending ticket reuses the same temp.zip under
                                 ' Declaraciones.Ruta. The file is deleted after each row so the
                                 ' next status call starts clean.
-                                Dim Valida As String = revizap.GetStatusSunat(ro(7).ToString, Rutas & "temp.zip", ro(4).ToString)
+                                Dim Valida As String = consultaSunat.GetStatusSunat(ro(7).ToString, Rutas & "temp.zip", ro(4).ToString)
                                 System.IO.File.Delete(Rutas & "temp.zip")
                             Next
                         End If

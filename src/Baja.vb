@@ -103,7 +103,7 @@ Module Baja
         ' estado=99 keeps only cancelled sales. Serie is "B" for type 03 and "F" otherwise, plus
         ' the terminal padded to three digits, and the number is padded to seven; for example type
         ' 03, terminal 2, sale 45 gives B002 and 0000045.
-        dsD = CargaDS("select tipdoc,concat(case when tipdoc='03' then 'B' else 'F' end, lpad(id_terminal,3,'0')) Serie, lpad(id_venta,7,'0') Corre  from tbl_ventah where id_terminal=" & Val(Separador(1)) & " and id_venta=" & Val(Separador(2)) & " and tipdoc='" & Separador(0).ToString.Replace("'", "''") & "' and estado=99")
+        dsD = CargaDS("select tipdoc,concat(case when tipdoc='03' then 'B' else 'F' end, lpad(id_terminal,3,'0')) Serie, lpad(id_venta,7,'0') Corre  from tbl_ventah where id_terminal=" & Val(Separador(1)) & " and id_venta=" & Val(Separador(2)) & " and tipdoc='" & Separador(0).Replace("'", "''") & "' and estado=99")
 
         For Each Actual As DataRow In dsD.Tables(0).Rows
             ' Lines are numbered from 1 in the order the query returns them. When nothing matches,

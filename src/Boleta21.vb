@@ -163,7 +163,7 @@ Module Boleta21
             dscli.Dispose()
 
             'NODO DOCUMENTO GUIA REMISION
-            If ConstantesDE.Formatos.GuiaDato.ToString.Length > 0 Then
+            If ConstantesDE.Formatos.GuiaDato.Length > 0 Then
                 NuevoInvoice.DespatchDocumentReference = New UblLarsen.Ubl2.Cac.DocumentReferenceType() {New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = ConstantesDE.Formatos.GuiaDato,
                     .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT", .listName = "SUNAT:Identificador de guía relacionada",
                     .listURI = "urn:pe:gob:sunat:cpe:see:gem:catalogos:catalogo01", .Value = ConstantesDE.Formatos.GuiaCode}}}
@@ -178,7 +178,7 @@ Module Boleta21
             Rel = ds.Tables(0).Rows(0).Item("comentarios").ToString.Split(":")
             ' comentarios must contain a ":". The text after the first colon becomes the ID of a
             ' type 99 related document. Without a colon, Rel(1) raises IndexOutOfRangeException.
-            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = Rel(1).ToString, .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
+            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = Rel(1), .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
                                                 .listName = "Documento Relacionado", .listURI = "urn:pe:gob:sunat:cpe:see:gem:catalogos:catalogo12", .Value = "99"}})
 
             Dim pre As String = "", tdoc As String = "02", i1 As Integer = 0
@@ -193,9 +193,9 @@ Module Boleta21
                     Dim dx = row.Item("doc").ToString.Split(":")
                     ' If the type is neither 01 nor 03, pre and tdoc keep the previous row's
                     ' values. For the first row those are "" and "02".
-                    If dx(0).ToString = "01" Then pre = "F" & dx(1).ToString : tdoc = "02"
+                    If dx(0) = "01" Then pre = "F" & dx(1) : tdoc = "02"
 
-                    If dx(0).ToString = "03" Then pre = "B" & dx(1).ToString : tdoc = dx(0).ToString
+                    If dx(0) = "03" Then pre = "B" & dx(1) : tdoc = dx(0)
 
                     drel = New UblLarsen.Ubl2.Cac.DocumentReferenceType : drel.ID = pre
                     drel.DocumentStatusCode = New UblLarsen.Ubl2.Udt.CodeType With {.Value = pre, .listName = "Anticipo", .listAgencyName = "PE:SUNAT"}
@@ -263,9 +263,9 @@ Module Boleta21
                 For Each row As DataRow In dst.Tables(0).Rows
                     i1 = i1 + 1
                     Dim dx2 = row.Item("doc").ToString.Split(":")
-                    If dx2(0).ToString = "01" Then pre = "F" & dx2(1).ToString : tdoc = "02"
+                    If dx2(0) = "01" Then pre = "F" & dx2(1) : tdoc = "02"
 
-                    If dx2(0).ToString = "03" Then pre = "B" & dx2(1).ToString : tdoc = dx2(0).ToString
+                    If dx2(0) = "03" Then pre = "B" & dx2(1) : tdoc = dx2(0)
 
                     dp = New UblLarsen.Ubl2.Cac.PaymentType
                     dp.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = tdoc, .Value = pre}

@@ -106,7 +106,7 @@ Module Factura21
                         .OrderReference = New OrderReferenceType With {.ID = DS.Tables(0).Rows(0).Item("OC").ToString.Trim}
                     End If
                     ' preguntamos si hay datos para visualizar el número de guía
-                    If ConstantesDE.Formatos.GuiaDato.ToString.Length > 0 Then
+                    If ConstantesDE.Formatos.GuiaDato.Length > 0 Then
                         .DespatchDocumentReference = {
                             New DocumentReferenceType With {
                                 .ID = ConstantesDE.Formatos.GuiaDato,
@@ -126,7 +126,7 @@ Module Factura21
                     Dim DocDet As DocumentReferenceType
                     Dim MT As String = "Ninguno"
                     If ComentSplit.Count > 1 Then
-                        MT = ComentSplit(1).ToString
+                        MT = ComentSplit(1)
                     End If
                     DocDet = New DocumentReferenceType With {
         .ID = MT,
@@ -147,12 +147,12 @@ Module Factura21
                         For Each dr In nFound.Tables(0).Rows
                             ct = ct + 1
                             Dim sval As String() = dr("doc").ToString.Split(":"c)
-                            If sval(0).ToString = "01" Then
-                                SerieAnt = "F" & sval(1).ToString
+                            If sval(0) = "01" Then
+                                SerieAnt = "F" & sval(1)
                                 tdAnt = "02"
-                            ElseIf sval(0).ToString = "03" Then
-                                SerieAnt = "B" & sval(1).ToString
-                                tdAnt = sval(0).ToString
+                            ElseIf sval(0) = "03" Then
+                                SerieAnt = "B" & sval(1)
+                                tdAnt = sval(0)
                             End If
 
                             Dim DocRef As New DocumentReferenceType
@@ -334,12 +334,12 @@ Module Factura21
                             ct = ct + 1
                             Dim sval As String() = dr("doc").ToString.Split(":"c)
 
-                            If sval(0).ToString = "01" Then
-                                SerieAnt = "F" & sval(1).ToString
+                            If sval(0) = "01" Then
+                                SerieAnt = "F" & sval(1)
                                 tdAnt = "02"
-                            ElseIf sval(0).ToString = "03" Then
-                                SerieAnt = "B" & sval(1).ToString
-                                tdAnt = sval(0).ToString
+                            ElseIf sval(0) = "03" Then
+                                SerieAnt = "B" & sval(1)
+                                tdAnt = sval(0)
                             End If
                             '' añadimos los items 
                             PrepaidPayment = New PaymentType With {

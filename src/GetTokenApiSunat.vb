@@ -43,9 +43,8 @@ Public Class GetTokenApiSunat
                 ' A non-success status throws here and lands in the Catch, so a rejected login
                 ' returns Nothing just like a network failure.
                 response.EnsureSuccessStatusCode()
-                Dim responseJson As String = Await response.Content.ReadAsStringAsync()
                 ' Returns the raw JSON reply without parsing it, and does not set tokenSunat.
-                Return responseJson
+                Return Await response.Content.ReadAsStringAsync()
             End Using
         Catch ex As Exception
             Console.WriteLine($"Error obteniendo el token: {ex.Message}")

@@ -121,10 +121,10 @@ Module Ncredito2
                 ' fewer than four parts the indexing throws IndexOutOfRangeException. A dash
                 ' inside the reason text cuts it at that dash, because only part 3 is kept.
                 Dim afectado() As String = DS2.Tables(0).Rows(0)("comentarios").ToString.Replace(":", "-").Split("-")
-                docorigen = afectado(0).ToString
-                Dim motivo As String = afectado(2).ToString.PadLeft(2, "0")
-                Dim tdoseleccionado As String = afectado(1).ToString.PadLeft(7, "0")
-                Dim desmotivo As String = afectado(3).ToString
+                docorigen = afectado(0)
+                Dim motivo As String = afectado(2).PadLeft(2, "0")
+                Dim tdoseleccionado As String = afectado(1).PadLeft(7, "0")
+                Dim desmotivo As String = afectado(3)
                 Dim fullafectado As String = docorigen & "-" & tdoseleccionado
 
 

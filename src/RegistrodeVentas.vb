@@ -291,8 +291,8 @@ Public Class RegistrodeVentas
                 Dim Result2 As String = AnularDocumentos(Me.LstDetalle.SelectedItems(0).Text, Me.LstDetalle.SelectedItems(0).SubItems(1).Text, Me.LstDetalle.SelectedItems(0).SubItems(2).Text, 0)
                 ' Success is decided on the text before the first colon: it must be "Exito" or
                 ' contain "Se anuló". Any other reply is shown as an error.
-                Dim result3() As String = Result2.ToString.Split(":"c)
-                If result3(0).ToString = "Exito" Or result3(0).ToString.Contains("Se anuló") Then
+                Dim result3() As String = Result2.Split(":"c)
+                If result3(0) = "Exito" Or result3(0).Contains("Se anuló") Then
                     Dim Td As String = Me.LstDetalle.SelectedItems(0).Text
                     ' Notes take the first letter of comentarios as a prefix. A note becomes for
                     ' example "F07" or "B08", which decides below whether it is sent as a
@@ -1044,7 +1044,7 @@ Public Class RegistrodeVentas
                         consultar = True
                         ' Serie 1 becomes folio "F001". tp is assigned only where consultar
                         ' becomes True, and it is read only in that case.
-                        tp = "F" & serie.ToString().PadLeft(3, "0"c)
+                        tp = "F" & serie.PadLeft(3, "0"c)
                     Case "07"
                         ' En el caso de las NC generadas desde facturas no cambia 
                         ' la N, en el caso de las NB el sistema la convierte a NC, 
@@ -1052,7 +1052,7 @@ Public Class RegistrodeVentas
                         ' consultamos
                         If Strings.Left(Me.LstDetalle.SelectedItems(0).SubItems(17).Text, 1) = "F" Then
                             consultar = True
-                            tp = Strings.Left(Me.LstDetalle.SelectedItems(0).SubItems(17).Text, 1) & serie.ToString().PadLeft(3, "0"c)
+                            tp = Strings.Left(Me.LstDetalle.SelectedItems(0).SubItems(17).Text, 1) & serie.PadLeft(3, "0"c)
                         End If
                 End Select
 

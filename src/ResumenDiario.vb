@@ -92,7 +92,7 @@ Module ResumenDiario
         ' Fewer parts throw. Val turns a non-numeric part into 0, so "03-001-0000025" selects
         ' terminal 1 and sale 25. The query builds Corre as B + terminal padded to 3 + "-" + sale
         ' padded to 7, which gives B001-0000025 here.
-        ds = CargaDS("select tipdoc,concat('B', lpad(id_terminal,3,'0'),'-', lpad(id_venta,7,'0')) Corre, a.id_cliente, id_tipdoc,venta,subtotalb,impuestos, a.estado from (tbl_ventah a inner join tbl_clientes b on a.id_cliente=ruc) where id_terminal=" & Val(aDocumento(1)) & " and id_venta=" & Val(aDocumento(2)) & " and tipdoc='" & aDocumento(0).ToString.Replace("\", "\\").Replace("'", "''") & "' ")
+        ds = CargaDS("select tipdoc,concat('B', lpad(id_terminal,3,'0'),'-', lpad(id_venta,7,'0')) Corre, a.id_cliente, id_tipdoc,venta,subtotalb,impuestos, a.estado from (tbl_ventah a inner join tbl_clientes b on a.id_cliente=ruc) where id_terminal=" & Val(aDocumento(1)) & " and id_venta=" & Val(aDocumento(2)) & " and tipdoc='" & aDocumento(0).Replace("\", "\\").Replace("'", "''") & "' ")
         ' If the query returns no rows, the file still gets the full header and closing tag with
         ' no SummaryDocumentsLine in between.
         For Each row As Object In ds.Tables(0).Rows
@@ -428,7 +428,7 @@ Module ResumenDiario
         ' For tipdoc 07 the series letter is the first character of COMENTARIOS, so that column
         ' must start with the intended letter. The estado 99 filter means a document in any other
         ' state yields a header-only file.
-        ds = CargaDS("select tipdoc,concat(case when tipdoc='03' then 'B' else case when tipdoc='07' then LEFT(COMENTARIOS,1) else 'F' end end, lpad(id_terminal,3,'0'),'-', lpad(id_venta,7,'0')) Corre, a.id_cliente, id_tipdoc,venta,subtotalb,impuestos, a.estado from (tbl_ventah a inner join tbl_clientes b on a.id_cliente=ruc) where id_terminal=" & Val(aDocumento(1)) & " and id_venta=" & Val(aDocumento(2)) & " and tipdoc='" & aDocumento(0).ToString.Replace("\", "\\").Replace("'", "''") & "' and a.estado=99")
+        ds = CargaDS("select tipdoc,concat(case when tipdoc='03' then 'B' else case when tipdoc='07' then LEFT(COMENTARIOS,1) else 'F' end end, lpad(id_terminal,3,'0'),'-', lpad(id_venta,7,'0')) Corre, a.id_cliente, id_tipdoc,venta,subtotalb,impuestos, a.estado from (tbl_ventah a inner join tbl_clientes b on a.id_cliente=ruc) where id_terminal=" & Val(aDocumento(1)) & " and id_venta=" & Val(aDocumento(2)) & " and tipdoc='" & aDocumento(0).Replace("\", "\\").Replace("'", "''") & "' and a.estado=99")
         For Each row As Object In ds.Tables(0).Rows
             linea += 1
             Dim condition As Integer = 1

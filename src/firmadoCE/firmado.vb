@@ -118,13 +118,13 @@ Public Class firmado
                     ' Needs at least four dash-separated parts, or the index throws before any row
                     ' or file is written. For example, "X-01-F001-123.xml" gives tipdoc "01",
                     ' terminal "001" (the last 3 chars of "F001") and venta "123".
-                    Dim Arr As String() = cArchivo.Replace(".xml", "").ToString.Split("-")
+                    Dim Arr As String() = cArchivo.Replace(".xml", "").Split("-")
 
                     ' The row is stored before the file is saved or zipped, so it exists even when
                     ' zipping later fails. With INSERT IGNORE, a row whose key already exists is
                     ' skipped and the earlier hash and signature are kept.
                     BDTools.UpdateRegistrosS("INSERT ignore INTO tbl_ventafirmas (tipdoc, id_terminal, id_venta, Hash, Firma) " &
-                        "VALUES ('" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Arr(1).ToString) & "', '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Microsoft.VisualBasic.Right(Arr(2).ToString, 3)) & "', '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Arr(3)) & "', '" &
+                        "VALUES ('" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Arr(1)) & "', '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Microsoft.VisualBasic.Right(Arr(2), 3)) & "', '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Arr(3)) & "', '" &
                     Convert.ToBase64String(referencia.DigestValue) & "', '" & Convert.ToBase64String(firmaXml.SignatureValue) & "');")
 
                 End If
@@ -150,7 +150,7 @@ Public Class firmado
                 Dim cFilename As String = System.IO.Path.GetFileName(ConstantesDE.Formatos.xmlSignedFilename)
                 Dim cPath As String = System.IO.Path.GetDirectoryName(ConstantesDE.Formatos.xmlSignedFilename) & "\"
                 ' Replaces every ".xml" in the name, e.g. "a.xml" becomes "a.zip".
-                Dim cFilenameZip As String = cFilename.ToString.Replace(".xml", ".zip")
+                Dim cFilenameZip As String = cFilename.Replace(".xml", ".zip")
                 Dim cFilepath As String = cPath & cFilenameZip
 
                 ' --- Empaquetar ZIP con reintentos y validación (ante archivos bloqueados por antivirus) ---

@@ -294,7 +294,7 @@ Module Factura21
                         DesCondPago = DSCond.Tables(0).Rows(0).Item(1).ToString
                     End If
                     DSCond.Dispose()
-                    If IdCondPag = 1 Or IdCondPag = 11 Or IdCondPag = 3 Then
+                    If IdCondPag = 1 Or IdCondPag = 11 Or IdCondPag = ValidacionComprobanteBase.CONDPAGO_TRANSFERENCIA_GRATUITA Then
                         .PaymentTerms = {
                              New PaymentTermsType With {
                                     .ID = "FormaPago",
@@ -357,7 +357,7 @@ Module Factura21
 
                     Dim Gratuita As Double = 0.00
                     For Each row In DS.Tables(0).Rows
-                        If row("flag").ToString = "B" Or row("flag").ToString = "R" Or row("flag").ToString = "V" Or (IdCondPag = 3) Then
+                        If row("flag").ToString = "B" Or row("flag").ToString = "R" Or row("flag").ToString = "V" Or (IdCondPag = ValidacionComprobanteBase.CONDPAGO_TRANSFERENCIA_GRATUITA) Then
                             Gratuita = Gratuita + Format(row("cantidad") * row("precio"), "###,##00.00")
                         End If
                     Next

@@ -143,7 +143,7 @@ Module Invocador
 
                 ' A sale with id_condpago 3 goes to the free-transfer invoice builder. Every other
                 ' payment condition uses Factura21.
-                If condp = 3 Then
+                If condp = ValidacionComprobanteBase.CONDPAGO_TRANSFERENCIA_GRATUITA Then
                     invoice = FacturaTransferenciaGratuitaCompleta.GenerarFacturaTransferenciaGratuitaXML(Tp, Sr, Cr)
                 Else
                     invoice = Factura21.XMLInvoiceData(Tp, Sr, Cr)

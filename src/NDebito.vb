@@ -57,7 +57,7 @@ Module NDebito
                     Case 1
                         Moneda = "SOLES"
                         Simbolo = "S/"
-                    Case 2
+                    Case TipoCambioService.MONEDA_DOLAR
                         Moneda = "DOLARES AMERICANOS"
                         Simbolo = "USD"
                 End Select

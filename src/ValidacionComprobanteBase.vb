@@ -116,7 +116,7 @@ Public Module ValidacionComprobanteBase
     ' Una Transferencia Gratuita tiene total 0.00 ante SUNAT: su nota se emite por
     ' MONTO CERO y no genera movimiento de cobranza. Se detecta por el Id_condPago = 3
     ' de la venta (solo facturas y boletas).
-    Private Const CONDPAGO_TRANSFERENCIA_GRATUITA As Integer = 3
+    Friend Const CONDPAGO_TRANSFERENCIA_GRATUITA As Integer = 3
     Public Function EsTransferenciaGratuita(tipo As String, serie As String, numero As String) As Boolean
         Try
             ' Only types 01 and 03 can be free transfers. Any other type returns False without

@@ -43,8 +43,8 @@ Public Module CertificadoFirma
     Private Function MaterializarDesdeBD() As Boolean
         Try
             ' La tabla solo existe en BDs ya migradas.
-            Dim existe As String = Convert.ToString(Conexion.BuscarDato(
-                "SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA=DATABASE() AND TABLE_NAME='tbl_certificados_digitales'", 0))
+            Dim existe As String = Conexion.BuscarDato(
+                "SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA=DATABASE() AND TABLE_NAME='tbl_certificados_digitales'", 0)
             ' The count arrives as text and must be exactly "1".
             If existe <> "1" Then Return False
 
@@ -131,7 +131,7 @@ Public Module CertificadoFirma
             Dim idEmpresa As String = ""
             ' The first tbl_empresa row supplies the id. A query error is treated as having no
             ' company.
-            Try : idEmpresa = Convert.ToString(Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0)) : Catch : End Try
+            Try : idEmpresa = Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0) : Catch : End Try
             If String.IsNullOrWhiteSpace(idEmpresa) Then Return False
 
             Dim carpetaOrigen As String = ""

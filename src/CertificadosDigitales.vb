@@ -75,7 +75,7 @@ Partial Public Class CertificadosDigitales
         ' Any failure returns an empty string instead of throwing. The upload then stores an empty
         ' ruc_empresa and skips the CERT_VENCE write.
         Try
-            Return Convert.ToString(Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0))
+            Return Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0)
         Catch
             Return ""
         End Try
@@ -86,9 +86,9 @@ Partial Public Class CertificadosDigitales
         Try
             ' Checks that the table exists in the current schema first, so an unmigrated database
             ' shows a hint in the label rather than an error dialog.
-            Dim hay As String = Convert.ToString(Conexion.BuscarDato(
+            Dim hay As String = Conexion.BuscarDato(
                 "SELECT COUNT(*) FROM information_schema.TABLES " &
-                "WHERE TABLE_SCHEMA=DATABASE() AND TABLE_NAME='tbl_certificados_digitales'", 0))
+                "WHERE TABLE_SCHEMA=DATABASE() AND TABLE_NAME='tbl_certificados_digitales'", 0)
             If hay <> "1" Then
                 lblInfo.Text = "Falta aplicar el corrector de certificados (tbl_certificados_digitales). Actualiza el esquema."
                 Exit Sub

@@ -112,7 +112,7 @@ Public Class PanelAlertas
     ''' parámetro (ALERTAS_DIAS) y mismo default (30) que el <see cref="MonitorSunat"/>.</summary>
     Private Function DiasVentana() As Integer
         Try
-            Dim idEmpresa As String = Convert.ToString(Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0))
+            Dim idEmpresa As String = Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0)
             Dim v As String = ExtensionesEmpresaRepository.GetValor(idEmpresa, "ALERTAS_DIAS")
             Dim n As Integer
             If Not String.IsNullOrWhiteSpace(v) AndAlso Integer.TryParse(v.Trim(), n) AndAlso n >= 0 Then
@@ -159,7 +159,7 @@ Public Class PanelAlertas
             ' de pronto. Informar con anticipacion (sola, cada vez que se abre Jarvis)
             ' para que se renueve con tiempo y no quede el negocio sin poder facturar.
             Try
-                Dim idEmpresa As String = Convert.ToString(Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0))
+                Dim idEmpresa As String = Conexion.BuscarDato("SELECT id FROM tbl_empresa LIMIT 1", 0)
                 Dim vence As String = ExtensionesEmpresaRepository.GetValor(idEmpresa, "CERT_VENCE")
                 Dim dtVence As DateTime
                 If Not String.IsNullOrWhiteSpace(vence) AndAlso DateTime.TryParse(vence.Trim(), dtVence) Then

@@ -163,7 +163,7 @@ Module Boleta21
             dscli.Dispose()
 
             'NODO DOCUMENTO GUIA REMISION
-            If ConstantesDE.Formatos.GuiaDato.ToString.Length > 0 Then
+            If ConstantesDE.Formatos.GuiaDato.Length > 0 Then
                 NuevoInvoice.DespatchDocumentReference = New UblLarsen.Ubl2.Cac.DocumentReferenceType() {New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = ConstantesDE.Formatos.GuiaDato,
                     .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT", .listName = "SUNAT:Identificador de guía relacionada",
                     .listURI = "urn:pe:gob:sunat:cpe:see:gem:catalogos:catalogo01", .Value = ConstantesDE.Formatos.GuiaCode}}}
@@ -178,7 +178,7 @@ Module Boleta21
             Rel = ds.Tables(0).Rows(0).Item("comentarios").ToString.Split(":")
             ' comentarios must contain a ":". The text after the first colon becomes the ID of a
             ' type 99 related document. Without a colon, Rel(1) raises IndexOutOfRangeException.
-            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = Rel(1).ToString, .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
+            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = Rel(1), .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
                                                 .listName = "Documento Relacionado", .listURI = "urn:pe:gob:sunat:cpe:see:gem:catalogos:catalogo12", .Value = "99"}})
 
             Dim pre As String = "", tdoc As String = "02", i1 As Integer = 0
@@ -193,9 +193,9 @@ Module Boleta21
                     Dim dx = row.Item("doc").ToString.Split(":")
                     ' If the type is neither 01 nor 03, pre and tdoc keep the previous row's
                     ' values. For the first row those are "" and "02".
-                    If dx(0).ToString = "01" Then pre = "F" & dx(1).ToString : tdoc = "02"
+                    If dx(0) = "01" Then pre = "F" & dx(1) : tdoc = "02"
 
-                    If dx(0).ToString = "03" Then pre = "B" & dx(1).ToString : tdoc = dx(0).ToString
+                    If dx(0) = "03" Then pre = "B" & dx(1) : tdoc = dx(0)
 
                     drel = New UblLarsen.Ubl2.Cac.DocumentReferenceType : drel.ID = pre
                     drel.DocumentStatusCode = New UblLarsen.Ubl2.Udt.CodeType With {.Value = pre, .listName = "Anticipo", .listAgencyName = "PE:SUNAT"}
@@ -263,9 +263,9 @@ Module Boleta21
                 For Each row As DataRow In dst.Tables(0).Rows
                     i1 = i1 + 1
                     Dim dx2 = row.Item("doc").ToString.Split(":")
-                    If dx2(0).ToString = "01" Then pre = "F" & dx2(1).ToString : tdoc = "02"
+                    If dx2(0) = "01" Then pre = "F" & dx2(1) : tdoc = "02"
 
-                    If dx2(0).ToString = "03" Then pre = "B" & dx2(1).ToString : tdoc = dx2(0).ToString
+                    If dx2(0) = "03" Then pre = "B" & dx2(1) : tdoc = dx2(0)
 
                     dp = New UblLarsen.Ubl2.Cac.PaymentType
                     dp.ID = New UblLarsen.Ubl2.Udt.IdentifierType With {.schemeID = tdoc, .Value = pre}
@@ -348,9 +348,9 @@ Module Boleta21
 
             'AGREGAMOS EL DETALLE DE LA FACTURA ELECTRONICA
             '/////////////////////////////////////////////////////////////////////////////////////////
-            Dim igy As Integer = 0, tafe As String = "10", tafa As String = "01", codaf As String = "1000", gravado As String = "IGV"
+            Dim nroLinea As Integer = 0, tafe As String = "10", tafa As String = "01", codaf As String = "1000", gravado As String = "IGV"
             Dim vfor As String = "VAT", vaf As String = "S", iuni As Double = 0
-            Dim il As UblLarsen.Ubl2.Cac.InvoiceLineType, n4 As String, log As New List(Of UblLarsen.Ubl2.Cac.InvoiceLineType)
+            Dim il As UblLarsen.Ubl2.Cac.InvoiceLineType, n4 As String, lineas As New List(Of UblLarsen.Ubl2.Cac.InvoiceLineType)
             ' The count includes both taxed and free rows, matching the number of InvoiceLine
             ' entries built below.
             NuevoInvoice.LineCountNumeric = ds.Tables(0).Rows.Count
@@ -361,7 +361,7 @@ Module Boleta21
                 If row2("flag").ToString = "B" Or row2("flag").ToString = "R" Or row2("flag").ToString = "V" Then tafe = "31" : gravado = "GRA" : vfor = "FRE" : vaf = "Z" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00")) Else tafe = "10" : gravado = "IGV" : vfor = "VAT" : vaf = "S" : iuni = CDbl(Format(row2.Item("precio"), "###,##00.00"))
                 If tafe = "31" Then tafa = "02" Else tafa = "01"
                 If tafa = "01" Then codaf = "1000" Else codaf = "9996"
-                igy = igy + 1
+                nroLinea = nroLinea + 1
                 Dim monv As Double
                 ' monv is the unit price without IGV. With precio 59 and FactorIGV 18, monv is
                 ' 50.00. Free lines get 0: their value goes in the alternative price.
@@ -371,7 +371,7 @@ Module Boleta21
                 n4 = Conexion.BuscarDato("select ifnull((select sunat from tbl_umedida where abreviatura='" & SqlTexto(row2("umedida").ToString) & "'),' ')", 0)
                 il = New UblLarsen.Ubl2.Cac.InvoiceLineType()
                 ' Line IDs run from 1 in the order the query sorted the rows.
-                il.ID = igy
+                il.ID = nroLinea
                 il.InvoicedQuantity = New UblLarsen.Ubl2.Udt.QuantityType With {.unitCode = n4, .Value = CDec(Format(row2.Item("cantidad"), "###,##00.00"))}
                 il.LineExtensionAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(row2.Item("subtot"), "###,##00.00"))}
 
@@ -397,9 +397,9 @@ Module Boleta21
                 'INGRESAMOS EL PRECIO DE LA UNIDAD
                 il.Price = New UblLarsen.Ubl2.Cac.PriceType With {.PriceAmount = New UblLarsen.Ubl2.Udt.AmountType With {.currencyID = FacturaTransferenciaGratuitaCompleta.IsoMOneda, .Value = CDec(Format(CDbl(monv), "###,##00.00"))}}
 
-                log.Add(il)
+                lineas.Add(il)
             Next
-            NuevoInvoice.InvoiceLine = log.ToArray
+            NuevoInvoice.InvoiceLine = lineas.ToArray
             Return NuevoInvoice
         Else
             Return Nothing

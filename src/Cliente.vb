@@ -383,16 +383,16 @@ Public Class Cliente
 
     Private Sub btnVerifica_Click(sender As Object, e As EventArgs) Handles btnVerifica.Click
         ' Verificar datos vía RucApiClient
-        Dim cky As String = TxtRuc.Text.Trim()
+        Dim numDoc As String = TxtRuc.Text.Trim()
         ' Online verification only runs for IDs of 8 or 11 characters; other lengths skip straight
         ' to the part below.
-        If cky.Length = 11 OrElse cky.Length = 8 Then
+        If numDoc.Length = 11 OrElse numDoc.Length = 8 Then
             Dim cursorAnterior As Cursor = Me.Cursor
             Me.Cursor = Cursors.WaitCursor
             Try
-                If cky.Length = 11 Then
+                If numDoc.Length = 11 Then
                     ' === RUC: razón social + dirección fiscal + ubigeo ===
-                    Dim info As RucApiClient.RucInfo = Task.Run(Function() RucApiClient.ConsultarAsync(cky)).GetAwaiter().GetResult()
+                    Dim info As RucApiClient.RucInfo = Task.Run(Function() RucApiClient.ConsultarAsync(numDoc)).GetAwaiter().GetResult()
                     If info IsNot Nothing AndAlso info.Exitoso Then
                         TxtDato1.Text = info.RazonSocial
                         ' Rellenar Dirección y Ubigeo si la consulta los devuelve
@@ -418,7 +418,7 @@ Public Class Cliente
                     End If
                 Else
                     ' === DNI: solo nombre completo ===
-                    Dim info As RucApiClient.DniInfo = Task.Run(Function() RucApiClient.ConsultarDniAsync(cky)).GetAwaiter().GetResult()
+                    Dim info As RucApiClient.DniInfo = Task.Run(Function() RucApiClient.ConsultarDniAsync(numDoc)).GetAwaiter().GetResult()
                     If info IsNot Nothing AndAlso info.Exitoso Then
                         TxtDato1.Text = info.NombreCompleto
                         ' Tipo de documento = DNI

@@ -5,8 +5,8 @@ Imports MySql.Data.MySqlClient
 Imports RalraLio.BDTools
 Public Class ClienteAdd
     Public Function ClearChar(ByVal cadenaTexto As String, ByVal sustituirPor As String) As String
-        Dim valine  As String = ""
-        Dim consumo As String
+        Dim caracter  As String = ""
+        Dim resultado As String
         Dim letra As String
         Dim longit As String = 0
         longit = CStr(Len(cadenaTexto))
@@ -17,15 +17,15 @@ Public Class ClienteAdd
                 If InStr(permitido, letra, CompareMethod.Binary) <> 0 Then
                     ' Only a space, the digits and Latin letters including ñ and Ñ are kept.
                     ' Everything else becomes sustituirPor.
-                    valine = letra
+                    caracter = letra
                 Else
-                    valine = sustituirPor
+                    caracter = sustituirPor
                 End If
-                consumo = consumo & valine
+                resultado = resultado & caracter
             Next i
         End If
-        ' For empty input the loop never runs and consumo stays Nothing.
-        Return consumo
+        ' For empty input the loop never runs and resultado stays Nothing.
+        Return resultado
     End Function
 
     ''' <summary>
@@ -343,9 +343,9 @@ Public Class ClienteAdd
     End Sub
 
     Private Sub btnVerifica_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnVerifica.Click
-        Dim clc As String = TxtRuc.Text.Trim()
+        Dim numDoc As String = TxtRuc.Text.Trim()
 
-        If clc.Length <> 11 AndAlso clc.Length <> 8 Then
+        If numDoc.Length <> 11 AndAlso numDoc.Length <> 8 Then
             MessageBox.Show(Me, "Para verificar, ingrese un RUC (11 dígitos) o un DNI (8 dígitos).",
                             "Verificar cliente", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
@@ -355,9 +355,9 @@ Public Class ClienteAdd
         Me.Cursor = Cursors.WaitCursor
         btnVerifica.Enabled = False
         Try
-            If clc.Length = 11 Then
+            If numDoc.Length = 11 Then
                 ' ---- RUC ----
-                Dim r As RucApiClient.RucInfo = Task.Run(Function() RucApiClient.ConsultarAsync(clc)).GetAwaiter().GetResult()
+                Dim r As RucApiClient.RucInfo = Task.Run(Function() RucApiClient.ConsultarAsync(numDoc)).GetAwaiter().GetResult()
                 If r IsNot Nothing AndAlso r.Exitoso Then
                     TxtNom.Text = r.RazonSocial
                     ' The name is always replaced. Address and district change only when the
@@ -373,7 +373,7 @@ Public Class ClienteAdd
                 End If
             Else
                 ' ---- DNI ----
-                Dim d As RucApiClient.DniInfo = Task.Run(Function() RucApiClient.ConsultarDniAsync(clc)).GetAwaiter().GetResult()
+                Dim d As RucApiClient.DniInfo = Task.Run(Function() RucApiClient.ConsultarDniAsync(numDoc)).GetAwaiter().GetResult()
                 If d IsNot Nothing AndAlso d.Exitoso Then
                     TxtNom.Text = d.NombreCompleto
                     CboTipo.SelectedValue = "1"

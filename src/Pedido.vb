@@ -1254,11 +1254,11 @@ Public Class Pedido
 
     Private Sub TxtComEntrega_TextChanged(sender As Object, e As EventArgs) Handles TxtComEntrega.TextChanged
         ' Mostrar contador
-        Dim Carcres As Integer = If(TxtComEntrega.Text Is Nothing, 0, TxtComEntrega.Text.Length)
-        LblComEntregaCount.Text = $"{Carcres}/150"
-        If Carcres > 140 Then
+        Dim nCaracteres As Integer = If(TxtComEntrega.Text Is Nothing, 0, TxtComEntrega.Text.Length)
+        LblComEntregaCount.Text = $"{nCaracteres}/150"
+        If nCaracteres > 140 Then
             LblComEntregaCount.ForeColor = Color.DarkRed
-        ElseIf Carcres > 120 Then
+        ElseIf nCaracteres > 120 Then
             LblComEntregaCount.ForeColor = Color.Orange
         Else
             LblComEntregaCount.ForeColor = Color.Black

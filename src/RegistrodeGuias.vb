@@ -39,13 +39,13 @@ Public Class RegistrodeGuias
 #Region "Tooltip"
 
     Private Sub PediFact()
-        Dim xsala As String = "14"
-        Dim vsin As String = "Sin Reserva"
-        Dim xconve As String = ""
+        Dim xest As String = "14"
+        Dim xStock As String = "Sin Reserva"
+        Dim xtdoc As String = ""
         ' Column 14 holds the state code passed to ValidaEstado. ValidaEstado takes it as Integer,
         ' so its text must be numeric.
-        xsala = LstDetalle.SelectedItems.Item(0).SubItems(14).Text
-        Call ValidaEstado(xconve, xsala, vsin)
+        xest = LstDetalle.SelectedItems.Item(0).SubItems(14).Text
+        Call ValidaEstado(xtdoc, xest, xStock)
     End Sub
 
     Private Sub ValidaEstado(xtdoc As String, xest As Integer, xStock As String)

@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 Public Class Cliente
 
-    Private Sub Almacen_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Cliente_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Dispose()
     End Sub
 
@@ -155,7 +155,7 @@ Public Class Cliente
 
     End Sub
 
-    Private Sub Articulo_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Cliente_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then Close()
     End Sub
 

@@ -45,7 +45,7 @@ Partial Public Class Clientes
     Private Sub Usuarios_FormClosed(sender As Object, e As FormClosedEventArgs)
         Me.Dispose()
     End Sub
-    Private Sub Usuarios_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Clientes_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyData = (Keys.B Or Keys.Control) Then
             Call Buscar()
         End If

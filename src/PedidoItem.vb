@@ -438,7 +438,7 @@ Public Class PedidoItem
     End Sub
 
 
-    Private Sub VentaItem_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub PedidoItem_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then Me.Close()
     End Sub
 

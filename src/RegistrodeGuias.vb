@@ -156,17 +156,17 @@ Public Class RegistrodeGuias
         End Try
     End Sub
 
-    Private Sub DocList_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub RegistrodeGuias_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         MyBase.Dispose()
     End Sub
 
-    Private Sub DocList_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub RegistrodeGuias_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnBuscar_Click(sender, e)
         End If
     End Sub
 
-    Private Sub DocList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub RegistrodeGuias_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         LstDetalle.Dock = DockStyle.Fill
         ' Starts in "Resumen" so double-click editing works right away.
         dtModo.SelectedIndex = 0

@@ -33,7 +33,7 @@ Public Class GuiaItem
         Me.Close()
     End Sub
 
-    Private Sub PedidoItem_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub GuiaItem_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Me.Dispose()
     End Sub
 

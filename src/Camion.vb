@@ -612,7 +612,7 @@ Public Class Camion
             CboTransportista.SelectedItem = h
         Else
             ' Sin maestro: ¿coincide el RUC legacy exactamente con uno de la tabla?
-            Dim r As String = CStr(If(rucLegacy, "")).Trim()
+            Dim r As String = If(rucLegacy, "").Trim()
             If r.Length > 0 Then
                 For i As Integer = 0 To CboTransportista.Items.Count - 1
                     Dim itm = TryCast(CboTransportista.Items(i), ItemTransp)

@@ -36,7 +36,7 @@ Public Class ClienteAdd
         ' Create something to hold the result.
         Dim result As String
         ' Pad the string to 100 characters.
-        result = param.ToString().PadRight(100, " "c)
+        result = param.PadRight(100, " "c)
         result = result.Substring(startIndex, length)
         Return result
     End Function

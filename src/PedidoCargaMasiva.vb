@@ -93,11 +93,11 @@ Public Class PedidoCargaMasiva
 
             'AGREGAR UBICACION CLIENTE 
             id_cliente = hoja.Texto("B8") : Nom_Cliente = hoja.Texto("B9") : dir_Cliente = hoja.Texto("B10") : mail_Cliente = hoja.Texto("B11")
-            If id_cliente.ToString.Length = 0 Then MsgBox("El formato no cuenta con información de cliente", MsgBoxStyle.Critical, "NANO Invoice") : Exit Sub
+            If id_cliente.Length = 0 Then MsgBox("El formato no cuenta con información de cliente", MsgBoxStyle.Critical, "NANO Invoice") : Exit Sub
             Dim RucClienteVal As String = BuscarDato("select ruc from tbl_clientes where ruc='" & SqlTexto(id_cliente) & "'", 0)
             ' The customer must already exist in tbl_clientes; this screen never creates
             ' customers.
-            If RucClienteVal.ToString.Length = 0 Then MsgBox("Ingrese el cliente antes de cargar sus pedidos", MsgBoxStyle.Critical, "NANO Invoice") : Exit Sub
+            If RucClienteVal.Length = 0 Then MsgBox("Ingrese el cliente antes de cargar sus pedidos", MsgBoxStyle.Critical, "NANO Invoice") : Exit Sub
             ListaP = BuscarDato("select id_listaprecios from tbl_clientes where ruc='" & SqlTexto(id_cliente) & "'", 0)
 
             'Auto generar campos iniciales

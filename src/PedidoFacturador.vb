@@ -109,7 +109,7 @@ Public Class PedidoFacturador
         LblSeriePedido.Text = Serie
         LblNumeroPedido.Text = Pedido
 
-        Dim sTipo As String = Tdoc.ToString().PadLeft(2, "0")
+        Dim sTipo As String = Tdoc.PadLeft(2, "0")
         DtTipo.Tag = Tdoc
 
         ' Codes 19 and 91 map to 01, 39 and 93 to 03; other codes are only zero-padded, e.g. "1"

@@ -127,8 +127,8 @@ Public Class frmFlujoDocumento
             ' The title and root node come from the first event returned, so the repository's
             ' ordering decides which order is the root.
             Dim oRaiz = oEventos.First()
-            _seriePedido = CInt(oRaiz.SeriePedido)
-            _numeroPedido = CInt(oRaiz.NumeroPedido)
+            _seriePedido = oRaiz.SeriePedido
+            _numeroPedido = oRaiz.NumeroPedido
             _lblTitulo.Text = $"Flujo de {oRaiz.TDPedido} #{oRaiz.NumeroPedido} — {oEventos.Count} eventos"
 
             ' The root has no Tag, so selection and double-click ignore it like the placeholder.

@@ -39,13 +39,13 @@ Public Class RegistrodeGuias
 #Region "Tooltip"
 
     Private Sub PediFact()
-        Dim xsala As String = "14"
-        Dim vsin As String = "Sin Reserva"
-        Dim xconve As String = ""
+        Dim xest As String = "14"
+        Dim xStock As String = "Sin Reserva"
+        Dim xtdoc As String = ""
         ' Column 14 holds the state code passed to ValidaEstado. ValidaEstado takes it as Integer,
         ' so its text must be numeric.
-        xsala = LstDetalle.SelectedItems.Item(0).SubItems(14).Text
-        Call ValidaEstado(xconve, xsala, vsin)
+        xest = LstDetalle.SelectedItems.Item(0).SubItems(14).Text
+        Call ValidaEstado(xtdoc, xest, xStock)
     End Sub
 
     Private Sub ValidaEstado(xtdoc As String, xest As Integer, xStock As String)
@@ -156,17 +156,17 @@ Public Class RegistrodeGuias
         End Try
     End Sub
 
-    Private Sub DocList_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub RegistrodeGuias_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         MyBase.Dispose()
     End Sub
 
-    Private Sub DocList_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub RegistrodeGuias_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnBuscar_Click(sender, e)
         End If
     End Sub
 
-    Private Sub DocList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub RegistrodeGuias_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         LstDetalle.Dock = DockStyle.Fill
         ' Starts in "Resumen" so double-click editing works right away.
         dtModo.SelectedIndex = 0

@@ -3,7 +3,7 @@ Option Explicit On
 
 ''' <summary>
 ''' Reglas del flujo de estados de las órdenes de compra y sus recepciones, y la
-''' cancelación de OC (Fase E y F del rediseño de Órdenes de Compra).
+''' cancelación de OC.
 '''
 ''' El FLUJO de cada OC es:
 '''   BORRADOR → PENDIENTE_APROBACION → APROBADA

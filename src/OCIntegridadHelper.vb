@@ -5,7 +5,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' Centraliza las verificaciones de integridad de las compras (módulo de
-''' Órdenes de Compra — Fase E). Una factura no debe registrarse dos veces:
+''' Órdenes de Compra). Una factura no debe registrarse dos veces:
 ''' ni como gasto de importación de una OC ni como pago por caja chica.
 ''' </summary>
 Public Module OCIntegridadHelper

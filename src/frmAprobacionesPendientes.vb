@@ -16,7 +16,7 @@ Public Class frmAprobacionesPendientes
     ''' </summary>
     Private lastRefreshTime As DateTime = DateTime.MinValue
 
-    ' Estilo corporativo según PROMPT
+    ' Estilo corporativo
     Private ReadOnly COLOR_PRIMARIO As Color = Color.FromArgb(0, 77, 152)      ' Azul Oracle
     Private ReadOnly COLOR_SECUNDARIO As Color = Color.FromArgb(240, 240, 240) ' Gris suave
     Private ReadOnly COLOR_ALERTA_CRITICA As Color = Color.FromArgb(255, 235, 238) ' Rojo claro (>5 días)

@@ -679,7 +679,7 @@ Public Class frmGestionOrdenesCompra
                 dlg.ShowInTaskbar = False
 
                 ' Cabecera con los aprobadores pendientes
-                Dim lblCorazon As New Label() With {
+                Dim lblResumen As New Label() With {
                     .Dock = DockStyle.Top, .Height = 44,
                     .Padding = New Padding(8, 8, 8, 0),
                     .Font = New System.Drawing.Font("Segoe UI", 9.0F, FontStyle.Bold)
@@ -687,17 +687,17 @@ Public Class frmGestionOrdenesCompra
                 Dim todosAprobados As Boolean = dt.Rows.Cast(Of DataRow)().All(
                     Function(x) x("Estado").ToString().Equals("APROBADO", StringComparison.OrdinalIgnoreCase))
                 If pendientes.Count > 0 Then
-                    lblCorazon.Text = "Falta aprobar (avisar a):  " & String.Join("   ·   ", pendientes)
-                    lblCorazon.ForeColor = Color.FromArgb(198, 40, 40)
+                    lblResumen.Text = "Falta aprobar (avisar a):  " & String.Join("   ·   ", pendientes)
+                    lblResumen.ForeColor = Color.FromArgb(198, 40, 40)
                 ElseIf todosAprobados Then
-                    lblCorazon.Text = "Esta orden ya fue aprobada por todos sus niveles."
-                    lblCorazon.ForeColor = Color.FromArgb(46, 125, 50)
+                    lblResumen.Text = "Esta orden ya fue aprobada por todos sus niveles."
+                    lblResumen.ForeColor = Color.FromArgb(46, 125, 50)
                 Else
-                    lblCorazon.Text = "No quedan niveles pendientes, pero no todos aprobaron esta orden."
-                    lblCorazon.ForeColor = Color.FromArgb(198, 40, 40)
+                    lblResumen.Text = "No quedan niveles pendientes, pero no todos aprobaron esta orden."
+                    lblResumen.ForeColor = Color.FromArgb(198, 40, 40)
                 End If
 
-                Dim chk As New DataGridView() With {
+                Dim dgvAprobadores As New DataGridView() With {
                     .Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
                     .RowHeadersVisible = False,
                     .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill,
@@ -706,9 +706,9 @@ Public Class frmGestionOrdenesCompra
                 }
                 ' El coloreo de las filas va al terminar el bind: es ahi cuando se
                 ' sabe que la grilla ya esta cargada.
-                AddHandler chk.DataBindingComplete,
+                AddHandler dgvAprobadores.DataBindingComplete,
                     Sub(gs, ge)
-                        For Each fila As DataGridViewRow In chk.Rows
+                        For Each fila As DataGridViewRow In dgvAprobadores.Rows
                             Dim estadoFila As String = Convert.ToString(fila.Cells("Estado").Value)
                             If estadoFila.Equals("APROBADO", StringComparison.OrdinalIgnoreCase) Then
                                 fila.DefaultCellStyle.BackColor = Color.FromArgb(232, 245, 233)
@@ -725,9 +725,9 @@ Public Class frmGestionOrdenesCompra
 
                 ' Docked controls are laid out from the last added to the first, so the Fill grid
                 ' is added first and takes what the Top label and the Bottom button leave.
-                dlg.Controls.Add(chk)
+                dlg.Controls.Add(dgvAprobadores)
                 dlg.Controls.Add(btnCerrar)
-                dlg.Controls.Add(lblCorazon)
+                dlg.Controls.Add(lblResumen)
                 ' Enter closes the dialog through this button, which returns OK.
                 dlg.AcceptButton = btnCerrar
                 dlg.ShowDialog(Me)

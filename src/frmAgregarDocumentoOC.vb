@@ -146,19 +146,19 @@ Partial Public Class frmAgregarDocumentoOC
         Dim tipoValue As String = ValorTipoSeleccionado()
 
         ' This is true for all four types in _codigoSunat, not only Factura.
-        Dim esFactura As Boolean = _codigoSunat.ContainsKey(tipoValue)
+        Dim esTipoSunat As Boolean = _codigoSunat.ContainsKey(tipoValue)
         Dim esExtranjero As Boolean = (tipoValue = "DOCUMENTO_EXTRANJERO")
 
-        lblSerie.Visible = esFactura
-        txtSerie.Visible = esFactura
+        lblSerie.Visible = esTipoSunat
+        txtSerie.Visible = esTipoSunat
         ' Foreign documents show issuer fields but no serie, and the labels are changed below.
-        lblRucEmisor.Visible = esFactura OrElse esExtranjero
-        txtRucEmisor.Visible = esFactura OrElse esExtranjero
-        lblRazonSocial.Visible = esFactura OrElse esExtranjero
-        txtRazonSocial.Visible = esFactura OrElse esExtranjero
+        lblRucEmisor.Visible = esTipoSunat OrElse esExtranjero
+        txtRucEmisor.Visible = esTipoSunat OrElse esExtranjero
+        lblRazonSocial.Visible = esTipoSunat OrElse esExtranjero
+        txtRazonSocial.Visible = esTipoSunat OrElse esExtranjero
 
-        btnConsultarSunat.Visible = esFactura
-        lblEstadoSunat.Visible = esFactura
+        btnConsultarSunat.Visible = esTipoSunat
+        lblEstadoSunat.Visible = esTipoSunat
 
         If esExtranjero Then
             lblRucEmisor.Text = "Identificador emisor:"

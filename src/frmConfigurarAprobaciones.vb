@@ -71,11 +71,11 @@ Public Class frmConfigurarAprobaciones
     End Sub
 
     Private Sub BtnNuevaConfig_Click(sender As Object, e As EventArgs) Handles btnNuevaConfig.Click
-        AbrirEditorEnTab(Nothing)
+        AbrirEditorModal(Nothing)
     End Sub
 
     ' Abre el editor de configuracion como ventana modal.
-    Private Sub AbrirEditorEnTab(configId As Integer?)
+    Private Sub AbrirEditorModal(configId As Integer?)
         ' A Nothing id opens the editor for a new rule. The grid reloads only when the dialog ends
         ' with OK.
         Using frm As New frmEditarConfiguracion(configId)
@@ -92,7 +92,7 @@ Public Class frmConfigurarAprobaciones
         ' ObtenerIdConfigSeleccionada returns 0 when no row is selected or the id does not
         ' convert. The editor is opened only with a real id.
         If idConfig > 0 Then
-            AbrirEditorEnTab(idConfig)
+            AbrirEditorModal(idConfig)
         End If
     End Sub
 

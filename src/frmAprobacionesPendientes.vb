@@ -24,7 +24,7 @@ Public Class frmAprobacionesPendientes
     Private ReadOnly COLOR_ALERTA_LEVE As Color = Color.FromArgb(255, 249, 196)    ' Amarillo claro (<3 días)
     Private ReadOnly COLOR_HOVER As Color = Color.FromArgb(245, 249, 255)      ' Celeste de hover
 
-    ' Umbrales de alerta según PROMPT
+    ' Umbrales de alerta
     Private Const UMBRAL_CRITICO As Integer = 5  ' Más de 5 días
     Private Const UMBRAL_MEDIO As Integer = 3    ' 3-5 días
     Private Const UMBRAL_LEVE As Integer = 1     ' 1-2 días
@@ -222,8 +222,8 @@ Public Class frmAprobacionesPendientes
 
             cell = dgvAprobaciones(0, c)
             If cell IsNot Nothing AndAlso cell.Value IsNot Nothing Then
-                Dim timeSize = TextRenderer.MeasureText(cell.Value.ToString(), font)
-                maxW = Math.Max(maxW, timeSize.Width + padding)
+                Dim headerSize = TextRenderer.MeasureText(cell.Value.ToString(), font)
+                maxW = Math.Max(maxW, headerSize.Width + padding)
             End If
 
             For r As Integer = 1 To sampleRows

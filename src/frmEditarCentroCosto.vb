@@ -95,16 +95,16 @@ Public Class frmEditarCentroCosto
             .DialogResult = DialogResult.Cancel,
             .Font = New Font("Segoe UI", 9.5F), .Margin = New Padding(8, 0, 0, 0)
         }
-        Dim btnCrear = New Button() With {
+        Dim btnGuardar = New Button() With {
             .Text = "Guardar", .Width = 110, .Height = 34,
             .BackColor = Color.FromArgb(30, 64, 175), .ForeColor = Color.White,
             .FlatStyle = FlatStyle.Flat,
             .Font = New Font("Segoe UI", 9.5F, FontStyle.Bold)
         }
-        btnCrear.FlatAppearance.BorderSize = 0
-        AddHandler btnCrear.Click, Sub() Guardar()
+        btnGuardar.FlatAppearance.BorderSize = 0
+        AddHandler btnGuardar.Click, Sub() Guardar()
         flBot.Controls.Add(btnCancel)
-        flBot.Controls.Add(btnCrear)
+        flBot.Controls.Add(btnGuardar)
 
         ' The title is added last so it docks to the top before the bottom panel and the Fill
         ' table take their space.
@@ -113,7 +113,7 @@ Public Class frmEditarCentroCosto
         Me.Controls.Add(lblTitulo)
 
         ' Enter runs Guardar and Escape cancels.
-        Me.AcceptButton = btnCrear
+        Me.AcceptButton = btnGuardar
         Me.CancelButton = btnCancel
     End Sub
 

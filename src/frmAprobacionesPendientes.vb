@@ -16,7 +16,7 @@ Public Class frmAprobacionesPendientes
     ''' </summary>
     Private lastRefreshTime As DateTime = DateTime.MinValue
 
-    ' Estilo corporativo según PROMPT
+    ' Estilo corporativo
     Private ReadOnly COLOR_PRIMARIO As Color = Color.FromArgb(0, 77, 152)      ' Azul Oracle
     Private ReadOnly COLOR_SECUNDARIO As Color = Color.FromArgb(240, 240, 240) ' Gris suave
     Private ReadOnly COLOR_ALERTA_CRITICA As Color = Color.FromArgb(255, 235, 238) ' Rojo claro (>5 días)
@@ -24,7 +24,7 @@ Public Class frmAprobacionesPendientes
     Private ReadOnly COLOR_ALERTA_LEVE As Color = Color.FromArgb(255, 249, 196)    ' Amarillo claro (<3 días)
     Private ReadOnly COLOR_HOVER As Color = Color.FromArgb(245, 249, 255)      ' Celeste de hover
 
-    ' Umbrales de alerta según PROMPT
+    ' Umbrales de alerta
     Private Const UMBRAL_CRITICO As Integer = 5  ' Más de 5 días
     Private Const UMBRAL_MEDIO As Integer = 3    ' 3-5 días
     Private Const UMBRAL_LEVE As Integer = 1     ' 1-2 días
@@ -222,8 +222,8 @@ Public Class frmAprobacionesPendientes
 
             cell = dgvAprobaciones(0, c)
             If cell IsNot Nothing AndAlso cell.Value IsNot Nothing Then
-                Dim timeSize = TextRenderer.MeasureText(cell.Value.ToString(), font)
-                maxW = Math.Max(maxW, timeSize.Width + padding)
+                Dim headerSize = TextRenderer.MeasureText(cell.Value.ToString(), font)
+                maxW = Math.Max(maxW, headerSize.Width + padding)
             End If
 
             For r As Integer = 1 To sampleRows

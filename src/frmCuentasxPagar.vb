@@ -65,7 +65,7 @@ Friend Class frmCuentasxPagar
             ' También recupera tiene_cxcobrar para mostrar alerta cruzada
             ' ruc_proveedor se recupera para usarse como Tag en sub-listado
             ' tipo_doc se selecciona aquí para evitar segunda consulta BD por cada doc 07/08
-            ' CXP-16: columnas de compensación agrupadas via MAX() (documento único tiene un solo registro)
+            ' Columnas de compensación agrupadas via MAX() (documento único tiene un solo registro)
             Dim _compCols As String = If(CompensacionHelper.CompEstadoDisponible(),
                 ", MAX(cc.comp_estado) AS comp_estado, MAX(cc.comp_obs) AS comp_obs, MAX(cc.tipo_doc) AS tipo_doc",
                 ", NULL AS comp_estado, NULL AS comp_obs, MAX(cc.tipo_doc) AS tipo_doc")
@@ -169,7 +169,7 @@ Friend Class frmCuentasxPagar
                         Dim tieneCobrar As Boolean = Convert.ToInt32(row("tiene_cxcobrar")) = 1
                         Dim alertaDisplay As String = alerta & If(tieneCobrar, "  ⚠ Tiene CxCobrar", "")
                         it.SubItems.Add(alertaDisplay)
-                        ' ─── CXP-15: Columnas T/C y Eq. PEN ─────────────────────────────
+                        ' ─── Columnas T/C y Eq. PEN ─────────────────────────────
                         Dim monedaRow As String = row("moneda").ToString
                         Dim tcRow As Decimal = If(IsDBNull(row("tipo_cambio")), 0, Convert.ToDecimal(row("tipo_cambio")))
                         it.SubItems.Add(If(monedaRow = "USD" AndAlso tcRow > 0, Format(tcRow, "0.000"), ""))
@@ -178,7 +178,7 @@ Friend Class frmCuentasxPagar
                         ' column.
                         Dim eqPENRow As Decimal = If(monedaRow = "USD" AndAlso tcRow > 0, saldo * tcRow, saldo)
                         it.SubItems.Add(If(monedaRow = "USD", Format(eqPENRow, "##,##0.00"), ""))
-                        ' ─── CXP-16: Columna Comp. — visible solo para docs 07/08 ──────
+                        ' ─── Columna Comp. — visible solo para docs 07/08 ──────
                         Dim tipoDoc As String = If(IsDBNull(row("tipo_doc")), "", row("tipo_doc").ToString.Trim)
                         Dim compEstRow As String = If(IsDBNull(row("comp_estado")), "", row("comp_estado").ToString.Trim)
                         Dim compObsRow As String = If(IsDBNull(row("comp_obs")), "", row("comp_obs").ToString.Trim)
@@ -485,7 +485,7 @@ Friend Class frmCuentasxPagar
             ' The document id comes from the current LstCxP selection, because LstPagos always
             ' holds the history of that row.
             Dim idCompra As Integer = Convert.ToInt32(LstCxP.SelectedItems(0).Text)
-            ' ── CXCOBRAR-5: Cascada — si el pago es NOTA CREDITO, revertir la APLICACION NC vinculada ────
+            ' ── Cascada — si el pago es NOTA CREDITO, revertir la APLICACION NC vinculada ────
             ' Buscar si existe un pago APLICACION NC vinculado a este documento
             If tipoPago = "NOTA CREDITO" Then
                 Dim dsNCV As DataSet = BDTools.CargaDS(
@@ -553,7 +553,7 @@ Friend Class frmCuentasxPagar
         End Using
     End Sub
 
-    '─── UX-CXP-03: Actualizar T/C SUNAT para todos los documentos USD ───────────
+    '─── Actualizar T/C SUNAT para todos los documentos USD ───────────
 
     Private Sub btnActTipoCambio_Click(sender As Object, e As EventArgs) Handles btnActTipoCambio.Click
         Try

@@ -205,9 +205,7 @@ Public Class caja
     End Function
 
     Public Function GenerateGUID()
-        Dim gid As String
-        gid = Guid.NewGuid.ToString
-        Return gid
+        Return Guid.NewGuid.ToString
     End Function
     ''' <summary>
     ''' Returns without doing anything when the host is not reachable.
@@ -240,10 +238,10 @@ Public Class caja
             ' missing node makes Item(0) Nothing and throws, and the catch logs that instead of
             ' updating. Single quotes are doubled for the SQL literals, and a Nothing Id matches
             ' an empty Bin.
-            UpdateRegistrosE("UPDATE tbl_creditcard  SET TAJETA='" & doc.SelectNodes("/result/card").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") & "', TIPO='" & doc.SelectNodes("/result/type").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") &
-                            "', NIVEL='" & doc.SelectNodes("/result/level").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") &
-                            "',PAIS='" & doc.SelectNodes("/result/country").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") & "', BANCO='" & doc.SelectNodes("/result/bank").Item(0).InnerText.ToString.ToUpper.Replace("'", "''") &
-                            "', estado='" & doc.SelectNodes("/result/valid").Item(0).InnerText.ToString.Replace("'", "''") & "' WHERE Bin='" & If(Id, "").Replace("'", "''") & "'")
+            UpdateRegistrosE("UPDATE tbl_creditcard  SET TAJETA='" & doc.SelectNodes("/result/card").Item(0).InnerText.ToUpper.Replace("'", "''") & "', TIPO='" & doc.SelectNodes("/result/type").Item(0).InnerText.ToUpper.Replace("'", "''") &
+                            "', NIVEL='" & doc.SelectNodes("/result/level").Item(0).InnerText.ToUpper.Replace("'", "''") &
+                            "',PAIS='" & doc.SelectNodes("/result/country").Item(0).InnerText.ToUpper.Replace("'", "''") & "', BANCO='" & doc.SelectNodes("/result/bank").Item(0).InnerText.ToUpper.Replace("'", "''") &
+                            "', estado='" & doc.SelectNodes("/result/valid").Item(0).InnerText.Replace("'", "''") & "' WHERE Bin='" & If(Id, "").Replace("'", "''") & "'")
             End Using
             End Using
         Catch ex As Exception
@@ -446,7 +444,7 @@ Public Class caja
                 Dim cellp5 = New PdfPCell(phDesc)
                 cellp5.BorderWidth = pSpace
 
-                Dim cellpTot = New PdfPCell(New Phrase(Format(CDbl(Row("Total")), "###,##0.00").ToString, IIf(Row("Total") < 0, Font6Neg, Font6)))
+                Dim cellpTot = New PdfPCell(New Phrase(Format(CDbl(Row("Total")), "###,##0.00"), IIf(Row("Total") < 0, Font6Neg, Font6)))
                 cellpTot.BorderWidth = pSpace
                 cellpTot.HorizontalAlignment = 2
 
@@ -727,7 +725,7 @@ Public Class caja
             " AND MONTH(fecha)=month('" & Format([cDate], "yyyy-MM-dd") & "') order by fecha, referencia) t"
 
         pTotE = BuscarDato(cTitle, 0)
-        Dim cellTitu42 = New PdfPCell(New Phrase(Format(CDbl(pTotE), "###,##0.00"), Font8))
+        Dim cellTitu42 = New PdfPCell(New Phrase(Format(pTotE, "###,##0.00"), Font8))
         cellTitu42.BorderWidth = pSpace
         cellTitu42.HorizontalAlignment = 2
         cellTitu42.BackgroundColor = BaseColor.WHITE
@@ -941,7 +939,7 @@ Public Class caja
                 cellp3.BorderWidth = pSpace
 
                 ' "##,#00.00" forces at least two integer digits: 5 prints as "05.00".
-                Dim cellp4 = New PdfPCell(New Phrase(Format(Row("total"), "##,#00.00").ToString, Font6))
+                Dim cellp4 = New PdfPCell(New Phrase(Format(Row("total"), "##,#00.00"), Font6))
                 cellp4.BorderWidth = pSpace
                 cellp4.HorizontalAlignment = 2
 
@@ -951,7 +949,7 @@ Public Class caja
                 tbl20.AddCell(cellp4)
 
             Next
-            Dim pVenta As String = Format(CDbl(BuscarDato("select ifnull((select SUM(VENTA) Total from tbl_ventah where id_caja=" & id & "),0)", 0)), "##,##0.00").ToString
+            Dim pVenta As String = Format(CDbl(BuscarDato("select ifnull((select SUM(VENTA) Total from tbl_ventah where id_caja=" & id & "),0)", 0)), "##,##0.00")
             Dim cellp5 = New PdfPCell(New Phrase("TOTAL VENTA BRUTA", Font8))
             cellp5.BorderWidth = pSpace
             cellp5.Colspan = 3
@@ -1017,7 +1015,7 @@ Public Class caja
 
             For Each Row As Object In ds40.Tables(0).Rows
 
-                Dim cellp1 = New PdfPCell(New Phrase(Format(Row("fecha"), "dd/MM/yyyy").ToString, Font6))
+                Dim cellp1 = New PdfPCell(New Phrase(Format(Row("fecha"), "dd/MM/yyyy"), Font6))
                 cellp1.BorderWidth = pSpace
 
                 Dim cellp2 = New PdfPCell(New Phrase(Row("tipo").ToString, Font6))
@@ -1116,12 +1114,12 @@ Public Class caja
 
             For Each Row As Object In Ds17.Tables(0).Rows
 
-                Dim cellp1 = New PdfPCell(New Phrase(Format(Row("fecha"), "dd/MM/yyyy").ToString, Font6))
+                Dim cellp1 = New PdfPCell(New Phrase(Format(Row("fecha"), "dd/MM/yyyy"), Font6))
                 cellp1.BorderWidth = pSpace
 
                 ' The number is padded to 3 and 6 digits: terminal 2, order 145 gives
                 ' "002-000145". That is 10 characters, so PadLeft(11) adds one leading space.
-                Dim cellp2 = New PdfPCell(New Phrase((Row("id_terminal").ToString.PadLeft(3, "0") & "-" & Row("id_venta").ToString.PadLeft(6, "0")).ToString.PadLeft(11, " "), Font6))
+                Dim cellp2 = New PdfPCell(New Phrase((Row("id_terminal").ToString.PadLeft(3, "0") & "-" & Row("id_venta").ToString.PadLeft(6, "0")).PadLeft(11, " "), Font6))
                 cellp2.BorderWidth = pSpace
 
                 Dim cellp3 = New PdfPCell(New Phrase(Row("Cliente").ToString, Font6))
@@ -1135,7 +1133,7 @@ Public Class caja
                 cellp5.BorderWidth = pSpace
                 cellp5.HorizontalAlignment = 2
 
-                Dim cellp6 = New PdfPCell(New Phrase(Format(CDbl(Row("saldo")), "###,##0.00").ToString, Font6))
+                Dim cellp6 = New PdfPCell(New Phrase(Format(CDbl(Row("saldo")), "###,##0.00"), Font6))
                 cellp6.BorderWidth = pSpace
                 cellp6.HorizontalAlignment = 2
 
@@ -1148,7 +1146,7 @@ Public Class caja
 
             Next
             'Totales
-            Dim pend As String = Format(CDbl(BuscarDato("select ifnull((select sum(Venta) Total from tbl_pedidoh p where CAST(fechahora AS DATE)= current_date and  id_terminal=" & Lblterminal & " and estado<>99),0)", 0)), "##,##0.00").ToString
+            Dim pend As String = Format(CDbl(BuscarDato("select ifnull((select sum(Venta) Total from tbl_pedidoh p where CAST(fechahora AS DATE)= current_date and  id_terminal=" & Lblterminal & " and estado<>99),0)", 0)), "##,##0.00")
 
             ' The day total above uses the server's current_date, not the register date, and skips
             ' only estado 99.
@@ -1165,7 +1163,7 @@ Public Class caja
             tbl10.AddCell(cellp9)
             tbl10.AddCell(cellp10)
 
-            pend = Format(CDbl(BuscarDato("select ifnull((select sum((Venta-ifnull((select sum(monto) from tbl_pagoacuenta pa where pa.id_terminal=p.id_terminal and pedido=p.id_venta),0))) Total from tbl_pedidoh p where id_terminal=" & Lblterminal & " and estado<=2),0)", 0)), "##,##0.00").ToString
+            pend = Format(CDbl(BuscarDato("select ifnull((select sum((Venta-ifnull((select sum(monto) from tbl_pagoacuenta pa where pa.id_terminal=p.id_terminal and pedido=p.id_venta),0))) Total from tbl_pedidoh p where id_terminal=" & Lblterminal & " and estado<=2),0)", 0)), "##,##0.00")
 
             Dim cellp11 = New PdfPCell(New Phrase("TOTAL PEDIDOS POR FACTURAR", Font8))
             cellp11.BorderWidth = pSpace
@@ -1515,7 +1513,7 @@ Public Class caja
 
                 If Ds19.Tables(0).Rows.Count > 0 Then
                     For Each RowD As Object In Ds19.Tables(0).Rows
-                        Dim cellt1 = New PdfPCell(New Phrase(Format(RowD("fecha"), "dd/MM/yyyy").ToString, Font6))
+                        Dim cellt1 = New PdfPCell(New Phrase(Format(RowD("fecha"), "dd/MM/yyyy"), Font6))
                         cellt1.BorderWidth = pSpace
 
                         Dim cellt2 = New PdfPCell(New Phrase(RowD("tipo").ToString.PadLeft(2, " "), Font6))
@@ -1527,23 +1525,23 @@ Public Class caja
                         Dim cellt4 = New PdfPCell(New Phrase(RowD("articulo").ToString, Font6))
                         cellt4.BorderWidth = pSpace
 
-                        Dim cellt5 = New PdfPCell(New Phrase(Format(CDbl(RowD("Cantidad")), "###,##0.00").ToString, Font6))
+                        Dim cellt5 = New PdfPCell(New Phrase(Format(CDbl(RowD("Cantidad")), "###,##0.00"), Font6))
                         cellt5.BorderWidth = pSpace
                         cellt5.HorizontalAlignment = 2
 
-                        Dim cellt6d = New PdfPCell(New Phrase(Format(CDbl(RowD("precio")), "###,##0.00").ToString, Font6))
+                        Dim cellt6d = New PdfPCell(New Phrase(Format(CDbl(RowD("precio")), "###,##0.00"), Font6))
                         cellt6d.BorderWidth = pSpace
                         cellt6d.HorizontalAlignment = 2
 
-                        Dim cellt7d = New PdfPCell(New Phrase(Format(CDbl(RowD("precioO")), "###,##0.00").ToString, Font6))
+                        Dim cellt7d = New PdfPCell(New Phrase(Format(CDbl(RowD("precioO")), "###,##0.00"), Font6))
                         cellt7d.BorderWidth = pSpace
                         cellt7d.HorizontalAlignment = 2
 
-                        Dim cellt8 = New PdfPCell(New Phrase(Format(CDbl(RowD("porc")), "###,##0.00").ToString, Font6))
+                        Dim cellt8 = New PdfPCell(New Phrase(Format(CDbl(RowD("porc")), "###,##0.00"), Font6))
                         cellt8.BorderWidth = pSpace
                         cellt8.HorizontalAlignment = 2
 
-                        Dim cellt9 = New PdfPCell(New Phrase(Format(CDbl(RowD("Subtot")), "###,##0.00").ToString, Font6))
+                        Dim cellt9 = New PdfPCell(New Phrase(Format(CDbl(RowD("Subtot")), "###,##0.00"), Font6))
                         cellt9.BorderWidth = pSpace
                         cellt9.HorizontalAlignment = 2
 

@@ -15,7 +15,7 @@ Public Class EditarVoucherCobranza
         Dim oDs As New DataSet
         Me.Tag = Id
         oDs = CargaDS("SELECT id, descripcion FROM tbl_metodos WHERE grupo=0 AND estado=1")
-        With CType(Me.Forma, DataGridViewComboBoxColumn)
+        With Me.Forma
             .DataSource = oDs.Tables(0)
             .ValueMember = "id"
             .DisplayMember = "descripcion"

@@ -88,7 +88,7 @@ Public Class Liquidacion
             Exit Sub
         End If
         ' The "(0,0)" closes the list after the trailing comma, so the IN clause stays well-formed.
-        s = s & "(0,0)".ToString
+        s = s & "(0,0)"
 
 
         'Revisamos correlativo 

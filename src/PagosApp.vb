@@ -73,10 +73,9 @@ Public Class PagosApp
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click
         Dim sql As String = "select tipdoc,id_terminal,id_venta,Secuencia,Metodo,Monto Saldo,Dinero,Pago,Cambio,Referencia,Simbolo, Fecha from vw_pagosr " & FiltroPagos()
 
-        Dim DQ = sql
         ' The GUID in the file name keeps repeated exports from overwriting each other.
         Dim dest As String = RutaSunatTempo & "\ResumenPagos-" & GenerateGUID() & ".xlsx"
-        ExportarDataSet(DQ, dest, True)
+        ExportarDataSet(sql, dest, True)
 
     End Sub
     Private Sub btnPDF_Click(sender As Object, e As EventArgs) Handles btnPDF.Click

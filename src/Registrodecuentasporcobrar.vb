@@ -481,7 +481,7 @@ Public Class Registrodecuentasporcobrar
             Dim msubject As String = "facturas@emisor.example"
             Dim NombreComercial = BuscarDato("select nombre from tbl_empresa", 0)
 
-            If DestinoMail.ToString.Length > 0 Then
+            If DestinoMail.Length > 0 Then
                 ' A comma-separated list is split and blank entries are skipped, so "a@x, ,b@x"
                 ' yields two recipients. The sender copy is then always added to To as well.
                 If InStr(DestinoMail, ",") <> 0 Then

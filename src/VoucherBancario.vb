@@ -390,7 +390,7 @@ Public Class VoucherBancario
                 ' "##,##0.00" always shows two decimals, e.g. 1234.5 gives "1,234.50" and 0 gives
                 ' "0.00". Separators follow the current culture. PadLeft(6) only adds spaces to
                 ' shorter results such as "5.00". CDbl throws when Monto is null.
-                Monto = New PdfPCell(New Phrase(Format(CDbl(item("Monto")), "##,##0.00").ToString.Trim.PadLeft(6, " ").ToString, RalraLio.Declaraciones.FontBody))
+                Monto = New PdfPCell(New Phrase(Format(CDbl(item("Monto")), "##,##0.00").Trim.PadLeft(6, " "), RalraLio.Declaraciones.FontBody))
                 Monto.HorizontalAlignment = Element.ALIGN_RIGHT
                 Monto.PaddingLeft = 10
                 Monto.BorderColor = RalraLio.Declaraciones.BorderColor

@@ -761,16 +761,16 @@ Public Class caja
             Ch.Series.Clear()
             Ch.Titles.Clear()
             Ch.Titles.Add("COMPARATIVO").Text = "COMPORTAMIENTO DE LAS VENTAS EN LOS ULTIMOS 6 MESES"
-            CType(Ch.Titles(0), DataVisualization.Charting.Title).Alignment = System.Drawing.ContentAlignment.TopCenter
-            CType(Ch.ChartAreas(0), DataVisualization.Charting.ChartArea).AxisY.LabelStyle.Enabled = True
-            CType(Ch.ChartAreas(0), DataVisualization.Charting.ChartArea).AxisX.LabelStyle.Enabled = True
-            CType(Ch.ChartAreas(0), DataVisualization.Charting.ChartArea).AxisX.LabelStyle.Font = New Drawing.Font("Verdana", 10)
-            CType(Ch.ChartAreas(0), DataVisualization.Charting.ChartArea).AxisY.LabelStyle.Font = New Drawing.Font("Verdana", 10)
+            Ch.Titles(0).Alignment = System.Drawing.ContentAlignment.TopCenter
+            Ch.ChartAreas(0).AxisY.LabelStyle.Enabled = True
+            Ch.ChartAreas(0).AxisX.LabelStyle.Enabled = True
+            Ch.ChartAreas(0).AxisX.LabelStyle.Font = New Drawing.Font("Verdana", 10)
+            Ch.ChartAreas(0).AxisY.LabelStyle.Font = New Drawing.Font("Verdana", 10)
             Ch.Series.Add("Vta. Bruta")
             Ch.Series("Vta. Bruta").Font = New Drawing.Font("Times", 10)
             Ch.Legends.Add("Vta. Bruta")
-            CType(Ch.Legends(0), DataVisualization.Charting.Legend).Docking = DataVisualization.Charting.Docking.Top
-            CType(Ch.Legends(0), DataVisualization.Charting.Legend).Alignment = Drawing.StringAlignment.Center
+            Ch.Legends(0).Docking = DataVisualization.Charting.Docking.Top
+            Ch.Legends(0).Alignment = Drawing.StringAlignment.Center
             Ch.Series("Vta. Bruta").BorderWidth = 2
             Ch.Series("Vta. Bruta").Color = Color.Green
 

@@ -1442,41 +1442,41 @@ Public Class caja
 
                 tbl16.AddCell(cellNomClie)
 
-                Dim celltev = New PdfPCell(New Phrase("Fecha", Font8))
-                celltev.BackgroundColor = BaseColor.LightGray
-                celltev.BorderWidth = pSpace
+                Dim cellFecha = New PdfPCell(New Phrase("Fecha", Font8))
+                cellFecha.BackgroundColor = BaseColor.LightGray
+                cellFecha.BorderWidth = pSpace
 
-                Dim cellspace = New PdfPCell(New Phrase("TD", Font8))
-                cellspace.BackgroundColor = BaseColor.LightGray
-                cellspace.BorderWidth = pSpace
+                Dim cellTD = New PdfPCell(New Phrase("TD", Font8))
+                cellTD.BackgroundColor = BaseColor.LightGray
+                cellTD.BorderWidth = pSpace
 
-                Dim cellserv = New PdfPCell(New Phrase("Doc", Font8))
-                cellserv.BackgroundColor = BaseColor.LightGray
-                cellserv.BorderWidth = pSpace
+                Dim cellDoc = New PdfPCell(New Phrase("Doc", Font8))
+                cellDoc.BackgroundColor = BaseColor.LightGray
+                cellDoc.BorderWidth = pSpace
 
                 Dim cellArt = New PdfPCell(New Phrase("ARTICULO", Font8))
                 cellArt.BackgroundColor = BaseColor.LightGray
                 cellArt.BorderWidth = pSpace
 
-                Dim cellPers = New PdfPCell(New Phrase("Cant.", Font8))
-                cellPers.BackgroundColor = BaseColor.LightGray
-                cellPers.HorizontalAlignment = 2
-                cellPers.BorderWidth = pSpace
+                Dim cellCant = New PdfPCell(New Phrase("Cant.", Font8))
+                cellCant.BackgroundColor = BaseColor.LightGray
+                cellCant.HorizontalAlignment = 2
+                cellCant.BorderWidth = pSpace
 
-                Dim cellLect = New PdfPCell(New Phrase("Prec.", Font8))
-                cellLect.BackgroundColor = BaseColor.LightGray
-                cellLect.HorizontalAlignment = 2
-                cellLect.BorderWidth = pSpace
+                Dim cellPrec = New PdfPCell(New Phrase("Prec.", Font8))
+                cellPrec.BackgroundColor = BaseColor.LightGray
+                cellPrec.HorizontalAlignment = 2
+                cellPrec.BorderWidth = pSpace
 
-                Dim cellStock = New PdfPCell(New Phrase("Prec.L.", Font8))
-                cellStock.BackgroundColor = BaseColor.LightGray
-                cellStock.HorizontalAlignment = 2
-                cellStock.BorderWidth = pSpace
+                Dim cellPrecL = New PdfPCell(New Phrase("Prec.L.", Font8))
+                cellPrecL.BackgroundColor = BaseColor.LightGray
+                cellPrecL.HorizontalAlignment = 2
+                cellPrecL.BorderWidth = pSpace
 
-                Dim cellcc = New PdfPCell(New Phrase("%Dcto", Font8))
-                cellcc.BackgroundColor = BaseColor.LightGray
-                cellcc.HorizontalAlignment = 2
-                cellcc.BorderWidth = pSpace
+                Dim cellDcto = New PdfPCell(New Phrase("%Dcto", Font8))
+                cellDcto.BackgroundColor = BaseColor.LightGray
+                cellDcto.HorizontalAlignment = 2
+                cellDcto.BorderWidth = pSpace
 
                 Dim cellSt = New PdfPCell(New Phrase("Subtotal", Font8))
                 cellSt.BackgroundColor = BaseColor.LightGray
@@ -1487,14 +1487,14 @@ Public Class caja
                 cellcom.BackgroundColor = BaseColor.LightGray
                 cellcom.BorderWidth = pSpace
 
-                tbl16.AddCell(celltev)
-                tbl16.AddCell(cellspace)
-                tbl16.AddCell(cellserv)
+                tbl16.AddCell(cellFecha)
+                tbl16.AddCell(cellTD)
+                tbl16.AddCell(cellDoc)
                 tbl16.AddCell(cellArt)
-                tbl16.AddCell(cellPers)
-                tbl16.AddCell(cellLect)
-                tbl16.AddCell(cellStock)
-                tbl16.AddCell(cellcc)
+                tbl16.AddCell(cellCant)
+                tbl16.AddCell(cellPrec)
+                tbl16.AddCell(cellPrecL)
+                tbl16.AddCell(cellDcto)
                 tbl16.AddCell(cellSt)
                 tbl16.AddCell(cellcom)
 

@@ -193,18 +193,18 @@ Public Class VoucherBancario
             Dim CellRucString As String = "RUC"
             Dim CellRSString As String = "Razón Social"
 
-            Dim CellRucString0, CellRSString0156 As PdfPCell
+            Dim CellRucString0, CellRucValor As PdfPCell
             CellRucString0 = New PdfPCell(New Phrase(CellRucString, RalraLio.Declaraciones.FontDocument))
             CellRucString0.SetLeading(0, 1)
             CellRucString0.HorizontalAlignment = Element.ALIGN_LEFT
             CellRucString0.Border = Rectangle.NO_BORDER
             TblDatosCliente0.AddCell(CellRucString0)
 
-            CellRSString0156 = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("RUC").ToString, RalraLio.Declaraciones.FontBody))
-            CellRSString0156.SetLeading(0, 1)
-            CellRSString0156.HorizontalAlignment = Element.ALIGN_LEFT
-            CellRSString0156.Border = Rectangle.NO_BORDER
-            TblDatosCliente0.AddCell(CellRSString0156)
+            CellRucValor = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("RUC").ToString, RalraLio.Declaraciones.FontBody))
+            CellRucValor.SetLeading(0, 1)
+            CellRucValor.HorizontalAlignment = Element.ALIGN_LEFT
+            CellRucValor.Border = Rectangle.NO_BORDER
+            TblDatosCliente0.AddCell(CellRucValor)
 
             Dim CellRsString0 As PdfPCell
             CellRsString0 = New PdfPCell(New Phrase(CellRSString, RalraLio.Declaraciones.FontDocument))
@@ -236,18 +236,18 @@ Public Class VoucherBancario
             CellFormaPago.HorizontalAlignment = Element.ALIGN_LEFT
             TblDatosCliente0.AddCell(CellFormaPago)
 
-            Dim CellCuenta0, CellCuenta As PdfPCell
-            CellCuenta0 = New PdfPCell(New Phrase("Voucher de banco", RalraLio.Declaraciones.FontDocument))
-            CellCuenta0.SetLeading(0, 1)
-            CellCuenta0.Border = Rectangle.NO_BORDER
-            CellCuenta0.HorizontalAlignment = Element.ALIGN_LEFT
-            TblDatosCliente0.AddCell(CellCuenta0)
+            Dim CellVoucher0, CellVoucher As PdfPCell
+            CellVoucher0 = New PdfPCell(New Phrase("Voucher de banco", RalraLio.Declaraciones.FontDocument))
+            CellVoucher0.SetLeading(0, 1)
+            CellVoucher0.Border = Rectangle.NO_BORDER
+            CellVoucher0.HorizontalAlignment = Element.ALIGN_LEFT
+            TblDatosCliente0.AddCell(CellVoucher0)
 
-            CellCuenta = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("referencia").ToString, RalraLio.Declaraciones.FontBody))
-            CellCuenta.SetLeading(0, 1)
-            CellCuenta.Border = Rectangle.NO_BORDER
-            CellCuenta.HorizontalAlignment = Element.ALIGN_LEFT
-            TblDatosCliente0.AddCell(CellCuenta)
+            CellVoucher = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("referencia").ToString, RalraLio.Declaraciones.FontBody))
+            CellVoucher.SetLeading(0, 1)
+            CellVoucher.Border = Rectangle.NO_BORDER
+            CellVoucher.HorizontalAlignment = Element.ALIGN_LEFT
+            TblDatosCliente0.AddCell(CellVoucher)
 
             TblDatosCliente.AddCell(TblDatosCliente0)
 
@@ -282,38 +282,38 @@ Public Class VoucherBancario
             Cell301.HorizontalAlignment = Element.ALIGN_LEFT
             TblDatosCliente1.AddCell(Cell301)
 
-            Dim CallClase0, CellClase As PdfPCell
-            CallClase0 = New PdfPCell(New Phrase("CUENTA", RalraLio.Declaraciones.FontDocument))
-            CallClase0.SetLeading(0, 1)
-            CallClase0.HorizontalAlignment = Element.ALIGN_LEFT
-            CallClase0.Border = Rectangle.NO_BORDER
-            TblDatosCliente1.AddCell(CallClase0)
+            Dim CellCuenta0, CellCuenta As PdfPCell
+            CellCuenta0 = New PdfPCell(New Phrase("CUENTA", RalraLio.Declaraciones.FontDocument))
+            CellCuenta0.SetLeading(0, 1)
+            CellCuenta0.HorizontalAlignment = Element.ALIGN_LEFT
+            CellCuenta0.Border = Rectangle.NO_BORDER
+            TblDatosCliente1.AddCell(CellCuenta0)
 
-            CellClase = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("cuenta").ToString, RalraLio.Declaraciones.FontBody))
-            CellClase.SetLeading(0, 1)
-            CellClase.Border = Rectangle.NO_BORDER
-            CellClase.HorizontalAlignment = Element.ALIGN_LEFT
-            TblDatosCliente1.AddCell(CellClase)
+            CellCuenta = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("cuenta").ToString, RalraLio.Declaraciones.FontBody))
+            CellCuenta.SetLeading(0, 1)
+            CellCuenta.Border = Rectangle.NO_BORDER
+            CellCuenta.HorizontalAlignment = Element.ALIGN_LEFT
+            TblDatosCliente1.AddCell(CellCuenta)
 
-            Dim CallTipo0, CellTipo As PdfPCell
-            CallTipo0 = New PdfPCell(New Phrase("MONEDA", RalraLio.Declaraciones.FontDocument))
-            CallTipo0.SetLeading(0, 1)
-            CallTipo0.HorizontalAlignment = Element.ALIGN_LEFT
-            CallTipo0.Border = Rectangle.NO_BORDER
-            TblDatosCliente1.AddCell(CallTipo0)
+            Dim CellMoneda0, CellMoneda As PdfPCell
+            CellMoneda0 = New PdfPCell(New Phrase("MONEDA", RalraLio.Declaraciones.FontDocument))
+            CellMoneda0.SetLeading(0, 1)
+            CellMoneda0.HorizontalAlignment = Element.ALIGN_LEFT
+            CellMoneda0.Border = Rectangle.NO_BORDER
+            TblDatosCliente1.AddCell(CellMoneda0)
 
-            CellTipo = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("moneda").ToString & " - " & DSDatosDocumento.Tables(0).Rows(0).Item("Simbolo").ToString, RalraLio.Declaraciones.FontBody))
-            CellTipo.SetLeading(0, 1)
-            CellTipo.Border = Rectangle.NO_BORDER
-            CellTipo.HorizontalAlignment = Element.ALIGN_LEFT
-            TblDatosCliente1.AddCell(CellTipo)
+            CellMoneda = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("moneda").ToString & " - " & DSDatosDocumento.Tables(0).Rows(0).Item("Simbolo").ToString, RalraLio.Declaraciones.FontBody))
+            CellMoneda.SetLeading(0, 1)
+            CellMoneda.Border = Rectangle.NO_BORDER
+            CellMoneda.HorizontalAlignment = Element.ALIGN_LEFT
+            TblDatosCliente1.AddCell(CellMoneda)
 
-            Dim CellVendedor0, Cell283 As PdfPCell
-            CellVendedor0 = New PdfPCell(New Phrase("Banco", RalraLio.Declaraciones.FontDocument))
-            CellVendedor0.SetLeading(0, 1)
-            CellVendedor0.HorizontalAlignment = Element.ALIGN_LEFT
-            CellVendedor0.Border = Rectangle.NO_BORDER
-            TblDatosCliente1.AddCell(CellVendedor0)
+            Dim CellBanco0, Cell283 As PdfPCell
+            CellBanco0 = New PdfPCell(New Phrase("Banco", RalraLio.Declaraciones.FontDocument))
+            CellBanco0.SetLeading(0, 1)
+            CellBanco0.HorizontalAlignment = Element.ALIGN_LEFT
+            CellBanco0.Border = Rectangle.NO_BORDER
+            TblDatosCliente1.AddCell(CellBanco0)
 
             Cell283 = New PdfPCell(New Phrase(DSDatosDocumento.Tables(0).Rows(0).Item("Banco").ToString, RalraLio.Declaraciones.FontBody))
             Cell283.SetLeading(0, 1)

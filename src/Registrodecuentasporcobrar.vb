@@ -396,17 +396,17 @@ Public Class Registrodecuentasporcobrar
         Try
             Dim path As String = ""
             path = My.Application.Info.DirectoryPath & "\temp"
-            Dim txtpath As Boolean = System.IO.Directory.Exists(path)
+            Dim existeCarpeta As Boolean = System.IO.Directory.Exists(path)
 
             ' The temp folder is wiped and recreated, so only the newly generated statement
             ' remains in it.
-            If txtpath = True Then
+            If existeCarpeta = True Then
                 My.Computer.FileSystem.DeleteDirectory(path, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 My.Computer.FileSystem.CreateDirectory(path)
             End If
 
-            txtpath = System.IO.Directory.Exists(path)
-            If txtpath = False Then
+            existeCarpeta = System.IO.Directory.Exists(path)
+            If existeCarpeta = False Then
                 My.Computer.FileSystem.CreateDirectory(path)
             End If
             Dim archivo As String = ""
@@ -478,7 +478,7 @@ Public Class Registrodecuentasporcobrar
             Using message As New Net.Mail.MailMessage
             message.SubjectEncoding = System.Text.Encoding.UTF8
             message.IsBodyHtml = True
-            Dim msubject As String = "facturas@emisor.example"
+            Dim remitente As String = "facturas@emisor.example"
             Dim NombreComercial = BuscarDato("select nombre from tbl_empresa", 0)
 
             If DestinoMail.Length > 0 Then
@@ -518,7 +518,7 @@ Public Class Registrodecuentasporcobrar
                 End If
                 My.Computer.FileSystem.DeleteFile(foundFile)
             Next foundFile
-            message.From = New Net.Mail.MailAddress(msubject, "NANO Invoice - " & Prefixdoc, System.Text.Encoding.UTF8)
+            message.From = New Net.Mail.MailAddress(remitente, "NANO Invoice - " & Prefixdoc, System.Text.Encoding.UTF8)
 
             message.Subject = Prefixdoc
             Dim ms = HtmlString.HtmlStr(Cliente, NombreComercial, NombreSucursal)

@@ -26,7 +26,7 @@ Public Class CobranzaRapida
 
     End Sub
 
-    Private Sub CobrarCliente_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub CobranzaRapida_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Dispose()
     End Sub
 

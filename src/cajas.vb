@@ -145,8 +145,8 @@ Public Class cajas
     Private Sub btnExcel_Click(sender As Object, e As EventArgs) Handles btnExcel.Click
         ActivaTools(False)
         Dim lstV As New xmlClassExport
-        Dim patchFile = lstV.ExportListView(LstDetalle)
-        ExcelXmlExporter.OpenWithSpreadsheetApp(patchFile)
+        Dim pathFile = lstV.ExportListView(LstDetalle)
+        ExcelXmlExporter.OpenWithSpreadsheetApp(pathFile)
         ActivaTools(True)
         ActivaToolsP(LstDetalle.SelectedItems.Count = 1)
     End Sub

@@ -386,8 +386,8 @@ Friend Class frmCuentasxPagar
 
                 ' Si aún está vacío, buscar por serie y número
                 If rucProv = "" Then
-                    Dim columnaID As String = LstCxP.SelectedItems(0).SubItems(3).Text
-                    Dim partes As String() = columnaID.Split("-"c)
+                    Dim columnaDocumento As String = LstCxP.SelectedItems(0).SubItems(3).Text
+                    Dim partes As String() = columnaDocumento.Split("-"c)
                     If partes.Length >= 2 Then
                         Dim serie As String = partes(0).Trim()
                         Dim numero As String = String.Join("-", partes.Skip(1)).Trim()

@@ -139,7 +139,7 @@ Public Class frmEditarCostoInsumo
             Dim aid As String = IdArticulo.Replace("'", "''")
             ' Backslashes are doubled because MySQL string literals treat them as escapes. Quotes
             ' are doubled so they stay inside the literal.
-            Dim momo As String = TxtMotivo.Text.Trim().Replace("\", "\\").Replace("'", "''")
+            Dim motivo As String = TxtMotivo.Text.Trim().Replace("\", "\\").Replace("'", "''")
             Dim usr As String = BDTools._usuarioLogueado.Replace("'", "''")
             ' Invariant culture with five decimals keeps a dot as the decimal separator in the SQL
             ' text whatever the user's regional settings.
@@ -161,7 +161,7 @@ Public Class frmEditarCostoInsumo
             BDTools.UpdateRegistrosS("INSERT INTO tbl_articulos_costo_log " &
                                      "(id_articulo, usuario, costo_anterior, costo_nuevo, precio_envase, contenido_envase, unidad_envase, motivo) " &
                                      String.Format("VALUES ('{0}', '{1}', {2}, {3}, {4}, {5}, '{6}', '{7}')",
-                                                   aid, usr, OldCosto, NewCosto, precioLog, contenidoLog, unidadLog, momo))
+                                                   aid, usr, OldCosto, NewCosto, precioLog, contenidoLog, unidadLog, motivo))
 
             ' 3. Actualizar snapshots en detalle de recetas (costo unitario)
             BDTools.UpdateRegistrosS(String.Format(

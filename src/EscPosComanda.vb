@@ -125,13 +125,13 @@ Public Class EscPosComanda
         Return True
     End Function
 
-    Private Shared ReadOnly _cabesEnvio As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly _conColumnasEnvio As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private Function HayColumnasEnvio() As Boolean
         ' Only a positive check is cached, keyed by connection string, so a database that gains
         ' the column later is picked up on the next call. A missing column or a failed query
         ' returns False and is checked again every time.
-        SyncLock _cabesEnvio
-            If _cabesEnvio.Contains(_cs) Then Return True
+        SyncLock _conColumnasEnvio
+            If _conColumnasEnvio.Contains(_cs) Then Return True
         End SyncLock
         Try
             Dim res = HubEmpresas.Escalar(_cs,
@@ -139,8 +139,8 @@ Public Class EscPosComanda
                 "WHERE table_schema = DATABASE() AND table_name = 'tbl_comandas' " &
                 "AND column_name = 'enviada_por'")
             If res IsNot Nothing AndAlso Not IsDBNull(res) AndAlso Convert.ToInt32(res) > 0 Then
-                SyncLock _cabesEnvio
-                    _cabesEnvio.Add(_cs)
+                SyncLock _conColumnasEnvio
+                    _conColumnasEnvio.Add(_cs)
                 End SyncLock
                 Return True
             End If

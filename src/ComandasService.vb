@@ -89,8 +89,8 @@ Public Module ComandasService
         ' absent and stays cached until InvalidarCacheEsquema is called.
         If _tieneModificadores >= 0 Then Return _tieneModificadores = 1
         Try
-            Dim n As String = Convert.ToString(
-                Conexion.BuscarDato("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = DATABASE() AND table_name = 'tbl_pedidod_modificadores'", 0))
+            Dim n As String =
+                Conexion.BuscarDato("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = DATABASE() AND table_name = 'tbl_pedidod_modificadores'", 0)
             _tieneModificadores = If(CInt(Val(n)) > 0, 1, 0)
         Catch
             _tieneModificadores = 0
@@ -114,8 +114,8 @@ Public Module ComandasService
         Catch
         End Try
         Try
-            Dim n As String = Convert.ToString(
-                Conexion.BuscarDato("SELECT COUNT(*) FROM information_schema.columns WHERE table_schema = DATABASE() AND table_name = 'tbl_comandas' AND column_name = 'enviada_por'", 0))
+            Dim n As String =
+                Conexion.BuscarDato("SELECT COUNT(*) FROM information_schema.columns WHERE table_schema = DATABASE() AND table_name = 'tbl_comandas' AND column_name = 'enviada_por'", 0)
             _colsEnvio = If(CInt(Val(n)) > 0, 1, 0)
         Catch
             _colsEnvio = 0
@@ -192,8 +192,7 @@ Public Module ComandasService
                 Dim idArea As Integer = CInt(Val(r("id_area").ToString()))
                 ' Rows for one area arrive together, so each area gets a single AreaConPendientes,
                 ' which is appended in query order.
-                Dim area = res.FirstOrDefault(Function(x) x.IdArea = idArea)
-                Dim estacion As AreaConPendientes = area
+                Dim estacion As AreaConPendientes = res.FirstOrDefault(Function(x) x.IdArea = idArea)
                 If estacion Is Nothing Then
                     estacion = New AreaConPendientes() With {
                         .IdArea = idArea,
@@ -758,8 +757,7 @@ Public Module ComandasService
                 $" actualizada_por='{Escapar(usuario)}' " &
                 $" WHERE id={idComanda} AND estado <> 'ANULADA' " &
                 $"   AND {rank} < FIELD('{nuevo}','ENVIADA','EN_PREPARACION','LISTA','ENTREGADA')"
-            Dim ok As Boolean = BDTools.UpdateRegistrosS(sql)
-            Return ok
+            Return BDTools.UpdateRegistrosS(sql)
         Catch ex As Exception
             EventLogHelper.LogError("ComandasService.CambiarEstado", ex, $"id={idComanda} -> {nuevo}")
             Return False

@@ -214,29 +214,29 @@ Public Class EscPosComanda
     End Function
 
     Private Sub Init()
-        buffer.AddRange(New Byte() {27, 64})
-        buffer.AddRange(New Byte() {27, 116, 19}) ' ESC t 19: PC858, the code page of the text
+        buffer.AddRange(New Byte() {ESC, 64})
+        buffer.AddRange(New Byte() {ESC, 116, 19}) ' ESC t 19: PC858, the code page of the text
     End Sub
     Private Sub Center()
-        buffer.AddRange(New Byte() {27, 97, 1})
+        buffer.AddRange(New Byte() {ESC, 97, 1})
     End Sub
     Private Sub Left()
-        buffer.AddRange(New Byte() {27, 97, 0})
+        buffer.AddRange(New Byte() {ESC, 97, 0})
     End Sub
     Private Sub Bold()
-        buffer.AddRange(New Byte() {27, 33, 8})
+        buffer.AddRange(New Byte() {ESC, 33, 8})
     End Sub
     Private Sub BoldDouble()
-        buffer.AddRange(New Byte() {27, 33, 48})
+        buffer.AddRange(New Byte() {ESC, 33, 48})
     End Sub
     Private Sub Normal()
-        buffer.AddRange(New Byte() {27, 33, 0})
+        buffer.AddRange(New Byte() {ESC, 33, 0})
     End Sub
     Private Sub Feed()
         buffer.Add(LF)
     End Sub
     Private Sub Cut()
-        buffer.AddRange(New Byte() {29, 86, 66, 0})
+        buffer.AddRange(New Byte() {GS, 86, 66, 0})
     End Sub
     Private Sub Separator()
         AddLine("------------------------------")

@@ -401,11 +401,11 @@ Public Class Receta
         Dim idParte As String = texto.Split({" — "}, StringSplitOptions.None)(0).Trim()
         Dim correcto As String = Conexion.BuscarDato(
             $"SELECT id FROM tbl_articulos WHERE id='{EscSql(idParte)}'", 0)
-        If correcto IsNot Nothing AndAlso correcto.ToString().Length > 0 Then
+        If correcto IsNot Nothing AndAlso correcto.Length > 0 Then
             Dim sql As String = $"SELECT Descripcion FROM tbl_articulos WHERE id='{EscSql(idParte)}'"
-            Dim Descripcion As String = Conexion.BuscarDato(sql, 0).ToString()
+            Dim Descripcion As String = Conexion.BuscarDato(sql, 0)
             Dim um As String = Conexion.BuscarDato(
-                $"SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id='{EscSql(idParte)}'", 0).ToString()
+                $"SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id='{EscSql(idParte)}'", 0)
             Return (idParte, Descripcion, um)
         End If
 

@@ -52,12 +52,12 @@ Public Class frmArticuloCostos
             ' there is none, it takes the latest tbl_costomovil row by Ejercicio, Periodo and
             ' ultimodia. If neither exists, it is 0.
             Dim rAlm = Conexion.BuscarDato($"SELECT costo_real_unit FROM tbl_recetas WHERE id_articulo_prod='{catI}'", 0)
-            If rAlm Is Nothing OrElse String.IsNullOrWhiteSpace(rAlm.ToString()) Then
+            If rAlm Is Nothing OrElse String.IsNullOrWhiteSpace(rAlm) Then
                 rAlm = Conexion.BuscarDato("SELECT costo FROM tbl_costomovil " &
                                            $"WHERE id_articulo='{catI}' " &
                                            "ORDER BY Ejercicio DESC, Periodo DESC, ultimodia DESC LIMIT 1", 0)
             End If
-            CostoRealActual = If(rAlm IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(rAlm.ToString()),
+            CostoRealActual = If(rAlm IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(rAlm),
                                   CDec(rAlm),
                                   0D)
             TxtCostoReal.Text = CostoRealActual.ToString("N5")

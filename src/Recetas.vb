@@ -108,19 +108,19 @@ Public Class Recetas
                            "NANO Invoice", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Exit Sub
 
         ' ── Autorización obligatoria por supervisor (PIN) ──
-        Dim pinSup As String = ""
+        Dim supervisor As String = ""
         Try
             Using frm As New frmAutorizacion("ELIMINARRECETA", $"REC-{idReceta}", $"Eliminar receta de {nomProd}")
                 If frm.ShowDialog(Me) <> DialogResult.OK OrElse Not frm.Autorizado Then Exit Sub
-                pinSup = frm.SupervisorIdentificado
+                supervisor = frm.SupervisorIdentificado
             End Using
         Catch ex As Exception
             EventLogHelper.LogError("Recetas.PIN", ex, Nothing)
         End Try
 
-        ' pinSup stays empty when the authorization dialog throws, so an error there also stops
+        ' supervisor stays empty when the authorization dialog throws, so an error there also stops
         ' the deletion.
-        If String.IsNullOrEmpty(pinSup) Then
+        If String.IsNullOrEmpty(supervisor) Then
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Eliminación cancelada: se requiere un PIN válido.", MessageBoxEffects.MessageType.Warning)
             Exit Sub
         End If
@@ -133,7 +133,7 @@ Public Class Recetas
             Try
                 ' An audit failure is ignored so the already deleted recipe is not reported as an
                 ' error and the list still refreshes.
-                AutorizacionService.Anotar("ELIMINARRECETA", pinSup, $"REC-{idReceta}", $"Eliminó receta de {nomProd}", True)
+                AutorizacionService.Anotar("ELIMINARRECETA", supervisor, $"REC-{idReceta}", $"Eliminó receta de {nomProd}", True)
             Catch
             End Try
             Buscar()

@@ -294,19 +294,19 @@ Partial Public Class frmCierreProduccion
             cboMotivoTerm.Focus() : Exit Sub
         End If
 
-        Dim pinVal As String = ""
+        Dim supervisor As String = ""
         Try
             Using frm As New frmAutorizacion("CERRARPRODUCCION", $"PROD-{_idProd}", $"Cierre de producción #{_idProd}")
                 If frm.ShowDialog(Me) <> DialogResult.OK OrElse Not frm.Autorizado Then Exit Sub
                 ' The supervisor identity returned here is recorded as the user of the close.
-                pinVal = frm.SupervisorIdentificado
+                supervisor = frm.SupervisorIdentificado
             End Using
         Catch ex As Exception
             EventLogHelper.LogError("frmCierreProduccion.PIN", ex, Nothing)
         End Try
         ' An empty value covers a cancelled dialog, a denied authorisation and an exception while
         ' showing it. In each case nothing is saved.
-        If String.IsNullOrEmpty(pinVal) Then
+        If String.IsNullOrEmpty(supervisor) Then
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Cierre cancelado: se requiere un PIN válido.", MessageBoxEffects.MessageType.Warning) : Exit Sub
         End If
 
@@ -338,12 +338,12 @@ Partial Public Class frmCierreProduccion
                     ' callback.
                     DatabaseHelper.ExecuteNonQuery(tx, "CALL sp_cerrar_produccion(@id, @real, @usu, @mterm)",
                         New MySqlParameter("@id", _idProd), New MySqlParameter("@real", producidoReal),
-                        New MySqlParameter("@usu", pinVal),
+                        New MySqlParameter("@usu", supervisor),
                         New MySqlParameter("@mterm", If(mermaTerm > 0 AndAlso idMotTerm > 0, CObj(idMotTerm), DBNull.Value)))
                 End Sub)
             ' A failed audit note is ignored, so a close that already committed is not reported as
             ' failed.
-            Try : AutorizacionService.Anotar("CERRARPRODUCCION", pinVal, $"PROD-{_idProd}", $"Cierre OK, producido {producidoReal:N3}", True) : Catch : End Try
+            Try : AutorizacionService.Anotar("CERRARPRODUCCION", supervisor, $"PROD-{_idProd}", $"Cierre OK, producido {producidoReal:N3}", True) : Catch : End Try
             MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Producción #{_idProd} cerrada. Inventario ajustado a lo real.", MessageBoxEffects.MessageType.Hability)
             ' Reloads the list so that it reflects the runs still open.
             LimpiarCaptura() : Cargar()

@@ -125,13 +125,13 @@ Public Class EscPosComanda
         Return True
     End Function
 
-    Private Shared ReadOnly _cabesEnvio As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly _conColumnasEnvio As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private Function HayColumnasEnvio() As Boolean
         ' Only a positive check is cached, keyed by connection string, so a database that gains
         ' the column later is picked up on the next call. A missing column or a failed query
         ' returns False and is checked again every time.
-        SyncLock _cabesEnvio
-            If _cabesEnvio.Contains(_cs) Then Return True
+        SyncLock _conColumnasEnvio
+            If _conColumnasEnvio.Contains(_cs) Then Return True
         End SyncLock
         Try
             Dim res = HubEmpresas.Escalar(_cs,
@@ -139,8 +139,8 @@ Public Class EscPosComanda
                 "WHERE table_schema = DATABASE() AND table_name = 'tbl_comandas' " &
                 "AND column_name = 'enviada_por'")
             If res IsNot Nothing AndAlso Not IsDBNull(res) AndAlso Convert.ToInt32(res) > 0 Then
-                SyncLock _cabesEnvio
-                    _cabesEnvio.Add(_cs)
+                SyncLock _conColumnasEnvio
+                    _conColumnasEnvio.Add(_cs)
                 End SyncLock
                 Return True
             End If
@@ -214,29 +214,29 @@ Public Class EscPosComanda
     End Function
 
     Private Sub Init()
-        buffer.AddRange(New Byte() {27, 64})
-        buffer.AddRange(New Byte() {27, 116, 19}) ' ESC t 19: PC858, the code page of the text
+        buffer.AddRange(New Byte() {ESC, 64})
+        buffer.AddRange(New Byte() {ESC, 116, 19}) ' ESC t 19: PC858, the code page of the text
     End Sub
     Private Sub Center()
-        buffer.AddRange(New Byte() {27, 97, 1})
+        buffer.AddRange(New Byte() {ESC, 97, 1})
     End Sub
     Private Sub Left()
-        buffer.AddRange(New Byte() {27, 97, 0})
+        buffer.AddRange(New Byte() {ESC, 97, 0})
     End Sub
     Private Sub Bold()
-        buffer.AddRange(New Byte() {27, 33, 8})
+        buffer.AddRange(New Byte() {ESC, 33, 8})
     End Sub
     Private Sub BoldDouble()
-        buffer.AddRange(New Byte() {27, 33, 48})
+        buffer.AddRange(New Byte() {ESC, 33, 48})
     End Sub
     Private Sub Normal()
-        buffer.AddRange(New Byte() {27, 33, 0})
+        buffer.AddRange(New Byte() {ESC, 33, 0})
     End Sub
     Private Sub Feed()
         buffer.Add(LF)
     End Sub
     Private Sub Cut()
-        buffer.AddRange(New Byte() {29, 86, 66, 0})
+        buffer.AddRange(New Byte() {GS, 86, 66, 0})
     End Sub
     Private Sub Separator()
         AddLine("------------------------------")

@@ -198,9 +198,7 @@ Module BDTools
     Function SqlMaxSecuencia(ByVal tabla As String, ByVal filtro As String) As String
         ' Returns SQL text to embed in another statement, not a number; tabla and filtro go in
         ' verbatim. IFNULL turns an empty match into 0, so "this + 1" gives 1 for the first row.
-        Dim obtener As String
-        obtener = "ifnull((select mx from (select max(secuencia) mx from " & tabla & " where " & filtro & ") s),0)"
-        Return obtener
+        Return "ifnull((select mx from (select max(secuencia) mx from " & tabla & " where " & filtro & ") s),0)"
     End Function
 
     Function ExisteEnTabla(ByVal tabla As String, ByVal campo As String, ByVal valor As String, ByVal campoDescripcion As String) As String

@@ -171,8 +171,7 @@ Module Conexion
                 ' The stream is left open because GDI+ needs the source stream for as long as the
                 ' Image lives. Bytes that are not a valid image give Nothing.
                 Dim ImageStream As New MemoryStream(Imagen)
-                Dim RetornoImagen As Image = Image.FromStream(ImageStream)
-                Return RetornoImagen
+                Return Image.FromStream(ImageStream)
             Else : Return Nothing
             End If
         Catch ex As Exception

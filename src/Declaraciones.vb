@@ -253,9 +253,7 @@ Module Declaraciones
     End Function
 
     Public Function GenerateGUID()
-        Dim nuevoGuid As String
-        nuevoGuid = Guid.NewGuid.ToString()
-        Return nuevoGuid
+        Return Guid.NewGuid.ToString()
     End Function
 
     Public Function TienePrivilegios(_usuarioLogueado As String, Password As String) As Boolean

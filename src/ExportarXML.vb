@@ -14,7 +14,7 @@ Module ExportarXML
             Ruta = XlsxWriter.GuardarTablaXlsx(Ruta, myDS.Tables(0), "Datos")
             If Open Then ExcelXmlExporter.OpenWithSpreadsheetApp(Ruta)
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             Cursor.Current = Cursors.Default
         End Try

@@ -407,7 +407,7 @@ Public Class LoginsUser
             ' SetValue creates the HKCU key if it does not exist. Every value is stored as text.
             My.Computer.Registry.SetValue(CLAVE_TERMINAL, "BD", BDNom)
             My.Computer.Registry.SetValue(CLAVE_TERMINAL, "Servidor", ServerIPBD)
-            My.Computer.Registry.SetValue(CLAVE_TERMINAL, "Puerto", Puerto.ToString())
+            My.Computer.Registry.SetValue(CLAVE_TERMINAL, "Puerto", Puerto)
             My.Computer.Registry.SetValue(CLAVE_TERMINAL, "Empresa", NomEmpresa)
         Catch ex As Exception
             ' No bloquea el ingreso si no se pudo guardar la preferencia de la terminal

@@ -95,8 +95,7 @@ Public Module SourceGridStyleHelper
 
     Private Function CrearBorde(left As BorderLine, top As BorderLine, right As BorderLine, bottom As BorderLine) As RectangleBorder
         ' The argument order is left, top, right, bottom, matching RectangleBorder.
-        Dim border As New RectangleBorder(left, top, right, bottom)
-        Return border
+        Return New RectangleBorder(left, top, right, bottom)
     End Function
 
     Public Function ObtenerHeaderView() As Cells.Views.ColumnHeader
@@ -181,8 +180,7 @@ Public Module SourceGridStyleHelper
     ' ──────────────────────────────────────────────────────────────────────────
 
     Private Function CrearBordeFila() As RectangleBorder
-        Dim border As New RectangleBorder(New BorderLine(GridLineColor, 1.0F))
-        Return border
+        Return New RectangleBorder(New BorderLine(GridLineColor, 1.0F))
     End Function
 
     Private Function CrearBordeInput(colorBorde As Color) As RectangleBorder

@@ -391,7 +391,7 @@ Module BDTools
         End If
 
         ' Estado 7 = Listo para recoger → borde verde
-        Dim colorRecoger As Color = If(estado = 7,
+        Dim colorRecoger As Color = If(estado = Enu_EstadoPedido.ListoParaRecoger,
                                        Color.FromArgb(39, 174, 96),
                                        Color.FromArgb(224, 224, 224))
 
@@ -443,7 +443,7 @@ Module BDTools
             .Height = panelOrden.Height - 2
             .Left = 1
             .Top = 1
-            .BackColor = If(estado = 7,
+            .BackColor = If(estado = Enu_EstadoPedido.ListoParaRecoger,
                             Color.FromArgb(240, 255, 240), Color.White)
         End With
 
@@ -648,7 +648,7 @@ Module BDTools
         Dim colorBtnLR As Color
         Dim colorTextoLR As Color
         Dim textoBtnLR As String
-        If estado = 7 Then
+        If estado = Enu_EstadoPedido.ListoParaRecoger Then
             colorBtnLR = Color.FromArgb(39, 174, 96)
             colorTextoLR = Color.White
             textoBtnLR = "✅ Listo para Recoger"
@@ -666,7 +666,7 @@ Module BDTools
             .Cursor = Cursors.Hand
             .BackColor = colorBtnLR
             .ForeColor = colorTextoLR
-            .FlatAppearance.BorderColor = If(estado = 7,
+            .FlatAppearance.BorderColor = If(estado = Enu_EstadoPedido.ListoParaRecoger,
                                              Color.FromArgb(20, 140, 60), Color.FromArgb(200, 200, 200))
             ' BtnListoRecoger_Click reads this back as terminal|venta and puts both parts unquoted
             ' into its UPDATE, so both must stay numeric.
@@ -784,9 +784,9 @@ Module BDTools
             If btn.Text.Contains("Listo") AndAlso btn.BackColor = Color.FromArgb(39, 174, 96) Then
                 ' Un-marking always writes estado 2, whatever the order held (0, 1 or 2) before it
                 ' was set to 7.
-                newEstado = 2 ' Vuelve a normal
+                newEstado = Enu_EstadoPedido.Impreso ' Vuelve a normal
             Else
-                newEstado = 7 ' Cambia a listo para recoger
+                newEstado = Enu_EstadoPedido.ListoParaRecoger ' Cambia a listo para recoger
             End If
 
             ' Actualizar base de datos
@@ -794,7 +794,7 @@ Module BDTools
             If Not UpdateRegistrosS(mySQL) Then Return
 
             ' Cambiar apariencia del botón
-            If newEstado = 7 Then
+            If newEstado = Enu_EstadoPedido.ListoParaRecoger Then
                 btn.Text = "✅ Listo para Recoger"
                 btn.BackColor = Color.FromArgb(39, 174, 96)
                 btn.ForeColor = Color.White
@@ -822,9 +822,9 @@ Module BDTools
         Dim panelPrincipal As Panel = ObtenerPanelPrincipal(ctrl)
         If panelPrincipal Is Nothing Then Return
 
-        Dim colorBorde As Color = If(nuevoEstado = 7,
+        Dim colorBorde As Color = If(nuevoEstado = Enu_EstadoPedido.ListoParaRecoger,
                                      System.Drawing.Color.FromArgb(39, 174, 96), System.Drawing.Color.FromArgb(224, 224, 224))
-        Dim colorInterior As Color = If(nuevoEstado = 7,
+        Dim colorInterior As Color = If(nuevoEstado = Enu_EstadoPedido.ListoParaRecoger,
                                         System.Drawing.Color.FromArgb(240, 255, 240), System.Drawing.Color.White)
 
         If panelPrincipal.Controls.Count > 0 AndAlso TypeOf panelPrincipal.Controls(0) Is Panel Then
@@ -1508,7 +1508,7 @@ AbrirWaWebManual:
             DocumentoEmis.RefrescarDestinatario()
             ' ifnull yields 1 when the header row is missing, so only a header with estado 2 locks
             ' editing.
-            If CDbl(Conexion.BuscarDato("select ifnull((select estado from tbl_pedidoh  where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo & "),1)", 0)) = 2 Then
+            If CDbl(Conexion.BuscarDato("select ifnull((select estado from tbl_pedidoh  where id_terminal=" & Conexion.Lblterminal & " and id_venta=" & Conexion.LblCorrelativo & "),1)", 0)) = Enu_EstadoPedido.Impreso Then
                 DocumentoEmis.HabilitaEditar(False)
             End If
             Dim _DSvalidar As New DataSet

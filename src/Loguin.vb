@@ -272,15 +272,15 @@ Public Class Loguin
         Dim request As New Net.Mail.MailMessage()
         request.Subject = "Nano Invoice - Requiere ser actualizado"
         Dim dt As DataSet = CargaDS("SELECT email, tipo FROM tbl_email WHERE tipo IN('EMISOR')")
-        Dim adjunto As String = ""
+        Dim correoEmisor As String = ""
         If dt.Tables(0).Rows.Count > 0 Then
             For Each row As DataRow In dt.Tables(0).Rows
                 request.To.Add(row("email").ToString)
-                If row("tipo").ToString = "EMISOR" Then adjunto = row("email").ToString
+                If row("tipo").ToString = "EMISOR" Then correoEmisor = row("email").ToString
             Next
         End If
         dt.Dispose()
-        request.From = New Net.Mail.MailAddress(adjunto, NombreSucursal, System.Text.Encoding.UTF8)
+        request.From = New Net.Mail.MailAddress(correoEmisor, NombreSucursal, System.Text.Encoding.UTF8)
         request.Body = "La terminal " & My.Computer.Name() & " debe actualizarse. Version: " & version
         Dim servidor As New Net.Mail.SmtpClient()
         servidor.Host = HostEmail

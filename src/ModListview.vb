@@ -88,7 +88,7 @@ Module ModListview
             ' 0 becomes the item text. Subitems always start at column 1.
             For Li As Integer = 0 To count - 1
                 Dim R As DataRow = DS.Tables(0).Rows(Li)
-                Dim Estado As Integer = 1
+                Dim colInicio As Integer = 1
 
                 For col As Integer = 0 To DS.Tables(0).Columns.Count - 1
                     If Campo = DS.Tables(0).Columns(col).Caption And Check = True Then
@@ -100,11 +100,11 @@ Module ModListview
                     End If
                 Next
 
-                ' Estado is the first column index copied into subitems.
-                Estado = 1
+                ' colInicio is the first column index copied into subitems.
+                colInicio = 1
 
                 Dim LS As New ListViewItem(PrimerCampo, icono)
-                For col As Integer = Estado To DS.Tables(0).Columns.Count - 1
+                For col As Integer = colInicio To DS.Tables(0).Columns.Count - 1
                     Dim valorOriginal As Object = R(col)
                     Dim valorMostrar As String = ""
                     Dim nombreColumna As String = If(col < DS.Tables(0).Columns.Count,

@@ -110,8 +110,8 @@ Public Module SourceGridHelper
         Return XlsxWriter.GuardarXlsx(nombreArchivo, New List(Of XlsxHoja) From {hoja})
     End Function
     Public Sub ExportarYAbrirExcel(grid As SourceGrid.Grid, Optional nombreArchivo As String = Nothing)
-        Dim renviado As String = ExportarAExcel(grid, nombreArchivo)
-        ExcelXmlExporter.OpenWithSpreadsheetApp(renviado)
+        Dim rutaArchivo As String = ExportarAExcel(grid, nombreArchivo)
+        ExcelXmlExporter.OpenWithSpreadsheetApp(rutaArchivo)
 
     End Sub
     Public Function ObtenerFilasSeleccionadas(grid As SourceGrid.Grid) As Integer

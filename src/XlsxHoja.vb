@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' Estructura de datos en memoria de una hoja del libro: encabezados, filas,
 ''' formatos de columna y la capa extendida (estilos, combinados, dimensiones
-''' e impresión) con la que <see cref="XlsxEscritor"/> compone la hoja.
+''' e impresión) con la que <see cref="XlsxWriter"/> compone la hoja.
 ''' </summary>
 ''' <remarks>
 ''' La capa extendida vive en coordenadas 1-based (fila, columna), que es como

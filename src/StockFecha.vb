@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 Public Class StockFecha
     ' ---------------------------------------------------------------------------
-    '  Rev. 5 — migrado a un ListView con columnas dinámicas (estándar del resto
+    '  Migrado a un ListView con columnas dinámicas (estándar del resto
     '  de reportes), reutilizando el SP existente sp_stocktofecha / sp_stocktoFechamin.
     '  El SP se invoca vía ModListview.ListViewLS, que arma las columnas según lo que
     '  devuelve el SP. Como fallback se mantiene el SELECT directo a las tablas.
@@ -77,13 +77,13 @@ Public Class StockFecha
             End Try
         End If
 
-        ' 4) Resumen de totales / importe al pie (Rev. 5.11)
+        ' 4) Resumen de totales / importe al pie
         Try
             ' Columns are found by any of several names, because the procedure and the fallback
             ' may label them differently; a negative index leaves that total at zero.
             Dim idxStock As Integer = ResumenHelper.IndiceColumnaPorNombre(LstDetalle, "stock", "Stock", "Cantidad", "Saldo")
             Dim idxValor As Integer = ResumenHelper.IndiceColumnaPorNombre(LstDetalle, "valorizado", "Valorizado", "valor", "Total")
-            ' Rev. 5.13: columna Almacén detectada por nombre (no por posición fija).
+            ' Columna Almacén detectada por nombre (no por posición fija).
             Dim idxAlm As Integer = ResumenHelper.IndiceColumnaPorNombre(LstDetalle, "almacen", "Almacen", "Almacén")
 
             Dim totalStock As Double = 0
@@ -101,7 +101,7 @@ Public Class StockFecha
                 totalStock += st
                 totalValor += va
 
-                ' Rev. 5.13: subtotal por almacén (+ #ítems).
+                ' Subtotal por almacén (+ #ítems).
                 If idxAlm >= 0 AndAlso idxAlm < lvi.SubItems.Count Then
                     Dim vAlm As String = lvi.SubItems(idxAlm).Text.Trim()
                     If vAlm.Length > 0 Then

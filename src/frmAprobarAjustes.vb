@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' FASE 3 — Panel de aprobación de ajustes PENDIENTES.
+''' Panel de aprobación de ajustes PENDIENTES.
 ''' Lista los ajustes, muestra su detalle, y permite APROBAR (ejecuta el
 ''' ajuste vía sp_ejecutar_ajuste) o RECHAZAR (queda registrado en
 ''' tbl_ajustes_inventario con el motivo).

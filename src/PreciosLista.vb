@@ -112,7 +112,7 @@ Public Class PreciosLista
                     Dim dsa As New DataSet
                     dsa = CargaDS("select descripcion,umedida from vw_articulos where id='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'")
                     If dsa.Tables(0).Rows.Count > 0 Then
-                        DgList.Rows(e.RowIndex).Cells(0).Value = row(0).ToString
+                        DgList.Rows(e.RowIndex).Cells(0).Value = row(0)
                         DgList.Rows(e.RowIndex).Cells(2).Value = dsa.Tables(0).Rows(0)(0).ToString.Trim
                         DgList.Rows(e.RowIndex).Cells(3).Value = dsa.Tables(0).Rows(0)(1).ToString.Trim
                         DgList.Rows(e.RowIndex).Cells(4).Value = 0

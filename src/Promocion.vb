@@ -76,29 +76,29 @@ Public Class Promocion
                     ' error in the type 5 to 8 blocks or in the attachment load is skipped the
                     ' same way.
                     On Error Resume Next
-                    If dato(1).ToString = "lun" Then
+                    If dato(1) = "lun" Then
                         ChkLunes.Checked = True
                     End If
-                    If dato(1).ToString = "mar" Then
+                    If dato(1) = "mar" Then
                         ChkMartes.Checked = True
                     End If
-                    If dato(1).ToString = "mie" Then
+                    If dato(1) = "mie" Then
                         ChkMiercoles.Checked = True
                     End If
-                    If dato(1).ToString = "jue" Then
+                    If dato(1) = "jue" Then
                         Chkjueves.Checked = True
                     End If
-                    If dato(1).ToString = "vie" Then
+                    If dato(1) = "vie" Then
                         ChkViernes.Checked = True
                     End If
-                    If dato(1).ToString = "sab" Then
+                    If dato(1) = "sab" Then
                         ChkSabado.Checked = True
                     End If
-                    If dato(1).ToString = "dom" Then
+                    If dato(1) = "dom" Then
                         ChkDomingo.Checked = True
                     End If
                     If i = 0 Then
-                        DgList.Rows.Add(ds.Tables(0).Rows(0).Item(0).ToString.Trim, dato(0).ToString, "", "::", Format(CDbl(ds.Tables(0).Rows(i).Item(2)), "##,#00.00"), Format(CDbl(ds.Tables(0).Rows(i).Item(3)), "##,#00.00"))
+                        DgList.Rows.Add(ds.Tables(0).Rows(0).Item(0).ToString.Trim, dato(0), "", "::", Format(CDbl(ds.Tables(0).Rows(i).Item(2)), "##,#00.00"), Format(CDbl(ds.Tables(0).Rows(i).Item(3)), "##,#00.00"))
                     End If
                 Next
                 DgList.Columns(4).DefaultCellStyle.Format = "N2"
@@ -163,7 +163,7 @@ Public Class Promocion
                 For i As Integer = 0 To ds.Tables(0).Rows.Count - 1 Step 1
                     ' Only the part before "|" is shown in the combo column.
                     Dim Dato() As String = ds.Tables(0).Rows(i).Item(1).ToString.Trim.Split("|")
-                    DgList.Rows.Add(ds.Tables(0).Rows(i).Item(0).ToString.Trim, Dato(0).ToString, "", "::", Format(CDbl(ds.Tables(0).Rows(i).Item(2)), "##,#00.00"), Format(CDbl(ds.Tables(0).Rows(i).Item(3)), "##,#00.00"))
+                    DgList.Rows.Add(ds.Tables(0).Rows(i).Item(0).ToString.Trim, Dato(0), "", "::", Format(CDbl(ds.Tables(0).Rows(i).Item(2)), "##,#00.00"), Format(CDbl(ds.Tables(0).Rows(i).Item(3)), "##,#00.00"))
                 Next
                 DgList.Columns(4).DefaultCellStyle.Format = "N2"
                 DgList.Columns(4).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
@@ -623,7 +623,7 @@ Public Class Promocion
         ' inserted first because its id is needed as id_padre for the detail rows.
         If LblId.Text = "Id" Then
             sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text) & "', " & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
-                & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0).ToString & "')"
+                & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0) & "')"
             BDTools.UpdateRegistrosC(sql)
             ' LAST_INSERT_ID is per MySQL connection, so it only returns the new header id if it
             ' runs on the connection that executed the INSERT above.
@@ -645,7 +645,7 @@ Public Class Promocion
                     ' Only the text before the first "-" is kept as the article id, so column 2
                     ' must stay in the form "id - description" that cargar builds.
                     Dim dato() As String = Row.Cells(2).Value.ToString.Split("-")
-                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(dato(0).ToString.Trim) & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
+                    BDTools.UpdateRegistrosS("INSERT INTO tbl_ofertasd (id_padre, id_articulo, Cantidad, Precio) VALUES('" & CInt(LblId.Text) & "', '" & SqlTexto(dato(0).Trim) & "', " & CDbl(Row.Cells(4).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(Row.Cells(5).Value).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 ElseIf tipoSel = 4 Then
                     ' For type 4, each grid row becomes one detail row per checked weekday, with
                     ' the day appended after "|". For example, value 12 with Lunes and Viernes
@@ -702,10 +702,10 @@ Public Class Promocion
         ' case.
         If Conexion.VerificarRegistro("select id from tbl_ofertas where id=" & LblId.Text & "") = False Then
             sql = "INSERT INTO tbl_ofertas ( tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) VALUES (" & CInt(CboTipo.SelectedValue) & ", '" & SqlTexto(TxtCodigo.Text) & "', '" & SqlTexto(TxtComentarios.Text.ToUpper()) & "', " & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", '" & Format(TxtDesde.Value, "yyyy-MM-dd") _
-                    & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0).ToString & "')"
+                    & "', '" & Format(TxtHasta.Value, "yyyy-MM-dd") & "','" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', '" & SerieSN(0) & "')"
             BDTools.UpdateRegistrosC(sql)
         Else
-            BDTools.UpdateRegistrosC("update tbl_ofertas set tipo=" & CInt(CboTipo.SelectedValue) & ", codigo='" & SqlTexto(TxtCodigo.Text.Trim) & "',descripcion='" & SqlTexto(TxtComentarios.Text.ToUpper()) & "',factor=" & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ",unidades=" & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", desde='" & Format(TxtDesde.Value, "yyyy-MM-dd") & "', hasta='" & Format(TxtHasta.Value, "yyyy-MM-dd") & "',hora='" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', SERIE='" & SerieSN(0).ToString & "' where id=" & LblId.Text & "")
+            BDTools.UpdateRegistrosC("update tbl_ofertas set tipo=" & CInt(CboTipo.SelectedValue) & ", codigo='" & SqlTexto(TxtCodigo.Text.Trim) & "',descripcion='" & SqlTexto(TxtComentarios.Text.ToUpper()) & "',factor=" & CDbl(TxtCant.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ",unidades=" & CDbl(TxtPrecio.Text).ToString(Globalization.CultureInfo.InvariantCulture) & ", desde='" & Format(TxtDesde.Value, "yyyy-MM-dd") & "', hasta='" & Format(TxtHasta.Value, "yyyy-MM-dd") & "',hora='" & Format(CDate(TxtHora.Text), "HH:mm:00") & "', SERIE='" & SerieSN(0) & "' where id=" & LblId.Text & "")
         End If
 
 

@@ -178,7 +178,7 @@ Partial Public Class frmIngresoAlmacen
         Dim idEsc As String = id.Replace("'", "''")
         Dim desc = Conexion.BuscarDato(String.Format("SELECT Descripcion FROM tbl_articulos WHERE id='{0}'", idEsc), 0)
         If desc Is Nothing OrElse desc.Length = 0 Then Return ("", "", "")
-        Dim um = (If(Conexion.BuscarDato(String.Format("SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id='{0}'", idEsc), 0), "")).ToString()
+        Dim um = If(Conexion.BuscarDato(String.Format("SELECT IFNULL(unidad_medida_base,UMedida) FROM tbl_articulos WHERE id='{0}'", idEsc), 0), "")
         Return (id, desc, um)
     End Function
 

@@ -201,7 +201,7 @@ Public Class Importaciones
                 Select Case grgrid.Rows(grgrid.CurrentCell.RowIndex).Cells(5).Value
                     Case 1
                         grgrid.Rows(grgrid.CurrentCell.RowIndex).Cells(6).Value = 1
-                    Case 2
+                    Case TipoCambioService.MONEDA_DOLAR
                         grgrid.Rows(grgrid.CurrentCell.RowIndex).Cells(6).Value = BuscarDato("select ifnull((select compra from tbl_tc where id_moneda =" & CInt(grgrid.CurrentCell.Tag) & " and fecha='" & Format(CDate(grgrid.Rows(grgrid.CurrentCell.RowIndex).Cells(2).Value), "yyyy-MM-dd") & "'),0)", 0)
                 End Select
         End Select

@@ -108,7 +108,7 @@ Public Class frmTipoCambio
             Dim dt = DatabaseHelper.ExecuteQuery(
                 "SELECT Fecha, Compra, Venta, origen, IFNULL(usuario_registro,'') usuario, fecha_registro " &
                 "  FROM tbl_tc WHERE id_moneda=@m AND Fecha BETWEEN @d AND @h ORDER BY Fecha DESC",
-                New MySql.Data.MySqlClient.MySqlParameter("@m", 2),
+                New MySql.Data.MySqlClient.MySqlParameter("@m", TipoCambioService.MONEDA_DOLAR),
                 New MySql.Data.MySqlClient.MySqlParameter("@d", _desde.Value.Date),
                 New MySql.Data.MySqlClient.MySqlParameter("@h", _hasta.Value.Date))
 
@@ -221,7 +221,7 @@ Public Class frmTipoCambio
             ' Re-reads the same range that Cargar lists, so the count matches the grid.
             Dim dt = DatabaseHelper.ExecuteQuery(
                 "SELECT Fecha FROM tbl_tc WHERE id_moneda=@m AND Fecha BETWEEN @d AND @h",
-                New MySql.Data.MySqlClient.MySqlParameter("@m", 2),
+                New MySql.Data.MySqlClient.MySqlParameter("@m", TipoCambioService.MONEDA_DOLAR),
                 New MySql.Data.MySqlClient.MySqlParameter("@d", _desde.Value.Date),
                 New MySql.Data.MySqlClient.MySqlParameter("@h", _hasta.Value.Date))
             Dim registrados As New HashSet(Of Date)
@@ -275,7 +275,7 @@ Public Class frmTipoCambio
             ' Lets the wait cursor and the log line paint before the blocking call to the service.
             Application.DoEvents()
 
-            Dim resumen = TipoCambioService.SincronizarMeses(rangoDesde, rangoHasta, 2)
+            Dim resumen = TipoCambioService.SincronizarMeses(rangoDesde, rangoHasta, TipoCambioService.MONEDA_DOLAR)
             ' Item2 marks a cut for too many requests, and Item1 is how many rates were saved
             ' before the cut.
             If resumen.Item2 Then
@@ -316,7 +316,7 @@ Public Class frmTipoCambio
 
         Using frm As New frmTipoCambioEdicion(fechaInicial, compraInicial, ventaInicial)
             If frm.ShowDialog(Me) = DialogResult.OK Then
-                If TipoCambioService.Guardar(frm.Fecha, 2, frm.Compra, frm.Venta, "MANUAL") Then
+                If TipoCambioService.Guardar(frm.Fecha, TipoCambioService.MONEDA_DOLAR, frm.Compra, frm.Venta, "MANUAL") Then
                     _bitacora.Exito("Manual", $"{frm.Fecha:dd/MM/yyyy}: compra {frm.Compra:N4}, venta {frm.Venta:N4}.")
                     ' The end date is only moved forward, so a later saved day becomes visible.
                     ' The start date is left unchanged.
@@ -342,7 +342,7 @@ Public Class frmTipoCambio
             ' and id_moneda match the grid.
             Dim sql As String =
                 "SELECT Fecha, Compra, Venta, origen, usuario_registro, fecha_registro " &
-                $"  FROM tbl_tc WHERE id_moneda={2} " &
+                $"  FROM tbl_tc WHERE id_moneda={TipoCambioService.MONEDA_DOLAR} " &
                 $"   AND Fecha BETWEEN '{_desde.Value:yyyy-MM-dd}' AND '{_hasta.Value:yyyy-MM-dd}' " &
                 " ORDER BY Fecha DESC"
             ExportarXML.ExportarDataSet(sql, archivo, True)

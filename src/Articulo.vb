@@ -278,14 +278,14 @@ Public Class Articulo
             ' ExisteEnTabla returns the named description column of the matching row. An empty
             ' result means the id is not in the catalogue. Each check also fills the matching
             ' description label.
-            Dim id_tipo As String = BDTools.ExisteEnTabla("tbl_tipart", "id", Me.TxtTipo.Text, "Descripcion")
+            Dim descTipo As String = BDTools.ExisteEnTabla("tbl_tipart", "id", Me.TxtTipo.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_tipo) Then
+            If String.IsNullOrEmpty(descTipo) Then
                 Me.TxtTipo.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "El tipo de artículo seleccionado no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblTipoDescripcion.Text = id_tipo
+            Me.LblTipoDescripcion.Text = descTipo
             ' Validar unidad de medida
             If String.IsNullOrEmpty(Me.TxtUmedida.Text) Then
                 Me.TxtUmedida.Focus()
@@ -293,9 +293,9 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_unidadm As String = BDTools.ExisteEnTabla("tbl_umedida", "id", Me.TxtUmedida.Text, "Medida")
+            Dim descUmedida As String = BDTools.ExisteEnTabla("tbl_umedida", "id", Me.TxtUmedida.Text, "Medida")
 
-            If String.IsNullOrEmpty(id_unidadm) Then
+            If String.IsNullOrEmpty(descUmedida) Then
                 Me.TxtUmedida.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "La unidad de medida seleccionada no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
@@ -319,7 +319,7 @@ Public Class Articulo
                 Return False
             End If
 
-            Me.LblUmedidaDescripcion.Text = id_unidadm
+            Me.LblUmedidaDescripcion.Text = descUmedida
 
             ' Validar categoría
             If String.IsNullOrEmpty(Me.TxtCategoria.Text) Then
@@ -328,14 +328,14 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_categoria As String = BDTools.ExisteEnTabla("tbl_categorias", "id", Me.TxtCategoria.Text, "Descripcion")
+            Dim descCategoria As String = BDTools.ExisteEnTabla("tbl_categorias", "id", Me.TxtCategoria.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_categoria) Then
+            If String.IsNullOrEmpty(descCategoria) Then
                 Me.TxtCategoria.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "La categoría seleccionada no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblCategoriaDescripcion.Text = id_categoria
+            Me.LblCategoriaDescripcion.Text = descCategoria
 
             'Validar subcategoria
 
@@ -345,14 +345,14 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_subcategoria As String = BDTools.ExisteEnTabla("tbl_subcategorias", "id", Me.TxtSubcategoria.Text, "Descripcion")
+            Dim descSubcategoria As String = BDTools.ExisteEnTabla("tbl_subcategorias", "id", Me.TxtSubcategoria.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_subcategoria) Then
+            If String.IsNullOrEmpty(descSubcategoria) Then
                 Me.TxtSubcategoria.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "La subcategoría seleccionada no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblSubCategoria.Text = id_subcategoria
+            Me.LblSubCategoria.Text = descSubcategoria
 
             ' Validar marca
             If String.IsNullOrEmpty(Me.TxtMarca.Text) Then
@@ -361,14 +361,14 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_marca As String = BDTools.ExisteEnTabla("tbl_marcas", "id", Me.TxtMarca.Text, "Descripcion")
+            Dim descMarca As String = BDTools.ExisteEnTabla("tbl_marcas", "id", Me.TxtMarca.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_marca) Then
+            If String.IsNullOrEmpty(descMarca) Then
                 Me.TxtMarca.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "La marca seleccionada no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblMarcaDescripcion.Text = id_marca
+            Me.LblMarcaDescripcion.Text = descMarca
 
             ' Validar modelo
             If String.IsNullOrEmpty(Me.TxtModelo.Text) Then
@@ -377,14 +377,14 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_modelo As String = BDTools.ExisteEnTabla("tbl_modelos", "id", Me.TxtModelo.Text, "Descripcion")
+            Dim descModelo As String = BDTools.ExisteEnTabla("tbl_modelos", "id", Me.TxtModelo.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_modelo) Then
+            If String.IsNullOrEmpty(descModelo) Then
                 Me.TxtModelo.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "El modelo seleccionado no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblModeloDescripcion.Text = id_modelo
+            Me.LblModeloDescripcion.Text = descModelo
 
             ' Validar tax
             If String.IsNullOrEmpty(Me.TxtTax.Text) Then
@@ -393,14 +393,14 @@ Public Class Articulo
                 Return False
             End If
 
-            Dim id_tax As String = BDTools.ExisteEnTabla("tbl_tax", "id", Me.TxtTax.Text, "Descripcion")
+            Dim descTax As String = BDTools.ExisteEnTabla("tbl_tax", "id", Me.TxtTax.Text, "Descripcion")
 
-            If String.IsNullOrEmpty(id_tax) Then
+            If String.IsNullOrEmpty(descTax) Then
                 Me.TxtTax.Focus()
                 MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "El indicador de impuestos seleccionado no existe en el catálogo.", MessageBoxEffects.MessageType.ErrorType)
                 Return False
             End If
-            Me.LblTaxDescripcion.Text = id_tax
+            Me.LblTaxDescripcion.Text = descTax
 
             My.Application.DoEvents()
 
@@ -409,13 +409,13 @@ Public Class Articulo
             If Not String.IsNullOrEmpty(Me.Txtentrada.Text) Then
 
                 ' Validar paquete
-                Dim id_entrada As String = BDTools.ExisteEnTabla("tbl_um_conversion", "id", Me.Txtentrada.Text, "nombre")
+                Dim descEntrada As String = BDTools.ExisteEnTabla("tbl_um_conversion", "id", Me.Txtentrada.Text, "nombre")
 
                 ' The package dimensions are required only when Txtentrada names an existing
                 ' tbl_um_conversion row. An unknown or empty entry skips all four checks.
-                If Not String.IsNullOrEmpty(id_entrada) Then
+                If Not String.IsNullOrEmpty(descEntrada) Then
 
-                    Me.LblEntradaDescripcion.Text = id_entrada
+                    Me.LblEntradaDescripcion.Text = descEntrada
 
                     ' Only a blank value or the literal text "0" counts as missing. "0.0" or "00"
                     ' pass this check.
@@ -1041,7 +1041,7 @@ Public Class Articulo
         Me.TxtComis.SelectAll()
     End Sub
 
-    Private Sub TxtDato0_LostFocus(sender As Object, e As EventArgs) Handles TxtCodigo.LostFocus
+    Private Sub TxtCodigo_LostFocus(sender As Object, e As EventArgs) Handles TxtCodigo.LostFocus
         ' Leaving the code box loads the article with that code, if exactly one exists.
         Cargar(Me.TxtCodigo.Text)
     End Sub
@@ -1159,19 +1159,19 @@ Public Class Articulo
         Dim largo As String = Me.Txtlargo.Text.Trim
         Dim alto As String = Me.TxtAlto.Text.Trim
 
-        Dim algunoVacio As Boolean
+        Dim todosVacios As Boolean
         ' Volume is reset to "0" only when the unit and all three dimensions are blank or "0". Any
         ' other combination goes through the calculation.
         If (String.IsNullOrWhiteSpace(unidadEntrada) OrElse unidadEntrada = "0") _
            AndAlso (String.IsNullOrWhiteSpace(ancho) OrElse ancho = "0") _
            AndAlso (String.IsNullOrWhiteSpace(largo) OrElse largo = "0") Then
 
-            algunoVacio = (String.IsNullOrWhiteSpace(alto) OrElse alto = "0")
+            todosVacios = (String.IsNullOrWhiteSpace(alto) OrElse alto = "0")
         Else
-            algunoVacio = False
+            todosVacios = False
         End If
 
-        If algunoVacio Then
+        If todosVacios Then
             Me.TxtVolumen.Text = "0"
         Else
             ' Val reads only the leading number, so "12abc" counts as 12 and "abc" as 0. A 0 then

@@ -62,10 +62,10 @@ Public Class Marcas
     End Sub
 
     Private Sub Editar(id As Integer)
-        Dim marcas As New Marca()
-        If id >= 0 Then marcas.Cargar(id)
-        marcas.ShowDialog(Me)
-        marcas.Dispose()
+        Dim f As New Marca()
+        If id >= 0 Then f.Cargar(id)
+        f.ShowDialog(Me)
+        f.Dispose()
         ' The list is reloaded after the dialog closes, whether or not anything was saved.
         Buscar()
     End Sub

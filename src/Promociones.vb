@@ -26,7 +26,7 @@ Public Class Promociones
             .GripStyle = ToolStripGripStyle.Hidden
         }
         _barra.Items.Add(Boton("&Nueva", "prom_nueva.png", System.Drawing.Color.FromArgb(13, 110, 106), Sub() CmdNuevo_Click(CmdNuevo, EventArgs.Empty)))
-        _barra.Items.Add(Boton("&Editar", "prom_editar.png", System.Drawing.Color.FromArgb(30, 64, 175), AddressOf EditarAccesos))
+        _barra.Items.Add(Boton("&Editar", "prom_editar.png", System.Drawing.Color.FromArgb(30, 64, 175), AddressOf EditarPromocion))
         _barra.Items.Add(New ToolStripSeparator())
         _barra.Items.Add(Boton("&Buscar", "prom_buscar.png", System.Drawing.Color.FromArgb(30, 64, 175), Sub() Buscar()))
         _barra.Items.Add(Boton("E&xportar", "prom_exportar.png", System.Drawing.Color.FromArgb(30, 64, 175), AddressOf Exportar))
@@ -127,17 +127,17 @@ Public Class Promociones
 
         ' The fixed "WHERE o.ID>0 AND" needs querywhere to be non-empty. The date block gives the
         ' first condition, so it must stay ahead of the type and description filters.
-        ' EditarAccesos reads o.id back from the first column.
+        ' EditarPromocion reads o.id back from the first column.
         ListViewLS(LstDetalle, "select o.id Oferta, t.id idTipo,t.Descripcion Tipo, factor,cast(desde as date) Desde,hasta,hora,o.Descripcion Comentarios  " &
                  " from (tbl_ofertas o inner join tbl_ofertastipo t on o.tipo=t.id) WHERE o.ID>0 AND " & querywhere & "  ORDER BY o.id ", False, "", 0, -1)
 
     End Sub
 
     Private Sub LstDetalle_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles LstDetalle.MouseDoubleClick
-        EditarAccesos()
+        EditarPromocion()
     End Sub
 
-    Private Sub EditarAccesos()
+    Private Sub EditarPromocion()
         If LstDetalle.SelectedItems.Count = 0 Then
             MessageBox.Show("Seleccione una promocion de la lista.", "Promociones", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return

@@ -52,10 +52,10 @@ Public Class frmAprobarAjustes
             Next
             ' Quotes are doubled to keep the user name inside the SQL literal. Val turns a
             ' non-numeric result into 0, which denies approval.
-            Dim dt = Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_usuarios_roles " &
+            Dim cantRoles = Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_usuarios_roles " &
                 "WHERE id_usuario='" & u.Replace("'", "''") & "' " &
                 "AND rol IN ('APROBADOR_INVENTARIO','GERENCIA','ADMINISTRADOR') AND activo=1", 0))
-            Return dt > 0
+            Return cantRoles > 0
         Catch
             ' Any failure during the check denies approval rather than granting it.
             Return False

@@ -103,16 +103,16 @@ Public Class PreciosLista
                 ' A code typed in the grid's new row: under Mono that row is committed only after
                 ' this event, and until then its cells read empty, so the code is taken once it is.
                 If DgList.Rows(e.RowIndex).IsNewRow Then BeginInvoke(Sub() DgList_CellEndEdit(sender, e)) : Exit Sub
-                Dim row() As String
+                Dim partesLista() As String
                 ' The combo text starts with the list id followed by " - " (see the query in
                 ' Load), so the part before the first "-" is the list id.
-                row = Split(DtLp.Text, "-")
-                If VerificarRegistro("select id from tbl_listadepreciosdn where id_articulo='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "' and id=" & row(0) & "") = False Then
+                partesLista = Split(DtLp.Text, "-")
+                If VerificarRegistro("select id from tbl_listadepreciosdn where id_articulo='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "' and id=" & partesLista(0) & "") = False Then
 
                     Dim dsa As New DataSet
                     dsa = CargaDS("select descripcion,umedida from vw_articulos where id='" & TextoSQL(DgList.Rows(e.RowIndex).Cells(1).Value) & "'")
                     If dsa.Tables(0).Rows.Count > 0 Then
-                        DgList.Rows(e.RowIndex).Cells(0).Value = row(0)
+                        DgList.Rows(e.RowIndex).Cells(0).Value = partesLista(0)
                         DgList.Rows(e.RowIndex).Cells(2).Value = dsa.Tables(0).Rows(0)(0).ToString.Trim
                         DgList.Rows(e.RowIndex).Cells(3).Value = dsa.Tables(0).Rows(0)(1).ToString.Trim
                         DgList.Rows(e.RowIndex).Cells(4).Value = 0

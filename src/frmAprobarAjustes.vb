@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' FASE 3 — Panel de aprobación de ajustes PENDIENTES.
+''' Panel de aprobación de ajustes PENDIENTES.
 ''' Lista los ajustes, muestra su detalle, y permite APROBAR (ejecuta el
 ''' ajuste vía sp_ejecutar_ajuste) o RECHAZAR (queda registrado en
 ''' tbl_ajustes_inventario con el motivo).
@@ -52,10 +52,10 @@ Public Class frmAprobarAjustes
             Next
             ' Quotes are doubled to keep the user name inside the SQL literal. Val turns a
             ' non-numeric result into 0, which denies approval.
-            Dim dt = Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_usuarios_roles " &
+            Dim cantRoles = Val(Conexion.BuscarDato("SELECT COUNT(*) FROM tbl_usuarios_roles " &
                 "WHERE id_usuario='" & u.Replace("'", "''") & "' " &
                 "AND rol IN ('APROBADOR_INVENTARIO','GERENCIA','ADMINISTRADOR') AND activo=1", 0))
-            Return dt > 0
+            Return cantRoles > 0
         Catch
             ' Any failure during the check denies approval rather than granting it.
             Return False

@@ -76,9 +76,9 @@ Public Class Download
             For Each ArchivoXml As String In My.Computer.FileSystem.GetFiles(Declaraciones.DownloadFTP, FileIO.SearchOption.SearchAllSubDirectories, New String() {"*.xml"})
                 Dim ArchivoXmlnombre = Path.GetFileName(ArchivoXml)
                 doc.Load(ArchivoXml)
-                Dim origen = doc.SelectNodes("/Documento/Datos/Origen").Item(0).InnerText.ToString
-                Dim tabla = doc.SelectNodes("/Documento/Datos/Tabla").Item(0).InnerText.ToString
-                Dim forma = doc.SelectNodes("/Documento/Datos/Forma").Item(0).InnerText.ToString
+                Dim origen = doc.SelectNodes("/Documento/Datos/Origen").Item(0).InnerText
+                Dim tabla = doc.SelectNodes("/Documento/Datos/Tabla").Item(0).InnerText
+                Dim forma = doc.SelectNodes("/Documento/Datos/Forma").Item(0).InnerText
                 Nodes = doc.SelectNodes("/Documento/" & origen & "/" & origen & "")
                 pbi.Maximum = Nodes.Count
                 pbi.Minimum = 0

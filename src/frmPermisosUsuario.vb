@@ -439,7 +439,7 @@ Public Class frmPermisosUsuario
         End If
         If cboPerfil.SelectedItem Is Nothing Then Exit Sub
 
-        Dim idPerfil As Integer = Convert.ToInt32(CType(cboPerfil.SelectedItem, KeyValuePair(Of Integer, String)).Key)
+        Dim idPerfil As Integer = CType(cboPerfil.SelectedItem, KeyValuePair(Of Integer, String)).Key
         Dim nombrePerfil As String = CType(cboPerfil.SelectedItem, KeyValuePair(Of Integer, String)).Value
 
         Try

@@ -262,7 +262,7 @@ Public Class frmPermisosUsuario
 
         ' If the first leaf is hidden, the whole group is shown; otherwise it is hidden. The other
         ' leaves follow the first one, not their own state.
-        Dim hidden As Boolean = Not firstLeaf.Visible
+        Dim mostrar As Boolean = Not firstLeaf.Visible
 
         ' Alternar visibilidad de todas las LEAF de la categoría
         For i As Integer = e.RowIndex + 1 To MGrid.Rows.Count - 1
@@ -271,13 +271,13 @@ Public Class frmPermisosUsuario
             ' header.
             If t IsNot Nothing AndAlso t.StartsWith("HEADER:") Then Exit For
             If t IsNot Nothing AndAlso t = "LEAF:" & cat Then
-                MGrid.Rows(i).Visible = hidden
+                MGrid.Rows(i).Visible = mostrar
             End If
         Next
 
         ' Indicador de estado en texto de la celda categoría
         MGrid.Rows(e.RowIndex).Cells("Categoria").Value =
-            If(hidden, "▼ " & cat, "▶ " & cat)
+            If(mostrar, "▼ " & cat, "▶ " & cat)
     End Sub
 
     ' Al hacer clic en "Editar", "Eliminar" o cualquier checkbox de permiso: marcar dirty

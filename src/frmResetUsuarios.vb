@@ -207,7 +207,7 @@ Public Class frmResetUsuarios
                 cn.Open()
 
                 ' 1) Todos los usuarios del login centralizado con su acceso.
-                Dim xordenDeFilasGlobales As New List(Of Registro)
+                Dim filasGlobales As New List(Of Registro)
                 Using cm As New MySqlCommand(
                     "SELECT IFNULL(a.id_empresa,'') AS id_empresa, " &
                     "       IFNULL(a.id_usuario_local,'') AS usuario_local, " &
@@ -223,7 +223,7 @@ Public Class frmResetUsuarios
                     " ORDER BY g.nombre", cn)
                     Using dr = cm.ExecuteReader()
                         While dr.Read()
-                            xordenDeFilasGlobales.Add(New Registro With {
+                            filasGlobales.Add(New Registro With {
                                 .IdEmpresa = dr("id_empresa").ToString(),
                                 .UsuarioLocal = dr("usuario_local").ToString(),
                                 .Canal = dr("canal").ToString(),
@@ -261,7 +261,7 @@ Public Class frmResetUsuarios
                             Using dr = cmD.ExecuteReader()
                                 While dr.Read()
                                     Dim ul = dr("id").ToString()
-                                    Dim fila = xordenDeFilasGlobales.FirstOrDefault(Function(a) a.IdEmpresa = idEmp _
+                                    Dim fila = filasGlobales.FirstOrDefault(Function(a) a.IdEmpresa = idEmp _
                                                                    AndAlso String.Equals(a.UsuarioLocal, ul, StringComparison.OrdinalIgnoreCase))
                                     Dim r As Registro
                                     If fila IsNot Nothing Then
@@ -288,7 +288,7 @@ Public Class frmResetUsuarios
                 Next
 
                 ' 3) Accesos huérfanos (apuntan a una empresa que no está en la lista).
-                For Each g In xordenDeFilasGlobales
+                For Each g In filasGlobales
                     If yaMostrado.Contains(Clave(g)) Then Continue For
                     ' Si hay filtro de empresa y la fila huérfana no le pertenece, no la mostramos
                     If EmpresaFiltro IsNot Nothing AndAlso g.TieneAcceso AndAlso
@@ -328,12 +328,12 @@ Public Class frmResetUsuarios
 
         Dim filtro = If(_txtFiltro.Text, "").Trim().ToLower()
         Dim soloProblemas = _chkSoloProblemas.Checked
-        Dim nPuede As Integer = 0
+        Dim nSinPoderEntrar As Integer = 0
 
         For Each r In _registros
             Dim diag = r.Diagnostico
             Dim puedeEntrar = (diag = "puede entrar")
-            If Not puedeEntrar Then nPuede += 1
+            If Not puedeEntrar Then nSinPoderEntrar += 1
 
             If soloProblemas AndAlso puedeEntrar Then Continue For
             If filtro.Length > 0 AndAlso
@@ -368,7 +368,7 @@ Public Class frmResetUsuarios
 
         Dim nombreEmpresa = If(EmpresaFiltro Is Nothing, "todas las empresas", EmpresaFiltro("Nombre").ToString())
         _lblPie.Text = $"{nombreEmpresa} · {_lista.Items.Count} fila(s) mostradas de {_registros.Count} · " &
-                       $"{nPuede} sin poder entrar"
+                       $"{nSinPoderEntrar} sin poder entrar"
     End Sub
 
     ''' <summary>Registros seleccionados en la lista.</summary>

@@ -214,21 +214,21 @@ Public Class frmSeguridadAutorizaciones
 
     Private Sub Resumir()
         Dim quienes As Integer = 0
-        Dim siCon As Integer = 0
+        Dim sinPin As Integer = 0
         For Each it As ListViewItem In _lista.Items
             ' These tests read the captions Cargar writes: "(ninguno)" in column 4, and a PIN
             ' caption starting with "—" in column 3. If those captions change, this count is
             ' wrong.
             If it.SubItems(4).Text <> "(ninguno)" Then
                 quienes += 1
-                If it.SubItems(3).Text.StartsWith("—") Then siCon += 1
+                If it.SubItems(3).Text.StartsWith("—") Then sinPin += 1
             End If
         Next
         If quienes = 0 Then
             _resumen.Text = "Nadie puede autorizar. Ninguna acción controlada podrá aprobarse."
             _resumen.ForeColor = Color.FromArgb(192, 57, 43)
-        ElseIf siCon > 0 Then
-            _resumen.Text = $"{quienes} con permiso · {siCon} sin PIN (no podrán autorizar)"
+        ElseIf sinPin > 0 Then
+            _resumen.Text = $"{quienes} con permiso · {sinPin} sin PIN (no podrán autorizar)"
             _resumen.ForeColor = Color.FromArgb(180, 95, 6)
         Else
             _resumen.Text = $"{quienes} usuario(s) pueden autorizar"

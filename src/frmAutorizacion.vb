@@ -61,11 +61,11 @@ Public Class frmAutorizacion
         ' Heights match the labels: with detail, that label ends at 53 + 26 = 79, plus 5 of
         ' padding gives 84. Without it, the document label ends at 34 + 17 = 51, plus padding
         ' gives 62.
-        Dim mitad As Integer = If(detalle.Trim().Length > 0, 84, 62)
+        Dim altoContexto As Integer = If(detalle.Trim().Length > 0, 84, 62)
 
         ' ── Tarjeta de contexto ─────────────────────────────────────────────
         Dim contexto As New Panel With {
-            .Left = 0, .Top = 0, .Width = 340, .Height = mitad,
+            .Left = 0, .Top = 0, .Width = 340, .Height = altoContexto,
             .BackColor = Color.FromArgb(255, 248, 230)}
         contexto.Controls.Add(New Label With {
             .Text = AutorizacionService.NombreDeAccion(_tipo),
@@ -85,7 +85,7 @@ Public Class frmAutorizacion
                 .Font = New Drawing.Font("Segoe UI", 9.5F)})
         End If
         Me.Controls.Add(contexto)
-        y = mitad + 10
+        y = altoContexto + 10
 
         ' ── Título del área de PIN ──────────────────────────────────────────
         Me.Controls.Add(New Label With {

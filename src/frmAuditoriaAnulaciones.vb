@@ -246,8 +246,8 @@ Public Class frmAuditoriaAnulaciones
                 Return
             End If
             Dim xml As New xmlClassExport()
-            Dim nombreHoja As String = xml.ExportListView(_lv)
-            ExcelXmlExporter.OpenWithSpreadsheetApp(nombreHoja)
+            Dim rutaArchivo As String = xml.ExportListView(_lv)
+            ExcelXmlExporter.OpenWithSpreadsheetApp(rutaArchivo)
         Catch ex As Exception
             EventLogHelper.LogError("frmAuditoriaAnulaciones.ExportarExcel", ex, Nothing)
             MessageBox.Show(Me, "Error al exportar: " & ex.Message, "Auditoría", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -1216,14 +1216,14 @@ Public Class Usuario
         If ds.Tables(0).Rows.Count > 0 Then
             Dim y As Integer = 20
             For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
-                Dim grpBd As New CheckBox
-                grpBd.Name = "chkBD" & i
-                grpBd.TabIndex = i
-                grpBd.Location = New Point(16, y)
-                grpBd.Size = New Size(225, 17)
-                grpBd.Text = ds.Tables(0).Rows(i).Item(0).ToString
-                gpbd.Controls.Add(grpBd)
-                grpBd.Checked = True
+                Dim chkBd As New CheckBox
+                chkBd.Name = "chkBD" & i
+                chkBd.TabIndex = i
+                chkBd.Location = New Point(16, y)
+                chkBd.Size = New Size(225, 17)
+                chkBd.Text = ds.Tables(0).Rows(i).Item(0).ToString
+                gpbd.Controls.Add(chkBd)
+                chkBd.Checked = True
                 y = y + 20
             Next
         End If

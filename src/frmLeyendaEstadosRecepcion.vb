@@ -81,10 +81,10 @@ Public Class frmLeyendaEstadosRecepcion
             flujo.Controls.Add(Tarjeta(e))
         Next
 
-        Dim pnlIce = New Panel() With {.Width = ClientSize.Width, .Dock = DockStyle.Bottom, .Height = 50, .BackColor = Color.White}
+        Dim pnlPie = New Panel() With {.Width = ClientSize.Width, .Dock = DockStyle.Bottom, .Height = 50, .BackColor = Color.White}
         ' ClientSize must already be set. 620 − 106 = 514, and with its 92 px width the button
         ' ends 14 px from the edge, matching the padding.
-        Dim btnIce = New Button() With {
+        Dim btnCerrar = New Button() With {
             .Text = "Cerrar",
             .Size = New Size(92, 30),
             .Location = New Point(ClientSize.Width - 106, 10),
@@ -93,19 +93,19 @@ Public Class frmLeyendaEstadosRecepcion
             .FlatStyle = FlatStyle.Flat,
             .ForeColor = Color.FromArgb(90, 100, 112)
         }
-        btnIce.FlatAppearance.BorderColor = Color.FromArgb(208, 213, 221)
-        pnlIce.Controls.Add(btnIce)
+        btnCerrar.FlatAppearance.BorderColor = Color.FromArgb(208, 213, 221)
+        pnlPie.Controls.Add(btnCerrar)
 
         Controls.Add(flujo)
-        Controls.Add(pnlIce)
+        Controls.Add(pnlPie)
         Controls.Add(lblGuia)
         ' WinForms docks from the back of the z-order forward. Bringing the Fill panel to the
         ' front lays it out last, in the space the Top label and Bottom panel leave.
         flujo.BringToFront()
 
         ' Enter and Esc both close the dialog with OK. There is nothing to cancel.
-        AcceptButton = btnIce
-        CancelButton = btnIce
+        AcceptButton = btnCerrar
+        CancelButton = btnCerrar
     End Sub
 
     Private Function Tarjeta(e As Estado) As Control

@@ -104,11 +104,11 @@ Module PdfCChicaTicket
             End If
 
 
-            Dim TicticaPrint As String = ""
+            Dim terminalTicket As String = ""
             Dim dta = New DataSet
             dta = CargaDS("select descripcion from tbl_terminales where tipdoc='03'")
             If dta.Tables(0).Rows.Count = 1 Then
-                TicticaPrint = dta.Tables(0).Rows(0).Item(0).ToString
+                terminalTicket = dta.Tables(0).Rows(0).Item(0).ToString
             End If
             dta.Dispose()
             Dim gDatosEmp As New iTextSharp.text.Phrase
@@ -199,48 +199,48 @@ Module PdfCChicaTicket
             txtFecha.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
             Table.AddCell(txtFecha)
 
-            Dim gFecha21 As New iTextSharp.text.Phrase
-            gFecha21.Add(New Chunk("MONEDA", FontDeatilTikN))
-            Dim cellFechan As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha21)
-            cellFechan.Border = 0
-            cellFechan.Colspan = 1
-            cellFechan.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(cellFechan)
-            Dim gFecha31 As New iTextSharp.text.Phrase
-            gFecha31.Add(New Chunk(lmoneda.ToUpper(), FontHeaderTik))
-            Dim txtFechan As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha31)
-            txtFechan.Border = 0
-            txtFechan.Colspan = 3
-            txtFechan.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(txtFechan)
-            Dim gFecha212 As New iTextSharp.text.Phrase
-            gFecha212.Add(New Chunk("GESTOR", FontDeatilTikN))
-            Dim cellFechanq As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha212)
-            cellFechanq.Border = 0
-            cellFechanq.Colspan = 1
-            cellFechanq.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(cellFechanq)
-            Dim gFecha312 As New iTextSharp.text.Phrase
-            gFecha312.Add(New Chunk(lresponsable.ToUpper(), FontHeaderTik))
-            Dim txtFechanq As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha312)
-            txtFechanq.Border = 0
-            txtFechanq.Colspan = 3
-            txtFechanq.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(txtFechanq)
-            Dim gFecha2121 As New iTextSharp.text.Phrase
-            gFecha2121.Add(New Chunk("MOTIVO", FontDeatilTikN))
-            Dim cellFechanq1 As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha2121)
-            cellFechanq1.Border = 0
-            cellFechanq1.Colspan = 1
-            cellFechanq1.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(cellFechanq1)
-            Dim gFecha3121 As New iTextSharp.text.Phrase
-            gFecha3121.Add(New Chunk(lmotivo.ToUpper(), FontHeaderTik))
-            Dim txtFechanq1 As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gFecha3121)
-            txtFechanq1.Border = 0
-            txtFechanq1.Colspan = 3
-            txtFechanq1.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-            Table.AddCell(txtFechanq1)
+            Dim gMoneda As New iTextSharp.text.Phrase
+            gMoneda.Add(New Chunk("MONEDA", FontDeatilTikN))
+            Dim cellMoneda As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gMoneda)
+            cellMoneda.Border = 0
+            cellMoneda.Colspan = 1
+            cellMoneda.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(cellMoneda)
+            Dim gMonedaValor As New iTextSharp.text.Phrase
+            gMonedaValor.Add(New Chunk(lmoneda.ToUpper(), FontHeaderTik))
+            Dim txtMoneda As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gMonedaValor)
+            txtMoneda.Border = 0
+            txtMoneda.Colspan = 3
+            txtMoneda.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(txtMoneda)
+            Dim gGestor As New iTextSharp.text.Phrase
+            gGestor.Add(New Chunk("GESTOR", FontDeatilTikN))
+            Dim cellGestor As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gGestor)
+            cellGestor.Border = 0
+            cellGestor.Colspan = 1
+            cellGestor.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(cellGestor)
+            Dim gGestorValor As New iTextSharp.text.Phrase
+            gGestorValor.Add(New Chunk(lresponsable.ToUpper(), FontHeaderTik))
+            Dim txtGestor As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gGestorValor)
+            txtGestor.Border = 0
+            txtGestor.Colspan = 3
+            txtGestor.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(txtGestor)
+            Dim gMotivo As New iTextSharp.text.Phrase
+            gMotivo.Add(New Chunk("MOTIVO", FontDeatilTikN))
+            Dim cellMotivo As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gMotivo)
+            cellMotivo.Border = 0
+            cellMotivo.Colspan = 1
+            cellMotivo.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(cellMotivo)
+            Dim gMotivoValor As New iTextSharp.text.Phrase
+            gMotivoValor.Add(New Chunk(lmotivo.ToUpper(), FontHeaderTik))
+            Dim txtMotivo As iTextSharp.text.pdf.PdfPCell = New iTextSharp.text.pdf.PdfPCell(gMotivoValor)
+            txtMotivo.Border = 0
+            txtMotivo.Colspan = 3
+            txtMotivo.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            Table.AddCell(txtMotivo)
 
             Dim lst As New iTextSharp.text.Phrase
             lst.Add(New Chunk("ENTREGADO", FontDeatilTikN))

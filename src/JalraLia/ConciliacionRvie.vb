@@ -79,7 +79,7 @@ Namespace JalraLia
                 ' numero is UNSIGNED to match the CAST of the SUNAT number. serie must fit the
                 ' prefix plus the three-digit series. The utf8mb4_unicode_ci collation matches the
                 ' one forced in ConstruirSql, so the note join compares without mixing collations.
-                Dim insertSql As String =
+                Dim createSql As String =
                     "CREATE TABLE IF NOT EXISTS `tbl_conciliacion_rvie` (" &
                         "`periodo` VARCHAR(6) NOT NULL," &
                         "`tipo` VARCHAR(2) NOT NULL," &
@@ -95,7 +95,7 @@ Namespace JalraLia
                     ") ENGINE=InnoDB DEFAULT CHARSET=utf8mb4 COLLATE=utf8mb4_unicode_ci;"
                 ' A failure here is only logged, so a missing table surfaces later as GuardarNota
                 ' returning False.
-                DatabaseHelper.ExecuteNonQuery(insertSql, New MySqlParameter() {})
+                DatabaseHelper.ExecuteNonQuery(createSql, New MySqlParameter() {})
             Catch ex As Exception
                 EventLogHelper.LogError("ConciliacionRvie.AsegurarTabla", ex, Nothing)
             End Try
@@ -108,15 +108,15 @@ Namespace JalraLia
             ' The keys are the Resultado values of the query, not severities. Rows with any other
             ' Resultado are not counted, and every key starts at zero even for an empty or missing
             ' table.
-            Dim resumenSql As New Dictionary(Of String, Integer) From {
+            Dim conteo As New Dictionary(Of String, Integer) From {
                 {SEV_OK, 0}, {"DIF_IMPORTE", 0}, {"SOLO_LOCAL", 0}, {"SOLO_SUNAT", 0}
             }
-            If dt Is Nothing Then Return resumenSql
+            If dt Is Nothing Then Return conteo
             For Each row As DataRow In dt.Rows
                 Dim r As String = Convert.ToString(row("Resultado"))
-                If resumenSql.ContainsKey(r) Then resumenSql(r) += 1
+                If conteo.ContainsKey(r) Then conteo(r) += 1
             Next
-            Return resumenSql
+            Return conteo
         End Function
 
         ''' <summary>
@@ -130,14 +130,14 @@ Namespace JalraLia
             ' Only digits survive, so separators in the input are dropped before the period is
             ' placed inside the SQL text.
             periodo = New String((periodo & "").Where(Function(ch) Char.IsDigit(ch)).ToArray())
-            Dim param As String = String.Format("  FROM tbl_sire_propuesta_ventas WHERE periodo = '{0}'", periodo)
+            Dim fromSunat As String = String.Format("  FROM tbl_sire_propuesta_ventas WHERE periodo = '{0}'", periodo)
             ' CAST drops leading zeros, so a SUNAT number stored with leading zeros matches a
             ' local numero of 123.
             Dim sunat As String =
                 "SELECT CONVERT(tipo_cp USING utf8mb4) COLLATE utf8mb4_unicode_ci AS tipo, " &
                 "       CONVERT(serie_cdp USING utf8mb4) COLLATE utf8mb4_unicode_ci AS serie, " &
                 "       CAST(nro_cp_inicial AS UNSIGNED) AS numero, total_cp, igv_ipm " &
-                param
+                fromSunat
 
             ' La serie local se arma con el prefijo y la serie de 3 digitos para
             ' compararla con serie_cdp de SUNAT. Las columnas de texto se llevan

@@ -173,7 +173,7 @@ Module NotificadorCajaChica
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return Nothing
 
             Dim r = dt.Rows(0)
-            Dim d = New DatosCaja With {
+            Return New DatosCaja With {
                 .IdCaja = idCaja,
                 .NumeroDoc = idCaja.ToString.PadLeft(4, "0"c),
                 .Fecha = If(IsDBNull(r("Fecha")), Date.Today, Convert.ToDateTime(r("Fecha"))),
@@ -185,7 +185,6 @@ Module NotificadorCajaChica
                 .Moneda = If(IsDBNull(r("moneda")), "SOLES", r("moneda").ToString),
                 .SimboloMoneda = If(IsDBNull(r("sim")), "S/", r("sim").ToString)
             }
-            Return d
         Catch ex As Exception
             EventLogHelper.LogError(
                 "CajaChica/Notif: error al cargar datos de caja",

@@ -792,9 +792,8 @@ Public Class JalraLiaApiClient
             Dim xmlBytes As Byte() = Convert.FromBase64String(descargaResponse.arcCpe)
             Dim xmlContenido As String = System.Text.Encoding.UTF8.GetString(xmlBytes)
 
-            Dim resultado As DescargaXmlResult = DescargaXmlResult.Exito(xmlContenido, $"{rucEmisor}-{tipoDocumento}-{serie}-{numeroPadded}.xml",
+            Return DescargaXmlResult.Exito(xmlContenido, $"{rucEmisor}-{tipoDocumento}-{serie}-{numeroPadded}.xml",
                                                                          descargaResponse.estadoCpe, descargaResponse.fecEmision)
-            Return resultado
 
         Catch ex As System.Net.Http.HttpRequestException
             Return DescargaXmlResult.Fallido($"Error de conexión con SUNAT: {ex.Message}")

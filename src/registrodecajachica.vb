@@ -38,7 +38,7 @@ Public Class registrodecajachica
     ''' </summary>
     Private Sub ValidaEstado(xest As Integer)
 
-        If xest = 99 Then
+        If xest = CajaChicaEstados.EST_ANULADA Then
             DesactivaMenuEmergente()
             btnanular.Enabled = False
             mnuanular.Enabled = False
@@ -142,7 +142,7 @@ Public Class registrodecajachica
                     Case 3  ' Reembolsada
                         item.BackColor = Color.FromArgb(230, 230, 230)
                         item.ForeColor = Color.FromArgb(80, 80, 80)
-                    Case 99 ' Anulada
+                    Case CajaChicaEstados.EST_ANULADA ' Anulada
                         item.BackColor = Color.FromArgb(248, 215, 218)
                         item.ForeColor = Color.FromArgb(114, 28, 36)
                 End Select
@@ -246,7 +246,7 @@ Public Class registrodecajachica
 
     Private Sub LstDetalle_DoubleClick(sender As Object, e As EventArgs) Handles LstDetalle.DoubleClick
         ' Voided records (state 99) cannot be opened for editing.
-        If LstDetalle.SelectedItems(0).SubItems(9).Text = 99 Then
+        If LstDetalle.SelectedItems(0).SubItems(9).Text = CajaChicaEstados.EST_ANULADA Then
             MsgBox("Esta liquidación de cajachica esta anulada", MsgBoxStyle.Information, "Mensaje")
             Exit Sub
         End If

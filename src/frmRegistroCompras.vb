@@ -269,9 +269,9 @@ Friend Class frmRegistroCompras
                     fila(7) = ParseDec(item.SubItems(COL_TOTAL).Text)
                     fila(8) = ParseDec(item.SubItems(COL_PAGADO).Text)
                     fila(9) = ParseDec(item.SubItems(COL_SALDO).Text)
-                    fila(COL_SALDO) = item.SubItems(COL_ESTADO).Text
-                    fila(COL_ESTADO) = item.SubItems(COL_ALERTA).Text
-                    If item.SubItems.Count > COL_ORIGEN Then fila(COL_ALERTA) = item.SubItems(COL_ORIGEN).Text
+                    fila(10) = item.SubItems(COL_ESTADO).Text
+                    fila(11) = item.SubItems(COL_ALERTA).Text
+                    If item.SubItems.Count > COL_ORIGEN Then fila(12) = item.SubItems(COL_ORIGEN).Text
                     hoja.Filas.Add(fila)
                 Next
 

@@ -136,9 +136,9 @@ Module PDFInvocador
             Dim rawStream As FileStream = Nothing
             Try
                 rawStream = New FileStream(nombre, FileMode.Create, FileAccess.Write)
-                Dim ML As Single = 56.7F
-                Dim MR As Single = 28.35F
-                Dim MT As Single = 175.0F  ' arriba: espacio mínimo reservado para el encabezado
+                Dim ML As Single = HeaderFooterPageEvent.MARGEN_IZQUIERDO
+                Dim MR As Single = HeaderFooterPageEvent.MARGEN_DERECHO
+                Dim MT As Single = HeaderFooterPageEvent.MARGEN_ARRIBA  ' arriba: espacio mínimo reservado para el encabezado
                 Dim anchoContenido As Single = PageSize.A4.Width - ML - MR
 
                 ' ── Pre-medido del encabezado ─────────────────────────────
@@ -147,7 +147,7 @@ Module PDFInvocador
                 Try
                     Dim evt0 As New HeaderFooterPageEvent(Tipdoc, Ser, Doc)
                     Using msMedicion As New MemoryStream()
-                        Dim dM As New Document(PageSize.A4, ML, MR, 175.0F, evt0.AltoDelPie(anchoContenido))
+                        Dim dM As New Document(PageSize.A4, ML, MR, HeaderFooterPageEvent.MARGEN_ARRIBA, evt0.AltoDelPie(anchoContenido))
                         Dim wM As PdfWriter = PdfWriter.GetInstance(dM, msMedicion)
                         wM.PageEvent = evt0
                         dM.Open()
@@ -184,7 +184,7 @@ Module PDFInvocador
                 Dim tblPie As PdfPTable = evt.BloqueFinal(anchoContenido)
                 If tblPie IsNot Nothing Then
                     Dim altoBloque As Single = tblPie.TotalHeight
-                    Dim yBase As Single = 22.0F + altoBloque
+                    Dim yBase As Single = HeaderFooterPageEvent.BASE_BLOQUE_FINAL + altoBloque
                     Dim yActual As Single = wri.GetVerticalPosition(True)
                     If yActual < (yBase + 10) Then
                         doc_pdf.NewPage()

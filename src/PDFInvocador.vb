@@ -583,7 +583,7 @@ Module PDFInvocador
                                 Case "String"
                                     If Columna.Caption = "Cliente" Then
                                         Dim nombre_cliente() As String = Fila(Columna).ToString.Trim.Split("-")
-                                        _cell = New PdfPCell(New Phrase(nombre_cliente(1).ToString, FontBody))
+                                        _cell = New PdfPCell(New Phrase(nombre_cliente(1), FontBody))
                                         _cell.HorizontalAlignment = 0
                                     Else
                                         Dim data = Fila(Columna).ToString.Trim

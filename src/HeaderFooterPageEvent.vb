@@ -782,7 +782,7 @@ Public Class HeaderFooterPageEvent
                 totalVolumen += volReve
             Next
 
-            Dim celDet As Double = 0.0
+            Dim totalDescuento As Double = 0.0
 
             ' FILA: Etiquetas de columna con fondo gris (una sola vez, al inicio del cuerpo)
             itableCab.AddCell(CreateCell("CÓDIGO", FontDocument, 15, 1, Element.ALIGN_CENTER, TableDetailBackGroundColor))
@@ -870,28 +870,28 @@ Public Class HeaderFooterPageEvent
                 ' Discount per unit is precioO minus precio. When precio exceeds precioO, the
                 ' price column shows precio and the discount is 0. Example: precioO 10.00, precio
                 ' 8.50 and quantity 4 give price 10.000 and discount "6.00 (15.0%)", and 6.00 is
-                ' added to celDet.
+                ' added to totalDescuento.
                 Dim DNeto As Double = producto("precioO") - producto("precio")
                 Dim CampoPrecio As String = "PrecioO"
-                Dim PrecioFinal As Double = DNeto
+                Dim descuentoUnitario As Double = DNeto
                 If DNeto < 0 Then
                     CampoPrecio = "Precio"
-                    PrecioFinal = 0
+                    descuentoUnitario = 0
                 End If
 
                 itableCab.AddCell(CreateCell(Format(CDbl(producto(CampoPrecio)), "##,##0.000").Trim().PadLeft(10, " "c), FontBody, 15, 1, Element.ALIGN_RIGHT))
 
                 Dim precioSi As Double = producto("precioO")
                 Dim cantSi As Double = producto("Cantidad")
-                Dim totDsctoV As Double = PrecioFinal * cantSi
+                Dim totDsctoV As Double = descuentoUnitario * cantSi
                 Dim txtDscto As String = Format(totDsctoV, "##,##0.00")
 
-                ' The percentage and the running total celDet only count lines with a positive
+                ' The percentage and the running total totalDescuento only count lines with a positive
                 ' discount and price; a zero discount prints "0.00".
-                If PrecioFinal > 0 AndAlso precioSi > 0 Then
-                    Dim porcdscto As Double = (PrecioFinal / precioSi) * 100
+                If descuentoUnitario > 0 AndAlso precioSi > 0 Then
+                    Dim porcdscto As Double = (descuentoUnitario / precioSi) * 100
                     txtDscto = txtDscto & " (" & Format(porcdscto, "##0.0") & "%)"
-                    celDet = celDet + totDsctoV
+                    totalDescuento = totalDescuento + totDsctoV
                 End If
                 itableCab.AddCell(CreateCell(txtDscto, FontBody, 15, 1, Element.ALIGN_RIGHT))
 
@@ -956,12 +956,12 @@ Public Class HeaderFooterPageEvent
             infoFact.Add(New Chunk(sacon, FontDocument))
 
             ' Totales del documento; los descuentos se muestran con signo negativo
-            Dim mdt As Boolean = celDet > 0
+            Dim mdt As Boolean = totalDescuento > 0
             Dim bvts As Double = CDbl(ds.Tables(0).Rows(0)("SubTotal"))
-            ' celDet includes tax, so it is divided back to a net amount. With FactorIGV 18,
-            ' celDet 11.80 gives bvtd 10.00. A SubTotal of 100.00 then shows SUB TOTAL 110.00,
+            ' totalDescuento includes tax, so it is divided back to a net amount. With FactorIGV 18,
+            ' totalDescuento 11.80 gives bvtd 10.00. A SubTotal of 100.00 then shows SUB TOTAL 110.00,
             ' DESCUENTOS -10.00 and VALOR VENTA 100.00.
-            Dim bvtd As Double = celDet / (1 + FactorIGV / 100)
+            Dim bvtd As Double = totalDescuento / (1 + FactorIGV / 100)
             Dim bvta As Double = bvts + bvtd
 
             ' bloque de tabla derecho (Sub Total, descuentos, valor venta, impuestos y total)
@@ -993,12 +993,12 @@ Public Class HeaderFooterPageEvent
                 itableFin.AddCell(CreateCell("IMPUESTOS " & simbmoneda, FontDocument, 15, 2, Element.ALIGN_RIGHT, TableDetailBackGroundColor))
                 itableFin.AddCell(CreateCell(Format(CDbl(ds.Tables(0).Rows(0)("Impuestos")), "###,##0.00"), FontDocument, 15, 1, Element.ALIGN_RIGHT))
             Else
-                ' Outside 01/07/08 the amounts are shown with tax: the gross is Venta plus celDet.
-                Dim vtaSi As Double = CDbl(ds.Tables(0).Rows(0)("Venta")) + celDet
+                ' Outside 01/07/08 the amounts are shown with tax: the gross is Venta plus totalDescuento.
+                Dim vtaSi As Double = CDbl(ds.Tables(0).Rows(0)("Venta")) + totalDescuento
                 itableFin.AddCell(CreateCell("SUB TOTAL " & simbmoneda, FontDocument, 15, 2, Element.ALIGN_RIGHT, TableDetailBackGroundColor))
                 itableFin.AddCell(CreateCell(Format(vtaSi, "###,##0.00"), FontDocument, 15, 1, Element.ALIGN_RIGHT))
                 itableFin.AddCell(CreateCell("DESCUENTOS " & simbmoneda, FontDocument, 15, 2, Element.ALIGN_RIGHT, TableDetailBackGroundColor))
-                itableFin.AddCell(CreateCell(If(mdt, "-", "") & Format(celDet, "###,##0.00"), FontDocument, 15, 1, Element.ALIGN_RIGHT))
+                itableFin.AddCell(CreateCell(If(mdt, "-", "") & Format(totalDescuento, "###,##0.00"), FontDocument, 15, 1, Element.ALIGN_RIGHT))
             End If
             itableFin.AddCell(CreateCell("TOTAL " & simbmoneda, FontDocument, 15, 2, Element.ALIGN_RIGHT, TableDetailBackGroundColor))
             itableFin.AddCell(CreateCell(Format(CDbl(ds.Tables(0).Rows(0)("Venta")), "###,##0.00"), FontDocument, 15, 1, Element.ALIGN_RIGHT))

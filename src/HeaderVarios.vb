@@ -132,7 +132,7 @@ Public Class HeaderVarios
         Dim tipo_doc As String = "MOVIMIENTO DE ALMACÉN" & vbNewLine & Dato1
         ' Example: warehouse "1" and voucher "45" give "001-0000045". Longer values are not cut.
         ' Dato2 and Dato3 must not be Nothing here, although TextoSql accepts Nothing.
-        Serie = Dato2.ToString.PadLeft(3, "0") & "-" & Dato3.ToString.PadLeft(7, "0")
+        Serie = Dato2.PadLeft(3, "0") & "-" & Dato3.PadLeft(7, "0")
 
         Dim SerieAndNumber As New Phrase()
 
@@ -407,7 +407,7 @@ Public Class HeaderVarios
                 ' every line. Example: 1234.5 formats as "1,234.50", using the current culture's
                 ' separators. PadLeft(6) turns "5.00" into "  5.00".
                 Dim celda7 = Format(CDbl(Fila1("Cantidad")), "##,##0.00").Trim.PadLeft(6, " ")
-                detail = New PdfPCell(New Phrase(celda7.ToString, FontBody))
+                detail = New PdfPCell(New Phrase(celda7, FontBody))
 
 
                 detail.HorizontalAlignment = Element.ALIGN_RIGHT
@@ -417,7 +417,7 @@ Public Class HeaderVarios
                 Detalle.AddCell(detail)
 
                 Dim celda8 = Format(CDbl(Fila1("Costo")), "##,##0.00").Trim.PadLeft(6, " ")
-                detail = New PdfPCell(New Phrase(celda8.ToString, FontBody))
+                detail = New PdfPCell(New Phrase(celda8, FontBody))
 
                 detail.HorizontalAlignment = Element.ALIGN_RIGHT
                 detail.PaddingLeft = 10
@@ -427,7 +427,7 @@ Public Class HeaderVarios
 
 
                 Dim celda12 = Format(CDbl(Fila1("Total")), "##,##0.00").Trim.PadLeft(6, " ")
-                detail = New PdfPCell(New Phrase(celda12.ToString, FontBody))
+                detail = New PdfPCell(New Phrase(celda12, FontBody))
 
 
                 detail.HorizontalAlignment = Element.ALIGN_RIGHT

@@ -111,10 +111,10 @@ Public Class reporteCobrarVendedor
 
                 'REVISANDO QUE HAY EN EL CORREO
                 If CorreoDestino.Length > 0 Then
-                    Dim CorreoSinComas As String
+                    Dim CorreoEmisor As String
                     If Not InStr(CorreoDestino, ",") = 0 Then
-                        Dim PruebaVar() As String = CorreoDestino.Split(",")
-                        For Each Elemento As String In PruebaVar
+                        Dim correosDestino() As String = CorreoDestino.Split(",")
+                        For Each Elemento As String In correosDestino
                             If Elemento.Trim.Length > 0 Then
                                 mail.To.Add(Elemento)
                             End If
@@ -126,12 +126,12 @@ Public Class reporteCobrarVendedor
 
                     ' The issuer address is added to To in both branches, which gives the issuing
                     ' company its copy.
-                    CorreoSinComas = Conexion.BuscarDato("select email from tbl_email where tipo='EMISOR'", 0)
-                    mail.To.Add(CorreoSinComas)
+                    CorreoEmisor = Conexion.BuscarDato("select email from tbl_email where tipo='EMISOR'", 0)
+                    mail.To.Add(CorreoEmisor)
                 Else
-                    Dim CorreoSinComas As String
-                    CorreoSinComas = Conexion.BuscarDato("select email from tbl_email where tipo='EMISOR'", 0)
-                    mail.To.Add(CorreoSinComas)
+                    Dim CorreoEmisor As String
+                    CorreoEmisor = Conexion.BuscarDato("select email from tbl_email where tipo='EMISOR'", 0)
+                    mail.To.Add(CorreoEmisor)
                 End If
 
             End If

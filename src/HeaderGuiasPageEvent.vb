@@ -250,25 +250,25 @@ Public Class HeaderGuiasPageEvent
 
 
             Dim datolabelpersona As String = "CLIENTE"
-            Dim datototallabelpersona As String = "CÓDIGO"
+            Dim etiquetaDocumento As String = "CÓDIGO"
             ' Only these four document type codes change the labels. Any other code keeps
             ' "CLIENTE" and "CÓDIGO".
             Select Case reftd
                 Case 6
                     datolabelpersona = "CLIENTE"
-                    datototallabelpersona = "R.U.C."
+                    etiquetaDocumento = "R.U.C."
 
                 Case 1
                     datolabelpersona = "NOMBRE"
-                    datototallabelpersona = "D.N.I."
+                    etiquetaDocumento = "D.N.I."
 
                 Case 4
                     datolabelpersona = "NOMBRE"
-                    datototallabelpersona = "C.E."
+                    etiquetaDocumento = "C.E."
 
                 Case 7
                     datolabelpersona = "NOMBRE"
-                    datototallabelpersona = "PASAPORTE"
+                    etiquetaDocumento = "PASAPORTE"
 
             End Select
 
@@ -287,7 +287,7 @@ Public Class HeaderGuiasPageEvent
             c4.SetLeading(0, 1)
             table21.AddCell(c4)
 
-            Dim c6 = New PdfPCell(New Phrase(datototallabelpersona, Declaraciones.FontDocument)) With {
+            Dim c6 = New PdfPCell(New Phrase(etiquetaDocumento, Declaraciones.FontDocument)) With {
             .HorizontalAlignment = 0,
             .Border = 0
            }
@@ -338,9 +338,9 @@ Public Class HeaderGuiasPageEvent
 
             table21.AddCell(c6aa)
 
-            Dim IdAlm = Conexion.BuscarDato("select direccion from tbl_almacenes where id=" & dst.Tables(0).Rows(0).Item("id_almacen") & " ", 0)
+            Dim DireccionAlmacen = Conexion.BuscarDato("select direccion from tbl_almacenes where id=" & dst.Tables(0).Rows(0).Item("id_almacen") & " ", 0)
 
-            Dim CC = New PdfPCell(New Phrase(IdAlm, Declaraciones.FontBody)) With {
+            Dim CC = New PdfPCell(New Phrase(DireccionAlmacen, Declaraciones.FontBody)) With {
                .HorizontalAlignment = 0,
                .Border = 0
                      }

@@ -364,9 +364,6 @@ Partial Public Class CajaChica
                                                      BDTools.TransaccionCajas(idSeleccionado, 0, "E", "Asignación hacia caja #" & idCajaGasto.ToString(), "201", CStr(centavos), serieCajah.ToString(), idDocumento:=idCajaGasto)
                                                  End If
 
-                                                 ' Comprobante 2: Ingreso en la caja de gastos actual
-                                                 BDTools.TransaccionCajas(idCaja, 0, "G", "Ingreso desde caja #" & idSeleccionado.ToString(), "201", CStr(centavos), serieCajah.ToString(), idDocumento:=idSeleccionado)
-
                                                  MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, "Asignación registrada correctamente.")
 
                                                  ' Actualizar saldos de ambas cajas de la asignación

@@ -134,6 +134,26 @@ Public Class CajaChicaTesoreriaTests
     End Sub
 
     <Fact>
+    Public Sub AsignacionACajaDeGastos_AbonaUnaVezElMonto()
+        Dim idGastos = Convert.ToInt32(Sql("INSERT INTO tbl_c_chica_h (serie, fecha, usuario) VALUES (0, NOW(), 'p07'); SELECT LAST_INSERT_ID();"))
+        Dim etiqueta = Miembro(Of Label)(PorDefecto(Of Main)(), "LblNumero_cchicah")
+        etiqueta.Text = idGastos.ToString()
+        Using frm As New CajaChica(), r As New Respondedor(Function(f)
+                                                                If f.Text <> "Nueva Asignación" Then Return False
+                                                                f.Controls.OfType(Of TextBox)().First().Text = "50"
+                                                                Dim origen = f.Controls.OfType(Of ComboBox)().Last()
+                                                                origen.SelectedIndex = origen.Items.Count - 1 ' otro origen (banco / externo)
+                                                                Respondedor.Pulsar(f, "Guardar")
+                                                                Return True
+                                                            End Function)
+            Llamar(frm, "MostrarDialogoAsignacion")
+            etiqueta.Text = ""
+        End Using
+        Assert.Equal(5000D, Convert.ToDecimal(Sql("SELECT IFNULL(SUM(importe),0) FROM tbl_c_chica WHERE idcajah=@c AND tipo='G'", New MySqlParameter("@c", idGastos))))
+        Assert.Equal(5000D, Convert.ToDecimal(Sql("SELECT saldo FROM tbl_c_chica_h WHERE id=@c", New MySqlParameter("@c", idGastos))))
+    End Sub
+
+    <Fact>
     Public Sub EstadoDeCuentaBcp_SeImportaATesoreriaSinDuplicar()
         Dim numero = "191-" & Now.ToString("HHmmssf") & "-0-" & (Threading.Interlocked.Increment(_sec) Mod 90 + 10)
         Dim ruta = BcpExtracto(numero,

@@ -200,7 +200,7 @@ Partial Public Class CajaChica
                                                P("@idcaja", IdCajaActual()),
                                                P("@fecha", dtp.Value),
                                                MySqlParameterHelper.CreateDecimalParameter("@monto", monto),
-                                               P("@tipo", ComboTipo.SelectedItem.ToString()),
+                                               P("@tipo", ComboTipo.Text),
                                                P("@desc", TextBoxDefinicion.Text),
                                                P("@usuario", UsuarioAuditoria()),
                                                P("@cajah", If(idCajaOrigen > 0, CObj(idCajaOrigen), Nothing)),

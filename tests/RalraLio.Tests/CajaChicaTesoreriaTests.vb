@@ -32,8 +32,9 @@ Public Class CajaChicaTesoreriaTests
     End Sub
 
     ''' <summary>Caja nueva con gestor y moneda, su cabecera guardada y una asignación de 500 (o del monto
-    ''' dado, sacado de la caja del día cuyo texto empieza por <paramref name="origen"/>).</summary>
-    Private Shared Function CajaAbierta(frm As CajaChica, gestor As String, Optional monto As String = "500", Optional origen As String = Nothing) As Integer
+    ''' dado, sacado de la caja del día cuyo texto empieza por <paramref name="origen"/>; con el tipo
+    ''' escrito <paramref name="tipo"/> en vez del tercero de la lista).</summary>
+    Private Shared Function CajaAbierta(frm As CajaChica, gestor As String, Optional monto As String = "500", Optional origen As String = Nothing, Optional tipo As String = Nothing) As Integer
         frm.Show()
         Application.DoEvents()
         Miembro(Of TextBox)(frm, "TxtUsuario").Text = gestor
@@ -48,7 +49,7 @@ Public Class CajaChicaTesoreriaTests
                         cajas(0).Text = monto
                         cajas(1).Text = "Fondo de la semana"
                         Dim combos = f.Controls.OfType(Of ComboBox)().ToList()
-                        combos(1).SelectedIndex = 2
+                        If tipo Is Nothing Then combos(1).SelectedIndex = 2 Else combos(1).Text = tipo
                         If origen IsNot Nothing Then combos(0).SelectedItem = combos(0).Items.Cast(Of Object)().Single(Function(i) i.ToString().StartsWith(origen & " "))
                         Dim guardar = f.Controls.OfType(Of Button)().Single()
                         f.BeginInvoke(New MethodInvoker(AddressOf guardar.PerformClick))
@@ -131,6 +132,17 @@ Public Class CajaChicaTesoreriaTests
         Assert.Equal(300D, Convert.ToDecimal(asig("monto")))
         Assert.Equal(idCajah, Convert.ToInt32(asig("id_cajah")))
         Assert.Equal(-300D, Convert.ToDecimal(Sql("SELECT Monto FROM tbl_cajad WHERE id=@c AND sec=@s AND Tipo='CC'", New MySqlParameter("@c", idCajah), New MySqlParameter("@s", asig("cajad_sec")))))
+    End Sub
+
+    <Fact>
+    Public Sub Asignacion_ConTipoEscrito_SeGuardaConEseTipo()
+        Dim id As Integer
+        Using frm As New CajaChica()
+            id = CajaAbierta(frm, "GESTOR P07", "120", tipo:="MOVILIDAD")
+            Assert.Equal("120.00", Miembro(Of TextBox)(frm, "TxtEntregado").Text)
+            frm.Hide()
+        End Using
+        Assert.Equal("MOVILIDAD", Convert.ToString(Sql("SELECT tipo FROM tbl_cajachica_asignaciones WHERE id_caja=@id", New MySqlParameter("@id", id))))
     End Sub
 
     <Fact>

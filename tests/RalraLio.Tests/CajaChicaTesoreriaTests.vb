@@ -248,6 +248,30 @@ Public Class CajaChicaTesoreriaTests
     End Sub
 
     <Fact>
+    Public Sub CajaNuevaQueNoSePudoGuardar_AlReintentarSeCreaDeNuevo()
+        Using frm As New CajaChica()
+            frm.Show()
+            Application.DoEvents()
+            Miembro(Of TextBox)(frm, "TxtUsuario").Text = "GESTOR P07"
+            Miembro(Of ComboBox)(frm, "dtmoneda").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtEntregado").Text = "100.00"
+            Dim grid = Miembro(Of DataGridView)(frm, "MGrid")
+            ' Una descripción más larga que su columna hace fallar el detalle y se revierte la cabecera.
+            Dim larga As New String("x"c, 501)
+            Gasto(grid, "FACTURA", $"F001-{Now:mmssfff}", "LIBRERIA CENTRAL", "20.00", larga)
+            Llamar(frm, "Guardar")
+            Assert.Equal("", Miembro(Of Label)(frm, "LblNumero").Text)
+
+            grid.Rows.Cast(Of DataGridViewRow)().Single(Function(f) larga.Equals(f.Cells(10).Value)).Cells(10).Value = "Útiles de oficina"
+            Llamar(frm, "Guardar")
+            Dim id = CInt(Miembro(Of Label)(frm, "LblNumero").Text)
+            Assert.Equal(100D, Convert.ToDecimal(Sql("SELECT MontoEntregado FROM tbl_cajachicah WHERE id=@id", New MySqlParameter("@id", id))))
+            Assert.Equal(1L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_cajachicad WHERE id=@id", New MySqlParameter("@id", id))))
+            frm.Hide()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Importacion_ArchivoAjenoOSinCuenta_SeRechaza()
         Dim ajeno = Path.Combine(Path.GetTempPath(), "p07_ajeno.csv")
         File.WriteAllText(ajeno, "codigo,nombre" & vbCrLf & "1,uno" & vbCrLf)

@@ -6,6 +6,7 @@ Imports System.IO
 Imports System.Globalization
 Imports System.Threading
 Imports Google.Apis.Util.Store
+Imports MySql.Data.MySqlClient
 
 Module GoogleSheetsToDatabase
     ' Configuración de Google Sheets
@@ -78,8 +79,8 @@ Module GoogleSheetsToDatabase
 
             Dim IDventas As String = If(String.IsNullOrEmpty(row(0).ToString()), "NULL", row(0).ToString())
             Dim FechaHora As String = Format(If(String.IsNullOrEmpty(row(1).ToString()), Date.Now, CDate(row(1).ToString())), "yyyy-MM-dd")
-            Dim Escanear As String = If(String.IsNullOrEmpty(row(2).ToString()), "NULL", $"'{row(2).ToString()}'")
-            Dim Producto As String = If(String.IsNullOrEmpty(row(3).ToString()), "NULL", $"'{row(3).ToString()}'")
+            Dim Escanear As String = If(String.IsNullOrEmpty(row(2).ToString()), Nothing, row(2).ToString())
+            Dim Producto As String = If(String.IsNullOrEmpty(row(3).ToString()), Nothing, row(3).ToString())
             Dim Estado As String = If(String.IsNullOrEmpty(row(4).ToString()), "", row(4).ToString())
             Dim CLIENTE As String = If(String.IsNullOrEmpty(row(5).ToString()), "", row(5).ToString())
             Dim Nombre_del_cliente As String = If(String.IsNullOrEmpty(row(6).ToString()), "", row(6).ToString())
@@ -127,15 +128,21 @@ Module GoogleSheetsToDatabase
                                     Valor_de_transferencia, Pedido, AGREGAR_PRODUCTOS, Usuario, UsuarioDni, Numero_telefono,
                                     Mensaje, TOTAL_INPUT, tipoDocumento
                                 ) VALUES (
-                                    '{IDventas}', '{FechaHora}', {Escanear}, {Producto}, '{Estado}',
-                                    '{CLIENTE}', '{Nombre_del_cliente}', '{DireccionCliente}', '{Tipo_Cliente}', '{FECHA}',
-                                    '{HORA}', '{HoraReci}', {Efectivo_Recibido}, {Devueltas},
-                                    '{Conductor}', '{Icon}', {Direccion}, '{Costo_del_Domicilio}', {Porcentaje_de_propina}, '{Propina}', '{Medio_de_pago}',
-                                    {BANCO}, '{Valor_de_transferencia}', '{Pedido}', '{AGREGAR_PRODUCTOS}', '{Usuario}', '{Numero_telefono}',
-                                    '{Mensaje}', {TOTAL_INPUT}, '{tipoDocumento}'
+                                    @IDventas, @FechaHora, @Escanear, @Producto, @Estado,
+                                    @CLIENTE, @Nombre_del_cliente, @DireccionCliente, @Tipo_Cliente, @FECHA,
+                                    @HORA, @HoraReci, @Efectivo_Recibido, @Devueltas,
+                                    @Conductor, @Icon, @Direccion, @Costo_del_Domicilio, @Porcentaje_de_propina, @Propina, @Medio_de_pago,
+                                    @BANCO, @Valor_de_transferencia, @Pedido, @AGREGAR_PRODUCTOS, @Usuario, @Numero_telefono,
+                                    @Mensaje, @TOTAL_INPUT, @tipoDocumento
 )
 "
-            UpdateRegistrosS(Queryy)
+            DatabaseHelper.ExecuteNonQuery(Queryy,
+                New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@FechaHora", FechaHora), New MySqlParameter("@Escanear", Escanear), New MySqlParameter("@Producto", Producto), New MySqlParameter("@Estado", Estado),
+                New MySqlParameter("@CLIENTE", CLIENTE), New MySqlParameter("@Nombre_del_cliente", Nombre_del_cliente), New MySqlParameter("@DireccionCliente", DireccionCliente), New MySqlParameter("@Tipo_Cliente", Tipo_Cliente), New MySqlParameter("@FECHA", FECHA),
+                New MySqlParameter("@HORA", HORA), New MySqlParameter("@HoraReci", HoraReci), New MySqlParameter("@Efectivo_Recibido", Efectivo_Recibido), New MySqlParameter("@Devueltas", Devueltas),
+                New MySqlParameter("@Conductor", Conductor), New MySqlParameter("@Icon", Icon), New MySqlParameter("@Direccion", Direccion), New MySqlParameter("@Costo_del_Domicilio", Costo_del_Domicilio), New MySqlParameter("@Porcentaje_de_propina", Porcentaje_de_propina), New MySqlParameter("@Propina", Propina), New MySqlParameter("@Medio_de_pago", Medio_de_pago),
+                New MySqlParameter("@BANCO", BANCO), New MySqlParameter("@Valor_de_transferencia", Valor_de_transferencia), New MySqlParameter("@Pedido", Pedido), New MySqlParameter("@AGREGAR_PRODUCTOS", AGREGAR_PRODUCTOS), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@Numero_telefono", Numero_telefono),
+                New MySqlParameter("@Mensaje", Mensaje), New MySqlParameter("@TOTAL_INPUT", TOTAL_INPUT), New MySqlParameter("@tipoDocumento", tipoDocumento))
 
         Next
     End Sub

@@ -151,24 +151,24 @@ Module GoogleSheetsToDatabase
         For Each fila In data
             Dim row = Rellenar(fila, 15)
 
-            Dim IPosicion As String = If(String.IsNullOrEmpty(row(0).ToString()), "NULL", $"'{row(0).ToString()}'")
-            Dim IDventas As String = If(String.IsNullOrEmpty(row(1).ToString()), "NULL", $"'{row(1).ToString()}'")
-            Dim Categoria As String = If(String.IsNullOrEmpty(row(2).ToString()), "NULL", $"'{row(2).ToString()}'")
-            Dim Usuario As String = If(String.IsNullOrEmpty(row(3).ToString()), "NULL", $"'{row(3).ToString()}'")
-            Dim UsuarioDni As String = If(String.IsNullOrEmpty(row(4).ToString()), "NULL", $"'{row(4).ToString()}'")
-            Dim Nombre As String = If(String.IsNullOrEmpty(row(5).ToString()), "NULL", $"'{row(5).ToString()}'")
+            Dim IPosicion As String = If(String.IsNullOrEmpty(row(0).ToString()), Nothing, row(0).ToString())
+            Dim IDventas As String = If(String.IsNullOrEmpty(row(1).ToString()), Nothing, row(1).ToString())
+            Dim Categoria As String = If(String.IsNullOrEmpty(row(2).ToString()), Nothing, row(2).ToString())
+            Dim Usuario As String = If(String.IsNullOrEmpty(row(3).ToString()), Nothing, row(3).ToString())
+            Dim UsuarioDni As String = If(String.IsNullOrEmpty(row(4).ToString()), Nothing, row(4).ToString())
+            Dim Nombre As String = If(String.IsNullOrEmpty(row(5).ToString()), Nothing, row(5).ToString())
             Dim Cantidad As Decimal = 0
             Decimal.TryParse(row(6).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, Cantidad)
             Dim Precio As Decimal = 0
             Decimal.TryParse(row(7).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, Precio)
             Dim PrecioTotal As Decimal = 0
             Decimal.TryParse(row(8).ToString().Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, PrecioTotal)
-            Dim Estado As String = If(String.IsNullOrEmpty(row(9).ToString()), "NULL", $"'{row(9).ToString()}'")
-            Dim Comentarios As String = If(String.IsNullOrEmpty(row(10).ToString()), "NULL", $"'{row(10).ToString()}'")
-            Dim Imagen As String = If(String.IsNullOrEmpty(row(11).ToString()), "NULL", $"'{row(11).ToString()}'")
+            Dim Estado As String = If(String.IsNullOrEmpty(row(9).ToString()), Nothing, row(9).ToString())
+            Dim Comentarios As String = If(String.IsNullOrEmpty(row(10).ToString()), Nothing, row(10).ToString())
+            Dim Imagen As String = If(String.IsNullOrEmpty(row(11).ToString()), Nothing, row(11).ToString())
             Dim Fecha As String = Format(If(String.IsNullOrEmpty(row(12).ToString()), Date.Now, CDate(row(12).ToString())), "yyyy-MM-dd")
-            Dim Cliente As String = If(String.IsNullOrEmpty(row(13).ToString()), "NULL", $"'{row(13).ToString()}'")
-            Dim TipoDocumento As String = If(String.IsNullOrEmpty(row(14).ToString()), "NULL", $"'{row(14).ToString()}'")
+            Dim Cliente As String = If(String.IsNullOrEmpty(row(13).ToString()), Nothing, row(13).ToString())
+            Dim TipoDocumento As String = If(String.IsNullOrEmpty(row(14).ToString()), Nothing, row(14).ToString())
 
             ' Query de inserción en la tabla detalle
             Dim Queryy =
@@ -176,11 +176,14 @@ Module GoogleSheetsToDatabase
                                 idPosicion, IDventas, Categoria, Usuario, UsuarioDni, Nombre, 
                                 Cantidad, Precio, PrecioTotal, Estado, Comentarios, Imagen, Fecha, Cliente, TipoDocumento
                             ) VALUES (
-                                {IPosicion}, {IDventas}, {Categoria}, {Usuario}, {UsuarioDni}, {Nombre}, 
-                                {Cantidad.ToString(CultureInfo.InvariantCulture)}, {Precio.ToString(CultureInfo.InvariantCulture)}, {PrecioTotal.ToString(CultureInfo.InvariantCulture)}, {Estado}, {Comentarios}, {Imagen}, 
-                                '{Fecha}', {Cliente}, {TipoDocumento}
+                                @IPosicion, @IDventas, @Categoria, @Usuario, @UsuarioDni, @Nombre, 
+                                @Cantidad, @Precio, @PrecioTotal, @Estado, @Comentarios, @Imagen, 
+                                @Fecha, @Cliente, @TipoDocumento
                             )"
-            UpdateRegistrosS(Queryy)
+            DatabaseHelper.ExecuteNonQuery(Queryy,
+                New MySqlParameter("@IPosicion", IPosicion), New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@Categoria", Categoria), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@UsuarioDni", UsuarioDni), New MySqlParameter("@Nombre", Nombre),
+                New MySqlParameter("@Cantidad", Cantidad), New MySqlParameter("@Precio", Precio), New MySqlParameter("@PrecioTotal", PrecioTotal), New MySqlParameter("@Estado", Estado), New MySqlParameter("@Comentarios", Comentarios), New MySqlParameter("@Imagen", Imagen),
+                New MySqlParameter("@Fecha", Fecha), New MySqlParameter("@Cliente", Cliente), New MySqlParameter("@TipoDocumento", TipoDocumento))
         Next
     End Sub
 

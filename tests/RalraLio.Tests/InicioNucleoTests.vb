@@ -201,4 +201,23 @@ Public Class InicioNucleoTests
         End Try
     End Sub
 
+    ' Importación de pedidos desde Google Sheets: una celda con apóstrofo (un nombre como O'Brien) se
+    ' guarda tal cual en la cabecera y en el detalle; la celda vacía queda NULL.
+    <Fact>
+    Public Sub GoogleSheets_CeldaConApostrofeSeGuardaComoTexto()
+        TestDb.ConectarEmpresa()
+        Dim n = NumeroNuevo(), cab = "tbl_p01_gs_cab_" & n, det = "tbl_p01_gs_det_" & n
+        Sql("CREATE TABLE " & cab & " (" & String.Join(",", "IDventas Fecha_y_hora Escanear Producto Estado CLIENTE Nombre_del_cliente IdDireccion DireccionCliente Tipo_Cliente FECHA HORA Efectivo_Recibido Devueltas Icon Direccion Costo_del_Domicilio Porcentaje_de_propina Propina Medio_de_pago BANCO Valor_de_transferencia Pedido AGREGAR_PRODUCTOS Usuario UsuarioDni Numero_telefono Mensaje TOTAL_INPUT tipoDocumento".Split(" "c).Select(Function(c) c & " VARCHAR(60) NULL")) & ")")
+        Sql("CREATE TABLE " & det & " (" & String.Join(",", "idPosicion IDventas Categoria Usuario UsuarioDni Nombre Cantidad Precio PrecioTotal Estado Comentarios Imagen Fecha Cliente TipoDocumento".Split(" "c).Select(Function(c) c & " VARCHAR(60) NULL")) & ")")
+        Try
+            GoogleSheetsToDatabase.InsertarCabecera(New List(Of IList(Of Object)) From {New List(Of Object) From {"V1", "", "", "Pizza", "PASAR PEDIDO", "C1", "O'Brien"}}, cab)
+            GoogleSheetsToDatabase.InsertarDetalle(New List(Of IList(Of Object)) From {New List(Of Object) From {"1", "V1", "", "", "", "O'Brien", "2"}}, det)
+            Assert.Equal("O'Brien", Sql("SELECT Nombre_del_cliente FROM " & cab & " WHERE Producto='Pizza'"))
+            Assert.Equal(1L, Sql("SELECT COUNT(*) FROM " & cab & " WHERE Escanear IS NULL"))
+            Assert.Equal("O'Brien", Sql("SELECT Nombre FROM " & det & " WHERE IDventas='V1' AND Categoria IS NULL"))
+        Finally
+            Sql("DROP TABLE IF EXISTS " & cab & ", " & det)
+        End Try
+    End Sub
+
 End Class

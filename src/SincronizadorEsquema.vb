@@ -219,7 +219,7 @@ Public Module SincronizadorEsquema
     Private Function EsCorrectorPesado(s As ActualizadorEsquema.ScriptRemoto) As Boolean
         ' Only the file name is checked, case-insensitively; the folder is ignored.
         Dim arch As String = LCase(If(s.Archivo, ""))
-        Return arch.Contains("colacion") OrElse arch.Contains("colación") OrElse arch.Contains("collation")
+        Return arch.Contains("colacion") OrElse arch.Contains("colación") OrElse arch.Contains("collation") OrElse arch.Contains("charset")
     End Function
 
 End Module

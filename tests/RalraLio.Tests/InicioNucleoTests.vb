@@ -220,4 +220,33 @@ Public Class InicioNucleoTests
         End Try
     End Sub
 
+    ' Arranque: un corrector pendiente que convierte el juego de caracteres (charset) es de mantenimiento;
+    ' el sincronizador avisa y no lo aplica solo.
+    <Fact>
+    Public Sub SincronizadorEsquema_NoAutoAplicaUnCambioDeCharset()
+        TestDb.ConectarEmpresa()
+        Dim n = NumeroNuevo(), tabla = "tbl_p01_charset_" & n, raiz = Path.Combine(Path.GetTempPath(), "p01repo_" & n)
+        Dim previa = Sql("SELECT valor FROM tbl_config_apis_externas WHERE clave='schema_repo_url'")
+        Dim archivo = Path.Combine(raiz, "repo", "2099-" & n, "Estructura", "convertir_charset_" & tabla & ".sql")
+        Directory.CreateDirectory(Path.GetDirectoryName(archivo))
+        File.WriteAllText(archivo, "-- Pasa la tabla a utf8mb4" & vbLf & "ALTER TABLE " & tabla & " CONVERT TO CHARACTER SET utf8mb4;")
+        Sql("CREATE TABLE " & tabla & " (nombre VARCHAR(20)) DEFAULT CHARSET=latin1")
+        Dim colacion = Function() Sql("SELECT TABLE_COLLATION FROM information_schema.tables WHERE table_schema=DATABASE() AND table_name=@t", Parametro("@t", tabla))
+        Dim antes = colacion()
+        Using srv As New ActualizacionesRepo.ActualizacionesRepoServer("http://127.0.0.1:18121/", Path.Combine(raiz, "repo"), raiz)
+            srv.Start()
+            Try
+                Sql("REPLACE INTO tbl_config_apis_externas (clave, valor) VALUES ('schema_repo_url', 'http://127.0.0.1:18121/esquema')")
+                GetType(SincronizadorEsquema).GetMethod("Correr", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+                Assert.StartsWith("Esquema: hay actualizaciones de mantenimiento pendientes", SincronizadorEsquema.UltimoEstado)
+                Assert.Equal(antes, colacion())
+            Finally
+                Sql("REPLACE INTO tbl_config_apis_externas (clave, valor) VALUES ('schema_repo_url', @v)", Parametro("@v", previa))
+                Sql("DELETE FROM tbl_bd_versiones WHERE carpeta=@c", Parametro("@c", "2099-" & n))
+                Sql("DROP TABLE IF EXISTS " & tabla)
+                Try : Directory.Delete(raiz, True) : Catch : End Try
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -201,4 +201,52 @@ Public Class InicioNucleoTests
         End Try
     End Sub
 
+    ' Importación de pedidos desde Google Sheets: una celda con apóstrofo (un nombre como O'Brien) se
+    ' guarda tal cual en la cabecera y en el detalle; la celda vacía queda NULL.
+    <Fact>
+    Public Sub GoogleSheets_CeldaConApostrofeSeGuardaComoTexto()
+        TestDb.ConectarEmpresa()
+        Dim n = NumeroNuevo(), cab = "tbl_p01_gs_cab_" & n, det = "tbl_p01_gs_det_" & n
+        Sql("CREATE TABLE " & cab & " (" & String.Join(",", "IDventas Fecha_y_hora Escanear Producto Estado CLIENTE Nombre_del_cliente IdDireccion DireccionCliente Tipo_Cliente FECHA HORA Efectivo_Recibido Devueltas Icon Direccion Costo_del_Domicilio Porcentaje_de_propina Propina Medio_de_pago BANCO Valor_de_transferencia Pedido AGREGAR_PRODUCTOS Usuario UsuarioDni Numero_telefono Mensaje TOTAL_INPUT tipoDocumento".Split(" "c).Select(Function(c) c & " VARCHAR(60) NULL")) & ")")
+        Sql("CREATE TABLE " & det & " (" & String.Join(",", "idPosicion IDventas Categoria Usuario UsuarioDni Nombre Cantidad Precio PrecioTotal Estado Comentarios Imagen Fecha Cliente TipoDocumento".Split(" "c).Select(Function(c) c & " VARCHAR(60) NULL")) & ")")
+        Try
+            GoogleSheetsToDatabase.InsertarCabecera(New List(Of IList(Of Object)) From {New List(Of Object) From {"V1", "", "", "Pizza", "PASAR PEDIDO", "C1", "O'Brien"}}, cab)
+            GoogleSheetsToDatabase.InsertarDetalle(New List(Of IList(Of Object)) From {New List(Of Object) From {"1", "V1", "", "", "", "O'Brien", "2"}}, det)
+            Assert.Equal("O'Brien", Sql("SELECT Nombre_del_cliente FROM " & cab & " WHERE Producto='Pizza'"))
+            Assert.Equal(1L, Sql("SELECT COUNT(*) FROM " & cab & " WHERE Escanear IS NULL"))
+            Assert.Equal("O'Brien", Sql("SELECT Nombre FROM " & det & " WHERE IDventas='V1' AND Categoria IS NULL"))
+        Finally
+            Sql("DROP TABLE IF EXISTS " & cab & ", " & det)
+        End Try
+    End Sub
+
+    ' Arranque: un corrector pendiente que convierte el juego de caracteres (charset) es de mantenimiento;
+    ' el sincronizador avisa y no lo aplica solo.
+    <Fact>
+    Public Sub SincronizadorEsquema_NoAutoAplicaUnCambioDeCharset()
+        TestDb.ConectarEmpresa()
+        Dim n = NumeroNuevo(), tabla = "tbl_p01_charset_" & n, raiz = Path.Combine(Path.GetTempPath(), "p01repo_" & n)
+        Dim previa = Sql("SELECT valor FROM tbl_config_apis_externas WHERE clave='schema_repo_url'")
+        Dim archivo = Path.Combine(raiz, "repo", "2099-" & n, "Estructura", "convertir_charset_" & tabla & ".sql")
+        Directory.CreateDirectory(Path.GetDirectoryName(archivo))
+        File.WriteAllText(archivo, "-- Pasa la tabla a utf8mb4" & vbLf & "ALTER TABLE " & tabla & " CONVERT TO CHARACTER SET utf8mb4;")
+        Sql("CREATE TABLE " & tabla & " (nombre VARCHAR(20)) DEFAULT CHARSET=latin1")
+        Dim colacion = Function() Sql("SELECT TABLE_COLLATION FROM information_schema.tables WHERE table_schema=DATABASE() AND table_name=@t", Parametro("@t", tabla))
+        Dim antes = colacion()
+        Using srv As New ActualizacionesRepo.ActualizacionesRepoServer("http://127.0.0.1:18121/", Path.Combine(raiz, "repo"), raiz)
+            srv.Start()
+            Try
+                Sql("REPLACE INTO tbl_config_apis_externas (clave, valor) VALUES ('schema_repo_url', 'http://127.0.0.1:18121/esquema')")
+                GetType(SincronizadorEsquema).GetMethod("Correr", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+                Assert.StartsWith("Esquema: hay actualizaciones de mantenimiento pendientes", SincronizadorEsquema.UltimoEstado)
+                Assert.Equal(antes, colacion())
+            Finally
+                Sql("REPLACE INTO tbl_config_apis_externas (clave, valor) VALUES ('schema_repo_url', @v)", Parametro("@v", previa))
+                Sql("DELETE FROM tbl_bd_versiones WHERE carpeta=@c", Parametro("@c", "2099-" & n))
+                Sql("DROP TABLE IF EXISTS " & tabla)
+                Try : Directory.Delete(raiz, True) : Catch : End Try
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -136,13 +136,19 @@ Module GoogleSheetsToDatabase
                                     @Mensaje, @TOTAL_INPUT, @tipoDocumento
 )
 "
-            DatabaseHelper.ExecuteNonQuery(Queryy,
-                New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@FechaHora", FechaHora), New MySqlParameter("@Escanear", Escanear), New MySqlParameter("@Producto", Producto), New MySqlParameter("@Estado", Estado),
-                New MySqlParameter("@CLIENTE", CLIENTE), New MySqlParameter("@Nombre_del_cliente", Nombre_del_cliente), New MySqlParameter("@DireccionCliente", DireccionCliente), New MySqlParameter("@Tipo_Cliente", Tipo_Cliente), New MySqlParameter("@FECHA", FECHA),
-                New MySqlParameter("@HORA", HORA), New MySqlParameter("@HoraReci", HoraReci), New MySqlParameter("@Efectivo_Recibido", Efectivo_Recibido), New MySqlParameter("@Devueltas", Devueltas),
-                New MySqlParameter("@Conductor", Conductor), New MySqlParameter("@Icon", Icon), New MySqlParameter("@Direccion", Direccion), New MySqlParameter("@Costo_del_Domicilio", Costo_del_Domicilio), New MySqlParameter("@Porcentaje_de_propina", Porcentaje_de_propina), New MySqlParameter("@Propina", Propina), New MySqlParameter("@Medio_de_pago", Medio_de_pago),
-                New MySqlParameter("@BANCO", BANCO), New MySqlParameter("@Valor_de_transferencia", Valor_de_transferencia), New MySqlParameter("@Pedido", Pedido), New MySqlParameter("@AGREGAR_PRODUCTOS", AGREGAR_PRODUCTOS), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@Numero_telefono", Numero_telefono),
-                New MySqlParameter("@Mensaje", Mensaje), New MySqlParameter("@TOTAL_INPUT", TOTAL_INPUT), New MySqlParameter("@tipoDocumento", tipoDocumento))
+            Try
+                DatabaseHelper.ExecuteNonQuery(Queryy,
+                    New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@FechaHora", FechaHora), New MySqlParameter("@Escanear", Escanear), New MySqlParameter("@Producto", Producto), New MySqlParameter("@Estado", Estado),
+                    New MySqlParameter("@CLIENTE", CLIENTE), New MySqlParameter("@Nombre_del_cliente", Nombre_del_cliente), New MySqlParameter("@DireccionCliente", DireccionCliente), New MySqlParameter("@Tipo_Cliente", Tipo_Cliente), New MySqlParameter("@FECHA", FECHA),
+                    New MySqlParameter("@HORA", HORA), New MySqlParameter("@HoraReci", HoraReci), New MySqlParameter("@Efectivo_Recibido", Efectivo_Recibido), New MySqlParameter("@Devueltas", Devueltas),
+                    New MySqlParameter("@Conductor", Conductor), New MySqlParameter("@Icon", Icon), New MySqlParameter("@Direccion", Direccion), New MySqlParameter("@Costo_del_Domicilio", Costo_del_Domicilio), New MySqlParameter("@Porcentaje_de_propina", Porcentaje_de_propina), New MySqlParameter("@Propina", Propina), New MySqlParameter("@Medio_de_pago", Medio_de_pago),
+                    New MySqlParameter("@BANCO", BANCO), New MySqlParameter("@Valor_de_transferencia", Valor_de_transferencia), New MySqlParameter("@Pedido", Pedido), New MySqlParameter("@AGREGAR_PRODUCTOS", AGREGAR_PRODUCTOS), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@Numero_telefono", Numero_telefono),
+                    New MySqlParameter("@Mensaje", Mensaje), New MySqlParameter("@TOTAL_INPUT", TOTAL_INPUT), New MySqlParameter("@tipoDocumento", tipoDocumento))
+            Catch ex As Exception
+                ' As UpdateRegistrosS did: the failed row is logged and shown, and the next rows go on.
+                EventLogHelper.LogError("SQL", ex, Queryy)
+                MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, ex.Message, MessageBoxEffects.MessageType.ErrorType)
+            End Try
 
         Next
     End Sub
@@ -180,10 +186,16 @@ Module GoogleSheetsToDatabase
                                 @Cantidad, @Precio, @PrecioTotal, @Estado, @Comentarios, @Imagen, 
                                 @Fecha, @Cliente, @TipoDocumento
                             )"
-            DatabaseHelper.ExecuteNonQuery(Queryy,
-                New MySqlParameter("@IPosicion", IPosicion), New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@Categoria", Categoria), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@UsuarioDni", UsuarioDni), New MySqlParameter("@Nombre", Nombre),
-                New MySqlParameter("@Cantidad", Cantidad), New MySqlParameter("@Precio", Precio), New MySqlParameter("@PrecioTotal", PrecioTotal), New MySqlParameter("@Estado", Estado), New MySqlParameter("@Comentarios", Comentarios), New MySqlParameter("@Imagen", Imagen),
-                New MySqlParameter("@Fecha", Fecha), New MySqlParameter("@Cliente", Cliente), New MySqlParameter("@TipoDocumento", TipoDocumento))
+            Try
+                DatabaseHelper.ExecuteNonQuery(Queryy,
+                    New MySqlParameter("@IPosicion", IPosicion), New MySqlParameter("@IDventas", IDventas), New MySqlParameter("@Categoria", Categoria), New MySqlParameter("@Usuario", Usuario), New MySqlParameter("@UsuarioDni", UsuarioDni), New MySqlParameter("@Nombre", Nombre),
+                    New MySqlParameter("@Cantidad", Cantidad), New MySqlParameter("@Precio", Precio), New MySqlParameter("@PrecioTotal", PrecioTotal), New MySqlParameter("@Estado", Estado), New MySqlParameter("@Comentarios", Comentarios), New MySqlParameter("@Imagen", Imagen),
+                    New MySqlParameter("@Fecha", Fecha), New MySqlParameter("@Cliente", Cliente), New MySqlParameter("@TipoDocumento", TipoDocumento))
+            Catch ex As Exception
+                ' As UpdateRegistrosS did: the failed row is logged and shown, and the next rows go on.
+                EventLogHelper.LogError("SQL", ex, Queryy)
+                MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, ex.Message, MessageBoxEffects.MessageType.ErrorType)
+            End Try
         Next
     End Sub
 

@@ -33,7 +33,7 @@ Module ConfigServidorMod
         ' EscanearServidor needs in order to list the schemas.
         Dim db As String = If(String.IsNullOrWhiteSpace(bd), "", "Database=" & bd & ";")
         Return "Server=" & servidor & ";Port=" & p & ";" & db &
-               "User Id=nanouser;Password=" & ConstantesDE.EspacioNombres.PassowrdRoot & ";SslMode=Preferred;Connection Timeout=6;Charset=utf8mb4;"
+               "User Id=nanouser;Password=" & CredencialesBD.ClaveBD & ";SslMode=Preferred;Connection Timeout=6;Charset=utf8mb4;"
     End Function
 
     Public Function PuedeConectar(servidor As String, puerto As String, bd As String) As Boolean

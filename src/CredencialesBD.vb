@@ -17,7 +17,7 @@ Public Module CredencialesBD
     Private Const HKCU_TERMINAL As String = "HKEY_CURRENT_USER\Software\NANO Invoice\Terminal"
     Private Const HKLM_SETTING As String = "HKEY_LOCAL_MACHINE\Software\Wow6432Node\NANO Invoice\Setting"
     Private Const NOMBRE_VALOR As String = "ClaveBD"
-    Private Const CLAVE_DE_RESERVA As String = "CAMBIAR_CLAVE_BD"
+    Private Const CLAVE_DE_RESERVA As String = ConstantesDE.EspacioNombres.PassowrdRoot
 
     ' Calculada una sola vez por ejecución; la clave no cambia en vuelo.
     Private _resuelta As String = Nothing

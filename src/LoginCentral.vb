@@ -313,7 +313,7 @@ Module LoginCentral
 
     Public Function CadenaSociedades() As String
         Return String.Format("Server={0};Database=sociedades;Port={1};", ServerIPBD, CInt(Val(Puerto))) &
-               String.Format("UserID=nanouser;Password={0};", ConstantesDE.EspacioNombres.PassowrdRoot) &
+               String.Format("UserID=nanouser;Password={0};", CredencialesBD.ClaveBD) &
                "SslMode=None;Connection Timeout=5;Charset=utf8mb4;"
     End Function
 

@@ -396,7 +396,7 @@ Public Class LoginsUser
     ''' </summary>
     Private Sub Empresas_click(sender As Object, e As EventArgs) Handles btnEmpresas.Click
         VariableEmpresa(CStr(sender.tag))
-        ConUser(ServerIPBD, "nanouser", EspacioNombres.PassowrdRoot, BDNom)
+        ConUser(ServerIPBD, "nanouser", CredencialesBD.ClaveBD, BDNom)
         UsuariosLoad()
     End Sub
 
@@ -440,7 +440,7 @@ Public Class LoginsUser
             If sv.Length = 0 Then sv = ServerIPBD
 
             ' Abre la conexión a la BD de la empresa recordada
-            If Not Conectar(sv, "nanouser", EspacioNombres.PassowrdRoot, bd, CInt(Val(pt)), True) Then
+            If Not Conectar(sv, "nanouser", CredencialesBD.ClaveBD, bd, CInt(Val(pt)), True) Then
                 Return False
             End If
             ' The globals change only after Conectar succeeds; a failed connection leaves the
@@ -679,7 +679,7 @@ Public Class LoginsUser
             ' unreachable. Any failure here leaves those buttons without a logo.
             Dim connStr As String = String.Format(
                 "Server={0};Database=sociedades;Port={1};UserID=nanouser;Password={2};SslMode=Preferred;Connection Timeout=5;Charset=utf8mb4;",
-                ServerIPBD, CInt(Val(Puerto)), EspacioNombres.PassowrdRoot)
+                ServerIPBD, CInt(Val(Puerto)), CredencialesBD.ClaveBD)
             Using cn As New MySqlConnection(connStr)
                 cn.Open()
                 For Each par In pendientes
@@ -762,7 +762,7 @@ Public Class LoginsUser
             ' is required. If the id does not match exactly one company, the previous company's
             ' values remain in effect.
             VariableEmpresa(fila("id").ToString())
-            If Not Conectar(ServerIPBD, "nanouser", EspacioNombres.PassowrdRoot, BDNom, CInt(Val(Puerto)), True) Then
+            If Not Conectar(ServerIPBD, "nanouser", CredencialesBD.ClaveBD, BDNom, CInt(Val(Puerto)), True) Then
                 Return
             End If
 
@@ -1042,7 +1042,7 @@ Public Class LoginsUser
 
         ' When central login is active, ConUser opens modal dialogs during Load. The next line
         ' runs only after the login loop has ended.
-        ConUser(ServerIPBD, "nanouser", EspacioNombres.PassowrdRoot, BDNom)
+        ConUser(ServerIPBD, "nanouser", CredencialesBD.ClaveBD, BDNom)
         VincularEventoCambiarEmpresaToolStrip()
     End Sub
 

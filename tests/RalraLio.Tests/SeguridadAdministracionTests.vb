@@ -347,6 +347,21 @@ Public Class SeguridadAdministracionTests
         Assert.Equal(u, AutorizacionService.UsuarioDelPin(pin))
     End Sub
 
+    ''' <summary>La cuenta de servicio entra con la clave de CredencialesBD: la del registro si la hay, si no la de reserva.</summary>
+    <Fact>
+    Public Sub CuentaDeServicio_ConectaConLaClaveDeCredencialesBD()
+        Dim clave = GetType(CredencialesBD).GetField("_resuelta", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Try
+            clave.SetValue(Nothing, "otra-clave-del-registro")
+            Assert.False(ConfigServidorMod.PuedeConectar(TestDb.Servidor, TestDb.Puerto, TestDb.Empresa))
+            Assert.ThrowsAny(Of MySqlException)(Function() TestDb.Sociedades())
+        Finally
+            clave.SetValue(Nothing, Nothing)
+        End Try
+        Assert.True(ConfigServidorMod.PuedeConectar(TestDb.Servidor, TestDb.Puerto, TestDb.Empresa))
+        TestDb.Sociedades().Dispose()
+    End Sub
+
     <Fact>
     Public Sub GestionAccesos_RevocaYReactivaElAccesoAUnaEmpresa()
         Dim u = Nuevo("p11g")

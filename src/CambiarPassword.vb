@@ -157,7 +157,7 @@ Public Class CambiarPassword
 
             Dim hashNuevo As String = LoginCentral.Sha256Hex(nuevaPass)
             Dim cs As String = $"Server={Declaraciones.ServerIPBD};Database=sociedades;Port={CInt(Val(Declaraciones.Puerto))};" &
-                               $"UserID=nanouser;Password={ConstantesDE.EspacioNombres.PassowrdRoot};SslMode=Required;" &
+                               $"UserID=nanouser;Password={CredencialesBD.ClaveBD};SslMode=Required;" &
                                "Connection Timeout=5;Charset=utf8mb4;"
 
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(cs)

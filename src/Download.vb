@@ -51,12 +51,13 @@ Public Class Download
                     cmdComando.StartInfo.WorkingDirectory = BuscarDato("show variables like 'basedir'", 1) + "bin"
                     cmdComando.StartInfo.RedirectStandardInput = True
                     cmdComando.StartInfo.RedirectStandardOutput = True
+                    cmdComando.StartInfo.EnvironmentVariables("MYSQL_PWD") = "YOUR_DB_PASSWORD"
                     cmdComando.Start()
 
                     Dim cmdEscribir As System.IO.StreamWriter = cmdComando.StandardInput
                     Dim cmdLeer As System.IO.StreamReader = cmdComando.StandardOutput
 
-                    cmdEscribir.WriteLine("mysql --host=localhost --user=root --password=YOUR_DB_PASSWORD " + Declaraciones.BDNom + " < """ + ArchivoSQL + """")
+                    cmdEscribir.WriteLine("mysql --host=localhost --user=root " + Declaraciones.BDNom + " < """ + ArchivoSQL + """")
                     cmdEscribir.WriteLine("exit %ERRORLEVEL%")
                     cmdEscribir.Close()
                     cmdComando.WaitForExit()

@@ -240,8 +240,10 @@ Public Module ResumenHelper
                                      listView.Parent, form)
         destino.Controls.Add(derecho)
         ' The panel is brought to the front of its container's z-order, which decides where it
-        ' sits among the docked siblings.
+        ' sits among the docked siblings. Docking runs from back to front, so the list is then
+        ' brought in front of it: the panel docks first and the Fill list shrinks beside it.
         derecho.BringToFront()
+        If listView IsNot Nothing AndAlso listView.Parent Is destino Then listView.BringToFront()
         Return derecho
     End Function
 

@@ -185,6 +185,22 @@ Public Class RegistroVentasMonitorSunatTests
         Assert.Equal("NINGUNO", Dato($"SELECT estado_baja FROM tbl_monitor_sunat_pe WHERE id={id}"))
     End Sub
 
+    ' The summary panel the registers add beside their Fill list (as Registro de guías and de
+    ' vouchers lay it out: toolbar on top, list filling the rest) shrinks the list instead of
+    ' covering it.
+    <Fact>
+    Public Sub PanelResumen_ElListadoSeAcortaASuLado()
+        Using f As New Form With {.ClientSize = New System.Drawing.Size(800, 500)}
+            Dim lst As New ListView With {.Dock = DockStyle.Fill}
+            f.Controls.Add(lst)
+            f.Controls.Add(New ToolStrip With {.Dock = DockStyle.Top})
+            Dim p As Panel = ResumenHelper.ObtenerOcrearPanelResumen(f, lst, 250)
+            f.PerformLayout()
+            Assert.Equal(550, p.Left)
+            Assert.False(lst.Bounds.IntersectsWith(p.Bounds), $"{lst.Bounds} / {p.Bounds}")
+        End Using
+    End Sub
+
     ''' <summary>The SOAP stand-in on the address of the program's own WCF configuration.</summary>
     Private Shared Function SunatLocal() As SunatSoap.SunatSoapServer
         Using c As New SunatStateInvoice.billServiceClient()

@@ -65,14 +65,18 @@ Public Module ResumenHelper
         If panel Is Nothing OrElse secciones Is Nothing Then Return
         panel.SuspendLayout()
         ' Everything previously in the panel is removed, so each call replaces the whole
-        ' dashboard.
+        ' dashboard. The dashboard an earlier call built is released; controls the form put there
+        ' are only removed, since forms add them back.
+        Dim previo As Control = panel.Controls("_FlowResumenDashboard")
         panel.Controls.Clear()
+        If previo IsNot Nothing Then _Liberar(previo)
 
         ' Ancho util del dashboard segun el panel contenedor
         Dim w As Integer = Math.Max(120, panel.ClientSize.Width - 16 - 18)
 
         ' FlowLayoutPanel vertical con scroll interno
         Dim flow As New FlowLayoutPanel With {
+            .Name = "_FlowResumenDashboard",
             .Dock = System.Windows.Forms.DockStyle.Fill,
             .FlowDirection = FlowDirection.TopDown,
             .WrapContents = False,
@@ -109,6 +113,20 @@ Public Module ResumenHelper
         ' dashboard lays out once instead of once per row.
         panel.Controls.Add(flow)
         panel.ResumeLayout()
+    End Sub
+
+    ''' <summary>
+    ''' Disposes a dashboard control built here with its children. The shared tooltip first lets go
+    ''' of each one, and the Font each label here gets of its own, which Dispose leaves, goes too.
+    ''' </summary>
+    Private Sub _Liberar(ctrl As Control)
+        For Each hijo As Control In ctrl.Controls.Cast(Of Control)().ToArray()
+            _Liberar(hijo)
+        Next
+        _tip.SetToolTip(ctrl, Nothing)
+        Dim fuente As Font = If(TypeOf ctrl Is Label, ctrl.Font, Nothing)
+        ctrl.Dispose()
+        If fuente IsNot Nothing Then fuente.Dispose()
     End Sub
 
     Private Function _NuevoTitulo(texto As String, ancho As Integer) As Label

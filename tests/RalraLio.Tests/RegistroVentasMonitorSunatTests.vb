@@ -201,6 +201,23 @@ Public Class RegistroVentasMonitorSunatTests
         End Using
     End Sub
 
+    ' Repainting the register's dashboard (each list refresh) disposes the one it replaces, down
+    ' to its labels, while a label the form keeps in the panel is only taken out.
+    <Fact>
+    Public Sub PintarDashboard_LiberaElAnteriorYNoLoDelFormulario()
+        Using p As New Panel With {.Width = 250}, delForm As New Label()
+            p.Controls.Add(delForm)
+            Dim secs As New List(Of ResumenHelper.Seccion) From {New ResumenHelper.Seccion With {.Titulo = "Resumen",
+                .Items = New List(Of ResumenHelper.KpiItem) From {New ResumenHelper.KpiItem With {.Etiqueta = "Total", .Valor = "1.00"}}}}
+            ResumenHelper.PintarDashboard(p, secs)
+            Dim anterior As Control = p.Controls(0)
+            Dim etiqueta As Control = anterior.Controls(1).Controls(0)
+            ResumenHelper.PintarDashboard(p, secs)
+            Assert.True(anterior.IsDisposed AndAlso etiqueta.IsDisposed)
+            Assert.False(delForm.IsDisposed)
+        End Using
+    End Sub
+
     ''' <summary>The SOAP stand-in on the address of the program's own WCF configuration.</summary>
     Private Shared Function SunatLocal() As SunatSoap.SunatSoapServer
         Using c As New SunatStateInvoice.billServiceClient()

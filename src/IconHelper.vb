@@ -198,6 +198,12 @@ Public Module IconHelper
                 g.DrawLine(p, s - M - W * 0.2F, CY - H * 0.15F, s - M, CY)
                 g.DrawLine(p, s - M - W * 0.2F, CY + H * 0.15F, s - M, CY)
 
+            Case IconType.Back
+                ' The exit arrow turned round: from the right margin to a head on the left margin.
+                g.DrawLine(p, s - M, CY, M, CY)
+                g.DrawLine(p, M + W * 0.2F, CY - H * 0.15F, M, CY)
+                g.DrawLine(p, M + W * 0.2F, CY + H * 0.15F, M, CY)
+
             Case IconType.Save
                 Dim sl As Single = M
                 Dim stp As Single = M

@@ -218,6 +218,14 @@ Public Class RegistroVentasMonitorSunatTests
         End Using
     End Sub
 
+    ' The Back icon draws its arrow like every other icon type instead of coming back blank.
+    <Fact>
+    Public Sub IconoBack_NoSaleEnBlanco()
+        Using bmp = IconHelper.GetIcon(IconHelper.IconType.Back, System.Drawing.Color.Black)
+            Assert.True(Enumerable.Range(0, 400).Any(Function(i) bmp.GetPixel(i Mod 20, i \ 20).A > 0))
+        End Using
+    End Sub
+
     ''' <summary>The SOAP stand-in on the address of the program's own WCF configuration.</summary>
     Private Shared Function SunatLocal() As SunatSoap.SunatSoapServer
         Using c As New SunatStateInvoice.billServiceClient()

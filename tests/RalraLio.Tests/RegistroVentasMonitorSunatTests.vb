@@ -185,6 +185,47 @@ Public Class RegistroVentasMonitorSunatTests
         Assert.Equal("NINGUNO", Dato($"SELECT estado_baja FROM tbl_monitor_sunat_pe WHERE id={id}"))
     End Sub
 
+    ' The summary panel the registers add beside their Fill list (as Registro de guías and de
+    ' vouchers lay it out: toolbar on top, list filling the rest) shrinks the list instead of
+    ' covering it.
+    <Fact>
+    Public Sub PanelResumen_ElListadoSeAcortaASuLado()
+        Using f As New Form With {.ClientSize = New System.Drawing.Size(800, 500)}
+            Dim lst As New ListView With {.Dock = DockStyle.Fill}
+            f.Controls.Add(lst)
+            f.Controls.Add(New ToolStrip With {.Dock = DockStyle.Top})
+            Dim p As Panel = ResumenHelper.ObtenerOcrearPanelResumen(f, lst, 250)
+            f.PerformLayout()
+            Assert.Equal(550, p.Left)
+            Assert.False(lst.Bounds.IntersectsWith(p.Bounds), $"{lst.Bounds} / {p.Bounds}")
+        End Using
+    End Sub
+
+    ' Repainting the register's dashboard (each list refresh) disposes the one it replaces, down
+    ' to its labels, while a label the form keeps in the panel is only taken out.
+    <Fact>
+    Public Sub PintarDashboard_LiberaElAnteriorYNoLoDelFormulario()
+        Using p As New Panel With {.Width = 250}, delForm As New Label()
+            p.Controls.Add(delForm)
+            Dim secs As New List(Of ResumenHelper.Seccion) From {New ResumenHelper.Seccion With {.Titulo = "Resumen",
+                .Items = New List(Of ResumenHelper.KpiItem) From {New ResumenHelper.KpiItem With {.Etiqueta = "Total", .Valor = "1.00"}}}}
+            ResumenHelper.PintarDashboard(p, secs)
+            Dim anterior As Control = p.Controls(0)
+            Dim etiqueta As Control = anterior.Controls(1).Controls(0)
+            ResumenHelper.PintarDashboard(p, secs)
+            Assert.True(anterior.IsDisposed AndAlso etiqueta.IsDisposed)
+            Assert.False(delForm.IsDisposed)
+        End Using
+    End Sub
+
+    ' The Back icon draws its arrow like every other icon type instead of coming back blank.
+    <Fact>
+    Public Sub IconoBack_NoSaleEnBlanco()
+        Using bmp = IconHelper.GetIcon(IconHelper.IconType.Back, System.Drawing.Color.Black)
+            Assert.True(Enumerable.Range(0, 400).Any(Function(i) bmp.GetPixel(i Mod 20, i \ 20).A > 0))
+        End Using
+    End Sub
+
     ''' <summary>The SOAP stand-in on the address of the program's own WCF configuration.</summary>
     Private Shared Function SunatLocal() As SunatSoap.SunatSoapServer
         Using c As New SunatStateInvoice.billServiceClient()

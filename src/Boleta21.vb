@@ -176,9 +176,9 @@ Module Boleta21
                 drel As UblLarsen.Ubl2.Cac.DocumentReferenceType
 
             Rel = ds.Tables(0).Rows(0).Item("comentarios").ToString.Split(":")
-            ' comentarios must contain a ":". The text after the first colon becomes the ID of a
-            ' type 99 related document. Without a colon, Rel(1) raises IndexOutOfRangeException.
-            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = Rel(1), .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
+            ' The text after the first colon of comentarios (the order, "Pedido:001-000012")
+            ' becomes the ID of a type 99 related document. Without a colon the ID is "Ninguno".
+            otroDoc.Add(New UblLarsen.Ubl2.Cac.DocumentReferenceType() With {.ID = If(Rel.Length > 1, Rel(1), "Ninguno"), .DocumentTypeCode = New UblLarsen.Ubl2.Udt.CodeType With {.listAgencyName = "PE:SUNAT",
                                                 .listName = "Documento Relacionado", .listURI = "urn:pe:gob:sunat:cpe:see:gem:catalogos:catalogo12", .Value = "99"}})
 
             Dim pre As String = "", tdoc As String = "02", i1 As Integer = 0

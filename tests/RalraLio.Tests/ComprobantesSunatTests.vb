@@ -406,6 +406,23 @@ Public Class ComprobantesSunatTests
         Next
     End Sub
 
+    ' Receipts not made from an order (comentarios empty, or without "Pedido:serie-número") are
+    ' built and signed; their type 99 related document reads "Ninguno", as on invoices.
+    <Fact>
+    Public Sub BoletaSinPedidoEnComentarios_SeGeneraYFirma()
+        For Each v In {New With {.Nro = 52, .Com = ""}, New With {.Nro = 53, .Com = "VENTA DIRECTA"}}
+            BDTools.UpdateRegistrosS($"INSERT INTO tbl_ventah (id_terminal,id_venta,TipDoc,Fecha,Hora,FechaHora,id_cliente,Cliente,id_caja,id_condpago,Moneda,SubTotal,SubTotalB,Impuestos,Total,Venta,Comentarios) VALUES (901,{v.Nro},'03',CURDATE(),'10:40:00',NOW(),'46900001','JUAN PEREZ',7,1,1,50,50,9,59,59,'{v.Com}')")
+            BDTools.UpdateRegistrosS($"INSERT INTO tbl_ventad (id_terminal,id_venta,TipDoc,Secuencia,id_articulo,Flag,Cantidad,Precio,Subtotal,Impuestos,Venta) VALUES (901,{v.Nro},'03',1,'P03A1','P',1,59,50,9,59)")
+            f.EmitirYFirmar("03", v.Nro)
+            Dim xml As New XmlDocument()
+            xml.Load(ConstantesDE.Formatos.xmlSignedFilename)
+            Dim ns As New XmlNamespaceManager(xml.NameTable)
+            ns.AddNamespace("cbc", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")
+            ns.AddNamespace("cac", "urn:oasis:names:specification:ubl:schema:xsd:CommonAggregateComponents-2")
+            Assert.Equal("Ninguno", xml.SelectSingleNode("/*/cac:AdditionalDocumentReference[cbc:DocumentTypeCode='99']/cbc:ID", ns).InnerText)
+        Next
+    End Sub
+
     ' Voiding an invoice of a company whose name holds "&": the notice stays XML and is signed.
     <Fact>
     Public Sub BajaDeFactura_NombreDeEmpresaConAmpersandSeFirma()

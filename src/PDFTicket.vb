@@ -291,9 +291,9 @@ Module PDFTicket
             If rs1.Tables(0).Rows.Count = 1 Then
                 cliparent = rs1.Tables(0).Rows(0)(0).ToString
                 ' Distrito holds "distrito|provincia|region|pais". With no ubigeo match it splits
-                ' into one element, and vec(1) throws into the catch block.
+                ' into one element, and the address prints without them.
                 Dim vec() As String = rs1.Tables(0).Rows(0)(2).ToString.Split("|")
-                clidir = rs1.Tables(0).Rows(0)(1).ToString & " " & vec(0).ToString & " " & vec(1).ToString & " " & vec(2).ToString & " - " & vec(2).ToString
+                clidir = rs1.Tables(0).Rows(0)(1).ToString & If(vec.Length >= 4, " " & vec(0).ToString & " " & vec(1).ToString & " " & vec(2).ToString & " - " & vec(2).ToString, "")
                 clidpto = rs1.Tables(0).Rows(0)(3).ToString
             End If
             rs1.Dispose()

@@ -300,9 +300,9 @@ Module PDFTicket
 
             Dim pre As String = "CLI. "
             Dim txtruc As String = "COD."
-            ' Client document-type codes 6, 1, 4 and 7 select the ID label. Any other code keeps
-            ' "COD.".
-            Select Case clidpto
+            ' Client document-type codes 6, 1, 4 and 7 select the ID label. Any other code, or a
+            ' client not found (empty code), keeps "COD.".
+            Select Case Val(clidpto)
                 Case 6
                     pre = "CLI. "
                     txtruc = "RUC. "

@@ -264,7 +264,7 @@ Module PDFTicket80mm
 
         Dim clidwc As String = "CLI. "
         Dim clidtipdw As String = "COD."
-        Select Case ubigeo
+        Select Case Val(ubigeo)
             Case 6
                 clidwc = "CLI. "
                 clidtipdw = "RUC. "

@@ -348,6 +348,25 @@ Public Class ImpresionReportesMensajeriaTests
         Assert.Matches("TOTAL +S/ 123\.45", TextoPdf(pdf))
     End Sub
 
+    ''' <summary>El ticket de 58 mm (Lista de documentos → Regenerar) y el de 80 mm salen para un cliente
+    ''' registrado sin ubigeo y para una venta cuyo cliente no está en la tabla de clientes.</summary>
+    <Fact>
+    Public Sub TicketDelComprobante_ClienteSinUbigeoONoRegistrado()
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc)
+        Declaraciones.RutaEnviadosCliente = Carpeta("ticket58") & "/"
+        Declaraciones.Ruta = Carpeta("ticket80")
+        For Each registrado In {True, False}
+            If Not registrado Then Sql("DELETE FROM tbl_clientes WHERE ruc = @r", Parametro("@r", ruc))
+            Using r As New Respondedor()
+                Dim t58 = PDFTicket.PdfTickets(1, nro, "01", "", 58, False)
+                Assert.Empty(r.Mensajes)
+                Assert.Contains(If(registrado, "RUC. ", "COD.") & ruc, TextoPdf(t58.Replace("\", "/")))
+            End Using
+            Assert.Contains(ruc, TextoPdf(PDFTicket80mm.PdfTickets80mm(1, nro, "01", "", 2, False).Replace("\", "/")))
+        Next
+    End Sub
+
     ''' <summary>El ticket de 80 mm y el PDF A4 de una caja chica se generan otra vez en la misma sesión.</summary>
     <Fact>
     Public Sub CajaChica_SuTicketYSuPdfSeRehacenEnLaMismaSesion()

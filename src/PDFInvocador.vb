@@ -563,7 +563,7 @@ Module PDFInvocador
                             val.Border = 0
                             val.HorizontalAlignment = 2
                             TablaDetalle.AddCell(val)
-                            totCobrar = BuscarDato("SELECT sum(Saldo) Saldo from vw_cuentasxcobrar WHERE ID_CLIENTE='" + TextoSql(Clie) + "' AND saldo<>0", 0)
+                            totCobrar = BuscarDato("SELECT sum(Saldo) Saldo from vw_cuentasxcobrar WHERE ID_CLIENTE='" + TextoSql(Clie) + "' AND vendedor='" + TextoSql(Vende) + "' AND saldo<>0", 0)
                             Dim val3 As PdfPCell = New PdfPCell(New Phrase(Format(totCobrar, "###,#00.00"), FontDocument))
                             val3.BackgroundColor = TableDetailBackGroundColor
                             val3.SetLeading(0, 1)
@@ -612,7 +612,7 @@ Module PDFInvocador
                 val1.Border = 0
                 val1.HorizontalAlignment = 2
                 TablaDetalle.AddCell(val1)
-                totCobrar = BuscarDato("SELECT sum(Saldo) Saldo from vw_cuentasxcobrar WHERE ID_CLIENTE='" + TextoSql(Clie) + "' AND saldo<>0", 0)
+                totCobrar = BuscarDato("SELECT sum(Saldo) Saldo from vw_cuentasxcobrar WHERE ID_CLIENTE='" + TextoSql(Clie) + "' AND vendedor='" + TextoSql(Vende) + "' AND saldo<>0", 0)
                 Dim val2 As PdfPCell = New PdfPCell(New Phrase(Format(totCobrar, "###,#00.00"), FontDocument))
                 val2.BackgroundColor = TableDetailBackGroundColor
                 val2.SetLeading(0, 1)

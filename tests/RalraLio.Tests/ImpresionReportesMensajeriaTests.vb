@@ -273,6 +273,22 @@ Public Class ImpresionReportesMensajeriaTests
         End Using
     End Sub
 
+    ''' <summary>En las cuentas por cobrar de un vendedor, el subtotal de un cliente suma solo los documentos de
+    ''' ese vendedor, aunque el cliente deba también a otro.</summary>
+    <Fact>
+    Public Sub CobrarPorVendedor_SubtotalDelClienteSoloDeSusDocumentos()
+        Dim nomA As String = Nothing, nomB As String = Nothing
+        Dim idA = Vendedor(nomA), idB = Vendedor(nomB)
+        Dim ruc As String = Nothing, otro As String = Nothing
+        Dim nroA = Factura(ruc, idA, 2), nroB = Factura(otro, idB, 2)
+        Sql("UPDATE tbl_ventah SET id_cliente = @r WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @v", Parametro("@r", ruc), Parametro("@v", nroB))
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Parametro("@v", nroA))
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Parametro("@v", nroB))
+        Dim texto = TextoPdf(PDFInvocador.PdfCobraVendedor(nomA, Carpeta("cxc_cliente")).Replace("\", "/"))
+        Assert.DoesNotContain("246.90", texto)
+        Assert.Matches("TOTAL +123\.45", texto)
+    End Sub
+
     <Fact>
     Public Sub CorreoDeComprobantes_EnviaLaCarpetaDelDocumentoPorStartTls()
         Dim nomV As String = Nothing

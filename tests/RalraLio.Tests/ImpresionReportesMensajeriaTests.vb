@@ -273,6 +273,22 @@ Public Class ImpresionReportesMensajeriaTests
         End Using
     End Sub
 
+    ''' <summary>En las cuentas por cobrar de un vendedor, el subtotal de un cliente suma solo los documentos de
+    ''' ese vendedor, aunque el cliente deba también a otro.</summary>
+    <Fact>
+    Public Sub CobrarPorVendedor_SubtotalDelClienteSoloDeSusDocumentos()
+        Dim nomA As String = Nothing, nomB As String = Nothing
+        Dim idA = Vendedor(nomA), idB = Vendedor(nomB)
+        Dim ruc As String = Nothing, otro As String = Nothing
+        Dim nroA = Factura(ruc, idA, 2), nroB = Factura(otro, idB, 2)
+        Sql("UPDATE tbl_ventah SET id_cliente = @r WHERE TipDoc = '01' AND id_terminal = 1 AND id_venta = @v", Parametro("@r", ruc), Parametro("@v", nroB))
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Parametro("@v", nroA))
+        Sql("CALL sp_Cuentasxcobrar(1, @v, '01')", Parametro("@v", nroB))
+        Dim texto = TextoPdf(PDFInvocador.PdfCobraVendedor(nomA, Carpeta("cxc_cliente")).Replace("\", "/"))
+        Assert.DoesNotContain("246.90", texto)
+        Assert.Matches("TOTAL +123\.45", texto)
+    End Sub
+
     <Fact>
     Public Sub CorreoDeComprobantes_EnviaLaCarpetaDelDocumentoPorStartTls()
         Dim nomV As String = Nothing
@@ -346,6 +362,25 @@ Public Class ImpresionReportesMensajeriaTests
         PDFTicket80mm.PdfTickets80mm(1, nro, "01", "P12TICKET", 2, False)
         Dim pdf = PDFTicket80mm.PdfTickets80mm(1, nro, "01", "P12TICKET", 2, False).Replace("\", "/")
         Assert.Matches("TOTAL +S/ 123\.45", TextoPdf(pdf))
+    End Sub
+
+    ''' <summary>El ticket de 58 mm (Lista de documentos → Regenerar) y el de 80 mm salen para un cliente
+    ''' registrado sin ubigeo y para una venta cuyo cliente no está en la tabla de clientes.</summary>
+    <Fact>
+    Public Sub TicketDelComprobante_ClienteSinUbigeoONoRegistrado()
+        Dim ruc As String = Nothing
+        Dim nro = Factura(ruc)
+        Declaraciones.RutaEnviadosCliente = Carpeta("ticket58") & "/"
+        Declaraciones.Ruta = Carpeta("ticket80")
+        For Each registrado In {True, False}
+            If Not registrado Then Sql("DELETE FROM tbl_clientes WHERE ruc = @r", Parametro("@r", ruc))
+            Using r As New Respondedor()
+                Dim t58 = PDFTicket.PdfTickets(1, nro, "01", "", 58, False)
+                Assert.Empty(r.Mensajes)
+                Assert.Contains(If(registrado, "RUC. ", "COD.") & ruc, TextoPdf(t58.Replace("\", "/")))
+            End Using
+            Assert.Contains(ruc, TextoPdf(PDFTicket80mm.PdfTickets80mm(1, nro, "01", "", 2, False).Replace("\", "/")))
+        Next
     End Sub
 
     ''' <summary>El ticket de 80 mm y el PDF A4 de una caja chica se generan otra vez en la misma sesión.</summary>

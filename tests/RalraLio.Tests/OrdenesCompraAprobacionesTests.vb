@@ -197,6 +197,17 @@ Public Class OrdenesCompraAprobacionesTests
         Assert.False(New OrdenCompraRepository().VerificarNumeroOCExistente(oc.NumeroOC))
     End Sub
 
+    ' Una orden sin incoterm, condición de pago ni plazo, leída y guardada otra vez, los deja vacíos.
+    <Fact>
+    Public Sub OrdenSinIncotermNiCondicion_LeidaYGuardadaLosDejaVacios()
+        Dim repo As New OrdenCompraRepository()
+        Dim oc = OrdenGuardada(100D)
+        repo.GuardarOrdenCompra(repo.ObtenerOrdenCompraPorId(oc.IdOC))
+        Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM tbl_oc_ordenes_compra WHERE id_oc = @o AND " &
+                                            "(id_incoterm IS NOT NULL OR id_condicion_pago IS NOT NULL OR plazo_entrega_dias IS NOT NULL)",
+                                            New MySqlParameter("@o", oc.IdOC))))
+    End Sub
+
     <Fact>
     Public Sub FlujoDeEstados_SoloAdmiteLasTransicionesDelCatalogo()
         Assert.True(OCEstadosHelper.PuedeTransicionarOC("BORRADOR", "PENDIENTE_APROBACION"))

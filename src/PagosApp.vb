@@ -91,7 +91,8 @@ Public Class PagosApp
         ' document after it.
         HeaderReportPDF()
         ' The view is dropped and recreated on every print, with the till number written into its
-        ' WHERE clause. The later selects therefore see only that till.
+        ' WHERE clause. The later selects therefore see only that till; a blank till box keeps every
+        ' till, as the grid search does.
         UpdateRegistrosE("DROP VIEW vw_pagosf;")
 
         ' This builds one row per sale. The LEFT JOIN keeps sales without payments, and ifnull
@@ -111,7 +112,7 @@ Public Class PagosApp
                             "' '," &
                             "ifnull((select referencia from vw_pagosr x where id in(8) and x.id_terminal=p.id_terminal and x.id_venta=p.id_venta and x.tipdoc=p.tipdoc limit 1),'')" &
                             " )END forma, V.ID_TERMINAL Serie, id_caja Caja FROM (TBL_VENTAH v LEFT JOIN tbl_pagos p on v.id_terminal=p.id_terminal and v.id_venta=p.id_venta and v.tipdoc=p.tipdoc)" &
-                            " where id_caja=" & CInt(TxtCaja.Text) &
+                            If(Len(Trim(TxtCaja.Text)) > 0, " where id_caja=" & CInt(TxtCaja.Text), "") &
                             " group by v.id_terminal,v.id_venta, v.tipdoc " &
                             " order by v.tipdoc, v.id_terminal,v.id_venta"
         UpdateRegistrosS(sql)
@@ -257,7 +258,7 @@ Public Class PagosApp
         Dim rango = "No se han encontrado datos con los parametros indicados"
         ' MIN and MAX always return one row, holding nulls when nothing matches. The IsDBNull
         ' check is what detects "no data".
-        ds1 = CargaDS("SELECT min(Fecha) Minima, Max(Fecha) Maxima FROM vw_pagosr WHERE caja=" & CInt(TxtCaja.Text) & " and id_terminal in (" & Lblterminal & ")")
+        ds1 = CargaDS("SELECT min(Fecha) Minima, Max(Fecha) Maxima FROM vw_pagosr WHERE " & If(Len(Trim(TxtCaja.Text)) > 0, "caja=" & CInt(TxtCaja.Text) & " and ", "") & "id_terminal in (" & Lblterminal & ")")
         If ds1.Tables(0).Rows.Count = 1 AndAlso Not IsDBNull(ds1.Tables(0).Rows(0).Item(0)) Then
             rango = "Desde el " & Format(CDate(ds1.Tables(0).Rows(0).Item(0)), "dd-MM-yyyy") & " al " & Format(CDate(ds1.Tables(0).Rows(0).Item(1)), "dd-MM-yyyy")
         End If

@@ -221,6 +221,30 @@ Public Class CajaCuentasTests
         Assert.Contains("de la venta del día (S/ 80.00)", texto)
     End Sub
 
+    ''' <summary>El reporte de pagos con la caja en blanco: la búsqueda lista los pagos de todas las cajas
+    ''' de la serie, y su PDF también.</summary>
+    <Fact>
+    Public Sub ReporteDePagos_SinCaja_BuscaEImprimeTodasLasCajas()
+        Dim serie As Integer = 100000 + NumeroNuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, Total, Venta, Estado) " &
+            "VALUES (@s, 1, '03', CURDATE(), NOW(), @s, 80, 80, 3), (@s, 2, '03', CURDATE(), NOW(), @s + 1, 45, 45, 3)", Parametro("@s", serie))
+        Sql("INSERT INTO tbl_pagos (id_terminal, Id_venta, Secuencia, Monto, id_tpago, Pago, Dinero, TipDoc) " &
+            "VALUES (@s, 1, 1, 80, 1, 80, 80, '03'), (@s, 2, 1, 45, 1, 45, 45, '03')", Parametro("@s", serie))
+        Conexion.Lblterminal = serie
+        Declaraciones.Ruta = Path.Combine(Path.GetTempPath(), "p08_pagos")
+        If Directory.Exists(Declaraciones.Ruta) Then Directory.Delete(Declaraciones.Ruta, True)
+        Directory.CreateDirectory(Declaraciones.Ruta)
+        Using frm As New PagosApp()
+            Texto(frm, "TxtCaja", "")
+            Clic(frm, "btnBuscar_Click")
+            Assert.Equal(2, Miembro(Of DataGridView)(frm, "grdDetalle").Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
+            Clic(frm, "btnPDF_Click")
+        End Using
+        Dim contenido = Text.Encoding.GetEncoding(1252).GetString(New iTextSharp.text.pdf.PdfReader(Directory.GetFiles(Declaraciones.Ruta, "*.pdf").Single()).GetPageContent(1))
+        Assert.Contains("0000001", contenido)
+        Assert.Contains("0000002", contenido)
+    End Sub
+
     <Fact>
     Public Sub CuentaPorCobrar_SeCobraEnParteYLuegoDelTodo()
         Dim ruc As String = Nothing

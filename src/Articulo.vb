@@ -626,8 +626,8 @@ Public Class Articulo
 
     Private Sub CmdSave_Click(sender As Object, e As EventArgs) Handles CmdSave.Click
         If ValidarDatosFormulario() Then
-            ' Disabled for the duration of the save to block a second click. It is re-enabled only
-            ' at the end of this block.
+            ' Disabled for the duration of the save to block a second click. It is re-enabled at the
+            ' end of this block, or when the insert or update fails.
             Me.CmdSave.Enabled = False
 
             ' Only a Tag of exactly "Nuevo" inserts; any other Tag updates the row whose id is
@@ -676,6 +676,8 @@ Public Class Articulo
                     miComm.Dispose()
                 Catch ex As Exception
                     MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Error al guardar el artículo: {ex.Message}", MessageBoxEffects.MessageType.ErrorType)
+                    Me.CmdSave.Enabled = True
+                    Return
                 End Try
             Else
                 Try
@@ -712,6 +714,8 @@ Public Class Articulo
                     miComm.Dispose()
                 Catch ex As Exception
                     MessageBoxEffects.ShowMessageToolsTrip(Main.LblMensaje, $"Error al actualizar el artículo: {ex.Message}", MessageBoxEffects.MessageType.ErrorType)
+                    Me.CmdSave.Enabled = True
+                    Return
                 End Try
             End If
 

@@ -602,6 +602,27 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_articulos WHERE id=@i", Parametro("@i", cod))))
     End Sub
 
+    ' Un artículo nuevo con el código de otro ya guardado no se guarda: el error queda a la vista y
+    ' la lista de precios marcada no se le agrega al otro.
+    <Fact>
+    Public Sub Articulo_ConCodigoRepetidoMuestraElErrorYNoTocaSusListas()
+        Dim cod = Articulo("YA GUARDADO")
+        Using frm As New Articulo()
+            frm.Tag = "Nuevo"
+            Llamar(frm, "Articulo_Load", frm, EventArgs.Empty)
+            Miembro(Of TextBox)(frm, "TxtCodigo").Text = cod
+            Miembro(Of TextBox)(frm, "TxtDescripcion").Text = "otro con el mismo codigo"
+            For Each c In {"TxtTipo:01", "TxtUmedida:01", "TxtCategoria:1", "TxtSubcategoria:1", "TxtMarca:1", "TxtModelo:1", "TxtTax:1",
+                           "TxtComis:0", "TxtAlto:0", "Txtlargo:0", "TxtAncho:0", "TxtVolumen:0", "TxtPeso:0"}
+                Miembro(Of TextBox)(frm, c.Split(":"c)(0)).Text = c.Split(":"c)(1)
+            Next
+            Miembro(Of DataGridView)(frm, "DtListas").Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells(0).Value) = 1).Cells("X").Value = True
+            Llamar(frm, "CmdSave_Click", frm, EventArgs.Empty)
+        End Using
+        Assert.Contains("ERROR AL GUARDAR EL ARTÍCULO", Mensaje())
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", cod))))
+    End Sub
+
     ' Anular un ingreso cuya mercadería ya salió está bloqueado; uno libre se anula y el stock vuelve.
     <Fact>
     Public Sub AnularIngreso_BloqueadoSiDejaStockNegativo()

@@ -16,6 +16,12 @@ Public Class Promociones
         Catch ex As Exception
             EventLogHelper.LogError("Promociones.EstandarizarVentana", ex, Nothing)
         End Try
+        ' The pickers start blank, so Buscar lists the promotions active today; once the user
+        ' picks a date the picker shows it and the chosen range applies.
+        For Each fecha In {TxtDesde, TxtHasta}
+            fecha.Format = DateTimePickerFormat.Custom : fecha.CustomFormat = " "
+            AddHandler fecha.ValueChanged, Sub(s, ev) CType(s, DateTimePicker).Format = DateTimePickerFormat.Short
+        Next
         Buscar()
     End Sub
 
@@ -111,7 +117,7 @@ Public Class Promociones
         ElseIf Len(TxtDesde.Text.Trim) > 0 And Len(TxtHasta.Text.Trim) = 0 Then
             querywhere = querywhere & IIf(Len(querywhere.Trim) > 0, "AND", "") & "  DESDE >= '" & Format(CDate(TxtDesde.Text), "yyyy-MM-dd") & "'"
         ElseIf Len(TxtDesde.Text.Trim) = 0 And Len(TxtHasta.Text.Trim) > 0 Then
-            querywhere = querywhere & IIf(Len(querywhere.Trim) > 0, "AND", "") & "  DESDE >= '" & Format(CDate(TxtDesde.Text), "yyyy-MM-dd") & "'"
+            querywhere = querywhere & IIf(Len(querywhere.Trim) > 0, "AND", "") & "  HASTA <= '" & Format(CDate(TxtHasta.Text), "yyyy-MM-dd") & "'"
 
         End If
         If Len(Trim(TxtId.Text)) > 0 Then

@@ -623,6 +623,19 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", cod))))
     End Sub
 
+    ' La lista de promociones abre con las vigentes hoy, también las que empezaron antes y acaban después.
+    <Fact>
+    Public Sub Promociones_AbreConLasVigentesHoy()
+        Dim art = Articulo("PROMO VIGENTE"), d = Codigo("PV ")
+        Sql("INSERT INTO tbl_ofertas (tipo, Codigo, Descripcion, Factor, Unidades, Desde, Hasta, HORA, SERIE) " &
+            "VALUES (1, @a, @d, 3, 0, CURRENT_DATE - INTERVAL 2 DAY, CURRENT_DATE + INTERVAL 5 DAY, '00:00:00', '0')", Parametro("@a", art), Parametro("@d", d))
+        Using lista As New Promociones()
+            lista.Show()
+            Application.DoEvents()
+            Assert.Contains(d, Miembro(Of ListView)(lista, "LstDetalle").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(7).Text))
+        End Using
+    End Sub
+
     ' Anular un ingreso cuya mercadería ya salió está bloqueado; uno libre se anula y el stock vuelve.
     <Fact>
     Public Sub AnularIngreso_BloqueadoSiDejaStockNegativo()

@@ -72,6 +72,7 @@ Public Class ComprobantesSunatTests
 
     Public Sub New(fixture As ComprobantesSunatFixture)
         f = fixture
+        TestUi.SinContextoDeVentanas()
     End Sub
 
     ' An invoice of the sales register is built, signed (the signature verifies with

@@ -32,6 +32,7 @@ Public Class RegistroVentasMonitorSunatTests
             BDTools.UpdateRegistrosS(q)
         Next
         Directory.CreateDirectory(Carpeta)
+        TestUi.SinContextoDeVentanas()
     End Sub
 
     Private Shared Function Dato(q As String) As String

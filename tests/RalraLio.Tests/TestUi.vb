@@ -152,6 +152,15 @@ Friend Module TestUi
         Declaraciones.CertPassword = "clave123"
     End Sub
 
+    ''' <summary>The program calls SUNAT's WCF services synchronously on the UI thread. Under Mono, on
+    ''' a busy core, the HTTP stack may post a continuation to the WinForms context of that blocked
+    ''' thread, and the call waits out its timeout: a test that reaches the SOAP stand-in keeps its
+    ''' thread on a plain context, which no form put up later replaces.</summary>
+    Sub SinContextoDeVentanas()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(New Threading.SynchronizationContext())
+    End Sub
+
     Private Sub Ejecutar(exe As String, args As String)
         Using p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True})
             Dim err As String = p.StandardError.ReadToEnd()

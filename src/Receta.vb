@@ -443,6 +443,7 @@ Public Class Receta
 #Region " Guardar "
 
     Private Sub btnGuardar_Click(sender As Object, e As EventArgs) Handles btnGuardar.Click
+        Dim tx As MySql.Data.MySqlClient.MySqlTransaction = Nothing
         Try
             ' --- Validar encabezado ---
             Dim idArticuloProd As String = TxtProductoBusq.Text.Split({" — "}, StringSplitOptions.None)(0).Trim()
@@ -504,28 +505,28 @@ Public Class Receta
             Dim UnidPorcStr As String = If(UnidadPorcion.Length > 0, $"'{UnidadPorcion}'", "NULL")
 
             ' --- UPSERT cabecera ---
+            ' Header, detail lines and totals share one transaction: an error in any statement
+            ' rolls all of them back, so the stored recipe keeps its previous lines.
+            tx = DatabaseHelper.BeginTransaction()
             If Not _modoEdicion Then
-                BDTools.UpdateRegistrosS(
+                DatabaseHelper.ExecuteNonQuery(tx,
                     $"INSERT INTO tbl_recetas (id_articulo_prod, descripcion, rendimiento, unidad_medida, porciones, unidad_porcion, estado, usuario_creacion) " &
                     $"VALUES ('{EscSql(idArticuloProd)}', '{Descripcion}', {RendStr}, '{EscSql(UnidadMedida)}', " &
                     $"{PorcStr}, {UnidPorcStr}, {Estado}, '{EscSql(BDTools._usuarioLogueado)}')")
 
                 ' The new recipe's id is read back as the highest id stored for this finished
                 ' product, which is taken to be the row the INSERT just created.
-                IdRecetaEditar = CInt(Val(Conexion.BuscarDato(
-                    $"SELECT id FROM tbl_recetas WHERE id_articulo_prod='{EscSql(idArticuloProd)}' ORDER BY id DESC LIMIT 1", 0)))
-                ' Switching to edit mode here makes a second save on the same screen run the
-                ' UPDATE on this id instead of inserting another recipe.
-                _modoEdicion = True
+                IdRecetaEditar = CInt(Val(DatabaseHelper.ExecuteScalar(tx,
+                    $"SELECT id FROM tbl_recetas WHERE id_articulo_prod='{EscSql(idArticuloProd)}' ORDER BY id DESC LIMIT 1")))
             Else
-                BDTools.UpdateRegistrosS(
+                DatabaseHelper.ExecuteNonQuery(tx,
                     $"UPDATE tbl_recetas SET descripcion='{Descripcion}', rendimiento={RendStr}, unidad_medida='{EscSql(UnidadMedida)}', " &
                     $"  porciones={PorcStr}, unidad_porcion={UnidPorcStr}, estado={Estado}, fecha_actualizacion=NOW() " &
                     $" WHERE id={IdRecetaEditar}")
             End If
 
             ' --- REPLACE detalle ---
-            BDTools.UpdateRegistrosS($"DELETE FROM tbl_recetas_detalle WHERE id_receta={IdRecetaEditar}")
+            DatabaseHelper.ExecuteNonQuery(tx, $"DELETE FROM tbl_recetas_detalle WHERE id_receta={IdRecetaEditar}")
 
             ' Sec is renumbered 1..n in grid order, skipping blank rows, so gaps from deleted
             ' lines disappear. The Sec values shown after loading are not reused.
@@ -547,13 +548,13 @@ Public Class Receta
 
                 ' After these inserts the header totals are recomputed in SQL from the stored
                 ' rows, using the same cantidad*(1+merma/100)*costo formula as the screen.
-                BDTools.UpdateRegistrosS(
+                DatabaseHelper.ExecuteNonQuery(tx,
                     $"INSERT INTO tbl_recetas_detalle (id_receta, sec, id_insumo, cantidad, merma_pct, costo_std_snapshot, costo_real_vigente) " &
                     $"VALUES ({IdRecetaEditar}, {sec}, '{EscSql(idInsumo)}', {CantStr}, {MermaStr}, {CosStd}, {CosReal})")
             Next
 
             ' --- Recalcular totales en cabecera ---
-            BDTools.UpdateRegistrosS(
+            DatabaseHelper.ExecuteNonQuery(tx,
                 $"UPDATE tbl_recetas r INNER JOIN (" &
                 $"SELECT id_receta, " &
                 $"SUM(cantidad*(1+merma_pct/100)*costo_real_vigente) totReal, " &
@@ -562,12 +563,18 @@ Public Class Receta
                 $") t ON t.id_receta=r.id " &
                 $"SET r.costo_real_total=t.totReal, r.costo_real_unit=CASE WHEN r.rendimiento>0 THEN t.totReal/r.rendimiento ELSE 0 END, " &
                 $"r.costo_std_total=t.totStd, r.costo_std_unit=CASE WHEN r.rendimiento>0 THEN t.totStd/r.rendimiento ELSE 0 END")
+            DatabaseHelper.CommitTransaction(tx)
+            tx = Nothing
+            ' Switching to edit mode once the new recipe is committed makes a second save on the
+            ' same screen run the UPDATE on this id instead of inserting another recipe.
+            _modoEdicion = True
 
             _dirty = False
             Me.Text = $"Editar receta N° {IdRecetaEditar}"
             MessageBox.Show("Receta guardada.", "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
+            Try : DatabaseHelper.RollbackTransaction(tx) : Catch : End Try
             MessageBox.Show("Error al guardar: " & ex.Message, "NANO Invoice", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

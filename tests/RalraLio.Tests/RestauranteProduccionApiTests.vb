@@ -640,4 +640,20 @@ Public Class RestauranteProduccionApiTests
         Assert.Equal(2.5D, Convert.ToDecimal(Sql("SELECT porciones FROM tbl_recetas WHERE id=@r", Parametro("@r", rec))))
         Assert.Equal(0.12345D, Convert.ToDecimal(Sql("SELECT cantidad FROM tbl_recetas_detalle WHERE id_receta=@r AND sec=1", Parametro("@r", rec))))
     End Sub
+
+    ''' <summary>Si una línea no se puede guardar (cantidad mayor que la columna), la receta
+    ''' conserva sus líneas anteriores y no se anuncia como guardada.</summary>
+    <Fact>
+    Public Sub RecetaConUnaLineaQueNoSeGuardaConservaSusLineas()
+        Dim prod As String = "", a As String = "", b As String = ""
+        Dim rec As Integer = RecetaConStock(prod, a, b)
+        Using r As New Respondedor(), f As New Receta() With {.Tag = "Editar", .IdRecetaEditar = rec}
+            Llamar(f, "Receta_Load", f, EventArgs.Empty)
+            DirectCast(Miembro(f, "MGrid"), DataGridView).Rows(1).Cells("Cantidad").Value = "99999999999999"
+            Llamar(f, "btnGuardar_Click", Nothing, EventArgs.Empty)
+            Assert.DoesNotContain(r.Mensajes, Function(m) m.Contains("Receta guardada"))
+        End Using
+        Assert.Equal(0.2D, Convert.ToDecimal(Sql("SELECT cantidad FROM tbl_recetas_detalle WHERE id_receta=@r AND sec=2", Parametro("@r", rec))))
+        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM tbl_recetas_detalle WHERE id_receta=@r", Parametro("@r", rec))))
+    End Sub
 End Class

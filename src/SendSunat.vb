@@ -16,10 +16,12 @@ Public Class SendSunat
     Private ReadOnly rootFolder As String = AppDomain.CurrentDomain.BaseDirectory
     Sub New()
         Try
-            ' Only production mode assigns the client. With ModoSunat False, service stays
-            ' Nothing, the Endpoint access below throws, and the Catch rethrows.
+            ' Production mode uses the SunatProduccion endpoint; with ModoSunat False the client
+            ' goes to SUNAT's beta (test) service, the ServiceBeta endpoint.
             If ModoSunat Then 'Instancia dinámica según el modo
                 service = New SunatProduccion.billServiceClient()
+            Else
+                service = New ServiceBeta.billServiceClient()
             End If
             ' These ServicePointManager settings are process-wide and apply to every later HTTP
             ' connection in the application, not just this client.
@@ -230,7 +232,7 @@ Public Class SendSunat
     Private Sub ConsultarEstadoTicket(ticket As String, docEnvio As String)
         Try
             If service.State <> CommunicationState.Opened Then service.Open()
-            Dim statusResponse As SunatProduccion.statusResponse = service.getStatus(ticket)
+            Dim statusResponse As Object = service.getStatus(ticket)
             If statusResponse.statusCode = "0" Then
                 Dim respuestaPath As String = Path.Combine(RutaSunatTempo, $"ticket_{ticket}.zip")
                 File.WriteAllBytes(respuestaPath, statusResponse.content)
@@ -336,7 +338,7 @@ Public Class SendSunat
     Public Function GetStatusSunat(ByVal tik As String, ByVal SunatResponsePath As String, ByVal FileDB As String) As String
         Try
             If service.State <> CommunicationState.Opened Then service.Open()
-            Dim response As SunatProduccion.statusResponse = service.getStatus(tik)
+            Dim response As Object = service.getStatus(tik)
             Select Case response.statusCode
                 Case "0"
                     File.WriteAllBytes(SunatResponsePath, response.content)

@@ -169,6 +169,22 @@ Public Class ComprobantesSunatTests
         Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "st.zip"), zip))
     End Sub
 
+    ' A company in SUNAT's test mode (FormaSunat 0) sends to the beta service: its daily summary
+    ' goes with sendSummary and the ticket is read back as accepted.
+    <Fact>
+    Public Sub ModoBeta_ResumenDiarioSeEnviaYSuTicketQuedaAceptado()
+        Invocador.ResumenEnviarBoleta("03", 901, 46)
+        Dim zip As String = Path.ChangeExtension(ConstantesDE.Formatos.xmlSignedFilename, ".zip")
+        Declaraciones.ModoSunat = False
+        Try
+            Assert.True(New SendSunat().SendResumen(zip, Path.ChangeExtension(zip, Nothing) & "_beta.zip"))
+            Dim ticket As String = File.ReadAllText(Path.ChangeExtension(zip, Nothing) & "_beta.txt")
+            Assert.Equal("Aceptado", New SendSunat().GetStatusSunat(ticket, Path.Combine(f.Carpeta, "beta.zip"), zip))
+        Finally
+            Declaraciones.ModoSunat = True
+        End Try
+    End Sub
+
     ' A dispatched guide (T901-1) is built by Guias21, signed, sent to the GRE API and its
     ' ticket is read back as accepted. The certificate is first uploaded in "Certificados
     ' digitales" (file and password dialogs); signing then takes it, and its password, from there.

@@ -358,7 +358,7 @@ Public Class ComprobanteXmlParser
             Select Case modelo.CodigoRespuestaSunat
                 Case "0" ' Aceptado
                     modelo.EstadoSunat = "ACEPTADO"
-                Case "0001", "0002", "0003" ' Rechazado
+                Case "0001", "0002", "0003", "2000" To "3999" ' Rechazado (2000-3999: rechazo del CDR)
                     modelo.EstadoSunat = "RECHAZADO"
                 Case "0004" ' Observado
                     modelo.EstadoSunat = "OBSERVADO"

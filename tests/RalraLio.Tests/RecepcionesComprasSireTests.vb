@@ -280,6 +280,19 @@ Public Class RecepcionesComprasSireTests
         Assert.Equal(d.Base, doc.BaseImponibleGravada)
     End Sub
 
+    ' A purchase's CDR whose code is in SUNAT's rejection range (2000-3999) marks it rejected.
+    <Fact>
+    Public Sub CdrConCodigoDeRechazo_QuedaRechazado()
+        Dim cdr As String = Path.Combine(Path.GetTempPath(), "R-20100000001-01-F001-2800.xml")
+        File.WriteAllText(cdr, "<ApplicationResponse xmlns=""urn:oasis:names:specification:ubl:schema:xsd:ApplicationResponse-2"" xmlns:cac=""urn:oasis:names:specification:ubl:schema:xsd:CommonAggregateComponents-2"" xmlns:cbc=""urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2"">" &
+                               "<cbc:IssueDate>2024-01-15</cbc:IssueDate><cac:DocumentResponse><cac:Response><cbc:ReferenceID>F001-2800</cbc:ReferenceID><cbc:ResponseCode>2800</cbc:ResponseCode>" &
+                               "<cbc:Description>El dato ingresado en el tipo de documento de identidad del receptor no esta permitido.</cbc:Description></cac:Response></cac:DocumentResponse></ApplicationResponse>")
+        Dim doc As New DocumentoCompraModel()
+        ComprobanteXmlParser.ParsearCdr(cdr, doc)
+        Assert.Equal("2800", doc.CodigoRespuestaSunat)
+        Assert.Equal("RECHAZADO", doc.EstadoSunat)
+    End Sub
+
     ' ── reglas y errores ───────────────────────────────────────────────
 
     <Fact>

@@ -244,6 +244,25 @@ Public Class PuntoDeVentaTests
         Assert.Equal(2, v.LstDetalle.Items.Count)
     End Sub
 
+    ' After a saved line the dialog stays open with the quantity empty; the next code alone does not save.
+    <Fact>
+    Public Sub VentaItem_SegundoCodigoSinCantidadNoSeGuarda()
+        Dim v = VentaAbierta()
+        Dim fallo As Exception = Nothing
+        ConDialogos(Sub() TestUi.Clic(v, "CmdNuevo_Click"),
+                    Function(f)
+                        Dim item = CType(f, VentaItem)
+                        item.TxtCodigo.Text = "POS002" : item.TxtCantidad.Text = "1"
+                        item.CmdAceptar.PerformClick()
+                        item.TxtCodigo.Text = "POS003"
+                        fallo = Record.Exception(Sub() item.CmdAceptar.PerformClick())
+                        f.Close()
+                        Return True
+                    End Function)
+        Assert.Null(fallo)
+        Assert.Equal(3, v.LstDetalle.Items.Count)
+    End Sub
+
     <Fact>
     Public Sub Cupon_SeRedimeUnaSolaVezHastaElConsumoYNoVencido()
         Dim cup = CuponService.EmitirCortesia(10D, 5, "", "admin")

@@ -58,8 +58,8 @@ Public Class VentaItem
 
             Dim rs As New DataSet
             rs = BDTools.CargaDS("select precio,descuento, MedidaVenta from tbl_listapreciosd where id_articulo='" & SqlTexto(TxtCodigo.Text) & "' and id_listaprecios=" & Venta.dtlistaprec.SelectedValue & "")
-            ' With no price-list row, Precio, PorcDescuento and Lblprecio keep their earlier
-            ' values.
+            ' With no price-list row, Precio, PorcDescuento and Lblprecio go back to 0.00, so
+            ' the price has to be typed.
             If rs.Tables(0).Rows.Count = 1 Then
                 Lblprecio.Text = rs.Tables(0).Rows(0).ItemArray(0).ToString
                 Lblprecio.BackColor = Color.Yellow
@@ -67,6 +67,11 @@ Public Class VentaItem
                 PorcDescuento = CDbl(rs.Tables(0).Rows(0).ItemArray(1).ToString)
                 MedidaVenta = CDbl(rsd.Tables(0).Rows(0).ItemArray(3).ToString)
 
+            Else
+                Lblprecio.Text = "0.00"
+                Lblprecio.BackColor = Color.Red
+                Precio = 0.00
+                PorcDescuento = 0.00
             End If
             rs.Dispose()
             Id_Tax = CInt(rsd.Tables(0).Rows(0).ItemArray(3).ToString)

@@ -263,6 +263,25 @@ Public Class PuntoDeVentaTests
         Assert.Equal(3, v.LstDetalle.Items.Count)
     End Sub
 
+    ' An article with no row on the price list does not take the price of the article chosen before it.
+    <Fact>
+    Public Sub VentaItem_ArticuloSinPrecioNoTomaElPrecioDelAnterior()
+        Dim sinPrecio = "SP" & (Date.Now.Ticks Mod 100000000).ToString()
+        Sql("INSERT INTO tbl_articulos (id, Descripcion, Umedida, id_categorias, id_tax, Inventariable, estado) VALUES (@p, 'SIN PRECIO P02', 'NIU', 1, 1, 0, 1)", New MySqlParameter("@p", sinPrecio))
+        Dim v = VentaAbierta()
+        ConDialogos(Sub() TestUi.Clic(v, "CmdNuevo_Click"),
+                    Function(f)
+                        Dim item = CType(f, VentaItem)
+                        item.TxtCodigo.Text = "POS002"
+                        item.TxtCodigo.Text = sinPrecio
+                        item.TxtCantidad.Text = "1"
+                        item.CmdAceptar.PerformClick()
+                        f.Close()
+                        Return True
+                    End Function)
+        Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_ventad WHERE id_articulo=@p AND Precio=2", New MySqlParameter("@p", sinPrecio))))
+    End Sub
+
     <Fact>
     Public Sub Cupon_SeRedimeUnaSolaVezHastaElConsumoYNoVencido()
         Dim cup = CuponService.EmitirCortesia(10D, 5, "", "admin")

@@ -169,7 +169,7 @@ Public Class VentaItem
     End Sub
 
     ''' <summary>
-    ''' Saving is allowed only with a loaded article, a quantity and a price above zero. A lone "." or "," is
+    ''' Saving is allowed only with a loaded article, a price typed and a quantity above zero. A lone "." or "," is
     ''' caught before CDbl, which would throw on it.
     ''' </summary>
     Private Sub TxtCantidad_TextChanged(sender As Object, e As EventArgs) Handles TxtCantidad.TextChanged
@@ -183,7 +183,7 @@ Public Class VentaItem
             If TxtCantidad.Text = "." Or TxtCantidad.Text = "," Then
                 CmdAceptar.Enabled = False
             Else
-                If CDbl(TxtCantidad.Text) > 0 And Val(Lblprecio.Text) > 0 Then
+                If CDbl(TxtCantidad.Text) > 0 And Lblprecio.Text.Trim.Length > 0 Then
                     CmdAceptar.Enabled = True
                 Else
                     CmdAceptar.Enabled = False
@@ -211,7 +211,7 @@ Public Class VentaItem
             If Lblprecio.Text = "." Or Lblprecio.Text = "," Then
                 CmdAceptar.Enabled = False
             Else
-                If CDbl(Lblprecio.Text) > 0 And Val(TxtCantidad.Text) > 0 Then
+                If CDbl(Lblprecio.Text) > 0 And TxtCantidad.Text.Trim.Length > 0 Then
                     CmdAceptar.Enabled = True
                 Else
                     CmdAceptar.Enabled = False

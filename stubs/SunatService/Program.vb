@@ -75,7 +75,7 @@ Namespace SunatService
             Conexion.FactorIGV = Conexion.BuscarDato("SELECT factor FROM tbl_taxes d INNER JOIN tbl_tax t ON d.id=t.id WHERE defecto=1", 0)
             Declaraciones.Certificados = My.Application.Info.DirectoryPath & "\certificado\" & Declaraciones.CertName
             Try : CertificadoFirma.AsegurarCertificadoLocal() : Catch : End Try
-            ' A company that does not send to SUNAT (FormaSunat 0: SendSunat has no client) is left alone.
+            ' A company that does not send to SUNAT (FormaSunat 0) is left alone, as the program's own send in RegistrodeVentas is.
             Return Declaraciones.ModoSunat
         End Function
     End Module

@@ -307,12 +307,8 @@ Partial Public Class CierredeCaja
                     End If
                 Next
 
-                ' This sums VENTA over every document of the caja, voided ones included, so the
-                ' TOTAL VENTA BRUTA row can exceed the sum of the ACTIVO rows above it. IFNULL
-                ' gives 0 when the caja has no sales.
-                Dim totalGeneral As String = Format(CType(Conexion.BuscarDato( _
-                    String.Format("select ifnull((select SUM(VENTA) Total " & _
-                                  "from tbl_ventah where id_caja={0}),0)", idCaja), 0), Double), "##,##0.00")
+                ' TOTAL VENTA BRUTA is the sum of the ACTIVO rows above; voided documents are left out.
+                Dim totalGeneral As String = Format(totalVentas, "##,##0.00")
 
                 Dim fuenteTotales As iTextSharp.text.Font = _
                     iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 7)

@@ -221,6 +221,30 @@ Public Class CajaCuentasTests
         Assert.Contains("de la venta del día (S/ 80.00)", texto)
     End Sub
 
+    ''' <summary>El resumen de documentos emitidos de una caja con una boleta de 80.00 y otra de 45.00 anulada:
+    ''' la venta bruta es la de los documentos activos.</summary>
+    <Fact>
+    Public Sub ResumenDeDocumentos_ConUnaBoletaAnulada_NoLaSumaALaVentaBruta()
+        Dim serie As Integer = 100000 + NumeroNuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, id_condpago, Total, Venta, Estado) " &
+            "VALUES (@s, 1, '03', CURDATE(), NOW(), @s, 1, 80, 80, 3), (@s, 2, '03', CURDATE(), NOW(), @s, 1, 45, 45, 99)", Parametro("@s", serie))
+        Dim pdf As String = Path.Combine(Path.GetTempPath(), $"p08_resumen_{serie}.pdf")
+        Using fs As New FileStream(pdf, FileMode.Create)
+            Dim doc As New iTextSharp.text.Document()
+            iTextSharp.text.pdf.PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            Llamar(New CierredeCaja(), "AgregarResumenDocumentos", doc, serie, Date.Today)
+            doc.Close()
+        End Using
+        Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", "-raw """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim texto As String
+        Using p = Diagnostics.Process.Start(psi)
+            texto = Text.RegularExpressions.Regex.Replace(p.StandardOutput.ReadToEnd(), "\s+", " ")
+            p.WaitForExit()
+        End Using
+        Assert.Contains("TOTAL VENTA BRUTA 80.00", texto)
+    End Sub
+
     ''' <summary>El reporte de pagos con la caja en blanco: la búsqueda lista los pagos de todas las cajas
     ''' de la serie, y su PDF también.</summary>
     <Fact>

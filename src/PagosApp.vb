@@ -257,8 +257,8 @@ Public Class PagosApp
         Dim ds1 = New DataSet
         Dim rango = "No se han encontrado datos con los parametros indicados"
         ' MIN and MAX always return one row, holding nulls when nothing matches. The IsDBNull
-        ' check is what detects "no data".
-        ds1 = CargaDS("SELECT min(Fecha) Minima, Max(Fecha) Maxima FROM vw_pagosr WHERE " & If(Len(Trim(TxtCaja.Text)) > 0, "caja=" & CInt(TxtCaja.Text) & " and ", "") & "id_terminal in (" & Lblterminal & ")")
+        ' check is what detects "no data". Terminal 0 covers every terminal, as in the grid search.
+        ds1 = CargaDS("SELECT min(Fecha) Minima, Max(Fecha) Maxima FROM vw_pagosr WHERE " & If(Len(Trim(TxtCaja.Text)) > 0, "caja=" & CInt(TxtCaja.Text) & " and ", "") & If(Lblterminal > 0, "id_terminal in (" & Lblterminal & ")", "1=1"))
         If ds1.Tables(0).Rows.Count = 1 AndAlso Not IsDBNull(ds1.Tables(0).Rows(0).Item(0)) Then
             rango = "Desde el " & Format(CDate(ds1.Tables(0).Rows(0).Item(0)), "dd-MM-yyyy") & " al " & Format(CDate(ds1.Tables(0).Rows(0).Item(1)), "dd-MM-yyyy")
         End If

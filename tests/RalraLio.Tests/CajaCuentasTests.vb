@@ -269,6 +269,27 @@ Public Class CajaCuentasTests
         Assert.Contains("0000002", contenido)
     End Sub
 
+    ''' <summary>El PDF de pagos de una caja sin terminal elegido (0, todos los terminales, como en la búsqueda):
+    ''' su cabecera da el rango de fechas de los pagos que lista.</summary>
+    <Fact>
+    Public Sub ReporteDePagos_SinTerminal_DaElRangoDeFechas()
+        Dim serie As Integer = 100000 + NumeroNuevo()
+        Sql("INSERT INTO tbl_ventah (id_terminal, id_venta, TipDoc, Fecha, FechaHora, id_caja, Total, Venta, Estado) " &
+            "VALUES (@s, 1, '03', CURDATE(), NOW(), @s, 80, 80, 3)", Parametro("@s", serie))
+        Sql("INSERT INTO tbl_pagos (id_terminal, Id_venta, Secuencia, Monto, id_tpago, Pago, Dinero, TipDoc) VALUES (@s, 1, 1, 80, 1, 80, 80, '03')", Parametro("@s", serie))
+        Conexion.Lblterminal = 0
+        Declaraciones.Ruta = Path.Combine(Path.GetTempPath(), "p08_pagos")
+        If Directory.Exists(Declaraciones.Ruta) Then Directory.Delete(Declaraciones.Ruta, True)
+        Directory.CreateDirectory(Declaraciones.Ruta)
+        Using frm As New PagosApp()
+            Texto(frm, "TxtCaja", serie.ToString())
+            Clic(frm, "btnPDF_Click")
+        End Using
+        Dim contenido = Text.Encoding.GetEncoding(1252).GetString(New iTextSharp.text.pdf.PdfReader(Directory.GetFiles(Declaraciones.Ruta, "*.pdf").Single()).GetPageContent(1))
+        Assert.Contains("0000001", contenido)
+        Assert.Contains($"Desde el {Date.Today:dd-MM-yyyy} al {Date.Today:dd-MM-yyyy}", contenido)
+    End Sub
+
     <Fact>
     Public Sub CuentaPorCobrar_SeCobraEnParteYLuegoDelTodo()
         Dim ruc As String = Nothing

@@ -142,6 +142,7 @@ Partial Public Class CierredeCaja
                            concat(year(fechahora),'-',lpad(Month(FechaHora),2,'0')) MesNum 
                     FROM Tbl_ventah 
                     where id_cliente not in(select ruc from tbl_clientes where id_condpago>1) 
+                        and estado<>99 
                         and id_caja<={0} 
                         and cast(fechahora as date) >= DATE_ADD('{1:yyyy-MM-dd}', INTERVAL -6 Month)
                 ) t 

@@ -308,8 +308,12 @@ Partial Public Class CierredeCaja
                     End If
                 Next
 
-                ' TOTAL VENTA BRUTA is the sum of the ACTIVO rows above; voided documents are left out.
-                Dim totalGeneral As String = Format(totalVentas, "##,##0.00")
+                ' This sums VENTA over the caja's documents that are not voided (estado 99), so the
+                ' TOTAL VENTA BRUTA row is the sum of the ACTIVO rows above it. IFNULL
+                ' gives 0 when the caja has no sales.
+                Dim totalGeneral As String = Format(CType(Conexion.BuscarDato( _
+                    String.Format("select ifnull((select SUM(VENTA) Total " & _
+                                  "from tbl_ventah where id_caja={0} and estado<>99),0)", idCaja), 0), Double), "##,##0.00")
 
                 Dim fuenteTotales As iTextSharp.text.Font = _
                     iTextSharp.text.FontFactory.GetFont("Helvetica-Bold", 7)

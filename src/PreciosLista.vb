@@ -149,12 +149,14 @@ Public Class PreciosLista
             ' follows the current rate, not the loaded one.
             DgList.Rows(e.RowIndex).Cells(5).Value = FactorIGV
             If e.ColumnIndex = 6 Or e.ColumnIndex = 7 Or e.ColumnIndex = 10 Then
-                ' The sale value is recomputed only when the price column itself is edited with a
-                ' positive number. A negative price is reset to 0.
-                If CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) > 0 And e.ColumnIndex = 6 Then
+                ' The sale value is recomputed only when the price column itself is edited, so a
+                ' price of 0 gives a sale value of 0. A negative price is reset to 0, and its sale
+                ' value with it.
+                If CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) >= 0 And e.ColumnIndex = 6 Then
                     DgList.Rows(e.RowIndex).Cells(4).Value = CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) / Factor
                 ElseIf (CDbl(DgList.Rows(e.RowIndex).Cells(6).Value) < 0 And e.ColumnIndex = 6) Then
                     DgList.Rows(e.RowIndex).Cells(6).Value = "0"
+                    DgList.Rows(e.RowIndex).Cells(4).Value = 0
                     MsgBox("Ingrese un número correcto", vbInformation, "Nano Invoice")
                 End If
                 Dim Descuento As Double = CDbl(DgList.Rows(e.RowIndex).Cells(7).Value)

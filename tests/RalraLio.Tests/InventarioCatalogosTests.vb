@@ -255,6 +255,25 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", falso))))
     End Sub
 
+    ' Un precio llevado a cero en la lista deja también en cero su valor sin IGV.
+    <Fact>
+    Public Sub ListaPrecios_PrecioEnCeroDejaElValorEnCero()
+        Dim art = Articulo("LIMON EN LISTA")
+        Sql("INSERT INTO tbl_listadepreciosdn VALUES (1, @i, 10, 11.8, 18, 0, 0, 0, 1, 0)", Parametro("@i", art))
+        Using frm As New PreciosLista()
+            frm.Show()
+            Application.DoEvents()
+            Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
+            Miembro(Of TextBox)(frm, "TxtId").Text = art
+            frm.Buscar()
+            Dim grid = Miembro(Of DataGridView)(frm, "DgList")
+            grid.Rows(0).Cells(6).Value = "0"
+            Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
+        End Using
+        Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
+        Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Valv FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
+    End Sub
+
     ' El stock a una fecha no cuenta lo que entró después.
     <Fact>
     Public Sub StockFecha_ReconstruyeElStockDeUnDiaPasado()

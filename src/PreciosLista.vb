@@ -143,7 +143,7 @@ Public Class PreciosLista
             End If
             ' Tax multiplier from the IGV percentage, e.g. FactorIGV 18 gives 1.18, so a price of
             ' 118 gives a sale value of 118 / 1.18 = 100.
-            Factor = 1 + CInt(FactorIGV) / 100
+            Factor = 1 + FactorIGV / 100
 
             ' Every edit rewrites the IGV cell with the current FactorIGV, so the saved igv
             ' follows the current rate, not the loaded one.

@@ -274,6 +274,29 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Valv FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
     End Sub
 
+    ' Con una tasa de IGV con decimales (10.5) el valor sin IGV sale de esa tasa entera.
+    <Fact>
+    Public Sub ListaPrecios_TasaDeIgvConDecimalesDaElValorExacto()
+        Dim art = Articulo("NARANJA EN LISTA"), tasa = Conexion.FactorIGV
+        Sql("INSERT INTO tbl_listadepreciosdn VALUES (1, @i, 0, 0, 18, 0, 0, 0, 1, 0)", Parametro("@i", art))
+        Conexion.FactorIGV = 10.5
+        Try
+            Using frm As New PreciosLista()
+                frm.Show()
+                Application.DoEvents()
+                Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
+                Miembro(Of TextBox)(frm, "TxtId").Text = art
+                frm.Buscar()
+                Dim grid = Miembro(Of DataGridView)(frm, "DgList")
+                grid.Rows(0).Cells(6).Value = "11.05"
+                Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
+            End Using
+        Finally
+            Conexion.FactorIGV = tasa
+        End Try
+        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
+    End Sub
+
     ' El stock a una fecha no cuenta lo que entró después.
     <Fact>
     Public Sub StockFecha_ReconstruyeElStockDeUnDiaPasado()

@@ -255,31 +255,13 @@ Public Class InventarioCatalogosTests
         Assert.Equal(0L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tbl_listadepreciosdn WHERE id_articulo=@i", Parametro("@i", falso))))
     End Sub
 
-    ' Un precio llevado a cero en la lista deja también en cero su valor sin IGV.
+    ' El valor sin IGV sigue al precio editado en la lista: un precio llevado a cero lo deja en cero, y una
+    ' tasa de IGV con decimales (10.5) lo da con esa tasa entera.
     <Fact>
-    Public Sub ListaPrecios_PrecioEnCeroDejaElValorEnCero()
-        Dim art = Articulo("LIMON EN LISTA")
+    Public Sub ListaPrecios_ElValorSinIgvSigueAlPrecioEditado()
+        Dim art = Articulo("LIMON EN LISTA"), tasa = Conexion.FactorIGV
         Sql("INSERT INTO tbl_listadepreciosdn VALUES (1, @i, 10, 11.8, 18, 0, 0, 0, 1, 0)", Parametro("@i", art))
-        Using frm As New PreciosLista()
-            frm.Show()
-            Application.DoEvents()
-            Miembro(Of ComboBox)(frm, "DtLp").SelectedValue = 1
-            Miembro(Of TextBox)(frm, "TxtId").Text = art
-            frm.Buscar()
-            Dim grid = Miembro(Of DataGridView)(frm, "DgList")
-            grid.Rows(0).Cells(6).Value = "0"
-            Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
-        End Using
-        Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
-        Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Valv FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
-    End Sub
-
-    ' Con una tasa de IGV con decimales (10.5) el valor sin IGV sale de esa tasa entera.
-    <Fact>
-    Public Sub ListaPrecios_TasaDeIgvConDecimalesDaElValorExacto()
-        Dim art = Articulo("NARANJA EN LISTA"), tasa = Conexion.FactorIGV
-        Sql("INSERT INTO tbl_listadepreciosdn VALUES (1, @i, 0, 0, 18, 0, 0, 0, 1, 0)", Parametro("@i", art))
-        Conexion.FactorIGV = 10.5
+        Dim valv = Function() Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art)))
         Try
             Using frm As New PreciosLista()
                 frm.Show()
@@ -288,13 +270,18 @@ Public Class InventarioCatalogosTests
                 Miembro(Of TextBox)(frm, "TxtId").Text = art
                 frm.Buscar()
                 Dim grid = Miembro(Of DataGridView)(frm, "DgList")
+                grid.Rows(0).Cells(6).Value = "0"
+                Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
+                Assert.Equal(0D, Convert.ToDecimal(Sql("SELECT Precio FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
+                Assert.Equal(0D, valv())
+                Conexion.FactorIGV = 10.5
                 grid.Rows(0).Cells(6).Value = "11.05"
                 Llamar(frm, "DgList_CellEndEdit", grid, New DataGridViewCellEventArgs(6, 0))
+                Assert.Equal(10D, valv())
             End Using
         Finally
             Conexion.FactorIGV = tasa
         End Try
-        Assert.Equal(10D, Convert.ToDecimal(Sql("SELECT ROUND(Valv,2) FROM tbl_listadepreciosdn WHERE id=1 AND id_articulo=@i", Parametro("@i", art))))
     End Sub
 
     ' El stock a una fecha no cuenta lo que entró después.
